@@ -1,0 +1,56 @@
+Partial Class frmDevice2012
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents chkLogOverwirte As System.Windows.Forms.CheckBox
+    Friend WithEvents pnlCalLimit As System.Windows.Forms.Panel
+    Friend WithEvents rdoCalLimitTypeDisable As System.Windows.Forms.RadioButton
+    Friend WithEvents rdoCalLimitTypeEnable As System.Windows.Forms.RadioButton
+    Friend WithEvents rdoCalLimitTypeNone As System.Windows.Forms.RadioButton
+    Friend WithEvents Label24 As System.Windows.Forms.Label
+    Friend WithEvents pnlOption2 As System.Windows.Forms.Panel
+    Friend WithEvents Label25 As System.Windows.Forms.Label
+    Friend WithEvents cmbLBmode As System.Windows.Forms.ComboBox
+    Friend WithEvents Label26 As System.Windows.Forms.Label
+    Friend WithEvents Label27 As System.Windows.Forms.Label
+    Friend WithEvents cmbHcPattern As System.Windows.Forms.ComboBox
+    Friend WithEvents Label28 As System.Windows.Forms.Label
+    Friend WithEvents cmbBattery As System.Windows.Forms.ComboBox
+    Friend WithEvents nudBacklight As System.Windows.Forms.NumericUpDown
+    Friend WithEvents Label29 As System.Windows.Forms.Label
+    Friend WithEvents chkLogaClear As System.Windows.Forms.CheckBox
+    Friend WithEvents nudBhTime As System.Windows.Forms.NumericUpDown
+    Friend WithEvents rdoL_H As System.Windows.Forms.RadioButton
+    Friend WithEvents TabPage3 As System.Windows.Forms.TabPage
+    Friend WithEvents pnlOption3 As System.Windows.Forms.Panel
+    Friend WithEvents Panel5 As System.Windows.Forms.Panel
+    Friend WithEvents rdoBumpLimitTypeDisable As System.Windows.Forms.RadioButton
+    Friend WithEvents rdoBumpLimitTypeEnable As System.Windows.Forms.RadioButton
+    Friend WithEvents rdoBumpLimitTypeNone As System.Windows.Forms.RadioButton
+    Friend WithEvents Label30 As System.Windows.Forms.Label
+    Friend WithEvents Label23 As System.Windows.Forms.Label
+    Friend WithEvents GroupBox2 As System.Windows.Forms.GroupBox
+    Friend WithEvents nudCalAfterBump As System.Windows.Forms.NumericUpDown
+    Friend WithEvents Label31 As System.Windows.Forms.Label
+    Friend WithEvents chkCalAfterBump As System.Windows.Forms.CheckBox
+    Friend WithEvents nudBumpThreshold As System.Windows.Forms.NumericUpDown
+    Friend WithEvents Label33 As System.Windows.Forms.Label
+    Friend WithEvents nudBumpTime As System.Windows.Forms.NumericUpDown
+    Friend WithEvents Label34 As System.Windows.Forms.Label
+    Friend WithEvents chkBumpFunction As System.Windows.Forms.CheckBox
+    Friend WithEvents chkBumpRemainder As System.Windows.Forms.CheckBox
+    Friend WithEvents nudBumpInterval As System.Windows.Forms.NumericUpDown
+    Friend WithEvents Label35 As System.Windows.Forms.Label
+    Friend WithEvents chkDemanZero As System.Windows.Forms.CheckBox
+    Friend WithEvents cmbDestination As System.Windows.Forms.ComboBox
+    Friend WithEvents chkBeep As System.Windows.Forms.CheckBox
+    Friend WithEvents chkPeakBar As System.Windows.Forms.CheckBox
+    Friend WithEvents chkLeakBuzzer As System.Windows.Forms.CheckBox
+    Friend WithEvents chkAutoPpm As System.Windows.Forms.CheckBox
+    Friend WithEvents Panel2 As System.Windows.Forms.Panel
+    Friend WithEvents chkStelTwa As System.Windows.Forms.CheckBox
+    Friend WithEvents chkAlarm As System.Windows.Forms.CheckBox
+    Friend WithEvents Panel3 As System.Windows.Forms.Panel
+    Friend WithEvents chkCustom As System.Windows.Forms.CheckBox
+    Friend WithEvents cmbSensor As System.Windows.Forms.ComboBox
+    Friend WithEvents lblCalChk As System.Windows.Forms.Label
+End Class

@@ -1,0 +1,4 @@
+Partial Class frmDevice
+    Inherits System.Windows.Forms.Form
+
+End Class

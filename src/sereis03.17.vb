@@ -1,0 +1,540 @@
+Imports System.Data.SqlClient
+Imports System.IO.Ports
+
+Partial Public Class sereis03
+    Inherits BaseDevice
+
+    ''' <summary>
+    ''' Reads every setting from the docked device in a fixed order, sets its clock, replaces its
+    ''' database rows and, when asked, downloads its logs. Returns 0 when it runs to the end or
+    ''' stops early after losing the device. Returns -9 when the database update fails or the thread
+    ''' is aborted, and -10 on any other exception.
+    ''' </summary>
+    Friend Overrides Function getAllParameter() As Integer
+
+        Dim blnRetryErr As Boolean = False
+        Dim strMessageTmp As String
+        Dim datetimeConnect As DateTime
+        Dim intRet As Integer
+        Dim datetimeWrite As DateTime
+        Dim IDTmp As Integer
+        Dim strSql As String
+        Dim spantmp As TimeSpan
+        Dim datetime2 As DateTime
+
+        Try
+            IDTmp = StationIDRead()
+            If IDTmp <> 0 Then
+                ' Every read below follows this pattern. A nonzero result only marks the run as
+                ' failed, and reading goes on with the next item. The run stops only when the
+                ' follow-up connection check itself fails or reports "NOTUSED". Leaving there
+                ' returns 0, writes nothing to the database and leaves the cradle status
+                ' unchanged.
+                blnRetryErr = True
+                IDTmp = Cradle.DeviceConnectionConfirmRead
+                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                    Exit Function
+                End If
+            End If
+            IDTmp = UserIDRead()
+            If IDTmp <> 0 Then
+                blnRetryErr = True
+                IDTmp = Cradle.DeviceConnectionConfirmRead
+                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                    Exit Function
+                End If
+            End If
+            IDTmp = AllGasDataRead()
+            If IDTmp <> 0 Then
+                blnRetryErr = True
+                IDTmp = Cradle.DeviceConnectionConfirmRead
+                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                    Exit Function
+                End If
+            End If
+            ' This runs even when AllGasDataRead returned nonzero, so it uses whatever
+            ' AllGasData.Read holds at that point.
+            For intRet = 0 To Me.SensorCount - 1
+                If AllGasData.Read.GasName(intRet) <> "" Then
+                    ' Each label is the gas name followed by its unit in brackets, e.g. "CO" and
+                    ' "ppm" give "CO(ppm)". A slot with no gas name gets an empty label so older
+                    ' text is not kept.
+                    Me.Sensor(intRet) = AllGasData.Read.GasName(intRet) & "(" & AllGasData.Read.Unit(intRet) & ")"
+                Else
+                    Me.Sensor(intRet) = ""
+                End If
+            Next
+            IDTmp = RomNumberRead()
+            If IDTmp <> 0 Then
+                blnRetryErr = True
+                IDTmp = Cradle.DeviceConnectionConfirmRead
+                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                    Exit Function
+                End If
+            End If
+            IDTmp = SUMValueRead()
+            If IDTmp <> 0 Then
+                blnRetryErr = True
+                IDTmp = Cradle.DeviceConnectionConfirmRead
+                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                    Exit Function
+                End If
+            End If
+            IDTmp = ADValueRead()
+            If IDTmp <> 0 Then
+                blnRetryErr = True
+                IDTmp = Cradle.DeviceConnectionConfirmRead
+                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                    Exit Function
+                End If
+            End If
+            ' Channel 0 of the values from ADValueRead becomes BaseFlow, so this line has to stay
+            ' after that read.
+            BaseFlow = ADValue.Read.Ch(0)
+            IDTmp = AlarmPatternRead()
+            If IDTmp <> 0 Then
+                blnRetryErr = True
+                IDTmp = Cradle.DeviceConnectionConfirmRead
+                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                    Exit Function
+                End If
+            End If
+            IDTmp = AlarmPattern2ndRead()
+            If IDTmp <> 0 Then
+                blnRetryErr = True
+                IDTmp = Cradle.DeviceConnectionConfirmRead
+                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                    Exit Function
+                End If
+            End If
+
+            IDTmp = AutoStopTimeRead()
+            If IDTmp <> 0 Then
+                blnRetryErr = True
+                IDTmp = Cradle.DeviceConnectionConfirmRead
+                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                    Exit Function
+                End If
+            End If
+            IDTmp = AutoResetRead()
+            If IDTmp <> 0 Then
+                blnRetryErr = True
+                IDTmp = Cradle.DeviceConnectionConfirmRead
+                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                    Exit Function
+                End If
+            End If
+            IDTmp = CalibrationIntervalRead()
+            If IDTmp <> 0 Then
+                blnRetryErr = True
+                IDTmp = Cradle.DeviceConnectionConfirmRead
+                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                    Exit Function
+                End If
+            End If
+            IDTmp = CalibrationReminderRead()
+            If IDTmp <> 0 Then
+                blnRetryErr = True
+                IDTmp = Cradle.DeviceConnectionConfirmRead
+                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                    Exit Function
+                End If
+            End If
+            IDTmp = CalibrationPeriodCheckMethodRead()
+            If IDTmp <> 0 Then
+                blnRetryErr = True
+                IDTmp = Cradle.DeviceConnectionConfirmRead
+                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                    Exit Function
+                End If
+            End If
+            IDTmp = IntervalTrendCycleRead()
+            If IDTmp <> 0 Then
+                blnRetryErr = True
+                IDTmp = Cradle.DeviceConnectionConfirmRead
+                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                    Exit Function
+                End If
+            End If
+            IDTmp = ConfirmationBeepRead()
+            If IDTmp <> 0 Then
+                blnRetryErr = True
+                IDTmp = Cradle.DeviceConnectionConfirmRead
+                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                    Exit Function
+                End If
+            End If
+            IDTmp = DataLogOverwriteOnOffRead()
+            If IDTmp <> 0 Then
+                blnRetryErr = True
+                IDTmp = Cradle.DeviceConnectionConfirmRead
+                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                    Exit Function
+                End If
+            End If
+            IDTmp = LCDBacklightTimeRead()
+            If IDTmp <> 0 Then
+                blnRetryErr = True
+                IDTmp = Cradle.DeviceConnectionConfirmRead
+                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                    Exit Function
+                End If
+            End If
+            ' Only the OX-03 model does this read. Other models skip it without touching
+            ' blnRetryErr.
+            If Model = "OX-03" Then
+                IDTmp = OxyAlarmTypeRead()
+                If IDTmp <> 0 Then
+                    blnRetryErr = True
+                    IDTmp = Cradle.DeviceConnectionConfirmRead
+                    If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                        Exit Function
+                    End If
+                End If
+            End If
+            IDTmp = DemandZeroSpanFCDispRead()
+            If IDTmp <> 0 Then
+                blnRetryErr = True
+                IDTmp = Cradle.DeviceConnectionConfirmRead
+                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                    Exit Function
+                End If
+            End If
+
+            IDTmp = AutoZeroRead()
+            If IDTmp <> 0 Then
+                blnRetryErr = True
+                IDTmp = Cradle.DeviceConnectionConfirmRead
+                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                    Exit Function
+                End If
+            End If
+
+            IDTmp = PasswordSetRead()
+            If IDTmp <> 0 Then
+                blnRetryErr = True
+                IDTmp = Cradle.DeviceConnectionConfirmRead
+                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                    Exit Function
+                End If
+            End If
+
+            IDTmp = PasswordProtectionRead()
+            If IDTmp <> 0 Then
+                blnRetryErr = True
+                IDTmp = Cradle.DeviceConnectionConfirmRead
+                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                    Exit Function
+                End If
+            End If
+            IDTmp = LanguageRead()
+            If IDTmp <> 0 Then
+                blnRetryErr = True
+                IDTmp = Cradle.DeviceConnectionConfirmRead
+                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                    Exit Function
+                End If
+            End If
+
+            IDTmp = SPENoRead()
+            If IDTmp <> 0 Then
+                blnRetryErr = True
+                IDTmp = Cradle.DeviceConnectionConfirmRead
+                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                    Exit Function
+                End If
+            End If
+
+            IDTmp = BumpCondRead()
+            If IDTmp <> 0 Then
+                blnRetryErr = True
+                IDTmp = Cradle.DeviceConnectionConfirmRead
+                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                    Exit Function
+                End If
+            End If
+
+            IDTmp = BumpReminderRead()
+            If IDTmp <> 0 Then
+                blnRetryErr = True
+                IDTmp = Cradle.DeviceConnectionConfirmRead
+                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                    Exit Function
+                End If
+            End If
+
+            IDTmp = BumpIntervalRead()
+            If IDTmp <> 0 Then
+                blnRetryErr = True
+                IDTmp = Cradle.DeviceConnectionConfirmRead
+                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                    Exit Function
+                End If
+            End If
+
+            IDTmp = BumpPeriodCheckMethodRead()
+            If IDTmp <> 0 Then
+                blnRetryErr = True
+                IDTmp = Cradle.DeviceConnectionConfirmRead
+                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                    Exit Function
+                End If
+            End If
+
+            IDTmp = BumpFuncRead()
+            If IDTmp <> 0 Then
+                blnRetryErr = True
+                IDTmp = Cradle.DeviceConnectionConfirmRead
+                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                    Exit Function
+                End If
+            End If
+
+            IDTmp = BuzzerSelectionRead()
+            If IDTmp <> 0 Then
+                blnRetryErr = True
+                IDTmp = Cradle.DeviceConnectionConfirmRead
+                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                    Exit Function
+                End If
+            End If
+
+            IDTmp = SpanAllowDispRead()
+            If IDTmp <> 0 Then
+                blnRetryErr = True
+                IDTmp = Cradle.DeviceConnectionConfirmRead
+                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                    Exit Function
+                End If
+            End If
+
+            IDTmp = AfterFailRead()
+            If IDTmp <> 0 Then
+                blnRetryErr = True
+                IDTmp = Cradle.DeviceConnectionConfirmRead
+                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                    Exit Function
+                End If
+            End If
+
+            IDTmp = StartDateRead()
+            If IDTmp <> 0 Then
+                blnRetryErr = True
+                IDTmp = Cradle.DeviceConnectionConfirmRead
+                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                    Exit Function
+                End If
+            End If
+            ' Only HS-03 and CO-03 read the TWA amount.
+            If Model = "HS-03" Or Model = "CO-03" Then
+                IDTmp = TWAisAmountRead()
+                If IDTmp <> 0 Then
+                    blnRetryErr = True
+                    IDTmp = Cradle.DeviceConnectionConfirmRead
+                    If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                        Exit Function
+                    End If
+                End If
+            End If
+            IDTmp = AutoWakeUPRead() 'Add for logger
+            If IDTmp <> 0 Then
+                blnRetryErr = True
+                IDTmp = Cradle.DeviceConnectionConfirmRead
+                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                    Exit Function
+                End If
+            End If
+            IDTmp = Me.AutoWakeUpTimeRead() 'Add for logger
+            If IDTmp <> 0 Then
+                blnRetryErr = True
+                IDTmp = Cradle.DeviceConnectionConfirmRead
+                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                    Exit Function
+                End If
+            End If
+            IDTmp = AutoCalTimeRead() 'Add for logger
+            If IDTmp <> 0 Then
+                blnRetryErr = True
+                IDTmp = Cradle.DeviceConnectionConfirmRead
+                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                    Exit Function
+                End If
+            End If
+            ' The device clock is read here, before DateTimeWrite further down overwrites it with
+            ' the PC time. The value read is therefore the device's own clock, not the time just
+            ' written.
+            IDTmp = DateTimeRead()
+            If IDTmp <> 0 Then
+                blnRetryErr = True
+                IDTmp = Cradle.DeviceConnectionConfirmRead
+                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                    Exit Function
+                End If
+            End If
+            ' Taken right after the device clock is read. It later stamps the device log entry
+            ' instead of the time of the database write.
+            datetimeConnect = Now
+            IDTmp = FirstAlarmRead()
+            If IDTmp <> 0 Then
+                blnRetryErr = True
+                IDTmp = Cradle.DeviceConnectionConfirmRead
+                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                    Exit Function
+                End If
+            End If
+            IDTmp = SecondAlarmRead()
+            If IDTmp <> 0 Then
+                blnRetryErr = True
+                IDTmp = Cradle.DeviceConnectionConfirmRead
+                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                    Exit Function
+                End If
+            End If
+            IDTmp = STELAlarmRead()
+            If IDTmp <> 0 Then
+                blnRetryErr = True
+                IDTmp = Cradle.DeviceConnectionConfirmRead
+                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                    Exit Function
+                End If
+            End If
+            IDTmp = TWAAlarmRead()
+            If IDTmp <> 0 Then
+                blnRetryErr = True
+                IDTmp = Cradle.DeviceConnectionConfirmRead
+                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                    Exit Function
+                End If
+            End If
+
+            IDTmp = AutoCALDensityRead()
+            If IDTmp <> 0 Then
+                blnRetryErr = True
+                IDTmp = Cradle.DeviceConnectionConfirmRead
+                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                    Exit Function
+                End If
+            End If
+            IDTmp = LastCalibrationRead()
+            If IDTmp <> 0 Then
+                blnRetryErr = True
+                IDTmp = Cradle.DeviceConnectionConfirmRead
+                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                    Exit Function
+                End If
+            End If
+            IDTmp = LastBumpRead()
+            If IDTmp <> 0 Then
+                blnRetryErr = True
+                IDTmp = Cradle.DeviceConnectionConfirmRead
+                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                    Exit Function
+                End If
+            End If
+            IDTmp = SerialNumberRead()
+            If IDTmp <> 0 Then
+                blnRetryErr = True
+                IDTmp = Cradle.DeviceConnectionConfirmRead
+                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                    Exit Function
+                End If
+            End If
+            ' A serial number that differs from SerialNo marks the run as failed but does not stop
+            ' it. The clock is still set and the database rows for ID are still replaced.
+            If SerialNo <> SerialNumber.Read Then blnRetryErr = True
+            ' The clock is written only after every read, including DateTimeRead, has finished.
+            datetimeWrite = Now
+            IDTmp = Me.DateTimeWrite(datetimeWrite)
+            If IDTmp <> 0 Then
+                blnRetryErr = True
+                IDTmp = Cradle.DeviceConnectionConfirmRead
+                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                    Exit Function
+                End If
+            End If
+
+            Dim clsDB As General.OleDbCon = Nothing
+            Try
+                clsDB = New General.OleDbCon(g_Setting.DataLocation, "<db-password>", 1000, 10)
+                ' The three deletes and the device log insert share one transaction. Any exception
+                ' before CommitTrans rolls all of them back, so the old rows for ID remain.
+                ' Messages already written to the log list stay.
+                clsDB.BeginTrans()
+                ' A ThreadAbortException inside this block is caught with no action. The runtime
+                ' raises it again at the end of that catch, so the Finally below still disconnects
+                ' and the outer handler returns -9.
+                Try
+                    strSql = "DELETE"
+                    strSql = strSql & " FROM IDS"
+                    strSql = strSql & " WHERE ID = " & CStr(ID)
+                    clsDB.ExecuteSql(strSql)
+                    strSql = "DELETE"
+                    strSql = strSql & " FROM SETUP2012"
+                    strSql = strSql & " WHERE ID = " & CStr(ID)
+                    clsDB.ExecuteSql(strSql)
+                    strSql = "DELETE"
+                    strSql = strSql & " FROM FACTORY2012"
+                    strSql = strSql & " WHERE ID = " & CStr(ID)
+                    clsDB.ExecuteSql(strSql)
+                    InsertDeviceLog(0, ID, clsDB, datetimeConnect)
+                    If blnRetryErr Then
+                        ' The failure status and Message598 are set before commit. Message100
+                        ' below is still logged as well, so a failed run writes both messages.
+                        Cradle.CradleStatus = BaseCradle.EnumStatus.STS_FAILURE
+                        strMessageTmp = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message598"), Trim(SerialNo), "", "")
+                        g_MainForm.WriteLogList(1, strMessageTmp)
+                    End If
+                    strMessageTmp = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message100"), Trim(SerialNo), "", "")
+                    g_MainForm.WriteLogList(1, strMessageTmp)
+                    clsDB.CommitTrans()
+                Catch eAbort As Threading.ThreadAbortException
+                Catch ex As Exception
+                    g_AppLog.WriteLine(General.AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
+                    clsDB.RollbackTrans()
+                    strMessageTmp = g_ClsAppMessage.GetMessage("Message568")
+                    g_MainForm.WriteLogList(1, strMessageTmp)
+                    ' The Finally below still disconnects before this value is returned, and the
+                    ' log download is skipped.
+                    Return -9
+                End Try
+            Finally
+                ' Runs on every path out of the database block, including the -9 return and an
+                ' abort, so the connection is always released.
+                If Not (clsDB Is Nothing) Then
+                    clsDB.Disconnect()
+                    clsDB = Nothing
+                End If
+            End Try
+
+            ' The log download runs only when intTmp is 1, and only after the database changes are
+            ' committed. Its return value in IDTmp does not change this function's result.
+            If intTmp = 1 Then
+                datetimeTmp = Now
+                g_AppLog.WriteLine(General.AppLog.EnumLogMode.DEBUG, "S " & CStr(Now))
+                IDTmp = DownloadLogs()
+                datetime2 = Now
+                spantmp = datetime2.Subtract(datetimeTmp)
+                g_AppLog.WriteLine(General.AppLog.EnumLogMode.DEBUG, "E " & CStr(Now))
+                ' Only the minute and second parts are printed. A 75 second download prints
+                ' "01:15", and one of 1 h 2 min 5 s prints "02:05".
+                g_AppLog.WriteLine(General.AppLog.EnumLogMode.DEBUG, "Download DM->PC (" & Trim(SerialNo) & ") " & Format(spantmp.Minutes, "00") & ":" & Format(spantmp.Seconds, "00"))
+            End If
+
+        Catch eAbort As Threading.ThreadAbortException
+            ' Reached by an abort anywhere in the routine, including one raised again from the
+            ' inner database handler.
+            strMessageTmp = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message571"), g_ClsAppMessage.GetMessage("String171"), "", "")
+            g_MainForm.WriteLogList(1, strMessageTmp)
+            Return -9
+        Catch ex As Exception
+            ' Exceptions from opening the connection or starting the transaction land here rather
+            ' than on the -9 path, as do any from DownloadLogs.
+            g_AppLog.WriteLine(General.AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
+            strMessageTmp = g_ClsAppMessage.GetMessage("Message000")
+            g_MainForm.WriteLogList(1, strMessageTmp)
+            Return -10
+        End Try
+
+    End Function
+
+End Class
