@@ -11,7 +11,7 @@ Partial Public Class GX2009
     ''' send error code if the send fails, or -9 on any exception. A null user or a reply shorter
     ''' than 26 characters raises an exception and so returns -9.
     ''' </summary>
-    Public Function UserIDWrite(ByVal user As String) As Integer
+    Public Overloads Function UserIDWrite(ByVal user As String) As Integer
         Try
 
             m_CommTimeOut = g_Setting.TimeOutA

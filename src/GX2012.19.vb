@@ -1,6 +1,8 @@
 Option Strict Off
 Option Explicit On
 
+Imports DockingE2.General
+
 Partial Public Class GX2012
 	Inherits BaseDevice
 	

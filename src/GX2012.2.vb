@@ -9,7 +9,7 @@ Partial Public Class GX2012
     ''' current argument is not used. Returns 0, the nonzero code from MakeCmdStrAndSendCmdStr, or
     ''' -9 on any exception, which is also logged.
     ''' </summary>
-    Public Function StationIDRead(ByVal current As Boolean) As Integer
+    Public Overloads Function StationIDRead(ByVal current As Boolean) As Integer
         Try
             m_CommTimeOut = g_Setting.TimeOutA
 

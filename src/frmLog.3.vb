@@ -5,7 +5,9 @@ Imports DockingE2.General
 Partial Public Class frmLog
     Inherits System.Windows.Forms.Form
 
+#If False Then ' duplicate of frmLog.vb's LVM_HISTORY_ID_COL, left out of the build
     Private Const LVM_HISTORY_ID_COL As Int32 = 11
+#End If
 
     Private Sub RefreshHistoryTree()
         Dim dbcon As OleDbCon = Nothing

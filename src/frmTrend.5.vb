@@ -7,6 +7,7 @@ Imports System.Drawing.Printing
 Partial Public Class frmTrend
     Inherits System.Windows.Forms.Form
 
+#If False Then ' duplicate of the gdi32 declarations in frmTrend.vb, left out of the build
     <System.Runtime.InteropServices.DllImport("gdi32.dll", EntryPoint:="Rectangle")> _
     Private Shared Function Rectangle(ByVal hdc As IntPtr, ByVal ulCornerX As Integer, ByVal ulCornerY As Integer, ByVal lrCornerX As Integer, ByVal lrCornerY As Integer) As Boolean
     End Function
@@ -22,6 +23,7 @@ Partial Public Class frmTrend
     <System.Runtime.InteropServices.DllImport("gdi32.dll", EntryPoint:="SelectObject")> _
     Private Shared Function SelectObject(ByVal hdc As IntPtr, ByVal hgdiObject As Integer) As Integer
     End Function
+#End If
 
     Private Sub picLogGraph_MouseMove(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picLogGraph.MouseMove
         Try

@@ -8,7 +8,9 @@ Imports System.Drawing.Printing
 Partial Public Class frmTrend
     Inherits System.Windows.Forms.Form
 
+#If False Then ' duplicate of the gdi32 declarations in frmTrend.vb, left out of the build
     Private Declare Function Rectangle Lib "gdi32.dll" (ByVal hdc As IntPtr, ByVal ulCornerX As Int32, ByVal ulCornerY As Int32, ByVal lrCornerX As Int32, ByVal lrCornerY As Int32) As Boolean
+#End If
 
 
     ''' <summary>

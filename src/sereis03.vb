@@ -40,6 +40,7 @@ Partial Public Class sereis03
 
     Private m_PumpOffDisplay As Short
 
+#If False Then ' duplicate of sereis03.19.vb (the fuller copy), left out of the build
     Class GasIntervalBaseInfoType
         Public Rec_TryID As Long
         'Head area
@@ -67,6 +68,7 @@ Partial Public Class sereis03
         Public EventDetailCode As Long
 
     End Class
+#End If
 
     Private GasBase As GasIntervalBaseInfoType 'TumamiBinary
     Private tmpGasBase As GasIntervalBaseInfoType 'TumamiBinary
@@ -83,6 +85,7 @@ Partial Public Class sereis03
     Private mUnitEventCount As Long
     Private mEventCount As Long
     'Wizard Trend
+#If False Then ' duplicate of sereis03.19.vb (the fuller copy), left out of the build
     Structure GasAlarmValuesType
         Dim Val As Single
         Dim StatusAlarm As Integer
@@ -99,6 +102,7 @@ Partial Public Class sereis03
         Public StatusAlarm As Integer
         Public over As Integer
     End Class
+#End If
 
     Private GasDatas(1024) As GasAlarmValuesType
     Private mDataCount As Long

@@ -1,0 +1,2 @@
+Public Class ConvertUnit
+End Class

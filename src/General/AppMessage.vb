@@ -1,0 +1,7 @@
+Namespace General
+
+    Public Class AppMessage
+
+    End Class
+
+End Namespace

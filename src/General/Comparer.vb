@@ -1,0 +1,7 @@
+Namespace General
+
+    Public Class Comparer
+
+    End Class
+
+End Namespace

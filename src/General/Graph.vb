@@ -1,0 +1,7 @@
+Namespace General
+
+    Public Class Graph
+
+    End Class
+
+End Namespace

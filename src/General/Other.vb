@@ -1,0 +1,7 @@
+Namespace General
+
+    Public Class Other
+
+    End Class
+
+End Namespace

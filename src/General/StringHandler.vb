@@ -1,0 +1,7 @@
+Namespace General
+
+    Public Class StringHandler
+
+    End Class
+
+End Namespace

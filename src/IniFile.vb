@@ -1,0 +1,2 @@
+Public Class IniFile
+End Class

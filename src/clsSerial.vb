@@ -1,0 +1,2 @@
+Public Class clsSerial
+End Class
