@@ -18,6 +18,8 @@ Public MustInherit Class BaseCradle
         BLINK_GREEN = 4
         RED = 5
         BLINK_RED = 6
+        ' The blinking orange the station sets while a detector is expected (RK,W,p,2).
+        SOFT_ORG = BLINK_ORANGE
     End Enum
 
     Public Enum EnumLEDPosition
@@ -36,6 +38,8 @@ Public MustInherit Class BaseCradle
     Public Enum EnumErrString
         DuplicateSerialNo = -1
         Standby = 0
+        NoError = Standby
+        NoDSU = 1
     End Enum
     Public Enum EnumStatus
         ''' <summary>

@@ -178,6 +178,32 @@ Public MustInherit Class BaseDevice
         BatteryFail = 16    '16. 亜鉛剤寿命
         GoOff = 17    '17. 電源停止中
         Busy = 18    '18. BUSY
+        ' The members below are only compared (frmMain.4/.12/.14); each has its own value so that
+        ' no Case of those Select blocks hides another. Available is the idle state and
+        ' COMM_ERROR the communication error, so both reuse those values.
+        Available = Standby
+        COMM_ERROR = CommunicationError
+        BattLowAndBump = 19
+        BattLowAndCal = 20
+        BattLowAndFirstCal = 21
+        CalibrationFailed = 22
+        CradleBusy = 23
+        DeviceChanged = 24
+        DeviceError = 25
+        DeviceExpire = 26
+        DeviceResetFailed = 27
+        ExtendOperation = 28
+        FalseAlarm = 29
+        FirstCal = 30
+        GasApplyTimerExpiredSingle = 31
+        LowMemory = 32
+        MultipleSensor = 33
+        NO_POWER = 34
+        NoSensor = 35
+        ReadLogs = 36
+        Stabilization = 37
+        SwitchMode = 38
+        UnknownDevice = 39
     End Enum
 
 

@@ -369,7 +369,7 @@ re:
                     m_FullScale.Read.Data(i - 1) = -101
                     m_digit.Read.Data(i - 1) = -101
                     m_unit.Read.Data(i - 1) = CStr(0)
-                    m_SensorType.Read.Type(i - 1) = SensorType.NoDefine
+                    m_SensorType.Read.Type(i - 1) = EnumSensorType.NoDefine
                 Else
                     ' The decimal-point position comes from the digit field. It must be set before
                     ' FullScale and Digit below, because both are converted with it.
@@ -392,9 +392,9 @@ re:
                     Select Case (i - 1)
                         ' Only slots 0 and 1 get a type. Any further slot keeps its previous type.
                         Case 0
-                            m_SensorType.Read.Type(i - 1) = SensorType.AssistSensor
+                            m_SensorType.Read.Type(i - 1) = EnumSensorType.AssistSensor
                         Case 1
-                            m_SensorType.Read.Type(i - 1) = SensorType.Sensor
+                            m_SensorType.Read.Type(i - 1) = EnumSensorType.Sensor
                     End Select
                     '-------------------------------------------------------------------
 
@@ -460,7 +460,7 @@ re:
                     m_FullScale.Read.Data(i - 1) = -101
                     m_digit.Read.Data(i - 1) = -101
                     m_unit.Read.Data(i - 1) = CStr(0)
-                    m_SensorType.Read.Type(i - 1) = SensorType.NoDefine
+                    m_SensorType.Read.Type(i - 1) = EnumSensorType.NoDefine
                 Else
                     m_Point.Read.Point(i - 1) = g_ClsOther.CheckPointPos(Mid(recv, 1 + 4 + 5, 5))
                     m_AllGasData.Read.GasName(i - 1) = Mid(recv, 1, 3).Trim()             'm_name
@@ -477,9 +477,9 @@ re:
                     '-------------------------------------------------------------------
                     Select Case (i - 1)
                         Case 0
-                            m_SensorType.Read.Type(i - 1) = SensorType.AssistSensor
+                            m_SensorType.Read.Type(i - 1) = EnumSensorType.AssistSensor
                         Case 1
-                            m_SensorType.Read.Type(i - 1) = SensorType.Sensor
+                            m_SensorType.Read.Type(i - 1) = EnumSensorType.Sensor
                     End Select
                     '-------------------------------------------------------------------
 

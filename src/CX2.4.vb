@@ -33,18 +33,18 @@ Partial Public Class CX2
         Dim UserID As String = "" 'mlog
         Dim StationID As String = "" 'mlog
         Dim NewEquip As Boolean
-        Dim result(CX2.SensorCmdCount - 1) As String
-        Dim FullScaleList(CX2.SensorCmdCount - 1) As Single
-        Dim DigitList(CX2.SensorCmdCount - 1) As Single
+        Dim result(SensorCmdCount - 1) As String
+        Dim FullScaleList(SensorCmdCount - 1) As Single
+        Dim DigitList(SensorCmdCount - 1) As Single
         Dim Dcount As Integer = 0
         Dim curID As String = "0"
         Dim pos As Integer
-        Dim TrendList(CX2.SensorCmdCount - 1) As Single  'get the average data based on 5sec log file
+        Dim TrendList(SensorCmdCount - 1) As Single  'get the average data based on 5sec log file
         Dim CurTrendList As Single 'get the current average data based on 5sec log file
-        Dim TrendMin(CX2.SensorCmdCount - 1) As Single  'get the average data based on 5sec log file
-        Dim TrendMax(CX2.SensorCmdCount - 1) As Single  'get the average data based on 5sec log file
-        Dim TrendMinDate(CX2.SensorCmdCount - 1) As Date  'get the average data based on 5sec log file
-        Dim TrendMaxDate(CX2.SensorCmdCount - 1) As Date  'get the average data based on 5sec log file
+        Dim TrendMin(SensorCmdCount - 1) As Single  'get the average data based on 5sec log file
+        Dim TrendMax(SensorCmdCount - 1) As Single  'get the average data based on 5sec log file
+        Dim TrendMinDate(SensorCmdCount - 1) As Date  'get the average data based on 5sec log file
+        Dim TrendMaxDate(SensorCmdCount - 1) As Date  'get the average data based on 5sec log file
         Dim logMsg As String = ""
         Dim GasValueUnits(m_SensorDataCount - 1) As Single ' get the average gas value based on 5sec log file
         Dim n As Integer = 1 'event number for every interval

@@ -1,3 +1,4 @@
+Imports DockingE2.General
 Imports System.Data.OleDb
 
 Imports DockingE2.ClsIntervalTrendData

@@ -1,3 +1,4 @@
+Imports DockingE2.General
 Partial Public Class CX2
     Inherits BaseDevice
 

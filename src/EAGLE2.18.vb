@@ -170,9 +170,9 @@ Partial Public Class EAGLE2
             FileOpen(fnum, fpath, OpenMode.Binary, OpenAccess.Read)
             bData = getFlashDump(fnum, CalibrationSectorEp, 2)
             If bData(0) = 255 And bData(1) = 255 Then
-                m_sp = CalibrationSectorSp()
+                m_sp = CalibrationSectorSp
             Else
-                m_sp = CalibrationSectorEp()
+                m_sp = CalibrationSectorEp
             End If
 
             ClearHeaderBuffer()
@@ -180,7 +180,7 @@ Partial Public Class EAGLE2
 
             ' Scans from the start sector to the end of the end sector, one LG_CALIBRATION_SZ page
             ' at a time.
-            For iaddr = CalibrationSectorSp() To CalibrationSectorEp() + CalibrationSectorSz() - 1 Step LG_CALIBRATION_SZ
+            For iaddr = CalibrationSectorSp To CalibrationSectorEp + CalibrationSectorSz - 1 Step LG_CALIBRATION_SZ
                 bData = getFlashDump(fnum, iaddr, LG_CALIBRATION_SZ)
                 If bData(0) = 238 And bData(1) = 238 Then ' page start
                     m_lastCalpage = iaddr

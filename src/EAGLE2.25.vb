@@ -1,6 +1,155 @@
+Option Strict Off
+Option Explicit On
+
 Partial Public Class EAGLE2
 
+#Region "Database"
+    ''' <summary>
+    ''' Writes one 'Bump Test' Log_Head row (Types 10) for this detector if none is found, then
+    ''' one bump row per buffered test linked to it by RelNo. The buffers are filled by
+    ''' setHistBuffer and setBumpBuffer; a date already stored for the header is skipped.
+    ''' </summary>
     Friend Overrides Sub InsertBumpHist(ByVal logOleDB As General.OleDbCon, ByVal cradle As String, ByVal calDatePc As DateTime)
+        Dim sSql As String
+        Dim i As Integer
+        Dim nRelNo As Long
+        Dim nChildRelNo As Long
+
+        nRelNo = CheckDuplicate(logOleDB, mdlCalibrationStation.HeaderTypeEnums.enumHeadBumpTest)
+
+        If nRelNo < 0 Then
+            Dim vntValue As Object
+            sSql = "SELECT MAX(SEQNO)+1"
+            sSql = sSql & " FROM Log_Head"
+            vntValue = logOleDB.SelectSqlScalar(sSql)
+            If vntValue Is System.DBNull.Value Then
+                nRelNo = 1 'the first record
+            Else
+                nRelNo = CLng(vntValue)
+            End If
+            sSql = "Insert Into Log_Head(SeqNo,[Names],Dates,[Last],UserID,StationID,SerialNo,Types,Model,RomNum,[Interval],Sampling,FolderID,Dcount,LunchBreak,LEL_lo,LEL_hi,ppm_lo,ppm_hi,vol_lo,vol_hi,"
+            For i = 1 To 6
+                sSql = sSql & "Gas" & i & "Name,Gas" & i & "Full,Gas" & i & "Desit,Gas" & i & "Enable,Gas" & i & "Point,Gas" & i & "Unit,"
+                sSql = sSql & "Gas" & i & "Max,Gas" & i & "Avr,Gas" & i & "Min,Gas" & i & "MaxDate,Gas" & i & "MinDate,Gas" & i & "Warning,Gas" & i & "Alarm,Gas" & i & "Stel,Gas" & i & "Twa,Gas" & i & "Ratio,"
+                sSql = sSql & "Gas" & i & "_IRHiFs, Gas" & i & "_IRHiChg, Gas" & i & "_IRHiPnt, Gas" & i & "_IRHiUnit"
+                sSql = sSql & IIf(i = 6, "", ",")
+            Next i
+            sSql = sSql & ") Values ("
+            sSql = sSql & nRelNo & ","
+            sSql = sSql & "'Bump Test',"
+            sSql = sSql & "#" & Format(GasBase.Dates, mdlCalibrationStation.LocaleDateFormat) & "#,"
+            sSql = sSql & "#" & Format(GasBase.Last, mdlCalibrationStation.LocaleDateFormat) & "#,"
+            sSql = sSql & "'" & g_ClsOther.ChkNullsQuotes(GasBase.UserID, 16) & "',"
+            sSql = sSql & "'" & g_ClsOther.ChkNullsQuotes(GasBase.StationID, 16) & "',"
+            sSql = sSql & "'" & Replace(g_ClsOther.ChkNulls(GasBase.SerialNo, 20), "'", "''") & "',"
+            sSql = sSql & mdlCalibrationStation.HeaderTypeEnums.enumHeadBumpTest & ","
+            sSql = sSql & "'" & Replace(Model, "'", "''") & "',"
+            sSql = sSql & RomNumber.Read & ","
+            sSql = sSql & GasBase.Interval & ","
+            sSql = sSql & GasBase.Sampling & ","
+            sSql = sSql & "'-----',"
+            sSql = sSql & GasBase.Dcount & ","
+            sSql = sSql & GasBase.LunchBreak & ","
+            sSql = sSql & GasBase.LEL_lo & ","
+            sSql = sSql & GasBase.LEL_hi & ","
+            sSql = sSql & GasBase.ppm_lo & ","
+            sSql = sSql & GasBase.ppm_hi & ","
+            sSql = sSql & GasBase.vol_lo & ","
+            sSql = sSql & GasBase.vol_hi & ","
+
+            ' Six gas groups, as in the calibration history header.
+            For i = 0 To 5
+                sSql = sSql & "'" & Replace(IIf(Len(GasLists(i).Names) > 0, GasLists(i).Names, " "), "'", "''") & "',"
+                sSql = sSql & GasLists(i).FullScale & ","
+                sSql = sSql & GasLists(i).Digit & ","
+                sSql = sSql & IIf(GasLists(i).Enabled, "True", "False") & ","
+                sSql = sSql & GasLists(i).Points & ",'"
+                sSql = sSql & Replace(IIf(Len(GasLists(i).Units) > 0, GasLists(i).Units, " "), "'", "''") & "',"
+                sSql = sSql & GasLists(i).Max & ","
+                sSql = sSql & GasLists(i).Avr & ","
+                sSql = sSql & GasLists(i).Min & ","
+                sSql = sSql & "#" & Format(GasLists(i).MaxDate, mdlCalibrationStation.LocaleDateFormat) & "#,"
+                sSql = sSql & "#" & Format(GasLists(i).MinDate, mdlCalibrationStation.LocaleDateFormat) & "#,"
+                sSql = sSql & GasLists(i).Warning & ","
+                sSql = sSql & GasLists(i).Alarm & ","
+                sSql = sSql & GasLists(i).Stel & ","
+                sSql = sSql & GasLists(i).Twa & ","
+                sSql = sSql & GasLists(i).Ratio & ","
+                sSql = sSql & GasLists(i).IR_Hi_FullScale & ","
+                sSql = sSql & GasLists(i).IR_Hi_Chg & ","
+                sSql = sSql & GasLists(i).IR_Hi_Point & ",'"
+                sSql = sSql & Replace(GasLists(i).IR_Hi_Unit, "'", "''") & "'"
+                sSql = sSql & IIf(i = 5, ");", ",")
+            Next i
+            logOleDB.ExecuteSql(sSql)
+        End If
+
+        Dim vntChildValue As Object
+        For i = 0 To mCount - 1
+
+            sSql = "SELECT count(*)"
+            sSql = sSql & " FROM bump"
+            sSql = sSql & " Where RelNo=" & nRelNo
+            sSql = sSql & " And Dates=#" & Format(mDates(i), mdlCalibrationStation.LocaleDateFormat) & "#"
+
+            vntChildValue = logOleDB.SelectSqlScalar(sSql)
+
+            If vntChildValue = 0 Then
+
+                sSql = "SELECT MAX(SEQNO)+1"
+                sSql = sSql & " FROM bump"
+                vntChildValue = logOleDB.SelectSqlScalar(sSql)
+                If vntChildValue Is System.DBNull.Value Then
+                    nChildRelNo = 1 'the first record
+                Else
+                    nChildRelNo = CLng(vntChildValue)
+                End If
+                sSql = "Insert Into bump (SeqNo,RelNo,UserID,StationID,SerialNo,WriteDates,Dates,LunchBreak, cradle, Date_Pc, process_err,"
+                For j As Integer = 1 To 6
+                    sSql = sSql & "Gas" & j & "Name,Gas" & j & "Full,Gas" & j & "Desit,Gas" & j & "Point,Gas" & j & "Unit,Gas" & j & "Ratio,Gas" & j & "Enable,Gas" & j & "Before,Gas" & j & "After,Gas" & j & "Judge,"
+                    sSql = sSql & "Gas" & j & "_IRHiFs, Gas" & j & "_IRHiChg, Gas" & j & "_IRHiPnt, Gas" & j & "_IRHiUnit"
+                    sSql = sSql & IIf(j = 6, "", ",")
+                Next j
+                sSql = sSql & ") Values ("
+                sSql = sSql & nChildRelNo & ","
+                sSql = sSql & nRelNo & ",'"
+                sSql = sSql & g_ClsOther.ChkNullsQuotes(GasBase.UserID, 16) & "','"
+                sSql = sSql & g_ClsOther.ChkNullsQuotes(GasBase.StationID, 16) & "','"
+                sSql = sSql & Replace(g_ClsOther.ChkNulls(GasBase.SerialNo, 20), "'", "''") & "',"
+                sSql = sSql & "#" & Format(Now, mdlCalibrationStation.LocaleDateFormat) & "#,"
+                sSql = sSql & "#" & Format(mDates(i), mdlCalibrationStation.LocaleDateFormat) & "#,"
+                ' Tests from this PC run (dated at or after calDatePc) carry the cradle, the PC
+                ' date and the process error; older ones get the empty markers.
+                If calDatePc <> #12/31/1899# AndAlso mDates(i) >= calDatePc Then
+                    sSql = sSql & GasBase.LunchBreak & ",'"
+                    sSql = sSql & Replace(cradle, "'", "''") & "',#"
+                    sSql = sSql & Format(calDatePc, mdlCalibrationStation.LocaleDateFormat) & "#,"
+                    sSql = sSql & err & ","
+                Else
+                    sSql = sSql & GasBase.LunchBreak & ",'',#12/31/1899#, 0,"
+                End If
+                For j As Integer = 0 To 5
+                    sSql = sSql & "'" & Replace(GasLists(j).Names, "'", "''") & "',"
+                    sSql = sSql & GasLists(j).FullScale & ","
+                    sSql = sSql & GasLists(j).Digit & ","
+                    sSql = sSql & GasLists(j).Points & ",'"
+                    sSql = sSql & Replace(GasLists(j).Units, "'", "''") & "',"
+                    sSql = sSql & GasLists(j).Ratio & ","
+                    sSql = sSql & GasLists(j).Enabled & ","
+                    sSql = sSql & GasDataHist(j, i).Before & ","
+                    sSql = sSql & GasDataHist(j, i).After & ","
+                    sSql = sSql & GasDataHist(j, i).BumpJudge & ","
+                    sSql = sSql & GasLists(j).IR_Hi_FullScale & ","
+                    sSql = sSql & GasLists(j).IR_Hi_Chg & ","
+                    sSql = sSql & GasLists(j).IR_Hi_Point & ",'"
+                    sSql = sSql & Replace(GasLists(j).IR_Hi_Unit, "'", "''") & "'"
+                    sSql = sSql & IIf(j = 5, ");", ",")
+                Next j
+                logOleDB.ExecuteSql(sSql)
+            End If
+        Next i
+
     End Sub
+#End Region
 
 End Class

@@ -390,7 +390,7 @@ Partial Public Class EAGLE2
                     sGasData = sGasData & sClientSep & "0000"           '00,01: switch, 0040: gas value   , 01,1234 Mark1: 0040; Mark2: 0000
                 Else
                     CmdData = CmdData & "1"                             '00,01: switch, 0040: gas value   , 01,1234 Mark1: 1; Mark2: 0
-                    If m_SensorType.Read.Type(i) = SensorType.Ratio Then
+                    If m_SensorType.Read.Type(i) = EnumSensorType.Ratio Then
                         ' A ratio sensor sends its value divided by FullScale(i) / Ratio(0), so
                         ' FullScale 100 and Ratio 10 turn 50 into 5. Ratio index 0 is used for
                         ' every sensor.

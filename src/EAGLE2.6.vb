@@ -622,21 +622,21 @@ Partial Public Class EAGLE2
                 ' A code matching none of the cases leaves tmpValue at 0, so Read becomes 0.
                 Select Case CInt("&H" & iVB6ResMessage.Substring(10, 1))
                     Case Enum_IntervalTrendCycle_PC.s5
-                        tmpValue = IntervalTrendCycle.s5
+                        tmpValue = EnumIntervalTrendCycle.s5
                     Case Enum_IntervalTrendCycle_PC.s10
-                        tmpValue = IntervalTrendCycle.s10
+                        tmpValue = EnumIntervalTrendCycle.s10
                     Case Enum_IntervalTrendCycle_PC.s20
-                        tmpValue = IntervalTrendCycle.s20
+                        tmpValue = EnumIntervalTrendCycle.s20
                     Case Enum_IntervalTrendCycle_PC.s30
-                        tmpValue = IntervalTrendCycle.s30
+                        tmpValue = EnumIntervalTrendCycle.s30
                     Case Enum_IntervalTrendCycle_PC.s60
-                        tmpValue = IntervalTrendCycle.s60
+                        tmpValue = EnumIntervalTrendCycle.s60
                     Case Enum_IntervalTrendCycle_PC.s180
-                        tmpValue = IntervalTrendCycle.s180
+                        tmpValue = EnumIntervalTrendCycle.s180
                     Case Enum_IntervalTrendCycle_PC.s300
-                        tmpValue = IntervalTrendCycle.s300
+                        tmpValue = EnumIntervalTrendCycle.s300
                     Case Enum_IntervalTrendCycle_PC.s600
-                        tmpValue = IntervalTrendCycle.s600
+                        tmpValue = EnumIntervalTrendCycle.s600
                 End Select
                 m_IntervalTrendCycle.Read = tmpValue
             End If

@@ -363,10 +363,10 @@ Partial Public Class GX2009
             ' result is not checked, so result stays 0 either way.
             If intTmp = 1 Then
                 datetimeTmp = System.DateTime.Now
-                Call g_AppLog.WriteLine(AppLog.EnumLogMode.DEBUG, "S " & DateTime.Now)
+                Call g_AppLog.WriteLine(AppLog.EnumLogMode.DEBUG, "S " & System.DateTime.Now)
                 iResult = DownloadLogs()
                 Dim timeElapsed As TimeSpan = System.DateTime.Now().Subtract(datetimeTmp)
-                Call g_AppLog.WriteLine(AppLog.EnumLogMode.DEBUG, "E " & DateTime.Now)
+                Call g_AppLog.WriteLine(AppLog.EnumLogMode.DEBUG, "E " & System.DateTime.Now)
                 ' Only the Minutes and Seconds parts are shown. For example, 1 h 2 min 5 s prints
                 ' "02:05".
                 Call g_AppLog.WriteLine(AppLog.EnumLogMode.INFO_L2, "Download DM->PC (" & Trim(Me.SerialNo) & ") " & Format(timeElapsed.Minutes, "00") & ":" & Format(timeElapsed.Seconds, "00"))

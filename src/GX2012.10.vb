@@ -5,7 +5,6 @@ Imports System.Threading.Thread
 Imports DockingE2.General
 Imports BaseCommunication
 Imports System.Math
-Imports System.IO.File
 Partial Public Class GX2012
 	Inherits BaseDevice
 

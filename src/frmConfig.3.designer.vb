@@ -678,7 +678,7 @@ Partial Class frmConfig
         Me.dgdDefaultAlarmSetting.AllowSorting = False
         resources.ApplyResources(Me.dgdDefaultAlarmSetting, "dgdDefaultAlarmSetting")
         Me.dgdDefaultAlarmSetting.CaptionVisible = False
-        Me.dgdDefaultAlarmSetting.DataMember = General_AppMessage.Setup16cmb
+        Me.dgdDefaultAlarmSetting.DataMember = ""
         Me.dgdDefaultAlarmSetting.HeaderForeColor = System.Drawing.SystemColors.ControlText
         Me.dgdDefaultAlarmSetting.Name = "dgdDefaultAlarmSetting"
         '
@@ -699,7 +699,7 @@ Partial Class frmConfig
         Me.dgdAlarmRefference.AllowSorting = False
         resources.ApplyResources(Me.dgdAlarmRefference, "dgdAlarmRefference")
         Me.dgdAlarmRefference.CaptionVisible = False
-        Me.dgdAlarmRefference.DataMember = General_AppMessage.Setup16cmb
+        Me.dgdAlarmRefference.DataMember = ""
         Me.dgdAlarmRefference.HeaderForeColor = System.Drawing.SystemColors.ControlText
         Me.dgdAlarmRefference.Name = "dgdAlarmRefference"
         Me.dgdAlarmRefference.ReadOnly = True

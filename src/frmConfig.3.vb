@@ -143,6 +143,8 @@ Partial Public Class frmConfig
                 newSEQ = CInt(dstOleDB.SelectSqlScalar(sqlCmd))
             End If
 
+            ' Headers from this import (SEQNO >= firstSEQ) are not duplicates of the data already here.
+            Dim firstSEQ As Integer = newSEQ
             dstOleDB.BeginTrans()
 
             Try
@@ -179,7 +181,7 @@ Partial Public Class frmConfig
                     Dim seq As Long = CLng(dr.GetValue(dr.GetOrdinal("SEQNO")))
                     '||||| Check for existing data||||
                     Dim existSEQNO As Long = CheckDuplicate(dstOleDB, CType(tp, HeaderTypeEnums), ds, ui, si, dt)
-                    If (existSEQNO < 0) Then
+                    If (existSEQNO < 0 OrElse existSEQNO >= firstSEQ) Then
                         sqlCmd = "INSERT INTO LOG_HEAD"
                         sqlCmd &= " ("
                         seperator = ""
@@ -270,7 +272,7 @@ Partial Public Class frmConfig
                     sqlCmd &= " SerialNo='" & Replace(g_ClsOther.ChkNulls(ds, 20), "'", "''") & "'"
                     sqlCmd &= " And UserID='" & g_ClsOther.ChkNullsQuotes(ui, 16) & "'"
                     sqlCmd &= " And StationID ='" & g_ClsOther.ChkNullsQuotes(si, 16) & "'"
-                    srcOleDB.ExecuteSql(sqlCmd)
+                    dstOleDB.ExecuteSql(sqlCmd)
 
                     sqlCmd = "INSERT INTO CLATESTHIST"
                     sqlCmd &= " ("
@@ -296,6 +298,7 @@ Partial Public Class frmConfig
                     dstOleDB.ExecuteSql(sqlCmd)
                     newSEQ += 1
                 End While
+                dr.Close()
 
                 sqlCmd = "SELECT MAX(SEQNO)+1 AS NEW_SEQ"
                 sqlCmd &= " FROM CLATESTBUMPHIST"
@@ -316,7 +319,7 @@ Partial Public Class frmConfig
                     sqlCmd &= " SerialNo='" & Replace(g_ClsOther.ChkNulls(ds, 20), "'", "''") & "'"
                     sqlCmd &= " And UserID='" & g_ClsOther.ChkNullsQuotes(ui, 16) & "'"
                     sqlCmd &= " And StationID ='" & g_ClsOther.ChkNullsQuotes(si, 16) & "'"
-                    srcOleDB.ExecuteSql(sqlCmd)
+                    dstOleDB.ExecuteSql(sqlCmd)
 
                     sqlCmd = "INSERT INTO CLATESTBUMPHIST"
                     sqlCmd &= " ("
@@ -342,6 +345,7 @@ Partial Public Class frmConfig
                     dstOleDB.ExecuteSql(sqlCmd)
                     newSEQ += 1
                 End While
+                dr.Close()
 
                 'Image files
                 If srcOleDB.SelectSqlScalar("SELECT count(*) FROM LOG_HEAD WHERE SERIALNO IN (" & allNewDataStr & ") AND FOLDERID <> '-----' ") > 0 Then

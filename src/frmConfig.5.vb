@@ -443,7 +443,7 @@ Partial Public Class frmConfig
             ' SERIALNO, MODEL, STATION, USER, LOAD_DATE, NOTE, ID matches the GetValue indexes 0
             ' to 6 used below.
             sqlStr = "SELECT IDS.SERIALNO, MODEL, STATION, USER,"
-            sqlStr += " LOAD_DATE, NOTE, ID"
+            sqlStr += " LOAD_DATE, NOTE, IDS.ID"
             sqlStr += " FROM IDS ,"
             sqlStr += " (SELECT MAX(T1.ID) AS ID, T1.SERIALNO"
             sqlStr += "  FROM IDS AS T1 INNER JOIN (SELECT SERIALNO, MAX(LOAD_DATE) AS MAX_LOAD_DATE FROM IDS GROUP BY SERIALNO) AS T2 ON T1.LOAD_DATE = T2.MAX_LOAD_DATE GROUP BY T1.SERIALNO) AS T"

@@ -1,7 +1,7 @@
 Option Explicit On
 Imports System.Data.OleDb
 Imports System.ComponentModel
-Imports DevCommonLibrary
+Imports DevCommonLibrary = DockingE2
 Imports DevGX2009
 Imports DockingE2.General
 

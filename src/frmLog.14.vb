@@ -528,7 +528,7 @@ Partial Public Class frmLog
 							strSQL = "DELETE"
 							strSQL = strSQL & " FROM INTERVAL_EVENT"
 							strSQL = strSQL & " WHERE "
-							strSQL = strSQL & " DATES >= #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1), "s").Substring(0, 10) & "# AND DATES < #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1).AddMonths(1), "s").Substring(0, 10) & "#"
+							strSQL = strSQL & " DATETIMES >= #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1), "s").Substring(0, 10) & "# AND DATETIMES < #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1).AddMonths(1), "s").Substring(0, 10) & "#"
 							objOleDbCon.ExecuteSql(strSQL)
 							
 						Case 7

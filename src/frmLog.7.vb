@@ -571,16 +571,16 @@ Partial Public Class frmLog
                 Select Case iType
                     Case 4, 7
                         ' センサー情報
-                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String081"), lhdHeader.Width / 6.05, HorizontalAlignment.Left)
-                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String082"), lhdHeader.Width / 6.05, HorizontalAlignment.Center)
-                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String083"), lhdHeader.Width / 6.05, HorizontalAlignment.Center)
-                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String084"), lhdHeader.Width / 6.05, HorizontalAlignment.Center)
-                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String085"), lhdHeader.Width / 6.05, HorizontalAlignment.Left)
-                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String086"), lhdHeader.Width / 6.05, HorizontalAlignment.Left)
-                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String183"), lhdHeader.Width / 6.05, HorizontalAlignment.Center)
-                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String184"), lhdHeader.Width / 6.05, HorizontalAlignment.Center)
-                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String045"), lhdHeader.Width / 6.05, HorizontalAlignment.Center)
-                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String044"), lhdHeader.Width / 6.05, HorizontalAlignment.Center)
+                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String081"), CInt(lhdHeader.Width / 6.05), HorizontalAlignment.Left)
+                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String082"), CInt(lhdHeader.Width / 6.05), HorizontalAlignment.Center)
+                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String083"), CInt(lhdHeader.Width / 6.05), HorizontalAlignment.Center)
+                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String084"), CInt(lhdHeader.Width / 6.05), HorizontalAlignment.Center)
+                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String085"), CInt(lhdHeader.Width / 6.05), HorizontalAlignment.Left)
+                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String086"), CInt(lhdHeader.Width / 6.05), HorizontalAlignment.Left)
+                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String183"), CInt(lhdHeader.Width / 6.05), HorizontalAlignment.Center)
+                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String184"), CInt(lhdHeader.Width / 6.05), HorizontalAlignment.Center)
+                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String045"), CInt(lhdHeader.Width / 6.05), HorizontalAlignment.Center)
+                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String044"), CInt(lhdHeader.Width / 6.05), HorizontalAlignment.Center)
 
                         ' センサー情報の取得
                         iPosAvr = lRS.GetOrdinal("AVR")       'Column index for AVR measurement data
@@ -608,12 +608,12 @@ Partial Public Class frmLog
 
                     Case 1
                         ' センサー情報
-                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String181"), lhdHeader.Width / 6.05, HorizontalAlignment.Left)
-                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String185"), lhdHeader.Width / 6.05, HorizontalAlignment.Center)
-                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String183"), lhdHeader.Width / 6.05, HorizontalAlignment.Center)
-                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String184"), lhdHeader.Width / 6.05, HorizontalAlignment.Center)
-                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String045"), lhdHeader.Width / 6.05, HorizontalAlignment.Center) ' Warning
-                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String044"), lhdHeader.Width / 6.05, HorizontalAlignment.Center)  'Alarm
+                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String181"), CInt(lhdHeader.Width / 6.05), HorizontalAlignment.Left)
+                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String185"), CInt(lhdHeader.Width / 6.05), HorizontalAlignment.Center)
+                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String183"), CInt(lhdHeader.Width / 6.05), HorizontalAlignment.Center)
+                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String184"), CInt(lhdHeader.Width / 6.05), HorizontalAlignment.Center)
+                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String045"), CInt(lhdHeader.Width / 6.05), HorizontalAlignment.Center) ' Warning
+                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String044"), CInt(lhdHeader.Width / 6.05), HorizontalAlignment.Center)  'Alarm
 
                         ' センサー情報の取得
                         iPosFullscale = lRS.GetOrdinal("FULLSCALE")
@@ -631,10 +631,10 @@ Partial Public Class frmLog
 
                     Case 2
                         ' センサー情報
-                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String091"), lhdHeader.Width / 4.05, HorizontalAlignment.Left)
-                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String092"), lhdHeader.Width / 4.05, HorizontalAlignment.Center)
-                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String093"), lhdHeader.Width / 4.05, HorizontalAlignment.Center)
-                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String098"), lhdHeader.Width / 4.05, HorizontalAlignment.Center)
+                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String091"), CInt(lhdHeader.Width / 4.05), HorizontalAlignment.Left)
+                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String092"), CInt(lhdHeader.Width / 4.05), HorizontalAlignment.Center)
+                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String093"), CInt(lhdHeader.Width / 4.05), HorizontalAlignment.Center)
+                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String098"), CInt(lhdHeader.Width / 4.05), HorizontalAlignment.Center)
 
                         ' センサー情報の取得
                         iPosFullscale = lRS.GetOrdinal("FULLSCALE")
@@ -655,10 +655,10 @@ Partial Public Class frmLog
 
                     Case 6
                         ' センサー情報
-                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String101"), lhdHeader.Width / 4.05, HorizontalAlignment.Left)
-                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String103"), lhdHeader.Width / 4.05, HorizontalAlignment.Center)
-                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String104"), lhdHeader.Width / 4.05, HorizontalAlignment.Center)
-                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String105"), lhdHeader.Width / 4.05, HorizontalAlignment.Center)
+                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String101"), CInt(lhdHeader.Width / 4.05), HorizontalAlignment.Left)
+                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String103"), CInt(lhdHeader.Width / 4.05), HorizontalAlignment.Center)
+                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String104"), CInt(lhdHeader.Width / 4.05), HorizontalAlignment.Center)
+                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String105"), CInt(lhdHeader.Width / 4.05), HorizontalAlignment.Center)
 
                         ' センサー情報の取得
                         iPosFullscale = lRS.GetOrdinal("FULLSCALE")
@@ -671,9 +671,9 @@ Partial Public Class frmLog
                     Case 8
 
                         ' センサー情報
-                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String101"), lhdHeader.Width / 3.05, HorizontalAlignment.Left)
-                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String116"), lhdHeader.Width / 3.05, HorizontalAlignment.Center)
-                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String117"), lhdHeader.Width / 3.05, HorizontalAlignment.Center)
+                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String101"), CInt(lhdHeader.Width / 3.05), HorizontalAlignment.Left)
+                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String116"), CInt(lhdHeader.Width / 3.05), HorizontalAlignment.Center)
+                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String117"), CInt(lhdHeader.Width / 3.05), HorizontalAlignment.Center)
 
                         ' センサー情報の取得
                         iPosFullscale = lRS.GetOrdinal("FULLSCALE")
@@ -683,9 +683,9 @@ Partial Public Class frmLog
 
                     Case 9
                         ' センサー情報
-                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String101"), lhdHeader.Width / 3.05, HorizontalAlignment.Left)
-                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String116"), lhdHeader.Width / 3.05, HorizontalAlignment.Center)
-                        lhdHeader.lvwSensor.Columns.Add("", lhdHeader.Width / 3.05, HorizontalAlignment.Center)
+                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String101"), CInt(lhdHeader.Width / 3.05), HorizontalAlignment.Left)
+                        lhdHeader.lvwSensor.Columns.Add(g_ClsAppMessage.GetMessage("String116"), CInt(lhdHeader.Width / 3.05), HorizontalAlignment.Center)
+                        lhdHeader.lvwSensor.Columns.Add("", CInt(lhdHeader.Width / 3.05), HorizontalAlignment.Center)
 
                         ' センサー情報の取得
                         iPosFullscale = lRS.GetOrdinal("FULLSCALE")

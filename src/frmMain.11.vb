@@ -1,4 +1,5 @@
 Imports DockingE2.General
+Imports DockingE2.General.AppLog
 
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form

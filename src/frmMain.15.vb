@@ -630,7 +630,12 @@ Partial Public Class frmMain
                     msgstr = g_ClsAppMessage.GetMessage("Message103")
                 Case EnumStatus.ERROR_
                     msgstr = g_ClsAppMessage.GetMessage("Message104")
-                ' Any other value shows the standby text and is stored as STANDBY.
+                Case EnumStatus.CALIBRATION
+                    msgstr = g_ClsAppMessage.GetMessage("String171")
+                Case EnumStatus.BUMP
+                    msgstr = g_ClsAppMessage.GetMessage("String174")
+                ' Any other value (CANCEL, POLLING_STOPPED) shows the standby text and is stored as
+                ' STANDBY.
                 Case Else
                     msgstr = g_ClsAppMessage.GetMessage("Message101")
                     m_Status = EnumStatus.STANDBY

@@ -484,8 +484,8 @@ Partial Public Class frmMain
     '-----------------------------------------------------------------------------------
     Public Function GetDeviceFormBySerialNo2012(ByVal serialNo As String) As frmDevice2012
         For Each frm As Form In Me.OwnedForms
-            If TypeOf frm Is frmDevice Then
-                If DirectCast(frm, frmDevice).txtHeaderSerialNo.Text = serialNo Then Return DirectCast(CObj(frm), frmDevice2012)
+            If TypeOf frm Is frmDevice2012 Then
+                If DirectCast(frm, frmDevice2012).txtHeaderSerialNo.Text = serialNo Then Return DirectCast(CObj(frm), frmDevice2012)
             End If
         Next
 
@@ -506,8 +506,8 @@ Partial Public Class frmMain
     '-----------------------------------------------------------------------------------
     Public Function GetDeviceFormBySerialNo2009(ByVal serialNo As String) As frmDevice2009
         For Each frm As Form In Me.OwnedForms
-            If TypeOf frm Is frmDevice Then
-                If DirectCast(frm, frmDevice).txtHeaderSerialNo.Text = serialNo Then Return DirectCast(CObj(frm), frmDevice2009)
+            If TypeOf frm Is frmDevice2009 Then
+                If DirectCast(frm, frmDevice2009).txtHeaderSerialNo.Text = serialNo Then Return DirectCast(CObj(frm), frmDevice2009)
             End If
         Next
 
@@ -528,8 +528,8 @@ Partial Public Class frmMain
     '-----------------------------------------------------------------------------------
     Public Function GetDeviceFormBySerialNoCX2(ByVal serialNo As String) As frmDeviceCX2
         For Each frm As Form In Me.OwnedForms
-            If TypeOf frm Is frmDevice Then
-                If DirectCast(frm, frmDevice).txtHeaderSerialNo.Text = serialNo Then Return DirectCast(CObj(frm), frmDeviceCX2)
+            If TypeOf frm Is frmDeviceCX2 Then
+                If DirectCast(frm, frmDeviceCX2).txtHeaderSerialNo.Text = serialNo Then Return DirectCast(CObj(frm), frmDeviceCX2)
             End If
         Next
 
@@ -550,8 +550,8 @@ Partial Public Class frmMain
     '-----------------------------------------------------------------------------------
     Public Function GetDeviceFormBySerialNo03(ByVal serialNo As String) As frmDevice03
         For Each frm As Form In Me.OwnedForms
-            If TypeOf frm Is frmDevice Then
-                If DirectCast(frm, frmDevice).txtHeaderSerialNo.Text = serialNo Then Return DirectCast(CObj(frm), frmDevice03)
+            If TypeOf frm Is frmDevice03 Then
+                If DirectCast(frm, frmDevice03).txtHeaderSerialNo.Text = serialNo Then Return DirectCast(CObj(frm), frmDevice03)
             End If
         Next
 

@@ -245,7 +245,7 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub mnuMain_Popup(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuMain.Popup
+    Private Sub mnuMain_Popup(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuMain.Popup, lvwDevice.SelectedIndexChanged
 
         Dim COMM As String
         Dim SerialNo As String

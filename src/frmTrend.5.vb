@@ -51,19 +51,13 @@ Partial Public Class frmTrend
                         t_P.Y = e.Y
                     End If
 
-                    ' ReleaseHdc must run before the Graphics object is used again.
-                    t_Graphics = sender.CreateGraphics
-                    t_Hdc = t_Graphics.GetHdc
-                    ' The second Rectangle call over the same corners removes the outline drawn on
-                    ' the previous move, because SetROP2 puts the device context in XOR pen mode.
+                    ' The first frame, over the previous corners, removes the outline drawn on the
+                    ' previous move, because reversible frames are drawn in XOR mode (the gdi32
+                    ' SetROP2/Rectangle calls did the same; gdi32 is not there under Mono).
                     ' The old outline must be erased before m_P2 is overwritten below. If m_P2
                     ' were updated first, stale outlines would stay on screen.
-                    SetROP2(t_Hdc, 7)
-                    SelectObject(t_Hdc, GetStockObject(3))
-                    Rectangle(t_Hdc, m_P1.X, m_P1.Y, m_P2.X, m_P2.Y)
-                    Rectangle(t_Hdc, m_P1.X, m_P1.Y, t_P.X, t_P.Y)
-                    SelectObject(t_Hdc, GetStockObject(4))
-                    t_Graphics.ReleaseHdc(t_Hdc)
+                    ControlPaint.DrawReversibleFrame(sender.RectangleToScreen(System.Drawing.Rectangle.FromLTRB(Math.Min(m_P1.X, m_P2.X), Math.Min(m_P1.Y, m_P2.Y), Math.Max(m_P1.X, m_P2.X), Math.Max(m_P1.Y, m_P2.Y))), sender.BackColor, FrameStyle.Dashed)
+                    ControlPaint.DrawReversibleFrame(sender.RectangleToScreen(System.Drawing.Rectangle.FromLTRB(Math.Min(m_P1.X, t_P.X), Math.Min(m_P1.Y, t_P.Y), Math.Max(m_P1.X, t_P.X), Math.Max(m_P1.Y, t_P.Y))), sender.BackColor, FrameStyle.Dashed)
 
                     m_P2.X = t_P.X
                     m_P2.Y = t_P.Y

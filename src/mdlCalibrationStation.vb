@@ -277,6 +277,84 @@ Public Module mdlCalibrationStation
         enumHeadLastBumpHist = 12
         enumHeadLeakSnapShot = 13
 
+        ' The members below name the same LOG_HEAD Types codes in each family's CheckDuplicate.
+        ' Those are called with the common members above, so a family member equals the Types
+        ' its Case filters on, the code the family's own INSERT writes: 1 interval (9 with
+        ' sampling), 2 alarm, 3 calibration history, 5 alarm events, 6 trouble, 7 power,
+        ' 10 bump test, 11 snapshot, 13 leak snapshot. Members whose Case adds no Types filter,
+        ' or filters on a code nothing writes, get values of their own from 20 up.
+        ' CX2 (CX2.6)
+        enumHeadInitial = 11
+        enumHeadMemoryReady = 7
+        enumHeadMemoryPending = 6
+        enumHeadMemoryActivate = 5
+        enumHeadMemoryAutoStopped = 24
+        enumHeadMemoryMaunalStopped = 25
+        enumHeadMemoryFull_OverOneYear = 21
+        enumHeadCalibration = 3
+        enumHeadCalibrationNeeded = 10
+        enumHeadBumpCheck = 22
+        enumHeadBatteryDischarge = 20
+        enumHeadSensorResponse = 23
+        ' GX2009 (GX2009.8)
+        enumHeadOnline = 11
+        enumHeadNormal = 27
+        enumHeadInstant = 26
+        enumHeadPeak = 1
+        enumHeadTwa = 6
+        enumHeadIntEvent = 10
+        enumHeadIntPeak = 9
+        enumHeadIntTwa = 5
+        enumHeadEvent = 7
+        enumHeadUnknown = 28
+        ' sereis03 (sereis03.10)
+        enumHeadFresh = 3
+        enumHeadFreshMix = 30
+        enumHeadBurn = 13
+        enumHeadRoll = 11
+        enumHeadExpire = 5
+        enumHeadPumpRun = 2
+        enumHeadAlarmCount = 6
+        enumHeadPeak1 = 31
+        enumHeadPeak2 = 32
+        enumHeadManualBump = 29
+        ' EAGLE2 (EAGLE2.15), with the Types codes in EAGLE2.HeadTypeCodesEnum
+        enumHeadCommon = 3
+        enumHeadDaily = 33
+        enumHeadManual = 9
+        enumHead26Commonfmt = 6
+        enumHead26Interval = 34
+        enumHead83CommonFmt = 5
+        enumHead86CommonFmtGB = 7
+        ' GX2012 (GX2012.11), where each Case writes its Types as a literal
+        enumInterval = 1
+        enumAlarmTrend = 11
+        enumEventTrend = 13
+        enumEventList = 35
+        enumCalibration = 3
+        enumZeroSetting = 2
+        enumBumpPassEvent = 6
+        enumBumpFailEvent = 5
+        enumSensCalFailEvent = 7
+        enumManDosage = 37
+        enumOvDosage = 36
+        enumMuteActivate = 10
+        ' frmConfig.4, called with the Types read from LOG_HEAD while merging databases. The
+        ' pair of SC_SINGLE members share one dated header: interval with and without sampling.
+        OutPutCC = 11
+        OutPutCD = 6
+        OutPutSC = 7
+        LampOnTimeCheck = 13
+        AUTOZERO = 40
+        ADJUST_LAMP_CC_FULL_CD = 2
+        ADJUST_LAMP_CC_SINGLE_CD = 3
+        ADJUST_LAMP_SC_CURVE_CD = 38
+        ADJUST_LAMP_SC_SINGLE_CD = 1
+        ADJUST_LAMP_SC_SINGLE_GAIN = 9
+        ADJUST_LAMP_SC_GAIN_ALL_SET = 10
+        SC_GC_SINGLE_ABSOLUTE = 5
+        SC_GC_SINGLE_RATIO = 39
+
     End Enum
 
     ' "Long Time"

@@ -1,0 +1,23 @@
+' Stand-in for WMI (System.Management), which Mono lacks; see ManagementObjectSearcher.vb.
+' The result of ManagementObjectSearcher.Get, walked with For Each.
+Namespace Global.System.Management
+
+    ''' <summary>
+    ''' The objects a query found.
+    ''' </summary>
+    Public Class ManagementObjectCollection
+        Implements IEnumerable
+
+        Private ReadOnly m_Items As New List(Of ManagementObject)
+
+        Friend Sub Add(ByVal item As ManagementObject)
+            m_Items.Add(item)
+        End Sub
+
+        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return m_Items.GetEnumerator()
+        End Function
+
+    End Class
+
+End Namespace

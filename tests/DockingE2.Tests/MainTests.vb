@@ -1,0 +1,379 @@
+Imports System.Collections
+Imports System.Collections.Generic
+Imports System.Drawing
+Imports System.Reflection
+Imports System.Threading
+Imports DockingE2
+Imports DockingE2.General
+
+''' <summary>
+''' The main window's own jobs, driven through its handlers as the running program joins them:
+''' start-up, the device list and its views, the connected-only filter, sorting, the clock, cancel,
+''' and the password and purge dialogs. Run under xvfb-run with MONO_IOMAP=all.
+''' </summary>
+<Collection("DockingE2 globals")>
+Public Class MainTests
+    Implements IDisposable
+
+    Private ReadOnly m_Guard As New ModalGuard
+    Private ReadOnly m_OldMain As frmMain
+    Private m_Main As frmMain
+
+    Public Sub New()
+        LogTestEnv.NewLogDb()
+        If g_Cradles Is Nothing Then g_Cradles = New Cradles
+        m_OldMain = g_MainForm
+        g_LoadTestInterval = -1
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If m_Main IsNot Nothing AndAlso Not m_Main.IsDisposed Then
+            m_Main.Close()
+            m_Main.Dispose()
+        End If
+        g_LoadTestInterval = -1
+        g_MainForm = m_OldMain
+        m_Guard.Dispose()
+    End Sub
+
+#Region "Helpers"
+
+    ''' <summary>Opens the main window as Main does (Load runs) and makes it g_MainForm.</summary>
+    Private Function ShowMain() As frmMain
+        m_Main = New frmMain
+        g_MainForm = m_Main
+        m_Main.Show()
+        Pump(300)
+        Return m_Main
+    End Function
+
+    Friend Shared Sub Pump(ByVal ms As Integer)
+        Dim until As Date = Now.AddMilliseconds(ms)
+        Do
+            Application.DoEvents()
+            Thread.Sleep(10)
+        Loop While Now < until
+    End Sub
+
+    Friend Shared Function WaitFor(ByVal cond As Func(Of Boolean), ByVal seconds As Integer) As Boolean
+        Dim until As Date = Now.AddSeconds(seconds)
+        Do
+            Application.DoEvents()
+            If cond() Then Return True
+            Thread.Sleep(20)
+        Loop While Now < until
+        Return cond()
+    End Function
+
+    Friend Shared Function CallPrivate(ByVal target As Object, ByVal name As String, ParamArray args() As Object) As Object
+        Dim mi As MethodInfo = target.GetType().GetMethod(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public)
+        Return mi.Invoke(target, args)
+    End Function
+
+    Friend Shared Function GetField(ByVal target As Object, ByVal name As String) As Object
+        Return target.GetType().GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(target)
+    End Function
+
+    ''' <summary>
+    ''' A detector stored in the log database (IDS and SETUP rows, TYPE -1 as for a device whose
+    ''' settings were never read), as the list shows devices that are not docked.
+    ''' </summary>
+    Friend Shared Sub AddStoredDevice(ByVal id As Integer, ByVal serial As String, ByVal station As String, ByVal loadDate As Date)
+        Dim con As New OleDbCon(g_Setting.DataLocation, "", 1000, 10)
+        Try
+            con.ExecuteSql("INSERT INTO IDS (ID, TYPE, MODEL, SERIALNO, STATIONID, USERID, STATION, [USER], DATE_TIME, LOAD_DATE, TREND_CYCLE, CRADLE_SERIALNO) VALUES (" & _
+                con.Val2SqlStr(id) & ", -1, 'EAGLE2', " & con.Val2SqlStr(serial) & ", 0, 0, " & con.Val2SqlStr(station) & ", 'USER', " & _
+                con.Val2SqlStr(loadDate) & ", " & con.Val2SqlStr(loadDate) & ", 0, 'CR0001')")
+            con.ExecuteSql("INSERT INTO SETUP (ID) VALUES (" & con.Val2SqlStr(id) & ")")
+        Finally
+            con.Disconnect()
+        End Try
+    End Sub
+
+    Private Shared Function Serials(ByVal f As frmMain) As List(Of String)
+        Dim l As New List(Of String)
+        For Each item As ListViewItem In f.lvwDevice.Items
+            l.Add(item.SubItems(f.chdSerialNo.Index).Text)
+        Next
+        Return l
+    End Function
+
+    Private Sub AddThreeDevices()
+        AddStoredDevice(1, "SN-B", "ST2", New Date(2024, 3, 1, 9, 0, 0))
+        AddStoredDevice(2, "SN-C", "ST1", New Date(2024, 3, 2, 9, 0, 0))
+        AddStoredDevice(3, "SN-A", "ST3", New Date(2024, 3, 3, 9, 0, 0))
+    End Sub
+
+#End Region
+
+    <Fact>
+    Public Sub Load_PreparesWindowFromSettingsAndStartsThreads()
+        g_Setting.CanBumpTest = True
+        g_Setting.CanCalibration = False
+        Dim f As frmMain
+        Try
+            f = ShowMain()
+        Finally
+            g_Setting.CanCalibration = True
+        End Try
+
+        Assert.Equal(frmMain.EnumStatus.STANDBY, f.Status)
+        ' CommandEnable(0): commands shown and enabled, cancel hidden.
+        Assert.True(f.pnlCommand.Visible)
+        Assert.True(f.pnlCommand.Enabled)
+        Assert.False(f.pnlCancel.Visible)
+        Assert.True(f.btnConfig.Enabled)
+        ' As frmConfig.ApplySetting: auto needs both rights.
+        Assert.True(f.btnBump.Enabled)
+        Assert.False(f.btnCalibration.Enabled)
+        Assert.False(f.chkAuto.Enabled)
+        Assert.True(g_EnableComCheck)
+        Assert.True(f.tmrStatusTime.Enabled)
+        Assert.True(CType(GetField(f, "m_COMCheckThread"), Thread).IsAlive)
+        Assert.True(CType(GetField(f, "m_AutoProcThread"), Thread).IsAlive)
+
+        ' Closing stops both threads.
+        Dim comCheck As Thread = CType(GetField(f, "m_COMCheckThread"), Thread)
+        Dim autoProc As Thread = CType(GetField(f, "m_AutoProcThread"), Thread)
+        CallPrivate(f, "btnExit_Click", f.btnExit, EventArgs.Empty)
+        Assert.True(WaitFor(Function() Not comCheck.IsAlive AndAlso Not autoProc.IsAlive, 10))
+        Assert.False(g_EnableComCheck)
+        m_Guard.AssertNone()
+    End Sub
+
+    <Fact>
+    Public Sub List_ShowsStoredDevicesAndSwitchesViews()
+        AddThreeDevices()
+        Dim f As frmMain = ShowMain()
+
+        Assert.Equal(3, f.lvwDevice.Items.Count)
+        Assert.Contains("SN-A", Serials(f))
+        Assert.Equal("----", f.lvwDevice.Items(0).SubItems(f.chdCOMM.Index).Text)
+        ' Details is the view Load and every finished run choose.
+        Assert.True(f.rdoDetails.Checked)
+        Assert.Equal(View.Details, f.lvwDevice.View)
+
+        f.rdoLargeIcon.Checked = True
+        Assert.Equal(View.LargeIcon, f.lvwDevice.View)
+        f.rdoDetails.Checked = True
+        Assert.Equal(View.Details, f.lvwDevice.View)
+
+        ' F5 rebuilds the list from the database.
+        AddStoredDevice(4, "SN-D", "ST4", New Date(2024, 3, 4, 9, 0, 0))
+        CallPrivate(f, "frmMain_KeyDown", f, New KeyEventArgs(Keys.F5))
+        Assert.Equal(4, f.lvwDevice.Items.Count)
+        m_Guard.AssertNone()
+    End Sub
+
+    <Fact>
+    Public Sub ConnectedOnly_HidesDevicesNotDocked()
+        AddThreeDevices()
+        Dim f As frmMain = ShowMain()
+        Assert.Equal(3, f.lvwDevice.Items.Count)
+
+        ' No cradle holds any of them.
+        f.chkConnectedDevice.Checked = True
+        Assert.Equal(0, f.lvwDevice.Items.Count)
+
+        f.chkConnectedDevice.Checked = False
+        Assert.Equal(3, f.lvwDevice.Items.Count)
+        m_Guard.AssertNone()
+    End Sub
+
+    <Fact>
+    Public Sub ColumnClick_SortsAscendingThenDescending()
+        AddThreeDevices()
+        Dim f As frmMain = ShowMain()
+        Dim onColumnClick As MethodInfo = GetType(ListView).GetMethod("OnColumnClick", BindingFlags.Instance Or BindingFlags.NonPublic)
+
+        onColumnClick.Invoke(f.lvwDevice, New Object() {New ColumnClickEventArgs(f.chdSerialNo.Index)})
+        Assert.Equal(New List(Of String) From {"SN-A", "SN-B", "SN-C"}, Serials(f))
+
+        onColumnClick.Invoke(f.lvwDevice, New Object() {New ColumnClickEventArgs(f.chdSerialNo.Index)})
+        Assert.Equal(New List(Of String) From {"SN-C", "SN-B", "SN-A"}, Serials(f))
+
+        ' Another column starts ascending again: station ST1, ST2, ST3.
+        onColumnClick.Invoke(f.lvwDevice, New Object() {New ColumnClickEventArgs(f.chdStationID.Index)})
+        Assert.Equal(New List(Of String) From {"SN-C", "SN-B", "SN-A"}, Serials(f))
+        onColumnClick.Invoke(f.lvwDevice, New Object() {New ColumnClickEventArgs(f.chdStationID.Index)})
+        Assert.Equal(New List(Of String) From {"SN-A", "SN-B", "SN-C"}, Serials(f))
+
+        ' The sort holds across a rebuild of the list.
+        f.RefreshDeviceList()
+        Assert.Equal(New List(Of String) From {"SN-A", "SN-B", "SN-C"}, Serials(f))
+        m_Guard.AssertNone()
+    End Sub
+
+    <Fact>
+    Public Sub SelectingRow_EnablesOnlyWhatAStoredDeviceAllows()
+        AddThreeDevices()
+        Dim f As frmMain = ShowMain()
+
+        f.lvwDevice.Items(0).Selected = True
+        Pump(100)
+        ' Open works for a stored device; the instrument commands need a docked one.
+        Assert.True(f.mniOpen.Enabled)
+        Assert.False(f.mniEdit.Enabled)
+        Assert.False(f.mniDownload.Enabled)
+
+        f.lvwDevice.Items(0).Selected = False
+        Pump(100)
+        Assert.False(f.mniOpen.Enabled)
+        m_Guard.AssertNone()
+    End Sub
+
+    <Fact>
+    Public Sub Clock_ShowsCurrentTime()
+        Dim f As frmMain = ShowMain()
+        Assert.True(WaitFor(Function() f.lblDateTime.Text <> "", 5))
+        Dim shown As Date = CDate(f.lblDateTime.Text)
+        Assert.InRange(Math.Abs(Now.Subtract(shown).TotalSeconds), 0, 5)
+        m_Guard.AssertNone()
+    End Sub
+
+    <Fact>
+    Public Sub LogDoubleClick_ShowsWholeLineAsToolTip()
+        Dim f As frmMain = ShowMain()
+        Dim line As String = "a long line " & New String("x"c, 300)
+        f.WriteLogList(1, line)
+        Assert.True(WaitFor(Function() f.lstLog.Items.Count > 0, 5))
+        f.lstLog.SelectedIndex = f.lstLog.Items.Count - 1
+        CallPrivate(f, "lstLog_DoubleClick", f.lstLog, EventArgs.Empty)
+        Assert.EndsWith(line, f.ttpMain.GetToolTip(f.lstLog))
+        m_Guard.AssertNone()
+    End Sub
+
+    <Fact>
+    Public Sub Cancel_StopsRunningBumpLoopAndReturnsToStandby()
+        Dim f As frmMain = ShowMain()
+        ' A manual bump loop that repeats at once (no device is waiting, so each run ends at
+        ' once), started as ManualBump starts it.
+        g_LoadTestInterval = 0
+        Dim mi As MethodInfo = GetType(frmMain).GetMethod("ExecuteManualBump", BindingFlags.Instance Or BindingFlags.NonPublic)
+        Dim t As New Thread(Sub() mi.Invoke(f, Nothing))
+        t.IsBackground = True
+        t.Name = "ExecuteManualBump"
+        GetType(frmMain).GetField("m_CommandThread", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(f, t)
+        t.Start()
+        Pump(1500)
+        Assert.True(t.IsAlive)
+
+        CallPrivate(f, "btnCancel_Click", f.btnCancel, EventArgs.Empty)
+        Assert.True(WaitFor(Function() Not t.IsAlive, 10))
+        ' The negative interval ends the loops; the run's own Finally and the cancel both leave
+        ' the window in standby with the commands shown.
+        Assert.Equal(-1, g_LoadTestInterval)
+        Assert.True(WaitFor(Function() f.Status = frmMain.EnumStatus.STANDBY, 10))
+        Pump(300)
+        Assert.True(f.pnlCommand.Visible)
+        Assert.False(f.pnlCancel.Visible)
+        ' The automatic check was restarted.
+        Assert.True(CType(GetField(f, "m_AutoProcThread"), Thread).IsAlive)
+        m_Guard.AssertNone()
+    End Sub
+
+    <Fact>
+    Public Sub Status_KeepsRunningStatesAndMapsCancelToStandby()
+        Dim f As frmMain = ShowMain()
+        f.Status = frmMain.EnumStatus.BUMP
+        Assert.Equal(frmMain.EnumStatus.BUMP, f.Status)
+        ' BackProcess_ui picks the running branch from the stored status.
+        CallPrivate(f, "BackProcess_ui", CShort(1))
+        Assert.True(f.pnlCancel.Visible)
+        Assert.False(f.btnConfig.Enabled)
+        f.Status = frmMain.EnumStatus.CALIBRATION
+        Assert.Equal(frmMain.EnumStatus.CALIBRATION, f.Status)
+
+        f.Status = frmMain.EnumStatus.CANCEL
+        Assert.Equal(frmMain.EnumStatus.STANDBY, f.Status)
+        CallPrivate(f, "BackProcess_ui", CShort(0))
+        Assert.True(f.pnlCommand.Visible)
+        Assert.True(f.btnConfig.Enabled)
+        m_Guard.AssertNone()
+    End Sub
+
+    <Fact>
+    Public Sub Password_WrongKeepsDialogOpenRightClosesWithOK()
+        g_Setting.Password = "secret1"
+        Dim tries As Integer = 0
+        Dim noteSeen As String = Nothing
+        m_Guard.OnModal = Function(frm As Form) As Boolean
+                              Dim p As frmPassword = TryCast(frm, frmPassword)
+                              If p Is Nothing Then Return False
+                              tries += 1
+                              If tries = 1 Then
+                                  p.txtPassword.Text = "wrong"
+                                  p.btnOK.PerformClick()
+                              ElseIf tries = 2 Then
+                                  noteSeen = p.lblMessage.Text
+                                  p.txtPassword.Text = "secret1"
+                                  p.btnOK.PerformClick()
+                              End If
+                              Return True
+                          End Function
+        Dim f As New frmPassword
+        Dim r As DialogResult = f.ShowDialog()
+        f.Dispose()
+        Assert.Equal(DialogResult.OK, r)
+        Assert.False(String.IsNullOrEmpty(noteSeen))
+
+        ' Cancel is what the delete paths test for.
+        tries = 0
+        m_Guard.OnModal = Function(frm As Form) As Boolean
+                              Dim p As frmPassword = TryCast(frm, frmPassword)
+                              If p Is Nothing Then Return False
+                              p.btnCancel.PerformClick()
+                              Return True
+                          End Function
+        f = New frmPassword
+        Assert.Equal(DialogResult.Cancel, f.ShowDialog())
+        f.Dispose()
+        m_Guard.OnModal = Nothing
+        m_Guard.AssertNone()
+    End Sub
+
+    <Fact>
+    Public Sub Gas2Purge_NamesLastGasAndAnswersOKOrAbort()
+        g_Setting.LastGas = "CH4 50vol%"
+        Dim text As String = Nothing
+        m_Guard.OnModal = Function(frm As Form) As Boolean
+                              If Not TypeOf frm Is frmGas2Purge Then Return False
+                              Dim p As frmGas2Purge = DirectCast(frm, frmGas2Purge)
+                              text = p.lblMessage.Text
+                              p.btnAbort.PerformClick()
+                              Return True
+                          End Function
+        ' The callers use the default instance.
+        Assert.Equal(DialogResult.Abort, Global.DockingE2.My.MyProject.Forms.frmGas2Purge.ShowDialog())
+        Assert.Contains("CH4 50vol%", text)
+
+        m_Guard.OnModal = Function(frm As Form) As Boolean
+                              If Not TypeOf frm Is frmGas2Purge Then Return False
+                              DirectCast(frm, frmGas2Purge).btnOK.PerformClick()
+                              Return True
+                          End Function
+        Assert.Equal(DialogResult.OK, Global.DockingE2.My.MyProject.Forms.frmGas2Purge.ShowDialog())
+        m_Guard.OnModal = Nothing
+        m_Guard.AssertNone()
+    End Sub
+
+    <Fact>
+    Public Sub Signal_DrawsLampForEachState()
+        Using s As New Signal
+            s.Size = New Size(20, 20)
+            s.FrameWidth = 1
+            s.c = Signal.EnumSignal.OFF
+            Assert.Equal(Signal.EnumSignal.OFF, s.Signal)
+            Using bmp As New Bitmap(20, 20)
+                s.DrawToBitmap(bmp, New Rectangle(0, 0, 20, 20))
+                Dim off As Color = bmp.GetPixel(10, 10)
+                s.Signal = Signal.EnumSignal.GREEN
+                s.DrawToBitmap(bmp, New Rectangle(0, 0, 20, 20))
+                Dim onColor As Color = bmp.GetPixel(10, 10)
+                Assert.NotEqual(off.ToArgb(), onColor.ToArgb())
+                Assert.True(onColor.G > onColor.R AndAlso onColor.G > onColor.B)
+            End Using
+        End Using
+    End Sub
+
+End Class
