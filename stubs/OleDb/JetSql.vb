@@ -30,6 +30,9 @@ Namespace Global.System.Data.OleDb
         Private Shared ReadOnly TableDdl As New Regex("^\s*(CREATE|ALTER)\s+TABLE\b", RegexOptions.IgnoreCase)
         Private Shared ReadOnly UnionAll As New Regex("\bUNION\s+ALL\s*\(", RegexOptions.IgnoreCase)
         Private Shared ReadOnly DropTable As New Regex("^\s*DROP\s+TABLE\s+(?!IF\s)", RegexOptions.IgnoreCase)
+        Private Shared ReadOnly FinalOrderBy As New Regex("\bUNION\b.*\bORDER\s+BY\s+([^()]+?)\s*;?\s*$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+        Private Shared ReadOnly FirstSelect As New Regex("^\s*SELECT\s+(?:DISTINCT\s+)?", RegexOptions.IgnoreCase)
+        Private Shared ReadOnly ColumnName As New Regex("(?:\bAS\s+|\.|^)\[?(\w+)\]?\s*(ASC|DESC)?$", RegexOptions.IgnoreCase)
 
         ''' <summary>
         ''' A date as Jet reads it: US month/day order first, then the current culture.
@@ -74,6 +77,7 @@ Namespace Global.System.Data.OleDb
 
             sql = DropTable.Replace(sql, "DROP TABLE IF EXISTS ")
             sql = WithoutUnionParentheses(sql)
+            sql = UnionOrderByPositions(sql)
 
             Return Literal.Replace(sql, Function(m) texts(CInt(m.Groups(1).Value)))
         End Function
@@ -118,6 +122,39 @@ Namespace Global.System.Data.OleDb
                 m = UnionAll.Match(sql, m.Index + m.Length - 1)
             End While
             Return sql
+        End Function
+
+        ''' <summary>
+        ''' After a UNION, Jet sorts by the first SELECT's column names (SERIALNO for QD.SERIALNO);
+        ''' SQLite takes only aliases or the same expression, so such names become column numbers.
+        ''' </summary>
+        Private Shared Function UnionOrderByPositions(ByVal sql As String) As String
+            Dim orderBy As Match = FinalOrderBy.Match(sql)
+            Dim start As Match = FirstSelect.Match(sql)
+            If Not orderBy.Success OrElse Not start.Success Then Return sql
+            ' The first SELECT's columns: split at commas outside parentheses, up to its FROM.
+            Dim names As New List(Of String)
+            Dim depth As Integer = 0
+            Dim from As Integer = start.Length
+            For i As Integer = start.Length To sql.Length - 1
+                If sql(i) = "("c Then depth += 1
+                If sql(i) = ")"c Then depth -= 1
+                Dim atFrom As Boolean = depth = 0 AndAlso String.Compare(sql, i, " FROM ", 0, 6, StringComparison.OrdinalIgnoreCase) = 0
+                If depth = 0 AndAlso (sql(i) = ","c OrElse atFrom) Then
+                    Dim name As Match = ColumnName.Match(sql.Substring(from, i - from).Trim())
+                    names.Add(If(name.Success, name.Groups(1).Value.ToUpperInvariant(), ""))
+                    from = i + 1
+                    If atFrom Then Exit For
+                End If
+            Next
+            Dim terms As String() = orderBy.Groups(1).Value.Split(","c)
+            For t As Integer = 0 To terms.Length - 1
+                Dim term As Match = ColumnName.Match(terms(t).Trim())
+                If term.Success AndAlso names.Contains(term.Groups(1).Value.ToUpperInvariant()) Then
+                    terms(t) = " " & (names.IndexOf(term.Groups(1).Value.ToUpperInvariant()) + 1) & " " & term.Groups(2).Value
+                End If
+            Next
+            Return sql.Substring(0, orderBy.Groups(1).Index) & String.Join(",", terms)
         End Function
 
     End Class

@@ -103,7 +103,19 @@ Namespace Global.System.Data.OleDb
         ''' The Columns rowset: TABLE_NAME at index 2 and COLUMN_NAME at index 3. Restrictions are ignored.
         ''' </summary>
         Public Function GetOleDbSchemaTable(ByVal schema As Guid, ByVal restrictions As Object()) As DataTable
-            Return Inner.GetSchema("Columns")
+            Dim table As New DataTable
+            For Each name As String In {"TABLE_CATALOG", "TABLE_SCHEMA", "TABLE_NAME", "COLUMN_NAME"}
+                table.Columns.Add(name)
+            Next
+            ' One query instead of SqliteConnection.GetSchema, which takes a quarter second a call.
+            Using cmd As New SqliteCommand("SELECT m.name, c.name FROM sqlite_master AS m, pragma_table_info(m.name) AS c WHERE m.type = 'table'", Inner)
+                Using reader As SqliteDataReader = cmd.ExecuteReader()
+                    While reader.Read()
+                        table.Rows.Add(DBNull.Value, DBNull.Value, reader.GetString(0), reader.GetString(1))
+                    End While
+                End Using
+            End Using
+            Return table
         End Function
 
         Friend Function NextSavePoint() As String

@@ -186,7 +186,9 @@ Public Class ConfigTests
     <Fact>
     Public Sub ExportWithRemove_ThenImport_RestoresDevice()
         AddDevice(1, SERIAL, 1, 1)
-        Dim trend As String = LogTestEnv.WriteTrendFile(SERIAL, FOLDER, "IV0001", LOG_DATE, 5)
+        Dim trend As String = FileOf(g_Setting.DataLocation, SERIAL, FOLDER, "IV0001")
+        IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(trend))
+        IO.File.WriteAllBytes(trend, New Byte() {1, 2, 3})
         Dim exported As String = IO.Path.Combine(IO.Path.GetDirectoryName(g_Setting.DataLocation), "Export.mdb")
 
         Dim frm As New frmConfig
@@ -197,9 +199,12 @@ Public Class ConfigTests
         Assert.Equal(SERIAL, frm.lvwDevice.Items(0).Text)
 
         ' Export to a new database and remove the device, as btnExport then the timer do it.
+        frm.tabOption.SelectedTab = frm.tpgDatabase
+        Application.DoEvents()
         frm.rboMDB.Checked = True
         frm.chkRemove.Checked = True
         frm.lvwDevice.Items(0).Selected = True
+        Assert.Equal(1, frm.lvwDevice.SelectedItems.Count)
         StartWork(frm, exported, False)
         Assert.Equal(New String() {Msg("Message047")}, m_Shown.ToArray())
         Assert.Equal(0, LogTestEnv.Count("SELECT COUNT(*) FROM IDS"))
@@ -214,8 +219,9 @@ Public Class ConfigTests
         m_Guard.AssertNone()
         Assert.Equal(1, LogTestEnv.Count("SELECT COUNT(*) FROM IDS WHERE SERIALNO = '" & SERIAL & "' AND [NOTE] = 'note " & SERIAL & "'"))
         Assert.Equal(1, LogTestEnv.Count("SELECT COUNT(*) FROM PORT WHERE GASNAME1 = 'HC' AND ID IN (SELECT ID FROM IDS WHERE SERIALNO = '" & SERIAL & "')"))
-        Assert.Equal(2, LogTestEnv.Count("SELECT COUNT(*) FROM LOG_HEAD WHERE SERIALNO = '" & SERIAL & "'"))
-        Assert.Equal(2, LogTestEnv.Count("SELECT COUNT(*) FROM INTERVAL_EVENT WHERE RELNO IN (SELECT SEQNO FROM LOG_HEAD WHERE SERIALNO = '" & SERIAL & "')"))
+        Assert.Equal(4, LogTestEnv.Count("SELECT COUNT(*) FROM LOG_HEAD WHERE SERIALNO = '" & SERIAL & "'"))
+        Assert.Equal(2, LogTestEnv.Count("SELECT COUNT(*) FROM INTERVAL_EVENT WHERE RELNO IN (SELECT SEQNO FROM LOG_HEAD WHERE SERIALNO = '" & SERIAL & "' AND TYPES = 1)"))
+        Assert.Equal(2, LogTestEnv.Count("SELECT COUNT(*) FROM POWER_EVENT WHERE RELNO IN (SELECT SEQNO FROM LOG_HEAD WHERE SERIALNO = '" & SERIAL & "' AND TYPES = 7)"))
         Assert.Equal(1, LogTestEnv.Count("SELECT COUNT(*) FROM CLATESTHIST WHERE SERIALNO = '" & SERIAL & "'"))
         Assert.Equal(1, frm.lvwDevice.Items.Count)
         Assert.Equal(SERIAL, frm.lvwDevice.Items(0).Text)
@@ -227,7 +233,7 @@ Public Class ConfigTests
     <Fact>
     Public Sub Import_OfExportedDatabase_RestoresItsRows()
         AddDevice(1, SERIAL, 1, 1)
-        AddDevice(2, OTHER_SERIAL, 3, 5)
+        AddDevice(2, OTHER_SERIAL, 5, 5)
         Dim mine As Dictionary(Of String, List(Of String)) = DeviceRows(SERIAL)
         Dim others As Dictionary(Of String, List(Of String)) = DeviceRows(OTHER_SERIAL, True)
         Dim exported As String = IO.Path.Combine(IO.Path.GetDirectoryName(g_Setting.DataLocation), "One.mdb")
@@ -254,13 +260,14 @@ Public Class ConfigTests
         Assert.Equal(LogTestEnv.Count("SELECT COUNT(*) FROM IDS"), LogTestEnv.Count("SELECT COUNT(DISTINCT ID) FROM IDS"))
         Assert.Equal(LogTestEnv.Count("SELECT COUNT(*) FROM LOG_HEAD"), LogTestEnv.Count("SELECT COUNT(DISTINCT SEQNO) FROM LOG_HEAD"))
         Assert.Equal(LogTestEnv.Count("SELECT COUNT(*) FROM INTERVAL_EVENT"), LogTestEnv.Count("SELECT COUNT(DISTINCT SEQNO) FROM INTERVAL_EVENT"))
+        Assert.Equal(LogTestEnv.Count("SELECT COUNT(*) FROM POWER_EVENT"), LogTestEnv.Count("SELECT COUNT(DISTINCT SEQNO) FROM POWER_EVENT"))
 
         ' The same file again asks first; Cancel imports nothing.
         m_Answers.Enqueue(DialogResult.Cancel)
         Assert.Equal(-2, CInt(CallPrivate(frm, "ImportDataFromMDB", exported)))
         Assert.Equal(New String() {Msg("Message055") & vbCrLf & Msg("Message008")}, m_Shown.ToArray())
         Assert.Equal(2, LogTestEnv.Count("SELECT COUNT(*) FROM IDS"))
-        Assert.Equal(4, LogTestEnv.Count("SELECT COUNT(*) FROM LOG_HEAD"))
+        Assert.Equal(8, LogTestEnv.Count("SELECT COUNT(*) FROM LOG_HEAD"))
         m_Guard.AssertNone()
     End Sub
 
@@ -348,27 +355,33 @@ Public Class ConfigTests
         Dim started As Boolean = False
         m_Dialogs.Add(dlg)
         Dim t As New System.Windows.Forms.Timer With {.Interval = 100}
+        Dim watch As New System.Windows.Forms.Timer With {.Interval = 3000}
         AddHandler t.Tick, Sub(sender As Object, e As EventArgs)
                                If started OrElse Not dlg.Visible Then Return
                                started = True
                                t.Stop()
                                Try
                                    script()
-                                   If dlg.Visible Then Throw New Xunit.Sdk.XunitException("the dialog was left open")
                                Catch ex As Exception
                                    err = ex
-                                   If dlg.Visible Then
-                                       m_Dialogs.Remove(dlg)
-                                       dlg.Dispose()
-                                   End If
                                End Try
+                               ' A dialog closes once its loop sees DialogResult; one still up later is stuck.
+                               watch.Start()
                            End Sub
+        AddHandler watch.Tick, Sub(sender As Object, e As EventArgs)
+                                   watch.Stop()
+                                   If Not dlg.Visible Then Return
+                                   If err Is Nothing Then err = New Xunit.Sdk.XunitException("the dialog was left open")
+                                   m_Dialogs.Remove(dlg)
+                                   dlg.Dispose()
+                               End Sub
         t.Start()
         Dim result As DialogResult
         Try
             result = dlg.ShowDialog()
         Finally
             t.Dispose()
+            watch.Dispose()
         End Try
         If err IsNot Nothing Then
             Throw New Xunit.Sdk.XunitException("dialog script failed: " & err.ToString() & vbLf & String.Join(" | ", m_Shown) & vbLf & LogTestEnv.AppLogText())
@@ -387,7 +400,8 @@ Public Class ConfigTests
 
     ''' <summary>
     ''' One device with its settings row, two interval logs (seq, seq + 1) each with an event
-    ''' (evSeq, evSeq + 1), and its latest calibration row.
+    ''' (evSeq, evSeq + 1), two power logs (seq + 2, seq + 3) each with a power event, and its
+    ''' latest calibration row.
     ''' </summary>
     Private Shared Sub AddDevice(ByVal id As Integer, ByVal serial As String, ByVal seq As Integer, ByVal evSeq As Integer)
         Dim d As String = "#" & Format(LOG_DATE, "yyyy-MM-dd HH:mm:ss") & "#"
@@ -397,6 +411,10 @@ Public Class ConfigTests
         For i As Integer = 0 To 1
             LogTestEnv.InsertLogHead(seq + i, "IV000" & CStr(i + 1), 1, LOG_DATE.AddHours(i), 5, serial)
             LogTestEnv.InsertIntervalEvent(evSeq + i, seq + i, LOG_DATE.AddHours(i))
+            ' Power logs of one device differ only by date, which the duplicate check of type 7 ignores.
+            LogTestEnv.InsertLogHead(seq + 2 + i, "PW000" & CStr(i + 1), 7, LOG_DATE.AddDays(i + 1), 1, serial)
+            LogTestEnv.Exec("INSERT INTO POWER_EVENT (SEQNO, RELNO, LOGCNT, DATES, POWER_TYPE) VALUES (" & _
+                CStr(evSeq + i) & ", " & CStr(seq + 2 + i) & ", " & CStr(i + 1) & ", #" & Format(LOG_DATE.AddDays(i + 1), "yyyy-MM-dd HH:mm:ss") & "#, True)")
         Next
         LogTestEnv.Exec("INSERT INTO CLATESTHIST (SEQNO, USERID, STATIONID, SERIALNO, WRITEDATES) VALUES (" & id & ", 'U1', 'ST1', '" & serial & "', " & d & ")")
     End Sub
@@ -412,6 +430,7 @@ Public Class ConfigTests
             {"PORT", "SELECT * FROM PORT WHERE ID IN (SELECT ID FROM IDS WHERE SERIALNO = " & s & ")"},
             {"LOG_HEAD", "SELECT * FROM LOG_HEAD WHERE SERIALNO = " & s},
             {"INTERVAL_EVENT", "SELECT * FROM INTERVAL_EVENT WHERE RELNO IN (SELECT SEQNO FROM LOG_HEAD WHERE SERIALNO = " & s & ")"},
+            {"POWER_EVENT", "SELECT * FROM POWER_EVENT WHERE RELNO IN (SELECT SEQNO FROM LOG_HEAD WHERE SERIALNO = " & s & ")"},
             {"CLATESTHIST", "SELECT * FROM CLATESTHIST WHERE SERIALNO = " & s}}
         Dim result As New Dictionary(Of String, List(Of String))
         Dim con As New OleDbCon(g_Setting.DataLocation, "", 1000, 10)

@@ -4,52 +4,38 @@ Imports System.Reflection
 Imports System.Threading
 Imports DockingE2.General
 
-' The program keeps its settings and database paths in module-level globals (g_Setting, g_Cradles,
-' ...), which these tests set; test classes must not run at the same time.
-<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
-
 ''' <summary>
 ''' Tests of the device windows and of the members added to the detector classes: each family's
 ''' window opens read-only from a log database row written by that family's own insert code; the
 ''' EAGLE2 window refuses values the detector cannot take before it addresses the detector; the
 ''' CX2 list writes refuse a list longer than the detector holds; the timed notice closes itself.
 ''' Forms are made on an STA thread; any message box that appears is closed and fails the test.
+''' Run under xvfb-run with MONO_IOMAP=all (the program's paths use backslashes).
 ''' </summary>
+<Collection("DockingE2 globals")>
 Public Class DeviceTests
     Implements IDisposable
 
-    Private ReadOnly m_Dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "dev_" & Guid.NewGuid().ToString("N"))
     Private ReadOnly m_LogDb As String
+    Private ReadOnly m_OldMaxRetry As Short
+    Private ReadOnly m_OldTimeOutA As Single
 
     Public Sub New()
-        IO.Directory.CreateDirectory(m_Dir)
-        If g_AppLog Is Nothing Then g_AppLog = New AppLog
-        g_AppLog.Open(IO.Path.Combine(m_Dir, "app.log"), 1)
-        If g_ClsAppMessage Is Nothing Then g_ClsAppMessage = New AppMessage
-        If g_ClsStringHandler Is Nothing Then g_ClsStringHandler = New StringHandler
-        If g_ClsOther Is Nothing Then g_ClsOther = New Other
-        g_Cradles = New Cradles
-
-        ' A log database as Main makes it: the embedded template, then the program's own tables.
-        m_LogDb = IO.Path.Combine(m_Dir, "SDMLog.mdb")
-        g_ClsOther.Resorce2File("DockingE2.SDMLogOrg.mdb", m_LogDb)
-        CreateConfigDb(m_LogDb)
-        CreateLoggerDb(m_LogDb)
-        AlterLoggerDb(m_LogDb)
-
-        g_Setting = New Setting(IO.Path.Combine(m_Dir, "SDM-E2.ini"))
-        g_Setting.DataLocation = m_LogDb
+        ' The program's globals (messages, settings from the shipped SDMSys.mdb, the main window)
+        ' and an empty log database made as the program makes one.
+        LogTestEnv.NewLogDb()
+        m_LogDb = g_Setting.DataLocation
+        If g_Cradles Is Nothing Then g_Cradles = New Cradles()
+        m_OldMaxRetry = g_Setting.MaxRetry
+        m_OldTimeOutA = g_Setting.TimeOutA
         g_Setting.MaxRetry = 1
         g_Setting.TimeOutA = 1
         g_deviceID = 1
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        g_AppLog.Close()
-        Try
-            IO.Directory.Delete(m_Dir, True)
-        Catch ex As IO.IOException
-        End Try
+        g_Setting.MaxRetry = m_OldMaxRetry
+        g_Setting.TimeOutA = m_OldTimeOutA
     End Sub
 
 #Region " Windows opened read-only from the log database "
@@ -294,12 +280,10 @@ Public Class DeviceTests
 #Region " Helpers "
 
     ''' <summary>
-    ''' What the program logged during this test, for failure messages.
+    ''' What the program logged, for failure messages.
     ''' </summary>
     Private Function AppLogText() As String
-        Using r As New IO.StreamReader(New IO.FileStream(IO.Path.Combine(m_Dir, "app.log"), IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.ReadWrite))
-            Return r.ReadToEnd()
-        End Using
+        Return LogTestEnv.AppLogText()
     End Function
 
     ''' <summary>
@@ -484,6 +468,8 @@ Public Class DeviceTests
     ''' </summary>
     Private Sub ShowWatched(ByVal f As Form)
         Dim unexpected As New List(Of String)
+        Dim onError As Threading.ThreadExceptionEventHandler = Sub(sender, e) unexpected.Add(e.Exception.ToString())
+        AddHandler Application.ThreadException, onError
         Dim watchdog As New System.Windows.Forms.Timer With {.Interval = 200}
         AddHandler watchdog.Tick, Sub()
                                       For Each other As Form In Application.OpenForms.Cast(Of Form)().ToArray()
@@ -500,6 +486,7 @@ Public Class DeviceTests
         Finally
             watchdog.Stop()
             watchdog.Dispose()
+            RemoveHandler Application.ThreadException, onError
         End Try
         Assert.True(unexpected.Count = 0, "unexpected window: " & String.Join(" | ", unexpected) & vbNewLine & AppLogText())
     End Sub

@@ -486,16 +486,17 @@ Friend Module LogTestEnv
     ''' </summary>
     Private Sub Init()
         If m_Dir IsNot Nothing Then Exit Sub
-        m_Dir = IO.Path.Combine(IO.Path.GetTempPath(), "DockingE2.LogTests." & Guid.NewGuid().ToString("N"))
-        IO.Directory.CreateDirectory(m_Dir)
+        Dim dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "DockingE2.LogTests." & Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(dir)
 
         If g_AppLog Is Nothing Then g_AppLog = New AppLog
-        m_AppLogPath = IO.Path.Combine(m_Dir, "app.log")
+        m_AppLogPath = IO.Path.Combine(dir, "app.log")
         g_AppLog.Open(m_AppLogPath, 2)
         If g_ClsAppMessage Is Nothing Then g_ClsAppMessage = New AppMessage
         If g_ClsStringHandler Is Nothing Then g_ClsStringHandler = New StringHandler
         If g_ClsOther Is Nothing Then g_ClsOther = New Other
 
+        UseShippedSystemDb(dir)
         ' The certificate number needs the CERTIFICATE_COUNT row beside the station's GUID.
         Dim sys As New OleDbCon(g_SysDataLocation, "", 1000, 10)
         Try
@@ -508,11 +509,26 @@ Friend Module LogTestEnv
         If g_CertificateGUID = "" Then g_CertificateGUID = Guid.NewGuid().ToString()
 
         If g_Setting Is Nothing Then
-            g_Setting = New Setting(IO.Path.Combine(m_Dir, "SDM-E2.ini"))
+            g_Setting = New Setting(IO.Path.Combine(dir, "SDM-E2.ini"))
             g_Setting.ReadSetting()
         End If
         ' frmLog makes its trend and snapshot windows owned by the main window (not shown here).
         If g_MainForm Is Nothing Then g_MainForm = New frmMain
+        m_Dir = dir
+    End Sub
+
+    ''' <summary>
+    ''' g_SysDataLocation is StartupPath\SDMSys.mdb, and under a test host StartupPath is the
+    ''' host's folder. Where no system database is there, a copy of the one shipped beside the
+    ''' program is used.
+    ''' </summary>
+    Private Sub UseShippedSystemDb(ByVal dir As String)
+        Dim current As String = g_SysDataLocation.Replace("\", "/")
+        If IO.File.Exists(current) AndAlso New IO.FileInfo(current).Length > 4096 Then Exit Sub
+        Dim exeDir As String = IO.Path.GetDirectoryName(New Uri(GetType(frmMain).Assembly.CodeBase).LocalPath)
+        Dim copy As String = IO.Path.Combine(dir, "SDMSys.mdb")
+        IO.File.Copy(IO.Path.Combine(exeDir, "SDMSys.mdb"), copy, True)
+        GetType(frmMain).Assembly.GetType("DockingE2.mdlCalibrationStation").GetField("g_SysDataLocation", BindingFlags.Static Or BindingFlags.NonPublic Or BindingFlags.Public).SetValue(Nothing, copy)
     End Sub
 
     ''' <summary>

@@ -20,10 +20,8 @@ Public Class MainTests
     Private m_Main As frmMain
 
     Public Sub New()
-        LogTestEnv.NewLogDb()
-        If g_Cradles Is Nothing Then g_Cradles = New Cradles
+        MainTestEnv.Init()
         m_OldMain = g_MainForm
-        g_LoadTestInterval = -1
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -377,3 +375,35 @@ Public Class MainTests
     End Sub
 
 End Class
+
+''' <summary>
+''' Globals for the main-window tests on top of LogTestEnv: a fresh log database, the cradle list,
+''' no log files written beside the test host, no repeated runs.
+''' </summary>
+Friend Module MainTestEnv
+
+    ''' <summary>
+    ''' g_SysDataLocation is StartupPath\SDMSys.mdb, and under a test host StartupPath is the host's
+    ''' folder. Where no system database is found there, a copy of the one shipped beside the
+    ''' program is used instead.
+    ''' </summary>
+    Private Sub UseShippedSystemDb()
+        Dim current As String = g_SysDataLocation.Replace("\", "/")
+        If IO.File.Exists(current) AndAlso New IO.FileInfo(current).Length > 4096 Then Exit Sub
+        Dim exeDir As String = IO.Path.GetDirectoryName(New Uri(GetType(frmMain).Assembly.CodeBase).LocalPath)
+        Dim dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "DockingE2.MainTests." & Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(dir)
+        Dim copy As String = IO.Path.Combine(dir, "SDMSys.mdb")
+        IO.File.Copy(IO.Path.Combine(exeDir, "SDMSys.mdb"), copy)
+        GetType(frmMain).Assembly.GetType("DockingE2.mdlCalibrationStation").GetField("g_SysDataLocation", BindingFlags.Static Or BindingFlags.NonPublic Or BindingFlags.Public).SetValue(Nothing, copy)
+    End Sub
+
+    Public Sub Init()
+        UseShippedSystemDb()
+        LogTestEnv.NewLogDb()
+        If g_Cradles Is Nothing Then g_Cradles = New Cradles
+        g_Setting.LogListSaveFile = False
+        g_LoadTestInterval = -1
+    End Sub
+
+End Module
