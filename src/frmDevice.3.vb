@@ -42,7 +42,7 @@ Partial Public Class frmDevice
 
 		Me.Font = g_Setting.Font
 
-		Me.btnViewLogs.Image = New Bitmap(Application.StartupPath & "\bmp\MainLog.gif")
+		Me.btnViewLogs.Image = New Bitmap(IO.File.OpenRead(Application.StartupPath & "\bmp\MainLog.gif"))
 
 		'add tabpage
 		tabInstrument.TabPages.Clear()

@@ -35,7 +35,7 @@ Partial Public Class frmDevice03
 
         Me.Font = g_Setting.Font
 
-        btnViewLogs.Image = New Bitmap(Application.StartupPath & "\bmp\MainLog.gif")
+        btnViewLogs.Image = New Bitmap(IO.File.OpenRead(Application.StartupPath & "\bmp\MainLog.gif"))
 
         ' The tabs are cleared and added back to force Parameter Setting before Sensor Setting.
         tabInstrument.TabPages.Clear()

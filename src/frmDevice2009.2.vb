@@ -31,7 +31,7 @@ Partial Public Class frmDevice2009
 		MinimumSize = fSize
 		Font = g_Setting.Font
 
-		btnViewLogs.Image = New Bitmap(Application.StartupPath & "\bmp\" & "MainLog.gif")
+		btnViewLogs.Image = New Bitmap(IO.File.OpenRead(Application.StartupPath & "\bmp\" & "MainLog.gif"))
 
 
 		tabInstrument.TabPages.Clear()

@@ -22,7 +22,7 @@ Partial Public Class frmDevice2012
 
         Font = g_Setting.Font
 
-        btnViewLogs.Image = New Bitmap(Application.StartupPath & "\bmp\MainLog.gif")
+        btnViewLogs.Image = New Bitmap(IO.File.OpenRead(Application.StartupPath & "\bmp\MainLog.gif"))
 
         ' The pages are re-added in this order: parameters, sensors, then station/user.
         tabInstrument.TabPages.Clear()

@@ -29,8 +29,8 @@ Partial Public Class frmDeviceCX2
         Me.Font = g_Setting.Font
 
         ' A missing file throws here and stops the rest of Load.
-        Me.btnViewLogs.Image = New Bitmap(Application.StartupPath & _
-            "\bmp\MainLog.gif")
+        Me.btnViewLogs.Image = New Bitmap(IO.File.OpenRead(Application.StartupPath & _
+            "\bmp\MainLog.gif"))
 
         ' Tabs are removed and re-added so that their order is fixed: parameters first, sensors
         ' second.

@@ -83,13 +83,13 @@ Partial Public Class frmLog
 
         ' ボタン情報設定
         ' Print
-        Me.btnPrint.Image = New Bitmap(Application.StartupPath + "\bmp\btnPrint.gif")
+        Me.btnPrint.Image = New Bitmap(IO.File.OpenRead(Application.StartupPath + "\bmp\btnPrint.gif"))
         ' The report button uses the print image, so the two look the same.
-        Me.btnReport.Image = New Bitmap(Application.StartupPath + "\bmp\btnPrint.gif")
+        Me.btnReport.Image = New Bitmap(IO.File.OpenRead(Application.StartupPath + "\bmp\btnPrint.gif"))
         ' Save
-        Me.btnSave.Image = New Bitmap(Application.StartupPath + "\bmp\btnSave.gif")
+        Me.btnSave.Image = New Bitmap(IO.File.OpenRead(Application.StartupPath + "\bmp\btnSave.gif"))
         ' ClipBoard
-        Me.btnClipBoard.Image = New Bitmap(Application.StartupPath + "\bmp\btnClipBoard.gif")
+        Me.btnClipBoard.Image = New Bitmap(IO.File.OpenRead(Application.StartupPath + "\bmp\btnClipBoard.gif"))
 
         ' イメージリスト作成
         Me.ilsHistory.Images.Clear()

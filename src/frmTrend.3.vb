@@ -46,13 +46,13 @@ Partial Public Class frmTrend
         Me.btnPrint.Image = New System.Drawing.Bitmap(Application.StartupPath & "\bmp\btnPrint.gif")
         Me.btnSave.Image = New System.Drawing.Bitmap(Application.StartupPath & "\bmp\btnSave.gif")
         Me.btnClipBoard.Image = New System.Drawing.Bitmap(Application.StartupPath & "\bmp\btnClipBoard.gif")
-        Me.btnHeader.Image = New Bitmap(Application.StartupPath & "\bmp\LogHeader.gif")
-        Me.btnLeftRight.Image = New Bitmap(Application.StartupPath & "\bmp\LogPlacement1.gif") '-V1.26
-        Me.btnRightLeft.Image = New Bitmap(Application.StartupPath & "\bmp\LogPlacement2.gif") '-V1.26
-        Me.btnUpDown.Image = New Bitmap(Application.StartupPath & "\bmp\LogPlacement3.gif") '-V1.26
-        Me.btnDownUp.Image = New Bitmap(Application.StartupPath & "\bmp\LogPlacement4.gif") '-V1.26
-        Me.btnRestore.Image = New Bitmap(Application.StartupPath & "\bmp\LogGraphRestore.gif")
-        Me.btnPrevious.Image = New Bitmap(Application.StartupPath & "\bmp\LogGraphPrevious.gif")
+        Me.btnHeader.Image = New Bitmap(IO.File.OpenRead(Application.StartupPath & "\bmp\LogHeader.gif"))
+        Me.btnLeftRight.Image = New Bitmap(IO.File.OpenRead(Application.StartupPath & "\bmp\LogPlacement1.gif")) '-V1.26
+        Me.btnRightLeft.Image = New Bitmap(IO.File.OpenRead(Application.StartupPath & "\bmp\LogPlacement2.gif")) '-V1.26
+        Me.btnUpDown.Image = New Bitmap(IO.File.OpenRead(Application.StartupPath & "\bmp\LogPlacement3.gif")) '-V1.26
+        Me.btnDownUp.Image = New Bitmap(IO.File.OpenRead(Application.StartupPath & "\bmp\LogPlacement4.gif")) '-V1.26
+        Me.btnRestore.Image = New Bitmap(IO.File.OpenRead(Application.StartupPath & "\bmp\LogGraphRestore.gif"))
+        Me.btnPrevious.Image = New Bitmap(IO.File.OpenRead(Application.StartupPath & "\bmp\LogGraphPrevious.gif"))
 
         ' Width / 2 is a Double that is rounded to even when assigned. 301 gives 150 and 303 gives
         ' 152.

@@ -9,7 +9,8 @@ Namespace Global.System.Data.OleDb
     ''' <summary>
     ''' Jet SQL to SQLite: #date# literals and 'MM/dd/yyyy HH:mm:ss' texts to canonical ISO text,
     ''' FORMAT to strftime, ADD PRIMARY KEY to a unique index, MEMO/INTEGER/LONG to TEXT/INT,
-    ''' UNION ALL ( ... ) without the parentheses, DROP TABLE IF EXISTS.
+    ''' UNION ALL ( ... ) without the parentheses, a UNION's ORDER BY names as column numbers,
+    ''' DROP TABLE IF EXISTS.
     ''' </summary>
     Friend NotInheritable Class JetSql
 

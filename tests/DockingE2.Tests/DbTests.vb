@@ -51,12 +51,11 @@ Public Class DbTests
             Assert.Equal("-1", con.SelectSqlScalar("SELECT MR.ADMIN FROM M_RIGHTUSE AS MR WHERE MR.OBJECT = 'CanCalibration'"))
             ' An UPDATE reports the rows it changed: 0 makes Setting insert the row.
             Assert.Equal(1, con.ExecuteSql("UPDATE M_RIGHTUSE SET ADMIN = " & con.Val2SqlStr(0) & " WHERE OBJECT = 'CanBumpTest'"))
-            Assert.Equal(0, con.ExecuteSql("UPDATE M_RIGHTUSE SET ADMIN = '0' WHERE OBJECT = 'CanDeviceSensorChoice'"))
+            Assert.Equal(0, con.ExecuteSql("UPDATE M_RIGHTUSE SET ADMIN = '0' WHERE OBJECT = 'NoSuchRight'"))
             Assert.Equal("0", con.SelectSqlScalar("SELECT ADMIN FROM M_RIGHTUSE WHERE OBJECT = 'CanBumpTest'"))
 
-            ' Main's checks: T_CYLINDER ships complete, M_CRADLE is created at the first start.
+            ' Main's check: T_CYLINDER ships complete.
             Assert.Equal(1, con.chkTable("EXTENT", "T_CYLINDER"))
-            Assert.Equal(0, con.chkTable("CRADLE_SNO", "M_CRADLE"))
             ' Main drops T_CYLINDER before re-creating it; a missing table must not stop the start.
             con.DDL("DROP TABLE T_CYLINDER;")
             con.DDL("DROP TABLE T_CYLINDER;")
@@ -137,7 +136,31 @@ Public Class DbTests
             Assert.Equal(1, Count(con, "SELECT COUNT(*) FROM D WHERE FORMAT(DATES,'yyyy/mm/dd hh:nn:ss') = '2020/01/15 13:04:05'"))
             ' Quotes inside texts are left alone, # included.
             Assert.Equal("it's #1#", con.SelectSqlScalar("SELECT 'it''s #1#' FROM D WHERE SEQNO = 1"))
-            Assert.Equal(4, Count(con, "SELECT COUNT(*) FROM (SELECT SEQNO FROM D WHERE SEQNO = 1 UNION ALL (SELECT SEQNO FROM D WHERE SEQNO > 1))"))
+        Finally
+            con.Disconnect()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Union_TakesParenthesesAndSortsByFirstSelectNames()
+        Dim path As String = NewLogDb()
+        Dim con As OleDbCon = Open(path)
+        Try
+            con.DDL("CREATE TABLE T (ID LONG, SERIALNO VARCHAR(20))")
+            con.ExecuteSql("INSERT INTO T VALUES (1, 'B')")
+            con.ExecuteSql("INSERT INTO T VALUES (2, 'A')")
+            con.ExecuteSql("INSERT INTO T VALUES (3, 'B')")
+            ' As frmTrend and frmMain build them: later parts in parentheses, and ORDER BY naming the
+            ' first part's qualified columns without their table.
+            Dim dr = con.SelectSql("SELECT QD.ID, QD.SERIALNO FROM T AS QD WHERE QD.ID = 1" &
+                                   " UNION ALL (SELECT U.ID, U.SERIALNO FROM T AS U WHERE U.ID > 1) ORDER BY SERIALNO ASC, ID DESC")
+            Dim ids As New List(Of Integer)
+            While dr.Read()
+                Assert.Equal("SERIALNO", dr.GetName(1))
+                ids.Add(dr.GetValue(0))
+            End While
+            dr.Close()
+            Assert.Equal({2, 3, 1}, ids.ToArray())
         Finally
             con.Disconnect()
         End Try

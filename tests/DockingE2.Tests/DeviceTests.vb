@@ -16,6 +16,7 @@ Imports DockingE2.General
 Public Class DeviceTests
     Implements IDisposable
 
+    Private Shared m_ArtLinked As Boolean
     Private ReadOnly m_LogDb As String
     Private ReadOnly m_OldMaxRetry As Short
     Private ReadOnly m_OldTimeOutA As Single
@@ -23,7 +24,8 @@ Public Class DeviceTests
     Public Sub New()
         ' The program's globals (messages, settings from the shipped SDMSys.mdb, the main window)
         ' and an empty log database made as the program makes one.
-        LogTestEnv.NewLogDb()
+        MainTestEnv.Init()
+        UseShippedArt()
         m_LogDb = g_Setting.DataLocation
         If g_Cradles Is Nothing Then g_Cradles = New Cradles()
         m_OldMaxRetry = g_Setting.MaxRetry
@@ -278,6 +280,36 @@ Public Class DeviceTests
 #End Region
 
 #Region " Helpers "
+
+    ''' <summary>
+    ''' The device windows load StartupPath &amp; "\bmp\..." without a guard, and under a test host
+    ''' StartupPath is the host's folder. Mono opens such a path as StartupPath/bmp/... in managed
+    ''' code (New Icon) but as a file named "&lt;host&gt;\bmp\..." beside the host folder in GDI+ (New
+    ''' Bitmap). Where the art is missing there, both are linked to the art shipped beside the
+    ''' program.
+    ''' </summary>
+    Private Shared Sub UseShippedArt()
+        If m_ArtLinked OrElse Environment.OSVersion.Platform <> PlatformID.Unix Then Exit Sub
+        m_ArtLinked = True
+        Dim host As String = Application.StartupPath
+        Dim exeDir As String = IO.Path.GetDirectoryName(New Uri(GetType(frmMain).Assembly.CodeBase).LocalPath)
+        Dim shipped As String = IO.Path.Combine(exeDir, "bmp")
+        Dim links As New List(Of String)
+        If Not IO.File.Exists(IO.Path.Combine(IO.Path.Combine(host, "bmp"), "MainLog.gif")) Then
+            links.Add("""" & shipped & """ """ & IO.Path.Combine(host, "bmp") & """")
+        End If
+        For Each art As String In IO.Directory.GetFiles(shipped)
+            ' Linked every run: managed IO cannot tell the literal name from the folder path.
+            links.Add("""" & art & """ """ & host & "\bmp\" & IO.Path.GetFileName(art) & """")
+        Next
+        For Each args As String In links
+            Dim psi As New ProcessStartInfo("ln", "-sfn " & args)
+            psi.UseShellExecute = False
+            Using p As Process = Process.Start(psi)
+                p.WaitForExit()
+            End Using
+        Next
+    End Sub
 
     ''' <summary>
     ''' What the program logged, for failure messages.

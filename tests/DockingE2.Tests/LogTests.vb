@@ -22,9 +22,13 @@ Public Class LogTests
 
     Private ReadOnly m_Guard As New ModalGuard
     Private ReadOnly m_Forms As New List(Of Form)
+    ' Exceptions that escape a window's event handler (Load, Paint) end here under Mono.
+    Private ReadOnly m_Errors As New List(Of String)
+    Private ReadOnly m_OnError As Threading.ThreadExceptionEventHandler = Sub(s As Object, e As Threading.ThreadExceptionEventArgs) m_Errors.Add(e.Exception.ToString())
 
     Public Sub New()
         LogTestEnv.NewLogDb()
+        AddHandler Application.ThreadException, m_OnError
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -36,6 +40,15 @@ Public Class LogTests
             f.Dispose()
         Next
         m_Guard.Dispose()
+        RemoveHandler Application.ThreadException, m_OnError
+    End Sub
+
+    ''' <summary>Fails on any message box or dialog shown, or exception escaped from a handler.</summary>
+    Private Sub AssertQuiet()
+        m_Guard.AssertNone()
+        If m_Errors.Count > 0 Then
+            Throw New Xunit.Sdk.XunitException("exception in a window's handler: " & String.Join(vbLf, m_Errors))
+        End If
     End Sub
 
 #Region "Graph"
@@ -123,7 +136,7 @@ Public Class LogTests
         Assert.Equal(SERIAL, frm.lhdHeader.txtSerialNo.Text)
         Assert.Equal(CStr(SAMPLES), frm.lhdHeader.txtSampleCount.Text)
         Assert.True(frm.lhdHeader.lvwSensor.Items.Count >= 1)
-        m_Guard.AssertNone()
+        AssertQuiet()
     End Sub
 
     <Fact>
@@ -142,21 +155,24 @@ Public Class LogTests
         Assert.Equal(20, sn.ImageIndex)
         Assert.NotNull(FindNode(sn.Nodes, g_ClsAppMessage.GetMessage("String061")))
 
-        ' Back to no filter, by date: the months are the roots, the types below them.
+        ' Back to no filter: the handler groups by date, the months are the roots, the types below.
         frm.chkSerialNo.Checked = False
-        frm.rdbDate.Checked = True
+        Assert.False(g_Setting.frmLog_chkSerialNo)
         Assert.True(frm.grpBase.Visible)
-        Assert.False(g_Setting.frmLog_rdbType)
+        Assert.True(frm.rdbDate.Checked)
         Dim may As TreeNode = FindNode(frm.tvwHistory.Nodes, Format(LOG_DATE, "yyyy/MM"))
         Assert.NotNull(may)
         Assert.NotNull(FindNode(frm.tvwHistory.Nodes, Format(LOG_DATE.AddMonths(1), "yyyy/MM")))
         Assert.NotNull(FindNode(may.Nodes, g_ClsAppMessage.GetMessage("String061")))
 
-        ' And by type again.
+        ' By type, then by date again; the choice is saved in MAIN mode.
         frm.rdbType.Checked = True
         Assert.True(g_Setting.frmLog_rdbType)
         Assert.NotNull(FindNode(frm.tvwHistory.Nodes, g_ClsAppMessage.GetMessage("String061")))
-        m_Guard.AssertNone()
+        frm.rdbDate.Checked = True
+        Assert.False(g_Setting.frmLog_rdbType)
+        Assert.NotNull(FindNode(frm.tvwHistory.Nodes, Format(LOG_DATE, "yyyy/MM")))
+        AssertQuiet()
     End Sub
 
 #End Region
@@ -174,7 +190,7 @@ Public Class LogTests
 
         CallPrivate(frm, "lvwHistory_DoubleClick", frm.lvwHistory, EventArgs.Empty)
         Application.DoEvents()
-        m_Guard.AssertNone()
+        AssertQuiet()
 
         Dim trend As frmTrend = Nothing
         For Each f As Form In Application.OpenForms
@@ -214,14 +230,14 @@ Public Class LogTests
         CallPrivate(trend, "picLogGraph_MouseMove", trend.picLogGraph, New MouseEventArgs(MouseButtons.Left, 0, (x1 + x2) \ 2, (y1 + y2) \ 2, 0))
         CallPrivate(trend, "picLogGraph_MouseMove", trend.picLogGraph, New MouseEventArgs(MouseButtons.Left, 0, x2, y2, 0))
         CallPrivate(trend, "picLogGraph_MouseUp", trend.picLogGraph, New MouseEventArgs(MouseButtons.Left, 1, x2, y2, 0))
-        m_Guard.AssertNone()
+        AssertQuiet()
         Assert.True(g.MaxX - g.MinX < oldSpan * 0.75, "zoom did not narrow the X range")
         Assert.True(trend.hsbLogGraph.Enabled)
 
         ' Restore brings the full range back.
         CallPrivate(trend, "btnRestore_Click", trend.btnRestore, EventArgs.Empty)
         Assert.Equal(oldSpan, g.MaxX - g.MinX)
-        m_Guard.AssertNone()
+        AssertQuiet()
     End Sub
 
     <Fact>
@@ -236,7 +252,7 @@ Public Class LogTests
 
         CallPrivate(frm, "lvwHistory_DoubleClick", frm.lvwHistory, EventArgs.Empty)
         Application.DoEvents()
-        m_Guard.AssertNone()
+        AssertQuiet()
 
         Dim snap As frmSnap = Nothing
         For Each f As Form In Application.OpenForms
@@ -275,7 +291,7 @@ Public Class LogTests
         Dim item As ListViewItem = FindItem(frm.lvwHistory, "IV0001")
         item.Selected = True
         CallPrivate(frm, "deleteHistoryList")
-        m_Guard.AssertNone()
+        AssertQuiet()
 
         Assert.Equal(0, LogTestEnv.Count("SELECT COUNT(*) FROM LOG_HEAD WHERE SEQNO = 1"))
         Assert.Equal(0, LogTestEnv.Count("SELECT COUNT(*) FROM INTERVAL_EVENT WHERE RELNO = 1"))
@@ -303,7 +319,7 @@ Public Class LogTests
         Assert.Equal(2, frm.lvwHistory.Items.Count)
         FindItem(frm.lvwHistory, Format(LOG_DATE, "yyyy/MM")).Selected = True
         CallPrivate(frm, "deleteHistoryList")
-        m_Guard.AssertNone()
+        AssertQuiet()
 
         Assert.Equal(0, LogTestEnv.Count("SELECT COUNT(*) FROM LOG_HEAD WHERE SEQNO = 1"))
         Assert.Equal(0, LogTestEnv.Count("SELECT COUNT(*) FROM INTERVAL_EVENT WHERE RELNO = 1"))
@@ -340,7 +356,7 @@ Public Class LogTests
                           End Function
 
         Assert.True(CBool(CallPrivate(header, "CertificateSet")))
-        m_Guard.AssertNone()
+        AssertQuiet()
         Assert.Equal(before + 1, LogTestEnv.CertificateCount())
         Assert.Equal(1, LogTestEnv.Count("SELECT COUNT(*) FROM T_CERTIFICATE WHERE RELNO = 7 AND SEQNO = 3 AND C_NUMBER = " & CStr(before + 1)))
 
@@ -354,7 +370,7 @@ Public Class LogTests
         Assert.True(CBool(CallPrivate(header, "CertificateSet")))
         Assert.Equal(g_CertificateGUID & "-" & CStr(before + 1), cert2.lblNumber_val.Text)
         Assert.Equal(before + 1, LogTestEnv.CertificateCount())
-        m_Guard.AssertNone()
+        AssertQuiet()
         header.Dispose()
     End Sub
 
@@ -371,7 +387,7 @@ Public Class LogTests
         m_Forms.Add(frm)
         frm.Show()
         Application.DoEvents()
-        m_Guard.AssertNone()
+        AssertQuiet()
         Return frm
     End Function
 
@@ -648,23 +664,22 @@ Friend Module LogTestEnv
     End Sub
 
     ''' <summary>
-    ''' Writes the trend file of a log where the program looks for it, with modTrendFile.PutData:
-    ''' one record every 10 s, gas 1 rising from 1 to count %LEL. Returns its path.
+    ''' Writes the trend file of a log where the program looks for it, in modTrendFile's record
+    ''' layout (8-byte date, six Singles; a real 0 stored as DUMMY_ZERO): one record every 10 s,
+    ''' gas 1 rising from 1 to count %LEL. Returns its path. VB file numbers belong to one
+    ''' assembly, so PutData cannot write to a file opened here.
     ''' </summary>
     Public Function WriteTrendFile(ByVal serial As String, ByVal folder As String, ByVal names As String, ByVal start As Date, ByVal count As Integer) As String
         Dim path As String = (g_ClsStringHandler.GetMainFileName(g_Setting.DataLocation) & "_Trend\" & ValideName(serial) & "\" & g_ClsOther.SwitchRL(folder) & "\" & ValideName(names) & ".Dat").Replace("\", "/")
         IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(path))
-        Dim fno As Integer = FreeFile()
-        FileOpen(fno, path, OpenMode.Binary, OpenAccess.Write)
-        Try
+        Using w As New IO.BinaryWriter(IO.File.Create(path))
             For r As Integer = 1 To count
+                w.Write(start.AddSeconds(10 * (r - 1)).ToOADate())
                 For mode As Integer = 1 To 6
-                    PutData(r, fno, mode, If(mode = 1, CSng(r), 0), start.AddSeconds(10 * (r - 1)))
+                    w.Write(If(mode = 1, CSng(r), DUMMY_ZERO))
                 Next
             Next
-        Finally
-            FileClose(fno)
-        End Try
+        End Using
         Return path
     End Function
 
