@@ -43,9 +43,9 @@ Partial Public Class frmTrend
         Me.lhdHeader.Font = g_Setting.Font      '-V1.25
 
         '各コントロールに画像を貼り付け
-        Me.btnPrint.Image = New System.Drawing.Bitmap(Application.StartupPath & "\bmp\btnPrint.gif")
-        Me.btnSave.Image = New System.Drawing.Bitmap(Application.StartupPath & "\bmp\btnSave.gif")
-        Me.btnClipBoard.Image = New System.Drawing.Bitmap(Application.StartupPath & "\bmp\btnClipBoard.gif")
+        Me.btnPrint.Image = New System.Drawing.Bitmap(IO.File.OpenRead(Application.StartupPath & "\bmp\btnPrint.gif"))
+        Me.btnSave.Image = New System.Drawing.Bitmap(IO.File.OpenRead(Application.StartupPath & "\bmp\btnSave.gif"))
+        Me.btnClipBoard.Image = New System.Drawing.Bitmap(IO.File.OpenRead(Application.StartupPath & "\bmp\btnClipBoard.gif"))
         Me.btnHeader.Image = New Bitmap(IO.File.OpenRead(Application.StartupPath & "\bmp\LogHeader.gif"))
         Me.btnLeftRight.Image = New Bitmap(IO.File.OpenRead(Application.StartupPath & "\bmp\LogPlacement1.gif")) '-V1.26
         Me.btnRightLeft.Image = New Bitmap(IO.File.OpenRead(Application.StartupPath & "\bmp\LogPlacement2.gif")) '-V1.26

@@ -2,12 +2,13 @@
 ' Module and cannot be split, so they stand here beside it.
 
 ''' <summary>
-''' Kind of log a snapshot or trend window shows (frmSnap.LogType, frmTrend.LogType). frmTrend
-''' treats 0 as a plain log and 1 as a calibration log.
+''' Kind of log a snapshot or trend window shows (frmSnap.LogType, frmTrend.LogType). frmLog sends
+''' an interval trend as CALIBRATION and an alarm trend as BUMP; frmTrend reads 0 as the interval
+''' log (INTERVAL_EVENT) and 1 as the alarm log.
 ''' </summary>
 Friend Enum LOGS
-    BUMP = 0
-    CALIBRATION = 1
+    CALIBRATION = 0
+    BUMP = 1
 End Enum
 
 ''' <summary>

@@ -237,7 +237,7 @@ Namespace General
         ''' "CO(ppm)" and 50. The number is the one right after the first "("; without one the
         ''' text is kept whole and the number is 0.
         ''' </summary>
-        Public Sub PickupNumeric(ByVal text As String, ByRef sym As String, ByRef num As Single)
+        Public Sub PickupNumeric(ByVal text As String, ByRef sym As String, ByRef num As Object)
             Dim s As String = If(text, "")
             Dim i As Integer = s.IndexOf("("c) + 1
             Dim j As Integer = i
@@ -412,11 +412,11 @@ Namespace General
 
         ''' <summary>
         ''' Snapshot sensor status as an event code: a detector event number goes through
-        ''' CheckToEventValue, a code (-101 and below) stays; "" for 0 (READY).
+        ''' CheckToEventValue, a code (-101 and below) stays; 0 (READY) and a non-number give READY.
         ''' </summary>
         Public Function SnapDataSts(ByVal status As Object) As Object
             If Not IsNumeric(status) OrElse CInt(status) = enumGasEventREADY Then
-                Return ""
+                Return enumGasEventREADY
             End If
             If CInt(status) <= NO_DATA Then
                 Return CInt(status)
