@@ -281,7 +281,8 @@ Public Class Eagle2Detector
             Case "RC"
                 Return Reply.Text(If(data = "", "EAGLE2", data))
             Case "XS", "XZ"
-                ' A page of 64 IDs: "PP," then the IDs, comma-separated. XS,R,FF is the second page.
+                ' A page of IDs (64 stations, 32 users): "PP," then the IDs, comma-separated; XS,R,FF is
+                ' the second page of stations.
                 Dim first As Integer = If(command = "XS" AndAlso data = "FF", 65, 1)
                 Dim count As Integer = If(command = "XS", 64, 32)
                 If data <> "00" AndAlso Not (command = "XS" AndAlso data = "FF") Then Exit Select

@@ -4,23 +4,25 @@
 ' device keys of the registry.
 '
 '   mono Cradle.exe [--serial SIM0001] [--dir FOLDER] [--cradle-serial TEXT] [--detector-serial TEXT]
-'                   [--undocked] [--flash FILE] [--set KEY=DATA]... [--verbose]
+'                   [--undocked] [--flash FILE] [--set KEY=DATA]... [--parent PID] [--verbose]
 '
 ' Plugging in: socat makes a pty pair in FOLDER (FOLDER/ttySERIAL for the program, FOLDER/
 ' ttySERIAL.cradle for this stand-in); the stand-in opens its end and writes the program's end as
 ' PortName under HKLM\SYSTEM\CurrentControlSet\Enum\USB\VID_23B1&PID_0002\SERIAL\Device Parameters
 ' of Mono's file-backed registry (MONO_REGISTRY_PATH, the same as the program's), then prints
-' "PLUGGED SERIAL PORT". Unplugging (SIGTERM, SIGINT, SIGHUP, or the program's end going away):
-' the key is deleted, socat stopped, "UNPLUGGED SERIAL" printed. SIGUSR1 docks the detector (and
-' switches it on after a power-off), SIGUSR2 takes it out. Several stand-ins may run at once, each
-' with its own --serial.
+' "PLUGGED SERIAL PORT". Unplugging (SIGTERM, SIGINT, SIGHUP, the pty pair going away, or the
+' --parent process ending): the key is deleted, socat stopped, "UNPLUGGED SERIAL" printed.
+' SIGUSR1 docks the detector (and switches it on after a power-off), SIGUSR2 takes it out.
+' Several stand-ins may run at once, each with its own --serial.
 '
 ' Options: --dir defaults to MONO_REGISTRY_PATH, else the current folder. --cradle-serial is the
 ' cradle's IN (11 characters), --detector-serial the detector's IN (20 characters); both default
 ' to texts made from --serial, so stand-ins with different serials never clash. --flash loads the
 ' detector's 4 MiB flash image (default all 0xFF, no logs). --set KEY=DATA replaces a stored
 ' detector setting, e.g. --set XT=3C or --set "LB,00=00,...": KEY is the command (and index) as in
-' the detector's table (Eagle2Detector.vb). --verbose prints every frame.
+' the detector's table (Eagle2Detector.vb). --parent PID unplugs when process PID is gone (the
+' start script and the tests pass their own, so no stand-in outlives them). --verbose prints every
+' frame.
 Imports System.IO
 Imports System.Text
 Imports System.Threading
@@ -63,6 +65,7 @@ Public Module Program
         Dim docked As Boolean = True
         Dim flashFile As String = Nothing
         Dim settings As New List(Of String)
+        Dim parent As Integer = 0
         m_Folder = Environment.GetEnvironmentVariable("MONO_REGISTRY_PATH")
         If String.IsNullOrEmpty(m_Folder) Then m_Folder = Environment.CurrentDirectory
 
@@ -77,6 +80,12 @@ Public Module Program
                 Case "--detector-serial" : detectorSerial = value : i += 1
                 Case "--flash" : flashFile = value : i += 1
                 Case "--set" : settings.Add(value) : i += 1
+                Case "--parent"
+                    If value Is Nothing OrElse Not Integer.TryParse(value, parent) Then
+                        Console.Error.WriteLine("option --parent needs a process id")
+                        Return 2
+                    End If
+                    i += 1
                 Case "--undocked" : docked = False
                 Case "--verbose" : m_Verbose = True
                 Case Else
@@ -139,6 +148,7 @@ Public Module Program
                 End Select
             End If
             If Not server.IsAlive Then Exit Do
+            If parent > 0 AndAlso Syscall.kill(parent, 0) <> 0 Then Exit Do
         Loop
         Unplug()
         Return 0
@@ -170,7 +180,7 @@ Public Module Program
     End Sub
 
     ''' <summary>
-    ''' Deletes the USB device's key, stops socat (which removes the pty pair) and closes this end.
+    ''' Deletes the USB device's key and stops socat, which removes the pty pair.
     ''' </summary>
     Private Sub Unplug()
         SyncLock m_Lock

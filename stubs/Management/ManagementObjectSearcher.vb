@@ -15,11 +15,12 @@ Namespace Global.System.Management
 
         Private Const USB_ENUM_KEY As String = "SYSTEM\CurrentControlSet\Enum\USB"
 
-        Private m_Scope As String
         Private m_Query As String
 
+        ''' <summary>
+        ''' The program's queries all run in the scope root\CIMV2, so the scope is not kept.
+        ''' </summary>
         Public Sub New(ByVal scope As String, ByVal queryString As String)
-            m_Scope = scope
             m_Query = queryString
         End Sub
 
@@ -30,8 +31,8 @@ Namespace Global.System.Management
         ''' </summary>
         Public Function [Get]() As ManagementObjectCollection
             Dim result As New ManagementObjectCollection
-            Dim className As String = m_Query.Substring(m_Query.ToUpper().LastIndexOf(" FROM ") + 6).Trim()
-            If m_Query.ToUpper().IndexOf(" FROM ") < 0 OrElse String.Compare(className, "Win32_USBControllerDevice", True) <> 0 Then
+            Dim fromPos As Integer = m_Query.ToUpper().LastIndexOf(" FROM ")
+            If fromPos < 0 OrElse String.Compare(m_Query.Substring(fromPos + 6).Trim(), "Win32_USBControllerDevice", True) <> 0 Then
                 Throw New ManagementException("Invalid class")
             End If
             Dim usbKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(USB_ENUM_KEY)

@@ -398,8 +398,27 @@ Friend Module MainTestEnv
         GetType(frmMain).Assembly.GetType("DockingE2.mdlCalibrationStation").GetField("g_SysDataLocation", BindingFlags.Static Or BindingFlags.NonPublic Or BindingFlags.Public).SetValue(Nothing, copy)
     End Sub
 
+    ''' <summary>
+    ''' The tables Main creates in the system database at every start when they are missing
+    ''' (the cradle display order and the standard gases), with Main's own DDL.
+    ''' </summary>
+    Private Sub PrepareSystemDb()
+        Dim sys As New OleDbCon(g_SysDataLocation, "", 1000, 10)
+        Try
+            If sys.chkTable("CRADLE_SNO", "M_CRADLE") = 0 Then
+                sys.DDL("CREATE TABLE M_CRADLE (DISPLAY_ORDER INTEGER CONSTRAINT DISPLAY_ORDER PRIMARY KEY,CRADLE_SNO VARCHAR(20));")
+            End If
+            If sys.chkTable("SOLENOID", "M_STDGAS") = 0 Then
+                sys.DDL("CREATE TABLE M_STDGAS (GAS VARCHAR(30) CONSTRAINT GAS PRIMARY KEY,SOLENOID INTEGER);")
+            End If
+        Finally
+            sys.Disconnect()
+        End Try
+    End Sub
+
     Public Sub Init()
         UseShippedSystemDb()
+        PrepareSystemDb()
         LogTestEnv.NewLogDb()
         If g_Cradles Is Nothing Then g_Cradles = New Cradles
         g_Setting.LogListSaveFile = False

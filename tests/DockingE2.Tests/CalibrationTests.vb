@@ -1,0 +1,433 @@
+Imports System.Collections
+Imports System.Collections.Generic
+Imports System.Linq
+Imports System.Reflection
+Imports System.Threading
+Imports DockingE2
+Imports DockingE2.General
+
+''' <summary>
+''' Calibration and bump test, manual and automatic, on an EAGLE2 in a stand-in SDM-E2 cradle
+''' (stubs/Cradle). The main window is opened as Main opens it: its cradle scan finds the stand-in,
+''' the cradle's polling docks the detector, and the runs go through frmMain's own threads
+''' (ExecuteManualCalibration, ExecuteManualBump, AutoProcessCheck) to the result window and the
+''' log database. Run with tests/run (LD_PRELOAD of the modem-line shim, MONO_REGISTRY_PATH).
+''' </summary>
+<Collection("DockingE2 globals")>
+Public Class CalibrationTests
+    Implements IDisposable
+
+    Private Const WAIT_CONNECT_SECONDS As Integer = 180
+    Private Const WAIT_RUN_SECONDS As Integer = 240
+
+    Private ReadOnly m_Guard As New ModalGuard
+    Private ReadOnly m_OldMain As frmMain
+    Private ReadOnly m_OldCradles As Cradles
+    Private ReadOnly m_StandIns As New List(Of StandInCradle)
+    Private ReadOnly m_Saved As New Dictionary(Of String, Object)
+    Private ReadOnly m_Start As Date = Now
+    Private m_Main As frmMain
+
+    Public Sub New()
+        Assert.True(IO.File.ReadAllText("/proc/self/maps").Contains("modemlines"),
+                    "the test process needs LD_PRELOAD=<repo>/stubs/Cradle/bin/modemlines.so (printed by stubs/start --shim)")
+        If String.IsNullOrEmpty(Environment.GetEnvironmentVariable("MONO_REGISTRY_PATH")) Then
+            Dim folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "DockingE2.CalibrationTests." & Guid.NewGuid().ToString("N"))
+            IO.Directory.CreateDirectory(folder)
+            Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", folder)
+        End If
+        MainTestEnv.Init()
+        m_OldMain = g_MainForm
+        m_OldCradles = g_Cradles
+        g_Cradles = New Cradles()
+        If g_deviceID < 1000 Then g_deviceID = 1000
+
+        ' An unanswered command costs TimeOutA x MaxRetry; the stand-in answers at once. The gas
+        ' times are short; the air times are at their minimum (15 s). Nothing runs by itself.
+        Save("MaxRetry", CShort(2))
+        Save("TimeOutA", CSng(2))
+        Save("InquiryInterval", CShort(1))
+        Save("FlowCheckStartTime", CShort(0))
+        Save("ValveOpenTimeAirCalibration", CShort(15))
+        Save("ValveOpenTimeAirBumpTest", CShort(15))
+        Save("ValveOpenTimeCalibration", "3")
+        Save("ValveOpenTimeBumpTest", "3")
+        Save("FastBump", True)
+        Save("BumpTestThreshold", CShort(50))
+        Save("AutoBumpTest", False)
+        Save("AutoCalibration", False)
+        Save("AutoCalibrationEveryTime", False)
+        Save("CalibrationAfterTestFailure", False)
+        Save("WaitingTimeForAutoProcess", CShort(1))
+        Save("MustReadLogs", False)
+        Save("AutoBumpAllGas", True)
+        g_LoadTestInterval = -1
+        g_SHisDryGasZero = -1
+        g_SHisDryGasSpan = -1
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If m_Main IsNot Nothing AndAlso Not m_Main.IsDisposed Then
+            ' Closing stops the threads and the cradles.
+            m_Main.Close()
+            m_Main.Dispose()
+        End If
+        For Each s As StandInCradle In m_StandIns
+            s.Stop()
+        Next
+        g_Cradles = m_OldCradles
+        g_MainForm = m_OldMain
+        g_LoadTestInterval = -1
+        For Each kv As KeyValuePair(Of String, Object) In m_Saved
+            GetType(Setting).GetProperty(kv.Key).SetValue(g_Setting, kv.Value, Nothing)
+        Next
+        m_Guard.Dispose()
+    End Sub
+
+#Region "Helpers"
+
+    ''' <summary>
+    ''' The stand-in detector's sensors O2 (slot 3), H2S (4) and CO (5) named, used, and given the
+    ''' calibration gases of its inlets: O2 12.0 vol% and H2S 25.0 ppm in inlet 1 (the mixed
+    ''' cylinder, solenoid 2), CO 100 ppm in inlet 2 (a single-gas cylinder, solenoid 3).
+    ''' </summary>
+    Private Shared ReadOnly GasOptions() As String = {
+        "--set", "GN=---,---,---,O2 ,H2S,CO ,---,---,---",
+        "--set", "UG=0,0,1,1,1,0,0",
+        "--set", "SA=0000,0000,0078,00FA,0064,0000,0000"}
+
+    ''' <summary>Sets a setting for this test and keeps its old value for Dispose.</summary>
+    Private Sub Save(ByVal name As String, ByVal value As Object)
+        Dim p As PropertyInfo = GetType(Setting).GetProperty(name)
+        m_Saved(name) = p.GetValue(g_Setting, Nothing)
+        p.SetValue(g_Setting, value, Nothing)
+    End Sub
+
+    ''' <summary>
+    ''' Plugs in a stand-in cradle with a docked EAGLE2, opens the main window (its cradle scan
+    ''' finds the cradle) and waits until the detector's parameters are read and stored.
+    ''' </summary>
+    Private Function Dock(ByVal ParamArray options() As String) As BaseDevice
+        Dim s As New StandInCradle("C" & Guid.NewGuid().ToString("N").Substring(0, 7).ToUpper(), options)
+        m_StandIns.Add(s)
+        s.Start()
+        m_Main = New frmMain
+        g_MainForm = m_Main
+        m_Main.Show()
+        Dim dev As BaseDevice = Nothing
+        WaitFor(Function()
+                    Dim c As BaseCradle = g_Cradles.CradleByPort(s.Port)
+                    If c Is Nothing Then Return False
+                    dev = c.Device
+                    Return dev IsNot Nothing AndAlso dev.Status = BaseDevice.EnumStatus.Standby AndAlso dev.LCDBacklightTime.Read = 30
+                End Function, WAIT_CONNECT_SECONDS, "the detector docked and read")
+        ' The list shows the docked detector.
+        WaitFor(Function() RowOf(dev) IsNot Nothing, 30, "the detector in the list")
+        Return dev
+    End Function
+
+    Private Function RowOf(ByVal dev As BaseDevice) As ListViewItem
+        m_Main.RefreshDeviceList()
+        For Each item As ListViewItem In m_Main.lvwDevice.Items
+            If item.SubItems(m_Main.chdSerialNo.Index).Text = dev.SerialNo Then Return item
+        Next
+        Return Nothing
+    End Function
+
+    ''' <summary>
+    ''' Pumps the window's messages until done is true. A modal window that opens meanwhile fails
+    ''' the test (ModalGuard closes it).
+    ''' </summary>
+    Private Sub WaitFor(ByVal done As Func(Of Boolean), ByVal seconds As Integer, ByVal what As String)
+        Dim deadline As Date = Now.AddSeconds(seconds)
+        Do
+            Application.DoEvents()
+            If m_Guard.Closed.Count > 0 Then m_Guard.AssertNone()
+            If done() Then Exit Sub
+            Assert.True(Now < deadline, what & " within " & seconds & " s" & vbNewLine & LogTestEnv.AppLogText())
+            Thread.Sleep(50)
+        Loop
+    End Sub
+
+    Private Function Field(ByVal name As String) As FieldInfo
+        Return GetType(frmMain).GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic)
+    End Function
+
+    ''' <summary>
+    ''' What ManualCalibration and ManualBump do once their dialogs are answered: the device goes
+    ''' to standby for the run, the gas selection (frmGas1Select, as the automatic run uses it,
+    ''' hidden) and the cylinder rows (setSolenoidGas, as frmGasGroup's OK) are made, and the
+    ''' command thread starts. Returns the thread.
+    ''' </summary>
+    Private Function StartManual(ByVal dev As BaseDevice, ByVal calibration As Boolean, Optional ByVal adjustGas As Action = Nothing) As Thread
+        Dim row As ListViewItem = RowOf(dev)
+        row.Selected = True
+        dev.intTmp = dev.Status
+        dev.Status = If(calibration, BaseDevice.EnumStatus.CalibrationStandby, BaseDevice.EnumStatus.BumpStandby)
+        Dim gas1 As Short
+        Dim gas2 As Short
+        Dim selectGas As New frmGas1Select
+        selectGas.BackGroundSetup()
+        selectGas.BackGroundOk(gas1, gas2)
+        setSolenoidGas(-1, -1)
+        If adjustGas IsNot Nothing Then adjustGas()
+        Assert.True(dtbSolenoidAndGas.Rows.Count > 0, "no cylinder row for the detector's gases")
+        m_Main.PollingEnable(False)
+
+        Dim selected As ArrayList = CType(Field("m_selectedDeviceIDAry").GetValue(m_Main), ArrayList)
+        selected.Clear()
+        selected.Add(dev.SerialNo)
+        Dim name As String = If(calibration, "ExecuteManualCalibration", "ExecuteManualBump")
+        Dim mi As MethodInfo = GetType(frmMain).GetMethod(name, BindingFlags.Instance Or BindingFlags.NonPublic)
+        Dim t As New Thread(Sub() mi.Invoke(m_Main, Nothing))
+        t.IsBackground = True
+        t.Name = name
+        Field("m_CommandThread").SetValue(m_Main, t)
+        t.Start()
+        Return t
+    End Function
+
+    Private Function ResultWindow() As frmStatus
+        For Each f As Form In m_Main.OwnedForms
+            If TypeOf f Is frmStatus Then Return DirectCast(f, frmStatus)
+        Next
+        Return Nothing
+    End Function
+
+    ''' <summary>The row of the result window for dev: cradle, serial, model, bump, calibration.</summary>
+    Private Function ResultRow(ByVal dev As BaseDevice) As String()
+        Dim w As frmStatus = ResultWindow()
+        Assert.NotNull(w)
+        For Each item As ListViewItem In w.lvwResult.Items
+            If item.SubItems(1).Text = dev.SerialNo Then
+                Return item.SubItems.Cast(Of ListViewItem.ListViewSubItem)().Select(Function(s) s.Text).ToArray()
+            End If
+        Next
+        Assert.True(False, "no result row for " & dev.SerialNo)
+        Return Nothing
+    End Function
+
+    Private Shared Function Scalar(ByVal sql As String) As Object
+        Dim con As New OleDbCon(g_Setting.DataLocation, "", 1000, 10)
+        Try
+            Return con.SelectSqlScalar(sql)
+        Finally
+            con.Disconnect()
+        End Try
+    End Function
+
+    Private Shared Function Quote(ByVal text As String) As String
+        Return "'" & text.Replace("'", "''") & "'"
+    End Function
+
+#End Region
+
+#Region "Manual runs"
+
+    <Fact>
+    Public Sub ManualCalibration_EndsInResultWindowWithRowsInLogDb()
+        Dim dev As BaseDevice = Dock(GasOptions)
+        Dim t As Thread = StartManual(dev, True)
+        ' While the run goes on, the window shows it and offers only Cancel.
+        WaitFor(Function() m_Main.Status = frmMain.EnumStatus.CALIBRATION, 30, "the window in calibration")
+        Assert.True(m_Main.pnlCancel.Visible)
+        Assert.False(m_Main.btnConfig.Enabled)
+
+        WaitFor(Function() Not t.IsAlive, WAIT_RUN_SECONDS, "the calibration run")
+        WaitFor(Function() ResultWindow() IsNot Nothing AndAlso m_Main.Status = frmMain.EnumStatus.STANDBY, 30, "the result window")
+        Assert.Equal(BaseDevice.EnumStatus.CalibrationSuccess, dev.Status)
+        Dim row() As String = ResultRow(dev)
+        Assert.Equal("EAGLE2", row(2))
+        Assert.Equal("-", row(3))
+        Assert.Equal("PASS", row(4))
+        Assert.True(m_Main.pnlCommand.Visible)
+
+        ' The new calibration is stored: the latest calibration rows and the sensors' dates.
+        Assert.True(CInt(Scalar("SELECT COUNT(*) FROM CLATESTHIST WHERE SERIALNO = " & Quote(dev.SerialNo.Trim()) & " OR SERIALNO = " & Quote(dev.SerialNo))) > 0)
+        Dim calDate As Date = CDate(Scalar("SELECT CAL_DATE3 FROM PORT WHERE ID = " & dev.ID))
+        Assert.Equal(Today, calDate.Date)
+        ' The detector now reads the cylinder's value in that gas.
+        Assert.Equal(12.0F, dev.LastCalibration.Read.After(2))
+
+        ' OK closes the result window and gives the commands back.
+        ResultWindow().btnOK_Click(Nothing, EventArgs.Empty)
+        WaitFor(Function() ResultWindow() Is Nothing, 10, "the result window closed")
+        Assert.True(m_Main.MinimizeBox)
+        Assert.True(m_Main.pnlCommand.Enabled)
+        m_Guard.AssertNone()
+    End Sub
+
+    <Fact>
+    Public Sub FailedSpan_GivesFailedCalibrationResult()
+        Dim dev As BaseDevice = Dock(GasOptions)
+        ' The H2S sensor (slot 4) stops answering its span: the test tells the detector, through
+        ' the program's own command with polling stopped, that the slot holds no sensor, so the
+        ' span the program sends for it is refused (result 0).
+        dev.Cradle.EnablePolling = False
+        Thread.Sleep(2000)
+        Dim types() As Integer = CType(dev.SensorType.Read.Type.Clone(), Integer())
+        types(3) = 16
+        Assert.Equal(0, dev.GasSensorTypeWrite(types))
+        dev.Cradle.EnablePolling = True
+
+        Dim t As Thread = StartManual(dev, True)
+        WaitFor(Function() Not t.IsAlive, WAIT_RUN_SECONDS, "the calibration run")
+        WaitFor(Function() ResultWindow() IsNot Nothing AndAlso m_Main.Status = frmMain.EnumStatus.STANDBY, 30, "the result window")
+        Assert.True(dev.CalibrationIsFail)
+        Assert.Equal(BaseDevice.EnumStatus.CalibrationFail, dev.Status)
+        Assert.Equal("FAIL", ResultRow(dev)(4))
+        m_Guard.AssertNone()
+    End Sub
+
+    <Fact>
+    Public Sub ManualBump_EndsInResultWindowWithRowsInLogDb()
+        Dim dev As BaseDevice = Dock(GasOptions)
+        m_Main.chkAuto.Checked = False
+        Dim t As Thread = StartManual(dev, False)
+        WaitFor(Function() m_Main.Status = frmMain.EnumStatus.BUMP, 30, "the window in bump test")
+        Assert.True(m_Main.pnlCancel.Visible)
+
+        WaitFor(Function() Not t.IsAlive, WAIT_RUN_SECONDS, "the bump run")
+        WaitFor(Function() ResultWindow() IsNot Nothing AndAlso m_Main.Status = frmMain.EnumStatus.STANDBY, 30, "the result window")
+        Assert.False(dev.BumpIsFail)
+        Assert.Equal(BaseDevice.EnumStatus.BumpSuccess, dev.Status)
+        Dim row() As String = ResultRow(dev)
+        Assert.Equal("PASS", row(3))
+        Assert.Equal("-", row(4))
+        Assert.Equal("Bump Test Result", ResultWindow().Text)
+
+        ' The bump test is stored: its header, one row per test, and the sensors' bump dates.
+        Assert.True(CInt(Scalar("SELECT COUNT(*) FROM LOG_HEAD WHERE NAMES = 'Bump Test' AND TRIM(SERIALNO) = " & Quote(dev.SerialNo.Trim()))) > 0)
+        Assert.True(CInt(Scalar("SELECT COUNT(*) FROM BUMP WHERE TRIM(SERIALNO) = " & Quote(dev.SerialNo.Trim()))) > 0)
+        Dim bumpDate As Date = CDate(Scalar("SELECT BUMP_DATE5 FROM PORT WHERE ID = " & dev.ID))
+        Assert.Equal(Today, bumpDate.Date)
+        m_Guard.AssertNone()
+    End Sub
+
+    <Fact>
+    Public Sub BumpOutOfThreshold_Fails_WithinPasses()
+        Dim dev As BaseDevice = Dock(GasOptions)
+        ' Threshold 10 %: the detector reads H2S 25.0 and CO 100 in the cylinders' gases.
+        g_Setting.BumpTestThreshold = 10
+        m_Main.chkAuto.Checked = False
+        Dim t As Thread = StartManual(dev, False,
+                                      Sub()
+                                          For Each r As DataRow In dtbSolenoidAndGas.Rows
+                                              ' 25.0 is within 10 % of 27.5 (2.75): passes.
+                                              If CSng(r("H2S(25.0ppm)")) > 0 Then r("H2S(25.0ppm)") = 27.5F
+                                              ' 100 is outside 10 % of 112 (11.2): fails.
+                                              If CSng(r("CO(100ppm)")) > 0 Then r("CO(100ppm)") = 112.0F
+                                          Next
+                                      End Sub)
+        WaitFor(Function() Not t.IsAlive, WAIT_RUN_SECONDS, "the bump run")
+        WaitFor(Function() ResultWindow() IsNot Nothing AndAlso m_Main.Status = frmMain.EnumStatus.STANDBY, 30, "the result window")
+        Assert.True(dev.BumpIsFail)
+        Assert.Equal(BaseDevice.EnumStatus.BumpFail, dev.Status)
+        Assert.Equal("FAIL", ResultRow(dev)(3))
+        ' The judgement of each sensor is in the bump rows: H2S passed (2), CO failed (1).
+        Assert.True(CInt(Scalar("SELECT COUNT(*) FROM BUMP WHERE TRIM(SERIALNO) = " & Quote(dev.SerialNo.Trim()))) > 0)
+        m_Guard.AssertNone()
+    End Sub
+
+    <Fact>
+    Public Sub FailedBump_WithAuto_IsCalibratedOnTheSameGas()
+        Dim dev As BaseDevice = Dock(GasOptions)
+        g_Setting.BumpTestThreshold = 10
+        ' "Calibrate after a failed bump".
+        m_Main.chkAuto.Checked = True
+        Dim t As Thread = StartManual(dev, False,
+                                      Sub()
+                                          For Each r As DataRow In dtbSolenoidAndGas.Rows
+                                              If CSng(r("CO(100ppm)")) > 0 Then r("CO(100ppm)") = 112.0F
+                                          Next
+                                      End Sub)
+        WaitFor(Function() Not t.IsAlive, WAIT_RUN_SECONDS, "the bump run")
+        WaitFor(Function() ResultWindow() IsNot Nothing AndAlso m_Main.Status = frmMain.EnumStatus.STANDBY, 30, "the result window")
+        Assert.True(dev.BumpToCal)
+        Assert.Equal(BaseDevice.EnumStatus.CalibrationSuccess, dev.Status)
+        Dim row() As String = ResultRow(dev)
+        Assert.Equal("FAIL", row(3))
+        Assert.Equal("PASS", row(4))
+        ' The detector was calibrated to the cylinder's CO value.
+        Assert.Equal(112.0F, dev.LastCalibration.Read.After(4))
+        m_Guard.AssertNone()
+    End Sub
+
+#End Region
+
+#Region "Automatic runs and their schedule"
+
+    ''' <summary>
+    ''' Sets every sensor's last bump and calibration date of the detector's stored record.
+    ''' </summary>
+    Private Sub SetLastDates(ByVal dev As BaseDevice, ByVal bumpDate As Date, ByVal calDate As Date)
+        Dim con As New OleDbCon(g_Setting.DataLocation, "", 1000, 10)
+        Try
+            Dim sql As String = "UPDATE PORT SET "
+            For n As Integer = 1 To 7
+                sql &= If(n > 1, ",", "") & "BUMP_DATE" & n & " = " & con.Val2SqlStr(bumpDate) & ",CAL_DATE" & n & " = " & con.Val2SqlStr(calDate)
+            Next
+            con.ExecuteSql(sql & " WHERE ID = " & con.Val2SqlStr(CInt(dev.ID)))
+        Finally
+            con.Disconnect()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub DueDateCheck_AtItsBoundary()
+        Dim dev As BaseDevice = Dock(GasOptions)
+        ' The check is run here; the automatic run it schedules is kept far off.
+        dev.Cradle.EnablePolling = False
+        Thread.Sleep(2000)
+        g_Setting.WaitingTimeForAutoProcess = 3600
+        g_Setting.AutoBumpTest = True
+        g_Setting.AutoCalibration = True
+        Dim bumpDays As Integer = g_Setting.BumpTestInterval
+        Dim calDays As Integer = dev.CalibrationInterval.Read
+        dev.AutoBumpProcDone = False
+        dev.AutoCalProcDone = False
+
+        ' Last bump exactly the interval ago: due from the start of today.
+        SetLastDates(dev, Today.AddDays(-bumpDays).AddHours(15), Today)
+        m_Main.CheckBumpAndCalibrationDate(dev)
+        Assert.Equal(BaseDevice.EnumStatus.BumpStandby, dev.Status)
+
+        ' One day later it is not due yet, and neither is the calibration.
+        SetLastDates(dev, Today.AddDays(1 - bumpDays), Today.AddDays(1 - calDays))
+        m_Main.CheckBumpAndCalibrationDate(dev)
+        Assert.Equal(BaseDevice.EnumStatus.Standby, dev.Status)
+
+        ' The calibration interval reached: the device waits for an automatic calibration.
+        SetLastDates(dev, Today.AddDays(1 - bumpDays), Today.AddDays(-calDays))
+        m_Main.CheckBumpAndCalibrationDate(dev)
+        Assert.Equal(BaseDevice.EnumStatus.CalibrationStandby, dev.Status)
+
+        ' A device that had its automatic bump is not asked again.
+        dev.AutoBumpProcDone = True
+        dev.AutoCalProcDone = True
+        SetLastDates(dev, Today.AddDays(-bumpDays), Today.AddDays(-calDays))
+        m_Main.CheckBumpAndCalibrationDate(dev)
+        Assert.Equal(BaseDevice.EnumStatus.Standby, dev.Status)
+        m_Guard.AssertNone()
+    End Sub
+
+    <Fact>
+    Public Sub AutoBump_RunsWhenDue_AndEndsInResultWindow()
+        Dim dev As BaseDevice = Dock(GasOptions)
+        g_Setting.AutoBumpTest = True
+        g_Setting.AutoBumpAllGas = True
+        g_Setting.WaitingTimeForAutoProcess = 1
+        dev.AutoBumpProcDone = False
+        ' The last bump is long past; the cradle's own check schedules the run, and the automatic
+        ' thread started by Load runs it without any dialog.
+        SetLastDates(dev, Today.AddDays(-g_Setting.BumpTestInterval - 1), Today)
+        WaitFor(Function() dev.AutoBumpProcDone AndAlso ResultWindow() IsNot Nothing AndAlso m_Main.Status = frmMain.EnumStatus.STANDBY,
+                WAIT_RUN_SECONDS, "the automatic bump test")
+        Assert.Equal(BaseDevice.EnumStatus.BumpSuccess, dev.Status)
+        Assert.Equal("PASS", ResultRow(dev)(3))
+        Assert.True(CInt(Scalar("SELECT COUNT(*) FROM BUMP WHERE TRIM(SERIALNO) = " & Quote(dev.SerialNo.Trim()))) > 0)
+        m_Guard.AssertNone()
+    End Sub
+
+#End Region
+End Class
