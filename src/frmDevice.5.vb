@@ -406,9 +406,10 @@ Partial Public Class frmDevice
             dgvME.Rows(dgvME.Rows.Count - 1).ReadOnly = True
             dgvME.Rows(dgvME.Rows.Count - 1).DefaultCellStyle.BackColor = dgvME.RowHeadersDefaultCellStyle.BackColor
 
-            ' The zero/span grid is set up only after the ME rows are in. The same array is reused
-            ' and its first three slots are overwritten for each gas.
+            ' The zero/span grid is set up only after the ME rows are in. The same array is reused,
+            ' cut to the grid's columns, and its slots are overwritten for each gas.
             DetailZeroSpanSetup()
+            ReDim Preserve strCell(dgvZeroSpan.Columns.Count - 1)
             strCell(0) = "OXY"
             strCell(1) = CStr(rd.GetValue(15))
             strCell(2) = CStr(rd.GetValue(16))

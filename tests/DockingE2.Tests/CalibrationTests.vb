@@ -89,12 +89,14 @@ Public Class CalibrationTests
     ''' <summary>
     ''' The stand-in detector's sensors O2 (slot 3), H2S (4) and CO (5) named, used, and given the
     ''' calibration gases of its inlets: O2 12.0 vol% and H2S 25.0 ppm in inlet 1 (the mixed
-    ''' cylinder, solenoid 2), CO 100 ppm in inlet 2 (a single-gas cylinder, solenoid 3).
+    ''' cylinder, solenoid 2), CO 100 ppm in inlet 2 (a single-gas cylinder, solenoid 3). The ROM
+    ''' number is numeric: the history inserts write it into the SQL unquoted.
     ''' </summary>
     Private Shared ReadOnly GasOptions() As String = {
         "--set", "GN=---,---,---,O2 ,H2S,CO ,---,---,---",
         "--set", "UG=0,0,1,1,1,0,0",
-        "--set", "SA=0000,0000,0078,00FA,0064,0000,0000"}
+        "--set", "SA=0000,0000,0078,00FA,0064,0000,0000",
+        "--set", "VP=20001"}
 
     ''' <summary>Sets a setting for this test and keeps its old value for Dispose.</summary>
     Private Sub Save(ByVal name As String, ByVal value As Object)
@@ -104,16 +106,24 @@ Public Class CalibrationTests
     End Sub
 
     ''' <summary>
-    ''' Plugs in a stand-in cradle with a docked EAGLE2, opens the main window (its cradle scan
-    ''' finds the cradle) and waits until the detector's parameters are read and stored.
+    ''' Plugs in a stand-in cradle with a docked EAGLE2 and opens the main window, whose cradle
+    ''' scan finds it.
     ''' </summary>
-    Private Function Dock(ByVal ParamArray options() As String) As BaseDevice
+    Private Function Plug(ByVal options() As String) As StandInCradle
         Dim s As New StandInCradle("C" & Guid.NewGuid().ToString("N").Substring(0, 7).ToUpper(), options)
         m_StandIns.Add(s)
         s.Start()
         m_Main = New frmMain
         g_MainForm = m_Main
         m_Main.Show()
+        Return s
+    End Function
+    ''' <summary>
+    ''' Plugs in a stand-in cradle with a docked EAGLE2, opens the main window (its cradle scan
+    ''' finds the cradle) and waits until the detector's parameters are read and stored.
+    ''' </summary>
+    Private Function Dock(ByVal ParamArray options() As String) As BaseDevice
+        Dim s As StandInCradle = Plug(options)
         Dim dev As BaseDevice = Nothing
         WaitFor(Function()
                     Dim c As BaseCradle = g_Cradles.CradleByPort(s.Port)
@@ -314,9 +324,9 @@ Public Class CalibrationTests
                                       Sub()
                                           For Each r As DataRow In dtbSolenoidAndGas.Rows
                                               ' 25.0 is within 10 % of 27.5 (2.75): passes.
-                                              If CSng(r("H2S(25.0ppm)")) > 0 Then r("H2S(25.0ppm)") = 27.5F
+                                              If Not r.IsNull("H2S(25.0ppm)") AndAlso CSng(r("H2S(25.0ppm)")) > 0 Then r("H2S(25.0ppm)") = 27.5F
                                               ' 100 is outside 10 % of 112 (11.2): fails.
-                                              If CSng(r("CO(100ppm)")) > 0 Then r("CO(100ppm)") = 112.0F
+                                              If Not r.IsNull("CO(100ppm)") AndAlso CSng(r("CO(100ppm)")) > 0 Then r("CO(100ppm)") = 112.0F
                                           Next
                                       End Sub)
         WaitFor(Function() Not t.IsAlive, WAIT_RUN_SECONDS, "the bump run")
@@ -338,7 +348,7 @@ Public Class CalibrationTests
         Dim t As Thread = StartManual(dev, False,
                                       Sub()
                                           For Each r As DataRow In dtbSolenoidAndGas.Rows
-                                              If CSng(r("CO(100ppm)")) > 0 Then r("CO(100ppm)") = 112.0F
+                                              If Not r.IsNull("CO(100ppm)") AndAlso CSng(r("CO(100ppm)")) > 0 Then r("CO(100ppm)") = 112.0F
                                           Next
                                       End Sub)
         WaitFor(Function() Not t.IsAlive, WAIT_RUN_SECONDS, "the bump run")
@@ -413,19 +423,28 @@ Public Class CalibrationTests
 
     <Fact>
     Public Sub AutoBump_RunsWhenDue_AndEndsInResultWindow()
-        Dim dev As BaseDevice = Dock(GasOptions)
+        ' No bump is stored and the factory calibration (2024) is far more than the bump interval
+        ' ago: the cradle's check after docking finds the detector due, and the automatic thread
+        ' started by Load runs the bump without any dialog.
         g_Setting.AutoBumpTest = True
         g_Setting.AutoBumpAllGas = True
         g_Setting.WaitingTimeForAutoProcess = 1
-        dev.AutoBumpProcDone = False
-        ' The last bump is long past; the cradle's own check schedules the run, and the automatic
-        ' thread started by Load runs it without any dialog.
-        SetLastDates(dev, Today.AddDays(-g_Setting.BumpTestInterval - 1), Today)
-        WaitFor(Function() dev.AutoBumpProcDone AndAlso ResultWindow() IsNot Nothing AndAlso m_Main.Status = frmMain.EnumStatus.STANDBY,
-                WAIT_RUN_SECONDS, "the automatic bump test")
+        Dim s As StandInCradle = Plug(GasOptions)
+        Dim dev As BaseDevice = Nothing
+        WaitFor(Function()
+                    Dim c As BaseCradle = g_Cradles.CradleByPort(s.Port)
+                    If c Is Nothing Then Return False
+                    dev = c.Device
+                    Return dev IsNot Nothing AndAlso dev.AutoBumpProcDone AndAlso ResultWindow() IsNot Nothing AndAlso m_Main.Status = frmMain.EnumStatus.STANDBY
+                End Function, WAIT_CONNECT_SECONDS + WAIT_RUN_SECONDS, "the automatic bump test")
         Assert.Equal(BaseDevice.EnumStatus.BumpSuccess, dev.Status)
         Assert.Equal("PASS", ResultRow(dev)(3))
         Assert.True(CInt(Scalar("SELECT COUNT(*) FROM BUMP WHERE TRIM(SERIALNO) = " & Quote(dev.SerialNo.Trim()))) > 0)
+        ' With this bump stored, the next check finds nothing due.
+        g_Setting.WaitingTimeForAutoProcess = 3600
+        dev.Cradle.EnablePolling = False
+        m_Main.CheckBumpAndCalibrationDate(dev)
+        Assert.Equal(BaseDevice.EnumStatus.Standby, dev.Status)
         m_Guard.AssertNone()
     End Sub
 

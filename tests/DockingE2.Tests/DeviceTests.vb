@@ -6,17 +6,19 @@ Imports DockingE2.General
 
 ''' <summary>
 ''' Tests of the device windows and of the members added to the detector classes: each family's
-''' window opens read-only from a log database row written by that family's own insert code; the
-''' EAGLE2 window refuses values the detector cannot take before it addresses the detector; the
-''' CX2 list writes refuse a list longer than the detector holds; the timed notice closes itself.
-''' Forms are made on an STA thread; any message box that appears is closed and fails the test.
-''' Run under xvfb-run with MONO_IOMAP=all (the program's paths use backslashes).
+''' window opens read-only from a log database row written by that family's own insert code and is
+''' found by the main window; the EAGLE2 window writes its settings to the detector of a stand-in
+''' SDM-E2 cradle, which reads them back; the added history inserts store bump tests, calibrations
+''' and power events once; the EAGLE2 window refuses values the detector cannot take before it
+''' addresses the detector; the CX2 list writes refuse a list longer than the detector holds; the
+''' timed notice closes itself. Forms are made on an STA thread; any message box that appears is
+''' closed and fails the test. Run by tests/run (xvfb, MONO_IOMAP=all, the modem-line shim for the
+''' stand-in cradle's pty, and the test output folder as StartupPath, where SDMSys.mdb and bmp\ are).
 ''' </summary>
 <Collection("DockingE2 globals")>
 Public Class DeviceTests
     Implements IDisposable
 
-    Private Shared m_ArtLinked As Boolean
     ''' <summary>
     ''' Under Mono the EAGLE2 window's initDetails (frmDevice.5.vb) fails on its last grid: it adds
     ''' a four-value row to the three-column zero/span grid, which .NET Framework truncates and
@@ -34,7 +36,6 @@ Public Class DeviceTests
         ' The program's globals (messages, settings from the shipped SDMSys.mdb, the main window)
         ' and an empty log database made as the program makes one.
         MainTestEnv.Init()
-        UseShippedArt()
         m_LogDb = g_Setting.DataLocation
         m_LogStart = LogTestEnv.AppLogText().Length
         If g_Cradles Is Nothing Then g_Cradles = New Cradles()
@@ -61,6 +62,8 @@ Public Class DeviceTests
         RunOnSta(Sub()
                      Using f As New frmDevice2012(id)
                          ShowWatched(f)
+                         ' The main window finds the open window of this family by its serial number.
+                         shown("found") = g_MainForm.GetDeviceFormBySerialNo2012(f.txtHeaderSerialNo.Text) Is f
                          shown("serial") = f.txtHeaderSerialNo.Text
                          shown("model") = f.txtHeaderModel.Text
                          shown("editable") = f.pnlParameterSetting1.Enabled
@@ -71,6 +74,7 @@ Public Class DeviceTests
         Assert.Equal("GX12TEST0000000001", Trim(shown("serial")))
         Assert.Equal("GX-2012", Trim(shown("model")))
         Assert.False(CBool(shown("editable")))
+        Assert.True(CBool(shown("found")))
     End Sub
 
     <Fact>
@@ -82,6 +86,8 @@ Public Class DeviceTests
         RunOnSta(Sub()
                      Using f As New frmDevice2009(id)
                          ShowWatched(f)
+                         ' The main window finds the open window of this family by its serial number.
+                         shown("found") = g_MainForm.GetDeviceFormBySerialNo2009(f.txtHeaderSerialNo.Text) Is f
                          shown("serial") = f.txtHeaderSerialNo.Text
                          shown("editable") = f.pnlParameterSetting1.Enabled
                          f.Close()
@@ -90,6 +96,7 @@ Public Class DeviceTests
 
         Assert.Equal("GX09TEST0000000001", Trim(shown("serial")))
         Assert.False(CBool(shown("editable")))
+        Assert.True(CBool(shown("found")))
     End Sub
 
     <Fact>
@@ -103,6 +110,8 @@ Public Class DeviceTests
         RunOnSta(Sub()
                      Using f As New frmDeviceCX2(id)
                          ShowWatched(f)
+                         ' The main window finds the open window of this family by its serial number.
+                         shown("found") = g_MainForm.GetDeviceFormBySerialNoCX2(f.txtHeaderSerialNo.Text) Is f
                          shown("serial") = f.txtHeaderSerialNo.Text
                          shown("station") = f.txtHeaderStationID.Text
                          shown("editable") = f.pnlParameterSetting1.Enabled
@@ -113,6 +122,7 @@ Public Class DeviceTests
         Assert.Equal("CX2TEST00001", Trim(shown("serial")))
         Assert.Equal("ST-CX2", Trim(shown("station")))
         Assert.False(CBool(shown("editable")))
+        Assert.True(CBool(shown("found")))
     End Sub
 
     <Fact>
@@ -130,6 +140,8 @@ Public Class DeviceTests
         RunOnSta(Sub()
                      Using f As New frmDevice03(id)
                          ShowWatched(f)
+                         ' The main window finds the open window of this family by its serial number.
+                         shown("found") = g_MainForm.GetDeviceFormBySerialNo03(f.txtHeaderSerialNo.Text) Is f
                          shown("serial") = f.txtHeaderSerialNo.Text
                          shown("editable") = f.pnlParameterSetting1.Enabled
                          f.Close()
@@ -138,6 +150,7 @@ Public Class DeviceTests
 
         Assert.Equal("GP03TEST00000001", Trim(shown("serial")))
         Assert.False(CBool(shown("editable")))
+        Assert.True(CBool(shown("found")))
     End Sub
 
     <Fact>
@@ -151,6 +164,7 @@ Public Class DeviceTests
                          ShowWatched(f)
                          shown("serial") = f.txtHeaderSerialNo.Text
                          shown("stations") = f.dgvStation.Rows.Count
+                         shown("found") = g_MainForm.GetDeviceFormBySerialNo(f.txtHeaderSerialNo.Text) Is f
                          shown("editable") = f.pnlParameterSetting1.Enabled
                          f.Close()
                      End Using
@@ -159,6 +173,236 @@ Public Class DeviceTests
         Assert.Equal("E2TEST00000000000001", Trim(shown("serial")))
         Assert.Equal(128, CInt(shown("stations")))
         Assert.False(CBool(shown("editable")))
+        Assert.True(CBool(shown("found")))
+    End Sub
+
+#End Region
+
+#Region " EAGLE2 window writing to the detector "
+
+    ''' <summary>
+    ''' The EAGLE2 window writes its settings to the detector in a stand-in SDM-E2 cradle (as its
+    ''' save timer does, with polling stopped), and a second detector object reads them back; the
+    ''' window's device log row holds them too. The detector's first log rows are written by the
+    ''' cradle's own polling, as at docking. Needs LD_PRELOAD=$(stubs/start --shim).
+    ''' </summary>
+    <Fact>
+    Public Sub Eagle2Window_WritesSettingsThatReadBackFromTheDetector()
+        Assert.True(IO.File.ReadAllText("/proc/self/maps").Contains("modemlines"),
+                    "the test process needs LD_PRELOAD=<repo>/stubs/Cradle/bin/modemlines.so (printed by stubs/start --shim)")
+        If String.IsNullOrEmpty(Environment.GetEnvironmentVariable("MONO_REGISTRY_PATH")) Then
+            Dim folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "DockingE2.DeviceTests." & Guid.NewGuid().ToString("N"))
+            IO.Directory.CreateDirectory(folder)
+            Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", folder)
+        End If
+        Dim oldCradles As Cradles = g_Cradles
+        Dim oldInquiry As Short = g_Setting.InquiryInterval
+        g_Cradles = New Cradles()
+        g_Setting.MaxRetry = 2
+        g_Setting.TimeOutA = 2
+        g_Setting.InquiryInterval = 1
+        Dim standIn As New StandInCradle("D" & Guid.NewGuid().ToString("N").Substring(0, 7).ToUpper(), New String() {})
+        Try
+            standIn.Start()
+            Dim scan As MethodInfo = GetType(frmMain).GetMethod("GetCommPort", BindingFlags.Instance Or BindingFlags.NonPublic)
+            Assert.True(CBool(scan.Invoke(g_MainForm, Nothing)))
+            Dim cradle As BaseCradle = g_Cradles.CradleByPort(standIn.Port)
+            Assert.NotNull(cradle)
+
+            ' Docking: the polling thread reads the detector and stores its log rows.
+            Dim dev As BaseDevice = Nothing
+            Dim deadline As Date = Now.AddSeconds(180)
+            Do
+                dev = cradle.Device
+                If dev IsNot Nothing AndAlso dev.Status = BaseDevice.EnumStatus.Standby AndAlso dev.LCDBacklightTime.Read > 0 Then Exit Do
+                Assert.True(Now < deadline, "the detector was not read" & vbNewLine & AppLogText())
+                Thread.Sleep(200)
+            Loop
+            cradle.EnablePolling = False
+            Thread.Sleep(1500)
+            Dim e2 As EAGLE2 = DirectCast(dev, EAGLE2)
+            Dim firstId As Integer = e2.ID
+            Dim newBacklight As Integer = If(e2.LCDBacklightTime.Read = 60, 90, 60)
+            Dim newWarning As Single = 0
+
+            Dim result As Integer = -99
+            RunOnSta(Sub()
+                         Using f As New frmDevice(firstId)
+                             ShowWatched(f)
+                             f.ToEditMode()
+                             f.nudBacklight.Value = newBacklight
+                             ' A warning of the first sensor within its range and below its alarm.
+                             Dim alarm As Single = CSng(f.dgvSensor.Item("Alarm", 2).Value)
+                             newWarning = CSng(Math.Round(alarm / 2))
+                             f.dgvSensor.Item("Warning", 2).Value = CStr(newWarning)
+                             f.cmbStationID.SelectedIndex = 1
+                             result = CallPrivate(Of Integer)(f, "SettingDeviceAndInsertDeviceLog", e2)
+                             CloseUnsaved(f)
+                         End Using
+                     End Sub, EAGLE2_DETAIL_FAULT)
+            Assert.True(result = 0, "SettingDeviceAndInsertDeviceLog returned " & result & vbNewLine & AppLogText())
+
+            ' A new detector object reads what the detector now holds.
+            Dim again As New EAGLE2
+            again.Cradle = cradle
+            Assert.Equal(0, again.LCDBacklightTimeRead())
+            Assert.Equal(newBacklight, again.LCDBacklightTime.Read)
+            Assert.Equal(0, again.GasPointRead())
+            Assert.Equal(0, again.FirstAlarmRead())
+            Assert.Equal(newWarning, again.FirstAlarm.Read.SensorValue(2))
+            Assert.Equal(0, again.StationIDRead())
+            Assert.Equal(0, again.UserIDRead())
+            Assert.Equal(0, again.Station_UserRead())
+            Assert.Equal(2, again.Station_User.Read.Station)
+
+            ' The window's device log row: a new ID with the written values.
+            Assert.NotEqual(firstId, e2.ID)
+            Dim con As New OleDbCon(m_LogDb, "", 1000, 10)
+            Try
+                Assert.Equal(newBacklight, CInt(con.SelectSqlScalar("SELECT BACKLIGHT_TIME FROM SETUP WHERE ID = " & e2.ID)))
+                Assert.Equal(newWarning, CSng(con.SelectSqlScalar("SELECT WARNING3 FROM PORT WHERE ID = " & e2.ID)))
+            Finally
+                con.Disconnect()
+            End Try
+        Finally
+            For i As Integer = g_Cradles.Count - 1 To 0 Step -1
+                Dim c As BaseCradle = g_Cradles(i)
+                c.EnablePolling = False
+                c.AbortPolling()
+                c.Dispose(True)
+            Next
+            standIn.Stop()
+            g_Cradles = oldCradles
+            g_Setting.InquiryInterval = oldInquiry
+        End Try
+    End Sub
+
+#End Region
+
+#Region " Histories stored by the added insert code "
+
+    ''' <summary>
+    ''' EAGLE2.InsertBumpHist: a bump test buffered by setHeaderBuffer, setHistBuffer and
+    ''' setBumpBuffer (as the bump job does) is stored under a 'Bump Test' header (Types 10), with
+    ''' this PC's cradle and date; storing it again adds nothing.
+    ''' </summary>
+    <Fact>
+    Public Sub Eagle2_BumpTestIsStoredOnceUnderABumpTestHeader()
+        Dim dev As EAGLE2 = NewEagle2()
+        Dim serial As String = "E2BUMP00000000000001"
+        PrepareForHistory(dev, serial, "EAGLE2")
+        Dim testDate As New Date(2024, 5, 2, 10, 0, 0)
+        dev.setHeaderBuffer()
+        dev.setHistBuffer(testDate)
+        ' Port 0 (channel 0): 50 applied, 48 read, passed.
+        dev.setBumpBuffer(0, 48, 50, 1)
+        dev.err = 0
+
+        Dim con As New OleDbCon(m_LogDb, "", 1000, 10)
+        Try
+            dev.InsertBumpHist(con, "CRADLE01", testDate.AddMinutes(-5))
+            dev.InsertBumpHist(con, "CRADLE01", testDate.AddMinutes(-5))
+
+            Assert.Equal(1, CInt(con.SelectSqlScalar("SELECT COUNT(*) FROM LOG_HEAD WHERE TYPES = 10 AND SERIALNO = '" & serial & "'")))
+            Assert.Equal("Bump Test", CStr(con.SelectSqlScalar("SELECT [NAMES] FROM LOG_HEAD WHERE TYPES = 10 AND SERIALNO = '" & serial & "'")))
+            Assert.Equal(1, CInt(con.SelectSqlScalar("SELECT COUNT(*) FROM BUMP WHERE SERIALNO = '" & serial & "'")))
+            Dim rd = con.SelectSql("SELECT GAS1BEFORE, GAS1AFTER, GAS1JUDGE, CRADLE, DATES, DATE_PC FROM BUMP WHERE SERIALNO = '" & serial & "'")
+            Try
+                Assert.True(rd.Read())
+                Assert.Equal(50.0, CDbl(rd.GetValue(0)))
+                Assert.Equal(48.0, CDbl(rd.GetValue(1)))
+                Assert.Equal(1, CInt(rd.GetValue(2)))
+                Assert.Equal("CRADLE01", CStr(rd.GetValue(3)))
+                Assert.Equal(testDate, CDate(rd.GetValue(4)))
+                Assert.Equal(testDate.AddMinutes(-5), CDate(rd.GetValue(5)))
+            Finally
+                rd.Close()
+            End Try
+        Finally
+            con.Disconnect()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' GX2012.InsertCalHist: a calibration buffered for the detector is stored under a
+    ''' 'Calibration Histories' header (Types 3); with no PC date (12/31/1899) the cradle stays
+    ''' empty; storing it again adds nothing.
+    ''' </summary>
+    <Fact>
+    Public Sub Gx2012_CalibrationIsStoredOnceUnderACalibrationHeader()
+        Dim dev As New GX2012
+        Dim serial As String = "GX12CAL00000000001"
+        PrepareForHistory(dev, serial, "GX-2012")
+        Dim calDate As New Date(2024, 5, 3, 11, 0, 0)
+        dev.setHeaderBuffer()
+        dev.setHistBuffer(calDate)
+        ' Channel 0 before and after the calibration.
+        dev.setBumpBuffer(0, 20.5F, 19.8F, 0)
+
+        Dim con As New OleDbCon(m_LogDb, "", 1000, 10)
+        Try
+            dev.InsertCalHist(con, "CRADLE02", #12/31/1899#)
+            dev.InsertCalHist(con, "CRADLE02", #12/31/1899#)
+
+            Assert.Equal(1, CInt(con.SelectSqlScalar("SELECT COUNT(*) FROM LOG_HEAD WHERE TYPES = 3 AND SERIALNO = '" & serial & "'")))
+            Assert.Equal("Calibration Histories", CStr(con.SelectSqlScalar("SELECT [NAMES] FROM LOG_HEAD WHERE TYPES = 3 AND SERIALNO = '" & serial & "'")))
+            Assert.Equal(1, CInt(con.SelectSqlScalar("SELECT COUNT(*) FROM CHISTORY WHERE SERIALNO = '" & serial & "'")))
+            Dim rd = con.SelectSql("SELECT GAS1BEFORE, GAS1AFTER, CRADLE, DATES FROM CHISTORY WHERE SERIALNO = '" & serial & "'")
+            Try
+                Assert.True(rd.Read())
+                Assert.Equal(19.8, CDbl(rd.GetValue(0)), 3)
+                Assert.Equal(20.5, CDbl(rd.GetValue(1)), 3)
+                Assert.Equal("", CStr(rd.GetValue(2)))
+                Assert.Equal(calDate, CDate(rd.GetValue(3)))
+            Finally
+                rd.Close()
+            End Try
+        Finally
+            con.Disconnect()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' GX2009.PowerOnOffEventFileRead: the power records of a flash dump (count, date, 1 = on) are
+    ''' stored under the detector's 'Power Events' header (Types 7); reading the dump again adds
+    ''' nothing.
+    ''' </summary>
+    <Fact>
+    Public Sub Gx2009_PowerEventsOfAFlashDumpAreStoredOnce()
+        Dim dev As New GX2009
+        Dim serial As String = "GX09PWR00000000001"
+        PrepareForHistory(dev, serial, "GX-2009")
+        ' The GX-2009 flash: power records of 256 bytes from 0x000000, unused bytes 0xFF.
+        Dim dump(&H80000 - 1) As Byte
+        For i As Integer = 0 To dump.Length - 1
+            dump(i) = &HFF
+        Next
+        Dim records()() As Byte = {New Byte() {0, 1, 24, 5, 4, 8, 30, 0, 1}, New Byte() {0, 2, 24, 5, 4, 17, 45, 10, 0}}
+        For r As Integer = 0 To records.Length - 1
+            Array.Copy(records(r), 0, dump, r * 256, records(r).Length)
+        Next
+        Dim path As String = IO.Path.Combine(IO.Path.GetDirectoryName(m_LogDb), serial & ".DAT")
+        IO.File.WriteAllBytes(path, dump)
+
+        Dim con As New OleDbCon(m_LogDb, "", 1000, 10)
+        Try
+            For pass As Integer = 1 To 2
+                ' As DownloadLogs: each reader runs in a sub-transaction of the download's.
+                con.BeginTrans()
+                Dim ret As Integer = CallPrivate(Of Integer)(dev, "PowerOnOffEventFileRead", dev.ID, con, path)
+                Assert.True(ret = 0, "PowerOnOffEventFileRead returned " & ret & vbNewLine & AppLogText())
+                con.CommitTrans()
+            Next
+
+            Dim relNo As Object = con.SelectSqlScalar("SELECT SEQNO FROM LOG_HEAD WHERE TYPES = 7 AND SERIALNO = '" & serial & "'")
+            Assert.NotNull(relNo)
+            Assert.Equal("Power Events", CStr(con.SelectSqlScalar("SELECT [NAMES] FROM LOG_HEAD WHERE SEQNO = " & relNo.ToString())))
+            Assert.Equal(2, CInt(con.SelectSqlScalar("SELECT COUNT(*) FROM POWER_EVENT WHERE RELNO = " & relNo.ToString())))
+            Assert.Equal(1, CInt(con.SelectSqlScalar("SELECT COUNT(*) FROM POWER_EVENT WHERE POWER_TYPE <> 0 AND DATES = " & con.Val2SqlStr(New Date(2024, 5, 4, 8, 30, 0)))))
+            Assert.Equal(1, CInt(con.SelectSqlScalar("SELECT COUNT(*) FROM POWER_EVENT WHERE POWER_TYPE = 0 AND DATES = " & con.Val2SqlStr(New Date(2024, 5, 4, 17, 45, 10)))))
+        Finally
+            con.Disconnect()
+        End Try
     End Sub
 
 #End Region
@@ -178,13 +422,13 @@ Public Class DeviceTests
         Dim result As Integer = 0
         RunOnSta(Sub()
                      Using f As New frmDevice(id)
-                         ShowWatched(f, EAGLE2_DETAIL_FAULT)
+                         ShowWatched(f)
                          Dim fullScale As Single = CSng(f.dgvSensor.Item("FULL_SCALE", 0).Value)
                          f.dgvSensor.Item("Warning", 0).Value = CStr(fullScale + 1)
                          result = CallPrivate(Of Integer)(f, "SettingDeviceAndInsertDeviceLog", dev)
-                         f.Close()
+                         CloseUnsaved(f)
                      End Using
-                 End Sub)
+                 End Sub, EAGLE2_DETAIL_FAULT)
 
         Assert.Equal(-1, result)
         Assert.Equal("E2TEST00000000000002", dev.SerialNumber.Read)
@@ -201,14 +445,14 @@ Public Class DeviceTests
         Dim tooHigh, inRange As Boolean
         RunOnSta(Sub()
                      Using f As New frmDevice(id)
-                         ShowWatched(f, EAGLE2_DETAIL_FAULT)
+                         ShowWatched(f)
                          Dim fullScale As Single = CSng(f.dgvSensor.Item("FULL_SCALE", 0).Value)
                          f.dgvSensor.CurrentCell = f.dgvSensor.Item("Warning", 0)
                          tooHigh = ValidateSensorEdit(f, CStr(fullScale + 1))
                          inRange = ValidateSensorEdit(f, CStr(fullScale / 2))
-                         f.Close()
+                         CloseUnsaved(f)
                      End Using
-                 End Sub)
+                 End Sub, EAGLE2_DETAIL_FAULT)
 
         Assert.True(tooHigh, "a warning above full scale must be cancelled")
         Assert.False(inRange, "a warning within full scale must be accepted")
@@ -227,12 +471,12 @@ Public Class DeviceTests
         Dim result As Integer = 0
         RunOnSta(Sub()
                      Using f As New frmDevice(id)
-                         ShowWatched(f, EAGLE2_DETAIL_FAULT)
+                         ShowWatched(f)
                          f.dgvStation.Rows.Add(New String() {"129", "EXTRA"})
                          result = CallPrivate(Of Integer)(f, "SettingDeviceAndInsertDeviceLog", dev)
-                         f.Close()
+                         CloseUnsaved(f)
                      End Using
-                 End Sub)
+                 End Sub, EAGLE2_DETAIL_FAULT)
 
         Assert.Equal(-1, result)
         Assert.Equal("E2TEST00000000000004", dev.SerialNumber.Read)
@@ -296,36 +540,6 @@ Public Class DeviceTests
 #Region " Helpers "
 
     ''' <summary>
-    ''' The device windows load StartupPath &amp; "\bmp\..." without a guard, and under a test host
-    ''' StartupPath is the host's folder. Mono opens such a path as StartupPath/bmp/... in managed
-    ''' code (New Icon) but as a file named "&lt;host&gt;\bmp\..." beside the host folder in GDI+ (New
-    ''' Bitmap). Where the art is missing there, both are linked to the art shipped beside the
-    ''' program.
-    ''' </summary>
-    Private Shared Sub UseShippedArt()
-        If m_ArtLinked OrElse Environment.OSVersion.Platform <> PlatformID.Unix Then Exit Sub
-        m_ArtLinked = True
-        Dim host As String = Application.StartupPath
-        Dim exeDir As String = IO.Path.GetDirectoryName(New Uri(GetType(frmMain).Assembly.CodeBase).LocalPath)
-        Dim shipped As String = IO.Path.Combine(exeDir, "bmp")
-        Dim links As New List(Of String)
-        If Not IO.File.Exists(IO.Path.Combine(IO.Path.Combine(host, "bmp"), "MainLog.gif")) Then
-            links.Add("""" & shipped & """ """ & IO.Path.Combine(host, "bmp") & """")
-        End If
-        For Each art As String In IO.Directory.GetFiles(shipped)
-            ' Linked every run: managed IO cannot tell the literal name from the folder path.
-            links.Add("""" & art & """ """ & host & "\bmp\" & IO.Path.GetFileName(art) & """")
-        Next
-        For Each args As String In links
-            Dim psi As New ProcessStartInfo("ln", "-sfn " & args)
-            psi.UseShellExecute = False
-            Using p As Process = Process.Start(psi)
-                p.WaitForExit()
-            End Using
-        Next
-    End Sub
-
-    ''' <summary>
     ''' What the program logged, for failure messages.
     ''' </summary>
     Private Function AppLogText() As String
@@ -373,6 +587,29 @@ Public Class DeviceTests
         End Try
         Return id
     End Function
+
+    ''' <summary>
+    ''' A detector as after a download, for the history inserts: texts and dates filled, serial
+    ''' number, model and IDs set, sensors 1 to 6 named and each channel on its own port.
+    ''' </summary>
+    Private Shared Sub PrepareForHistory(ByVal dev As BaseDevice, ByVal serial As String, ByVal model As String)
+        FillEmptyTexts(dev, 0)
+        dev.SerialNo = serial
+        SetField(dev, "m_Model", model)
+        SetStructField(dev, "m_SerialNumber", "Read", serial)
+        ' The ROM number is stored as a number.
+        SetStructField(dev, "m_RomNumber", "Read", "100")
+        If dev.Station = "" Then dev.Station = "STATION"
+        If dev.User = "" Then dev.User = "USER"
+        For i As Integer = 0 To dev.SensorCmdCount - 1
+            dev.Name.Read.Data(i) = "G" & (i + 1)
+            dev.FullScale.Read.Data(i) = 100
+            dev.Digit.Read.Data(i) = 1
+            dev.GasCombination.Read.Sensor(i) = CInt(2 ^ i)
+            ' Unit code 1 (%LEL), as the detector gives it.
+            dev.Unit.Read.Data(i) = "1"
+        Next
+    End Sub
 
     ''' <summary>
     ''' An EAGLE2 with a station and user in use (entry 1 of each list), as after a download.
@@ -502,14 +739,39 @@ Public Class DeviceTests
 
     ''' <summary>
     ''' Runs body on a new STA thread (as the program's UI thread) and rethrows what it threw.
+    ''' Every modal window that opens meanwhile (a message box; frmTimingDialog excepted) is closed
+    ''' by a watchdog timer and fails the test, as does an exception that reaches the message
+    ''' loop. knownFault names a known fault of code outside this part, accepted when it is the
+    ''' only thing that went wrong: one generic error box, and the fault's text in the log.
     ''' </summary>
-    Private Shared Sub RunOnSta(ByVal body As Action)
+    Private Sub RunOnSta(ByVal body As Action, Optional ByVal knownFault As String = Nothing)
         Dim failure As Exception = Nothing
+        Dim unexpected As New List(Of String)
+        Dim errorBoxes As Integer = 0
         Dim th As New Thread(Sub()
+                                 Dim onError As ThreadExceptionEventHandler = Sub(sender, e) unexpected.Add(e.Exception.ToString())
+                                 AddHandler Application.ThreadException, onError
+                                 Dim watchdog As New System.Windows.Forms.Timer With {.Interval = 200}
+                                 AddHandler watchdog.Tick, Sub()
+                                                               For Each other As Form In Application.OpenForms.Cast(Of Form)().ToArray()
+                                                                   If other.Modal AndAlso Not TypeOf other Is frmTimingDialog Then
+                                                                       Dim fi As FieldInfo = other.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)
+                                                                       Dim text As String = If(fi Is Nothing, other.Text, CStr(fi.GetValue(other)))
+                                                                       If text = g_ClsAppMessage.GetMessage("Message000") Then errorBoxes += 1
+                                                                       unexpected.Add(other.GetType().Name & ": " & text)
+                                                                       other.Close()
+                                                                   End If
+                                                               Next
+                                                           End Sub
+                                 watchdog.Start()
                                  Try
                                      body()
                                  Catch ex As Exception
                                      failure = ex
+                                 Finally
+                                     watchdog.Stop()
+                                     watchdog.Dispose()
+                                     RemoveHandler Application.ThreadException, onError
                                  End Try
                              End Sub)
         th.SetApartmentState(ApartmentState.STA)
@@ -517,47 +779,32 @@ Public Class DeviceTests
         If Not th.Join(TimeSpan.FromMinutes(2)) Then
             Throw New TimeoutException("the form did not finish within two minutes")
         End If
-        If failure IsNot Nothing Then
-            Throw New Exception(failure.Message, failure)
-        End If
-    End Sub
-
-    ''' <summary>
-    ''' Shows f and lets it load. Every other window that opens meanwhile (an error message box)
-    ''' is closed by a watchdog timer, and its text fails the test.
-    ''' </summary>
-    Private Sub ShowWatched(ByVal f As Form, Optional ByVal knownFault As String = Nothing)
-        Dim unexpected As New List(Of String)
-        Dim errorBoxes As Integer = 0
-        Dim onError As Threading.ThreadExceptionEventHandler = Sub(sender, e) unexpected.Add(e.Exception.ToString())
-        AddHandler Application.ThreadException, onError
-        Dim watchdog As New System.Windows.Forms.Timer With {.Interval = 200}
-        AddHandler watchdog.Tick, Sub()
-                                      For Each other As Form In Application.OpenForms.Cast(Of Form)().ToArray()
-                                          If other IsNot f AndAlso other.Owner IsNot f Then
-                                              Dim fi As FieldInfo = other.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)
-                                              Dim text As String = If(fi Is Nothing, "", CStr(fi.GetValue(other)))
-                                              If text = g_ClsAppMessage.GetMessage("Message000") Then errorBoxes += 1
-                                              unexpected.Add(other.GetType().Name & ": " & text)
-                                              other.Close()
-                                          End If
-                                      Next
-                                  End Sub
-        watchdog.Start()
-        Try
-            f.Show()
-            Application.DoEvents()
-        Finally
-            watchdog.Stop()
-            watchdog.Dispose()
-            RemoveHandler Application.ThreadException, onError
-        End Try
-        ' A known fault of code outside this part: accepted when it is the only thing that went
-        ' wrong (one generic error box, and the fault's text in the log).
         If knownFault IsNot Nothing AndAlso unexpected.Count = 1 AndAlso errorBoxes = 1 AndAlso AppLogText().Contains(knownFault) Then
             unexpected.Clear()
         End If
         Assert.True(unexpected.Count = 0, "unexpected window: " & String.Join(" | ", unexpected) & vbNewLine & AppLogText())
+        If failure IsNot Nothing Then
+            Throw New Exception(failure.Message & vbNewLine & AppLogText(), failure)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Closes a device window whose grid the test edited, without its "save changes?" prompt.
+    ''' </summary>
+    Private Shared Sub CloseUnsaved(ByVal f As Form)
+        SetField(f, "m_IsModify", False)
+        SetField(f, "m_IsModifyComment", False)
+        f.Close()
+    End Sub
+
+    ''' <summary>
+    ''' Shows f as the main window's ShowDeviceForm does (owned by the main window) and lets it
+    ''' load.
+    ''' </summary>
+    Private Shared Sub ShowWatched(ByVal f As Form)
+        g_MainForm.AddOwnedForm(f)
+        f.Show()
+        Application.DoEvents()
     End Sub
 
 #End Region

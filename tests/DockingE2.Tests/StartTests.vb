@@ -1,0 +1,45 @@
+Imports DockingE2.General
+
+''' <summary>
+''' The start: Sub Main on a run folder with only the shipped files (SDMSys.mdb, bmp\).
+''' </summary>
+Public Class StartTests
+
+    <Fact>
+    Public Sub Main_OnEmptyRunFolder_PreparesDatabasesAndOpensMainWindowWithItsList()
+        Dim dir As String = Application.StartupPath
+        For Each f As String In {"SDM-E2.ini", "CylinderList.ini", "SDMLog.mdb", "SDMLog.mdb-wal", "SDMLog.mdb-shm"}
+            IO.File.Delete(IO.Path.Combine(dir, f))
+        Next
+        Dim columns As Integer = -1
+
+        Using guard As New ModalGuard
+            ' The main window is shown modally: note its list, then close it as Exit does.
+            guard.OnModal = Function(f As Form)
+                                If TypeOf f Is frmMain AndAlso f.Visible Then
+                                    columns = CType(f, frmMain).lvwDevice.Columns.Count
+                                    CType(f, frmMain).btnExit.PerformClick()
+                                    Return True
+                                End If
+                                Return False
+                            End Function
+            mdlCalibrationStation.Main()
+            ' The only box on a first start says that a new log database was made.
+            Assert.Equal(1, guard.Closed.Count)
+            Assert.Contains(New AppMessage().GetMessage("Message010"), guard.Closed(0))
+        End Using
+
+        Assert.True(columns > 0)
+        Assert.True(IO.File.Exists(IO.Path.Combine(dir, "SDM-E2.ini")))
+        Dim sys As New OleDbCon(IO.Path.Combine(dir, "SDMSys.mdb"), "", 1000, 10)
+        Assert.Equal(1, sys.chkTable("CRADLE_SNO", "M_CRADLE"))
+        Assert.Equal(1, sys.chkTable("EXTENT", "T_CYLINDER"))
+        sys.Disconnect()
+        Dim log As New OleDbCon(IO.Path.Combine(dir, "SDMLog.mdb"), "", 1000, 10)
+        Assert.Equal(1, log.chkTable("SERIALNO", "IDS"))
+        Assert.Equal(1, log.chkTable("SERIALNO", "LOG_HEAD"))
+        Assert.Equal(1, log.chkTable("SAM_CLOSE", "T_LOG_HEAD"))
+        log.Disconnect()
+    End Sub
+
+End Class
