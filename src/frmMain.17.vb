@@ -323,8 +323,8 @@ Partial Public Class frmMain
                 bIsEAGLE2_EnableCat = False
             End Sub
 
-        ' One timestamp keys the whole run: the bump history, LastBump dates and any calibration
-        ' done on a failed device.
+        ' One timestamp keys the whole run: the PC date of the bump history, LastBump dates and
+        ' any calibration done on a failed device.
         dtTestDate = Now
         Dim OleDbCon As General.OleDbCon = Nothing
         Try
@@ -653,12 +653,15 @@ Partial Public Class frmMain
 #Region "Judge"
                             CommandEnable(-2)
                             Dim bToCal As Boolean = False
+                            ' Each cylinder's readings get their own test date (one bump row per
+                            ' cylinder); the run's date goes with them as the PC date.
+                            Dim dtJudged As Date = Now
                             For Each pCradle As BaseCradle In g_Cradles
                                 dev = pCradle.Device
                                 If Not dev Is Nothing Then
                                     If dev.Status = BaseDevice.EnumStatus.Bump AndAlso InStr(dev(SolenoidIdx - 1), "1") <> 0 AndAlso dev.err = 0 Then
                                         doneBump = False
-                                        Bump(dev, SolenoidIdx, sRowDtbSolenoid, OleDbCon, dtTestDate, dtTestDate, dtAirEnd, doneBump, remain)
+                                        Bump(dev, SolenoidIdx, sRowDtbSolenoid, OleDbCon, dtTestDate, dtJudged, dtAirEnd, doneBump, remain)
                                         If doneBump Then
                                             bShowResult = True
                                             ' With calibration after a failed bump, the failed

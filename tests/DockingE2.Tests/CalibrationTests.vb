@@ -87,14 +87,15 @@ Public Class CalibrationTests
 #Region "Helpers"
 
     ''' <summary>
-    ''' The stand-in detector's sensors O2 (slot 3), H2S (4) and CO (5) named, used, and given the
+    ''' The stand-in detector's sensors O2 (slot 3), H2S (4) and CO (5) named, used (on the
+    ''' detector's channels 1, 2 and 3: UG holds each sensor's channel bits), and given the
     ''' calibration gases of its inlets: O2 12.0 vol% and H2S 25.0 ppm in inlet 1 (the mixed
     ''' cylinder, solenoid 2), CO 100 ppm in inlet 2 (a single-gas cylinder, solenoid 3). The ROM
     ''' number is numeric: the history inserts write it into the SQL unquoted.
     ''' </summary>
     Private Shared ReadOnly GasOptions() As String = {
         "--set", "GN=---,---,---,O2 ,H2S,CO ,---,---,---",
-        "--set", "UG=0,0,1,1,1,0,0",
+        "--set", "UG=0,0,1,2,4,0,0",
         "--set", "SA=0000,0000,0078,00FA,0064,0000,0000",
         "--set", "VP=20001"}
 
@@ -226,6 +227,16 @@ Public Class CalibrationTests
         End Try
     End Function
 
+    ''' <summary>Bump rows of dev in which the named gas got the judgement given (1 fail, 2 pass).</summary>
+    Private Shared Function BumpRowsJudging(ByVal dev As BaseDevice, ByVal gas As String, ByVal judge As Integer) As Integer
+        Dim n As Integer = 0
+        For g As Integer = 1 To 6
+            n += CInt(Scalar("SELECT COUNT(*) FROM BUMP WHERE TRIM(SERIALNO) = " & Quote(dev.SerialNo.Trim()) &
+                             " AND TRIM(GAS" & g & "NAME) = " & Quote(gas) & " AND GAS" & g & "JUDGE = " & judge))
+        Next
+        Return n
+    End Function
+
     Private Shared Function Quote(ByVal text As String) As String
         Return "'" & text.Replace("'", "''") & "'"
     End Function
@@ -335,7 +346,9 @@ Public Class CalibrationTests
         Assert.Equal(BaseDevice.EnumStatus.BumpFail, dev.Status)
         Assert.Equal("FAIL", ResultRow(dev)(3))
         ' The judgement of each sensor is in the bump rows: H2S passed (2), CO failed (1).
-        Assert.True(CInt(Scalar("SELECT COUNT(*) FROM BUMP WHERE TRIM(SERIALNO) = " & Quote(dev.SerialNo.Trim()))) > 0)
+        Assert.True(BumpRowsJudging(dev, "H2S", 2) > 0)
+        Assert.True(BumpRowsJudging(dev, "CO", 1) > 0)
+        Assert.Equal(0, BumpRowsJudging(dev, "CO", 2))
         m_Guard.AssertNone()
     End Sub
 

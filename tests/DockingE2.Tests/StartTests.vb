@@ -12,6 +12,9 @@ Public Class StartTests
             IO.File.Delete(IO.Path.Combine(dir, f))
         Next
         Dim columns As Integer = -1
+        ' Main replaces the program's globals; the other tests keep theirs.
+        Dim oldLog As AppLog = g_AppLog, oldSetting As Setting = g_Setting
+        Dim oldMain As frmMain = g_MainForm, oldCradles As Cradles = g_Cradles
 
         Using guard As New ModalGuard
             ' The main window is shown modally: note its list, then close it as Exit does.
@@ -23,7 +26,11 @@ Public Class StartTests
                                 End If
                                 Return False
                             End Function
-            mdlCalibrationStation.Main()
+            Try
+                mdlCalibrationStation.Main()
+            Finally
+                g_AppLog = oldLog : g_Setting = oldSetting : g_MainForm = oldMain : g_Cradles = oldCradles
+            End Try
             ' The only box on a first start says that a new log database was made.
             Assert.Equal(1, guard.Closed.Count)
             Assert.Contains(New AppMessage().GetMessage("Message010"), guard.Closed(0))
