@@ -25,7 +25,6 @@ Public Class CalibrationTests
     Private ReadOnly m_OldCradles As Cradles
     Private ReadOnly m_StandIns As New List(Of StandInCradle)
     Private ReadOnly m_Saved As New Dictionary(Of String, Object)
-    Private ReadOnly m_Start As Date = Now
     Private m_Main As frmMain
 
     Public Sub New()
@@ -68,6 +67,10 @@ Public Class CalibrationTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         If m_Main IsNot Nothing AndAlso Not m_Main.IsDisposed Then
+            ' The result and log windows go with it.
+            For Each owned As Form In m_Main.OwnedForms
+                owned.Dispose()
+            Next
             ' Closing stops the threads and the cradles.
             m_Main.Close()
             m_Main.Dispose()
@@ -119,6 +122,7 @@ Public Class CalibrationTests
         m_Main.Show()
         Return s
     End Function
+
     ''' <summary>
     ''' Plugs in a stand-in cradle with a docked EAGLE2, opens the main window (its cradle scan
     ''' finds the cradle) and waits until the detector's parameters are read and stored.
@@ -373,6 +377,29 @@ Public Class CalibrationTests
         Assert.Equal("PASS", row(4))
         ' The detector was calibrated to the cylinder's CO value.
         Assert.Equal(112.0F, dev.LastCalibration.Read.After(4))
+        m_Guard.AssertNone()
+    End Sub
+
+    <Fact>
+    Public Sub CancelDuringBump_FlushesWithAirAndReturnsToStandby()
+        Dim dev As BaseDevice = Dock(GasOptions)
+        m_Main.chkAuto.Checked = False
+        g_Setting.ValveOpenTimeBumpTest = "60"
+        Dim t As Thread = StartManual(dev, False)
+        ' Cancel once the first cylinder is open.
+        WaitFor(Function() m_Main.sigSolenoid2.Signal = Signal.EnumSignal.GREEN, 60, "the first cylinder open")
+        Dim cancelled As Date = Now
+        MainTests.CallPrivate(m_Main, "btnCancel_Click", m_Main.btnCancel, EventArgs.Empty)
+        WaitFor(Function() Not t.IsAlive, 90, "the bump run to stop")
+        WaitFor(Function() m_Main.Status = frmMain.EnumStatus.STANDBY AndAlso m_Main.pnlCommand.Visible, 30, "the window back in standby")
+        ' The closing air flush ran (air valve open, cylinders shut) well before the 60 s of gas.
+        Assert.True(Now.Subtract(cancelled).TotalSeconds < 60)
+        Assert.Equal(Signal.EnumSignal.GREEN, m_Main.sigSolenoid1.Signal)
+        ' No result was recorded: the device is back in standby, polled again.
+        Assert.Equal(BaseDevice.EnumStatus.Standby, dev.Status)
+        Assert.True(dev.Cradle.EnablePolling)
+        Assert.Equal(-1, g_LoadTestInterval)
+        Assert.Equal(0, CInt(Scalar("SELECT COUNT(*) FROM BUMP WHERE TRIM(SERIALNO) = " & Quote(dev.SerialNo.Trim()))))
         m_Guard.AssertNone()
     End Sub
 

@@ -1,6 +1,7 @@
 Imports System.Collections
 Imports System.Collections.Generic
 Imports System.Drawing
+Imports System.Linq
 Imports System.Reflection
 Imports System.Threading
 Imports DockingE2
@@ -26,6 +27,10 @@ Public Class MainTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         If m_Main IsNot Nothing AndAlso Not m_Main.IsDisposed Then
+            ' The result and log windows go with it.
+            For Each owned As Form In m_Main.OwnedForms
+                owned.Dispose()
+            Next
             m_Main.Close()
             m_Main.Dispose()
         End If
@@ -356,6 +361,50 @@ Public Class MainTests
     End Sub
 
     <Fact>
+    Public Sub Config_OpensAsOwnedDialog()
+        Dim f As frmMain = ShowMain()
+        Dim seen As New List(Of String)
+        Dim pollingWhileOpen As Integer = 0
+        Dim handled As New HashSet(Of Form)
+        m_Guard.OnModal = Function(frm As Form) As Boolean
+                              If Not TypeOf frm Is frmConfig Then Return False
+                              ' A dialog still loading may ignore the first close; it is asked again
+                              ' on the next tick but counted once.
+                              If handled.Add(frm) Then
+                                  seen.Add("frmConfig owned=" & (frm.Owner Is f))
+                                  ' Polling stays refused while the settings are open.
+                                  pollingWhileOpen = f.PollingEnable(True)
+                              End If
+                              CallPrivate(frm, "btnCancel_Click", frm, EventArgs.Empty)
+                              Return True
+                          End Function
+        CallPrivate(f, "btnConfig_Click", f.btnConfig, EventArgs.Empty)
+        m_Guard.OnModal = Nothing
+        Assert.Equal(New List(Of String) From {"frmConfig owned=True"}, seen)
+        Assert.Equal(-1, pollingWhileOpen)
+        Assert.Empty(f.OwnedForms)
+        Assert.Equal(0, f.PollingEnable(True))
+        m_Guard.AssertNone()
+    End Sub
+
+    <Fact>
+    Public Sub ViewLogs_OpensOneLogWindowForAllDevices()
+        Dim f As frmMain = ShowMain()
+        CallPrivate(f, "btnViewLogs_Click", f.btnViewLogs, EventArgs.Empty)
+        Pump(300)
+        Dim logs As List(Of frmLog) = f.OwnedForms.OfType(Of frmLog)().ToList()
+        Assert.Single(logs)
+        Assert.True(logs(0).Visible)
+        Assert.Equal(frmLog.enumWhereFrom.MAIN, logs(0).whereFrom)
+        ' A second click brings the same window back.
+        CallPrivate(f, "btnViewLogs_Click", f.btnViewLogs, EventArgs.Empty)
+        Pump(300)
+        Assert.Single(f.OwnedForms.OfType(Of frmLog)())
+        logs(0).Dispose()
+        m_Guard.AssertNone()
+    End Sub
+
+    <Fact>
     Public Sub Signal_DrawsLampForEachState()
         Using s As New Signal
             s.Size = New Size(20, 20)
@@ -377,25 +426,31 @@ Public Class MainTests
 End Class
 
 ''' <summary>
-''' Globals for the main-window tests on top of LogTestEnv: a fresh log database, the cradle list,
-''' no log files written beside the test host, no repeated runs.
+''' Globals for the main-window and calibration tests on top of LogTestEnv: a fresh log database,
+''' a copy of the system database prepared as Main prepares it, the cradle list, no log files
+''' written beside the test host, no repeated runs.
 ''' </summary>
 Friend Module MainTestEnv
 
+    Private m_SystemDbCopy As String
+
     ''' <summary>
-    ''' g_SysDataLocation is StartupPath\SDMSys.mdb, and under a test host StartupPath is the host's
-    ''' folder. Where no system database is found there, a copy of the one shipped beside the
-    ''' program is used instead.
+    ''' g_SysDataLocation (StartupPath\SDMSys.mdb) is pointed, once per test run, at a copy of the
+    ''' system database as it is then, so the tables Main adds never reach the file shipped
+    ''' beside the program. Every later test reads and writes that copy.
     ''' </summary>
-    Private Sub UseShippedSystemDb()
-        Dim current As String = g_SysDataLocation.Replace("\", "/")
-        If IO.File.Exists(current) AndAlso New IO.FileInfo(current).Length > 4096 Then Exit Sub
-        Dim exeDir As String = IO.Path.GetDirectoryName(New Uri(GetType(frmMain).Assembly.CodeBase).LocalPath)
+    Private Sub UseSystemDbCopy()
+        If m_SystemDbCopy IsNot Nothing Then Exit Sub
         Dim dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "DockingE2.MainTests." & Guid.NewGuid().ToString("N"))
         IO.Directory.CreateDirectory(dir)
-        Dim copy As String = IO.Path.Combine(dir, "SDMSys.mdb")
-        IO.File.Copy(IO.Path.Combine(exeDir, "SDMSys.mdb"), copy)
-        GetType(frmMain).Assembly.GetType("DockingE2.mdlCalibrationStation").GetField("g_SysDataLocation", BindingFlags.Static Or BindingFlags.NonPublic Or BindingFlags.Public).SetValue(Nothing, copy)
+        m_SystemDbCopy = IO.Path.Combine(dir, "SDMSys.mdb")
+        Dim current As String = g_SysDataLocation.Replace("\", "/")
+        If Not IO.File.Exists(current) OrElse New IO.FileInfo(current).Length <= 4096 Then
+            ' Under a test host StartupPath is the host's folder: the shipped file is beside the program.
+            current = IO.Path.Combine(IO.Path.GetDirectoryName(New Uri(GetType(frmMain).Assembly.CodeBase).LocalPath), "SDMSys.mdb")
+        End If
+        IO.File.Copy(current, m_SystemDbCopy)
+        GetType(frmMain).Assembly.GetType("DockingE2.mdlCalibrationStation").GetField("g_SysDataLocation", BindingFlags.Static Or BindingFlags.NonPublic Or BindingFlags.Public).SetValue(Nothing, m_SystemDbCopy)
     End Sub
 
     ''' <summary>
@@ -417,7 +472,7 @@ Friend Module MainTestEnv
     End Sub
 
     Public Sub Init()
-        UseShippedSystemDb()
+        UseSystemDbCopy()
         PrepareSystemDb()
         LogTestEnv.NewLogDb()
         If g_Cradles Is Nothing Then g_Cradles = New Cradles
