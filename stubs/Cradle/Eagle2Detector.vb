@@ -34,7 +34,7 @@ Public Class Eagle2Detector
     Private Shared ReadOnly SlotAlarm2() As Integer = {0, 0, 235, 300, 50, 0, 0}
     Private Shared ReadOnly SlotStel() As Integer = {0, 0, 0, 50, 200, 0, 0}
     Private Shared ReadOnly SlotTwa() As Integer = {0, 0, 0, 10, 25, 0, 0}
-    Private Shared ReadOnly SlotAutoCal() As Integer = {0, 0, 209, 0, 0, 0, 0}
+    Private Shared ReadOnly SlotAutoCal() As Integer = {0, 0, &H78, &HFA, &H64, 0, 0}
     Private Shared ReadOnly SlotAir() As Integer = {0, 0, 209, 0, 0, 0, 0}
     Private Shared ReadOnly SlotInlet1() As Integer = {0, 0, 120, 250, 50, 0, 0}
     Private Shared ReadOnly SlotInlet2() As Integer = {0, 0, 180, 100, 100, 0, 0}
@@ -86,14 +86,14 @@ Public Class Eagle2Detector
 
         Put("IN", SdmE2Cradle.Fit(serial, 20))
         Put("HN", SdmE2Cradle.Fit("MFG-" & serial, 20))
-        Put("VP", "E2D01")
+        Put("VP", "20001")
         Put("VS", "7E21")
         Put("IT", Join(SlotType))
         Put("GP", Join(Array.ConvertAll(SlotPoint, Function(v) CStr(v))))
         Put("GU", Join(Array.ConvertAll(SlotUnit, Function(v) Hex(v))))
         Put("GF", Join(Array.ConvertAll(SlotFullScale, AddressOf Hex4)))
         Put("GD", Join(Array.ConvertAll(SlotDigit, Function(v) v.ToString("X2"))))
-        Put("GN", "---,---,---,---,---,---,---,---,---")
+        Put("GN", "---,---,---,O2 ,H2S,CO ,---,---,---")
         Dim blocks(SLOTS - 1) As String
         For i As Integer = 0 To SLOTS - 1
             If Present(SlotType(i)) Then
@@ -103,7 +103,7 @@ Public Class Eagle2Detector
             End If
         Next
         Put("GJ", Join(blocks))
-        Put("UG", "0,0,0,0,0,0,0")
+        Put("UG", "0,0,1,2,4,0,0")
         Put("US", "0,0,0,0,0,0,0")
         Put("FL", "0064,0064,0064,0064")
         Put("A1", Join(Array.ConvertAll(SlotAlarm1, AddressOf Hex4)))
