@@ -757,6 +757,10 @@ Public Module mdlCalibrationStation
             ' This runs on every start, for new and existing files alike, so older log databases
             ' receive the columns checked there.
             AlterLoggerDb(g_Setting.DataLocation)
+            ' New device log IDs follow the highest one stored (g_deviceID starts at 0).
+            oleDbCon = New General.OleDbCon(g_Setting.DataLocation, MDB_PASSWORD, 1000, 10)
+            g_deviceID = g_ClsStringHandler.DBNull2Zero(oleDbCon.SelectSqlScalar("SELECT MAX(ID) FROM IDS")) + 1
+            oleDbCon.Disconnect()
 
             g_AppLog.WriteLine(General.AppLog.EnumLogMode.RELEASE, "Log database exist")
 

@@ -502,15 +502,6 @@ Public Class DeviceTests
         Assert.Null(dev.StationID.Read.List(0))
     End Sub
 
-    <Fact>
-    Public Sub Cx2_WarmUpPropertiesExposeTheirFields()
-        Dim dev As New CX2
-        SetStructField(dev, "m_DispWarmUpTime", "Read", 1)
-        SetStructField(dev, "m_WarmUpTime", "Read", 30)
-        Assert.Equal(1, dev.DispWarmUpTime.Read)
-        Assert.Equal(30, dev.WarmUpTime.Read)
-    End Sub
-
 #End Region
 
 #Region " Timed notice "

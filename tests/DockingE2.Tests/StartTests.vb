@@ -13,6 +13,7 @@ Public Class StartTests
         Next
         Dim columns As Integer = -1
         ' Main replaces the program's globals; the other tests keep theirs.
+        If g_AppLog Is Nothing Then g_AppLog = New AppLog
         Dim oldLog As AppLog = g_AppLog, oldSetting As Setting = g_Setting
         Dim oldMain As frmMain = g_MainForm, oldCradles As Cradles = g_Cradles
 
@@ -47,6 +48,8 @@ Public Class StartTests
         Assert.Equal(1, log.chkTable("SERIALNO", "LOG_HEAD"))
         Assert.Equal(1, log.chkTable("SAM_CLOSE", "T_LOG_HEAD"))
         log.Disconnect()
+        ' New device log IDs follow those stored: none yet.
+        Assert.Equal(1, g_deviceID)
     End Sub
 
 End Class
