@@ -376,7 +376,125 @@ Public Class LogTests
 
 #End Region
 
+#Region "Save and copy"
+
+    <Fact>
+    Public Sub LogList_SaveWritesCsv()
+        LogTestEnv.InsertLogHead(1, "IV0001", 1, LOG_DATE, SAMPLES)
+        Dim frm As frmLog = OpenLog()
+        SelectLeaf(frm, "String061", LOG_DATE)
+        Dim path As String = NewOutputPath("csv")
+        m_Guard.OnModal = AcceptSaveDialog(path)
+        CallPrivate(frm, "btnSave_Click", frm.btnSave, EventArgs.Empty)
+        AssertQuiet()
+        ' The tree path, the column headers, then the row, cells joined by the list separator.
+        Dim lines() As String = IO.File.ReadAllLines(path)
+        Assert.Equal(3, lines.Length)
+        Assert.Contains(Format(LOG_DATE, "yyyy/MM"), lines(0))
+        Assert.Contains(SERIAL & separater(), lines(2))
+        Assert.Contains(separater() & MODEL & separater(), lines(2))
+    End Sub
+
+    <Fact>
+    Public Sub LogList_CopyPutsTabbedTextOnClipboard()
+        LogTestEnv.InsertLogHead(1, "IV0001", 1, LOG_DATE, SAMPLES)
+        Dim frm As frmLog = OpenLog()
+        SelectLeaf(frm, "String061", LOG_DATE)
+        CallPrivate(frm, "btnClipBoard_Click", frm.btnClipBoard, EventArgs.Empty)
+        AssertQuiet()
+        Dim text As String = Clipboard.GetText()
+        Assert.Contains(vbTab & SERIAL & vbTab, text)
+        Assert.Contains(vbTab & MODEL & vbTab, text)
+    End Sub
+
+    <Fact>
+    Public Sub Trend_SaveListWritesCsv()
+        Dim trend As frmTrend = OpenTrend()
+        trend.rdoList.Checked = True
+        Dim path As String = NewOutputPath("csv")
+        m_Guard.OnModal = AcceptSaveDialog(path)
+        CallPrivate(trend, "btnSave_Click", trend.btnSave, EventArgs.Empty)
+        AssertQuiet()
+        Assert.Contains(SERIAL, IO.File.ReadAllText(path))
+        ' One line per sample after the header lines.
+        Assert.True(IO.File.ReadAllLines(path).Length >= SAMPLES, "too few lines")
+    End Sub
+
+    <Fact>
+    Public Sub Trend_SaveGraphWritesBitmap()
+        Dim trend As frmTrend = OpenTrend()
+        trend.rdoGraph.Checked = True
+        Dim path As String = NewOutputPath("bmp")
+        m_Guard.OnModal = AcceptSaveDialog(path)
+        CallPrivate(trend, "btnSave_Click", trend.btnSave, EventArgs.Empty)
+        AssertQuiet()
+        Using bmp As New Bitmap(path)
+            Assert.Equal(trend.picLogGraph.Size, bmp.Size)
+            Assert.True(CountPixels(bmp, g_Setting.TrendColor1, New Rectangle(0, 0, bmp.Width, bmp.Height)) > 0, "no trend line")
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Trend_CopyPutsListTextOrGraphOnClipboard()
+        Dim trend As frmTrend = OpenTrend()
+        trend.rdoList.Checked = True
+        CallPrivate(trend, "btnClipBoard_Click", trend.btnClipBoard, EventArgs.Empty)
+        AssertQuiet()
+        Assert.Contains(vbTab & SERIAL, Clipboard.GetText())
+        ' The graph is drawn onto a bitmap and copied without error; Mono's X11 clipboard has no
+        ' bitmap format, so the image cannot be read back here.
+        trend.rdoGraph.Checked = True
+        CallPrivate(trend, "btnClipBoard_Click", trend.btnClipBoard, EventArgs.Empty)
+        AssertQuiet()
+    End Sub
+
+#End Region
+
 #Region "Helpers"
+
+    Private Function OpenTrend() As frmTrend
+        LogTestEnv.InsertLogHead(1, "IV0001", 1, LOG_DATE, SAMPLES)
+        LogTestEnv.WriteTrendFile(SERIAL, FOLDER, "IV0001", LOG_DATE, SAMPLES)
+        Dim frm As frmLog = OpenLog()
+        SelectLeaf(frm, "String061", LOG_DATE)
+        frm.lvwHistory.Items(0).Selected = True
+        CallPrivate(frm, "lvwHistory_DoubleClick", frm.lvwHistory, EventArgs.Empty)
+        Application.DoEvents()
+        AssertQuiet()
+        For Each f As Form In Application.OpenForms
+            If TypeOf f Is frmTrend Then m_Forms.Add(f) : Return DirectCast(f, frmTrend)
+        Next
+        Throw New Xunit.Sdk.XunitException("no trend window")
+    End Function
+
+    Private Shared Function NewOutputPath(ByVal ext As String) As String
+        Return IO.Path.Combine(IO.Path.GetDirectoryName(g_Setting.DataLocation), "out." & ext)
+    End Function
+
+    ''' <summary>
+    ''' Fills a save dialog (under Mono a Form with a file name box and a Save button) with path
+    ''' and accepts it.
+    ''' </summary>
+    Private Shared Function AcceptSaveDialog(ByVal path As String) As Func(Of Form, Boolean)
+        Return Function(f As Form)
+                   Dim box As ComboBox = Nothing
+                   Dim save As Button = Nothing
+                   Dim todo As New Stack(Of Control)
+                   todo.Push(f)
+                   Do While todo.Count > 0
+                       Dim c As Control = todo.Pop()
+                       If TypeOf c Is ComboBox AndAlso c.Text.StartsWith("Sample.") Then box = DirectCast(c, ComboBox)
+                       If TypeOf c Is Button AndAlso c.Text.Replace("&", "") = "Save" Then save = DirectCast(c, Button)
+                       For Each child As Control In c.Controls
+                           todo.Push(child)
+                       Next
+                   Loop
+                   If box Is Nothing OrElse save Is Nothing Then Return False
+                   box.Text = path
+                   save.PerformClick()
+                   Return True
+               End Function
+    End Function
 
     Private Function OpenLog() As frmLog
         g_Setting.frmLog_chkSerialNo = False
@@ -522,6 +640,8 @@ Friend Module LogTestEnv
         Finally
             sys.Disconnect()
         End Try
+        ' Save as CSV reads the Windows list separator, a key Mono's registry lacks.
+        If Microsoft.Win32.Registry.CurrentUser.OpenSubKey(SDECIMAL) Is Nothing Then Microsoft.Win32.Registry.CurrentUser.CreateSubKey(SDECIMAL).SetValue("sList", ",")
         If g_CertificateGUID = "" Then g_CertificateGUID = Guid.NewGuid().ToString()
 
         If g_Setting Is Nothing Then
