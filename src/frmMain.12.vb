@@ -32,11 +32,11 @@ Partial Public Class frmMain
     End Function
 
     ''' <summary>
-    ''' Also rejects idle, expired, low-battery, no-power and communication-error states.
+    ''' Also rejects expired, low-battery, no-power and communication-error states.
     ''' </summary>
     Private Function canAction(ByVal dev As BaseDevice) As Boolean
         Select Case dev.Status
-            Case BaseDevice.EnumStatus.STANDBY, BaseDevice.EnumStatus.DeviceExpire, BaseDevice.EnumStatus.BattLowAndBump, BaseDevice.EnumStatus.COMM_ERROR, BaseDevice.EnumStatus.BattLowAndFirstCal, BaseDevice.EnumStatus.BattLowAndCal, BaseDevice.EnumStatus.NO_POWER, BaseDevice.EnumStatus.Bump, BaseDevice.EnumStatus.BumpStandby, BaseDevice.EnumStatus.Calibration, BaseDevice.EnumStatus.FirstCal
+            Case BaseDevice.EnumStatus.DeviceExpire, BaseDevice.EnumStatus.BattLowAndBump, BaseDevice.EnumStatus.COMM_ERROR, BaseDevice.EnumStatus.BattLowAndFirstCal, BaseDevice.EnumStatus.BattLowAndCal, BaseDevice.EnumStatus.NO_POWER, BaseDevice.EnumStatus.Bump, BaseDevice.EnumStatus.BumpStandby, BaseDevice.EnumStatus.Calibration, BaseDevice.EnumStatus.FirstCal
                 canAction = False
             Case Else
                 canAction = True
