@@ -489,4 +489,16 @@ Public Class CalibrationTests
     End Sub
 
 #End Region
+
+    <Fact>
+    Public Sub ManualRuns_AcceptAnIdleDockedDetector_AndRefuseOneInAProcess()
+        Dim main As New frmMain
+        Dim canAction As MethodInfo = GetType(frmMain).GetMethod("canAction", BindingFlags.NonPublic Or BindingFlags.Instance)
+        Dim dev As New EAGLE2
+        dev.Status = BaseDevice.EnumStatus.Standby
+        Assert.True(CBool(canAction.Invoke(main, {dev})))
+        dev.Status = BaseDevice.EnumStatus.Calibration
+        Assert.False(CBool(canAction.Invoke(main, {dev})))
+        main.Dispose()
+    End Sub
 End Class
