@@ -404,6 +404,203 @@ Public Class MainTests
         m_Guard.AssertNone()
     End Sub
 
+    ''' <summary>Answers every message box with OK and records its text.</summary>
+    Private Shared Function AnswerBoxesOK(ByVal shown As List(Of String)) As Func(Of Form, Boolean)
+        Return Function(frm As Form) As Boolean
+                   Dim fi As FieldInfo = frm.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)
+                   If fi Is Nothing Then Return False
+                   shown.Add(CStr(fi.GetValue(frm)))
+                   frm.DialogResult = DialogResult.OK
+                   frm.Close()
+                   Return True
+               End Function
+    End Function
+
+    Private Shared Function CountRows(ByVal sql As String) As Integer
+        Dim con As New OleDbCon(g_Setting.DataLocation, "", 1000, 10)
+        Try
+            Return CInt(con.SelectSqlScalar(sql))
+        Finally
+            con.Disconnect()
+        End Try
+    End Function
+
+    <Fact>
+    Public Sub SaveAndClipBoard_WriteTheDeviceList()
+        AddThreeDevices()
+        Dim f As frmMain = ShowMain()
+        Dim path As String = IO.Path.Combine(IO.Path.GetTempPath(), "DockingE2.MainTests." & Guid.NewGuid().ToString("N") & ".csv")
+        ' The save dialog is answered with a file name and its Save button.
+        m_Guard.OnModal = Function(frm As Form) As Boolean
+                              Dim combo As ComboBox = Nothing
+                              Dim save As Button = Nothing
+                              Dim stack As New Stack(Of Control)
+                              stack.Push(frm)
+                              While stack.Count > 0
+                                  Dim c As Control = stack.Pop()
+                                  If TypeOf c Is ComboBox AndAlso combo Is Nothing AndAlso CType(c, ComboBox).DropDownStyle = ComboBoxStyle.DropDown Then combo = CType(c, ComboBox)
+                                  If TypeOf c Is Button AndAlso c.Text.Replace("&", "") = "Save" Then save = CType(c, Button)
+                                  For Each child As Control In c.Controls
+                                      stack.Push(child)
+                                  Next
+                              End While
+                              If combo Is Nothing OrElse save Is Nothing Then Return False
+                              combo.Text = path
+                              save.PerformClick()
+                              Return True
+                          End Function
+        CallPrivate(f, "btnSave_Click", f.btnSave, EventArgs.Empty)
+        m_Guard.OnModal = Nothing
+        Assert.True(IO.File.Exists(path))
+        Dim csv As String = IO.File.ReadAllText(path)
+        IO.File.Delete(path)
+        For Each sn As String In {"SN-A", "SN-B", "SN-C"}
+            Assert.Contains(sn, csv)
+        Next
+
+        CallPrivate(f, "btnClipBoard_Click", f.btnClipBoard, EventArgs.Empty)
+        Dim text As String = Clipboard.GetText()
+        ' The same rows as the file, tab-separated.
+        For Each sn As String In {"SN-A", "SN-B", "SN-C"}
+            Assert.Contains(sn & vbTab, text)
+        Next
+        m_Guard.AssertNone()
+    End Sub
+
+    <Fact>
+    Public Sub DeleteKey_RemovesStoredDataAfterPassword()
+        AddThreeDevices()
+        g_Setting.Password = "secret1"
+        Dim f As frmMain = ShowMain()
+        Dim shown As New List(Of String)
+        Dim boxes As Func(Of Form, Boolean) = AnswerBoxesOK(shown)
+        m_Guard.OnModal = Function(frm As Form) As Boolean
+                              Dim p As frmPassword = TryCast(frm, frmPassword)
+                              If p Is Nothing Then Return boxes(frm)
+                              p.txtPassword.Text = "secret1"
+                              p.btnOK.PerformClick()
+                              Return True
+                          End Function
+        For Each item As ListViewItem In f.lvwDevice.Items
+            item.Selected = item.SubItems(f.chdSerialNo.Index).Text = "SN-B"
+        Next
+        CallPrivate(f, "frmMain_KeyDown", f, New KeyEventArgs(Keys.Delete))
+        m_Guard.OnModal = Nothing
+        Assert.Equal(0, CountRows("SELECT COUNT(*) FROM IDS WHERE SERIALNO = 'SN-B'"))
+        Assert.Equal(0, CountRows("SELECT COUNT(*) FROM SETUP WHERE ID = 1"))
+        Assert.Equal(2, CountRows("SELECT COUNT(*) FROM IDS"))
+        Assert.Equal(2, f.lvwDevice.Items.Count)
+        m_Guard.AssertNone()
+    End Sub
+
+    <Fact>
+    Public Sub F12_CompactsLogDatabaseAndKeepsItsRows()
+        AddThreeDevices()
+        Dim f As frmMain = ShowMain()
+        Dim file As String = g_Setting.DataLocation.Replace("\", "/")
+        Dim before As Date = IO.File.GetLastWriteTime(file)
+        Thread.Sleep(1100)
+        CallPrivate(f, "frmMain_KeyDown", f, New KeyEventArgs(Keys.F12))
+        Assert.True(IO.File.GetLastWriteTime(file) > before)
+        Assert.Equal(3, CountRows("SELECT COUNT(*) FROM IDS"))
+        ' Polling was given back.
+        Assert.Equal(0, f.PollingEnable(True))
+        m_Guard.AssertNone()
+    End Sub
+
+    ''' <summary>
+    ''' The instrument commands of the device menu and keys on an EAGLE2 docked in a stand-in
+    ''' cradle: each is confirmed with OK and served by the cradle's polling thread.
+    ''' </summary>
+    <Fact>
+    Public Sub DockedDetector_DownloadClearLogsFlashDumpAndPowerOff()
+        Dim saved As New Dictionary(Of String, Object) From {
+            {"MaxRetry", CShort(2)}, {"TimeOutA", CSng(2)}, {"InquiryInterval", CShort(1)},
+            {"AutoBumpTest", False}, {"AutoCalibration", False}, {"MustReadLogs", False}, {"ClearLogAfterStored", False}}
+        For Each key As String In saved.Keys.ToList()
+            Dim p As PropertyInfo = GetType(Setting).GetProperty(key)
+            Dim value As Object = saved(key)
+            saved(key) = p.GetValue(g_Setting, Nothing)
+            p.SetValue(g_Setting, value, Nothing)
+        Next
+        Dim oldCradles As Cradles = g_Cradles
+        g_Cradles = New Cradles
+        If g_deviceID < 1000 Then g_deviceID = 1000
+        ' The ROM number is numeric, as CalibrationTests gives it: the log inserts write it unquoted.
+        Dim s As New StandInCradle("M" & Guid.NewGuid().ToString("N").Substring(0, 7).ToUpper(), New String() {"--set", "VP=20001"})
+        Try
+            s.Start()
+            Dim f As frmMain = ShowMain()
+            Dim dev As BaseDevice = Nothing
+            Assert.True(WaitFor(Function()
+                                    Dim c As BaseCradle = g_Cradles.CradleByPort(s.Port)
+                                    If c IsNot Nothing Then dev = c.Device
+                                    Return dev IsNot Nothing AndAlso dev.Status = BaseDevice.EnumStatus.Standby AndAlso dev.LCDBacklightTime.Read = 30
+                                End Function, 180), "the detector docked" & vbNewLine & LogTestEnv.AppLogText())
+            Dim logText As Func(Of String, Boolean) = Function(key As String) f.lstLog.Items.Cast(Of Object)().Any(
+                Function(o) o.ToString().Contains(g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage(key), Trim(dev.SerialNo), "", "")))
+            ' A command is given once the cradle has finished the last one and polls again: the
+            ' polling thread turns polling on early in a download and again at its end, after
+            ' the LED writes, so a command given between the two is undone.
+            Dim selectRow As Action = Sub()
+                                          Assert.True(WaitFor(Function() dev.Cradle.EnablePolling, 30))
+                                          Pump(2000)
+                                          f.RefreshDeviceList()
+                                          For Each item As ListViewItem In f.lvwDevice.Items
+                                              item.Selected = item.SubItems(f.chdSerialNo.Index).Text = dev.SerialNo
+                                          Next
+                                      End Sub
+            Dim dat As String = IO.Path.Combine(Application.StartupPath, "log", ValideName(dev.SerialNo) & "_" & dev.Model & ".DAT").Replace("\", "/")
+            If IO.File.Exists(dat) Then IO.File.Delete(dat)
+            Dim shown As New List(Of String)
+            m_Guard.OnModal = AnswerBoxesOK(shown)
+
+            ' Download: the flash is dumped to the .DAT file and read into the log database.
+            selectRow()
+            CallPrivate(f, "mniDownload_Click", f.mniDownload, EventArgs.Empty)
+            Assert.Equal(1, shown.Count)
+            Assert.True(WaitFor(Function() logText("Message088") OrElse dev.Status = BaseDevice.EnumStatus.Busy AndAlso Not dev.Downloaded, 240), "download ended" & vbNewLine & LogTestEnv.AppLogText())
+            Assert.True(WaitFor(Function() dev.Status = BaseDevice.EnumStatus.Standby, 30))
+            Assert.True(logText("Message088"), "download done" & vbNewLine & LogTestEnv.AppLogText())
+            Assert.True(IO.File.Exists(dat))
+            Assert.True(CountRows("SELECT COUNT(*) FROM Log_Head WHERE SerialNo = '" & dev.SerialNo.Replace("'", "''") & "'") > 0)
+
+            ' Clear logs.
+            selectRow()
+            CallPrivate(f, "mniClearLogs_Click", f.mniClearLogs, EventArgs.Empty)
+            Assert.Equal(2, shown.Count)
+            Assert.True(WaitFor(Function() logText("Message096"), 60), "logs cleared" & vbNewLine & String.Join(vbNewLine, f.lstLog.Items.Cast(Of Object)()))
+
+            ' F1: the flash dump of every docked detector.
+            IO.File.Delete(dat)
+            Assert.True(WaitFor(Function() dev.Status = BaseDevice.EnumStatus.Standby, 30))
+            CallPrivate(f, "frmMain_KeyDown", f, New KeyEventArgs(Keys.F1))
+            Assert.True(IO.File.Exists(dat))
+            IO.File.Delete(dat)
+
+            ' Power off: the detector leaves the list.
+            selectRow()
+            CallPrivate(f, "mniPowerOff_Click", f.mniPowerOff, EventArgs.Empty)
+            Assert.Equal(3, shown.Count)
+            Assert.True(WaitFor(Function() logText("Message589"), 60), "powered off" & vbNewLine & LogTestEnv.AppLogText())
+            f.RefreshDeviceList()
+            Assert.DoesNotContain(dev.SerialNo, Serials(f).Select(Function(x) x.Trim()))
+            m_Guard.OnModal = Nothing
+            m_Guard.AssertNone()
+        Finally
+            m_Guard.OnModal = Nothing
+            If m_Main IsNot Nothing Then
+                m_Main.Close()
+                m_Main.Dispose()
+            End If
+            s.Stop()
+            g_Cradles = oldCradles
+            For Each kv As KeyValuePair(Of String, Object) In saved
+                GetType(Setting).GetProperty(kv.Key).SetValue(g_Setting, kv.Value, Nothing)
+            Next
+        End Try
+    End Sub
+
     <Fact>
     Public Sub Signal_DrawsLampForEachState()
         Using s As New Signal
