@@ -638,6 +638,8 @@ Friend Module MainTestEnv
     ''' </summary>
     Private Sub UseSystemDbCopy()
         If m_SystemDbCopy IsNot Nothing Then Exit Sub
+        ' Main makes log\ beside the program at start; the flash dump writes there.
+        IO.Directory.CreateDirectory(IO.Path.Combine(Application.StartupPath, "log"))
         Dim dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "DockingE2.MainTests." & Guid.NewGuid().ToString("N"))
         IO.Directory.CreateDirectory(dir)
         m_SystemDbCopy = IO.Path.Combine(dir, "SDMSys.mdb")

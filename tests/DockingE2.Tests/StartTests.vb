@@ -39,7 +39,7 @@ Public Class StartTests
 
         Assert.True(columns > 0)
         Assert.True(IO.File.Exists(IO.Path.Combine(dir, "SDM-E2.ini")))
-        Dim sys As New OleDbCon(IO.Path.Combine(dir, "SDMSys.mdb"), "", 1000, 10)
+        Dim sys As New OleDbCon(g_SysDataLocation, "", 1000, 10)
         Assert.Equal(1, sys.chkTable("CRADLE_SNO", "M_CRADLE"))
         Assert.Equal(1, sys.chkTable("EXTENT", "T_CYLINDER"))
         sys.Disconnect()
