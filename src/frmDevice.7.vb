@@ -44,9 +44,9 @@ Partial Public Class frmDevice
                 ' After Exit For, Index still points at the frmLog that was found.
                 _Log = DirectCast(fmLogs(Index), frmLog)
                 _Log.whereFrom = frmLog.enumWhereFrom.DEVICE
-                _Log.SelectDevice(txtHeaderSerialNo.Text, True)
                 _Log.SerialNo = txtHeaderSerialNo.Text
                 _Log.initialView()
+                _Log.SelectDevice(txtHeaderSerialNo.Text, True)
                 _Log.Visible = True
                 ' A minimized log form is restored, otherwise it is brought to the front.
                 If _Log.WindowState = FormWindowState.Minimized Then

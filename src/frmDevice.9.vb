@@ -198,8 +198,7 @@ Partial Public Class frmDevice
 
     ''' <summary>
     ''' Validates the user conversion grid cell by cell, rewrites accepted values in their display
-    ''' form and colours rejected cells red. Rows start at index 1, so row 0 is neither checked nor
-    ''' coloured.
+    ''' form and colours rejected cells red.
     ''' </summary>
     Private Sub CheckConvImport()
         Dim bErr As Boolean
@@ -208,7 +207,7 @@ Partial Public Class frmDevice
         Dim iDensty As Single
         Dim sf As Color
 
-        For i = 1 To Me.dgvUserdefine.Rows.Count - 1
+        For i = 0 To Me.dgvUserdefine.Rows.Count - 1
             For j As Integer = 1 To Me.dgvUserdefine.ColumnCount - 1
                 bErr = False
                 sConv = Me.dgvUserdefine.Item(j, i).Value

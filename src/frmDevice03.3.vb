@@ -356,9 +356,9 @@ Partial Public Class frmDevice03
                 ' This reuses the form found by the loop instead of opening a second log window.
                 frm = CType(ownedForms(i), frmLog)
                 frm.whereFrom = frmLog.enumWhereFrom.DEVICE
-                frm.SelectDevice(txtHeaderSerialNo.Text, True)
                 frm.SerialNo = txtHeaderSerialNo.Text
                 frm.initialView()
+                frm.SelectDevice(txtHeaderSerialNo.Text, True)
                 frm.Visible = True
                 ' A minimized window is restored, and an already-visible one is brought to the
                 ' front.

@@ -28,9 +28,9 @@ Partial Public Class frmDevice2009
                 ' loop.
                 Dim fmLog As frmLog = ownedForms(i)
                 fmLog.whereFrom = frmLog.enumWhereFrom.DEVICE
-                fmLog.SelectDevice(txtHeaderSerialNo.Text, True)
                 fmLog.SerialNo = txtHeaderSerialNo.Text
                 fmLog.initialView()
+                fmLog.SelectDevice(txtHeaderSerialNo.Text, True)
                 fmLog.Visible = True
                 ' A minimized viewer is restored, and any other state is brought forward with
                 ' Activate.

@@ -420,9 +420,9 @@ Partial Public Class frmDevice2012
                 ' it is reused instead of opening a second one.
                 frm = ownedForm
                 frm.whereFrom = frmLog.enumWhereFrom.DEVICE
-                frm.SelectDevice(Me.txtHeaderSerialNo.Text, True)
                 frm.SerialNo = Me.txtHeaderSerialNo.Text
                 frm.initialView()
+                frm.SelectDevice(Me.txtHeaderSerialNo.Text, True)
                 frm.Visible = True
                 ' A minimized log window is restored; otherwise it is brought to the front.
                 If frm.WindowState = FormWindowState.Minimized Then

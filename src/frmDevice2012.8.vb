@@ -476,8 +476,8 @@ Partial Public Class frmDevice2012
                     dgvUser(1, x).Value = dgvUser(1, x).Value & "," & strB(y)
                 Next
                 x = x + 1
-                ' A user file fills at most 32 rows, 0 to 31.
-                If x > 31 Then Exit Do
+                ' A user file fills at most 128 rows, 0 to 127, as many as the detector holds.
+                If x > 127 Then Exit Do
             Loop
             objReader.Close()
 

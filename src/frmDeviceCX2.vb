@@ -465,9 +465,9 @@ Partial Public Class frmDeviceCX2
                 Dim frmLog As frmLog = CType(frm, frmLog)
 
                 frmLog.whereFrom = frmLog.enumWhereFrom.DEVICE
-                frmLog.SelectDevice(txtHeaderSerialNo.Text, True)
                 frmLog.SerialNo = txtHeaderSerialNo.Text
                 frmLog.initialView()
+                frmLog.SelectDevice(txtHeaderSerialNo.Text, True)
                 frmLog.Visible = True
                 ' A minimized viewer is restored to normal size. Otherwise it is brought to the
                 ' front.

@@ -19,18 +19,17 @@ Imports DockingE2.General
 Public Class DeviceTests
     Implements IDisposable
 
-    ''' <summary>
-    ''' Under Mono the EAGLE2 window's initDetails (frmDevice.5.vb) fails on its last grid: it adds
-    ''' a four-value row to the three-column zero/span grid, which .NET Framework truncates and
-    ''' Mono refuses. Everything else has loaded by then; the rule tests accept this one error box.
-    ''' </summary>
-    Private Const EAGLE2_DETAIL_FAULT As String = "frmDevice.initDetails"
     ''' <summary>The date given to every date a detector read would have filled.</summary>
     Private Shared ReadOnly READ_DATE As Date = New Date(2024, 5, 1, 9, 0, 0)
     Private ReadOnly m_LogDb As String
     Private ReadOnly m_LogStart As Integer
     Private ReadOnly m_OldMaxRetry As Short
     Private ReadOnly m_OldTimeOutA As Single
+    ''' <summary>
+    ''' Answers a modal window that opens in RunOnSta (returns True when it did); anything it
+    ''' leaves is closed and fails the test.
+    ''' </summary>
+    Private m_OnModal As Func(Of Form, Boolean)
 
     Public Sub New()
         ' The program's globals (messages, settings from the shipped SDMSys.mdb, the main window)
@@ -239,7 +238,7 @@ Public Class DeviceTests
                              result = CallPrivate(Of Integer)(f, "SettingDeviceAndInsertDeviceLog", e2)
                              CloseUnsaved(f)
                          End Using
-                     End Sub, EAGLE2_DETAIL_FAULT)
+                     End Sub)
             Assert.True(result = 0, "SettingDeviceAndInsertDeviceLog returned " & result & vbNewLine & AppLogText())
 
             ' A new detector object reads what the detector now holds.
@@ -428,7 +427,7 @@ Public Class DeviceTests
                          result = CallPrivate(Of Integer)(f, "SettingDeviceAndInsertDeviceLog", dev)
                          CloseUnsaved(f)
                      End Using
-                 End Sub, EAGLE2_DETAIL_FAULT)
+                 End Sub)
 
         Assert.Equal(-1, result)
         Assert.Equal("E2TEST00000000000002", dev.SerialNumber.Read)
@@ -452,7 +451,7 @@ Public Class DeviceTests
                          inRange = ValidateSensorEdit(f, CStr(fullScale / 2))
                          CloseUnsaved(f)
                      End Using
-                 End Sub, EAGLE2_DETAIL_FAULT)
+                 End Sub)
 
         Assert.True(tooHigh, "a warning above full scale must be cancelled")
         Assert.False(inRange, "a warning within full scale must be accepted")
@@ -476,7 +475,7 @@ Public Class DeviceTests
                          result = CallPrivate(Of Integer)(f, "SettingDeviceAndInsertDeviceLog", dev)
                          CloseUnsaved(f)
                      End Using
-                 End Sub, EAGLE2_DETAIL_FAULT)
+                 End Sub)
 
         Assert.Equal(-1, result)
         Assert.Equal("E2TEST00000000000004", dev.SerialNumber.Read)
@@ -626,6 +625,9 @@ Public Class DeviceTests
             dev.FullScale.Read.Data(i) = 100
             dev.Digit.Read.Data(i) = 1
         Next
+        ' A detector's password has 4 digits; the window's password box keeps the focus (and the
+        ' window open) with any other length.
+        SetStructField(dev, "m_Password", "Read", "1234")
         Return dev
     End Function
 
@@ -732,23 +734,20 @@ Public Class DeviceTests
     ''' Runs body on a new STA thread (as the program's UI thread) and rethrows what it threw.
     ''' Every modal window that opens meanwhile (a message box; frmTimingDialog excepted) is closed
     ''' by a watchdog timer and fails the test, as does an exception that reaches the message
-    ''' loop. knownFault names a known fault of code outside this part, accepted when it is the
-    ''' only thing that went wrong: one generic error box, and the fault's text in the log.
+    ''' loop.
     ''' </summary>
-    Private Sub RunOnSta(ByVal body As Action, Optional ByVal knownFault As String = Nothing)
+    Private Sub RunOnSta(ByVal body As Action)
         Dim failure As Exception = Nothing
         Dim unexpected As New List(Of String)
-        Dim errorBoxes As Integer = 0
         Dim th As New Thread(Sub()
                                  Dim onError As ThreadExceptionEventHandler = Sub(sender, e) unexpected.Add(e.Exception.ToString())
                                  AddHandler Application.ThreadException, onError
                                  Dim watchdog As New System.Windows.Forms.Timer With {.Interval = 200}
                                  AddHandler watchdog.Tick, Sub()
                                                                For Each other As Form In Application.OpenForms.Cast(Of Form)().ToArray()
-                                                                   If other.Modal AndAlso Not TypeOf other Is frmTimingDialog Then
+                                                                   If other.Modal AndAlso Not TypeOf other Is frmTimingDialog AndAlso Not (m_OnModal IsNot Nothing AndAlso m_OnModal(other)) Then
                                                                        Dim fi As FieldInfo = other.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)
                                                                        Dim text As String = If(fi Is Nothing, other.Text, CStr(fi.GetValue(other)))
-                                                                       If text = g_ClsAppMessage.GetMessage("Message000") Then errorBoxes += 1
                                                                        unexpected.Add(other.GetType().Name & ": " & text)
                                                                        other.Close()
                                                                    End If
@@ -770,14 +769,42 @@ Public Class DeviceTests
         If Not th.Join(TimeSpan.FromMinutes(2)) Then
             Throw New TimeoutException("the form did not finish within two minutes")
         End If
-        If knownFault IsNot Nothing AndAlso unexpected.Count = 1 AndAlso errorBoxes = 1 AndAlso AppLogText().Contains(knownFault) Then
-            unexpected.Clear()
-        End If
         Assert.True(unexpected.Count = 0, "unexpected window: " & String.Join(" | ", unexpected) & vbNewLine & AppLogText())
         If failure IsNot Nothing Then
             Throw New Exception(failure.Message & vbNewLine & AppLogText(), failure)
         End If
     End Sub
+
+    ''' <summary>
+    ''' Fills a file dialog (under Mono a Form with an editable file name box and a Save or Open
+    ''' button) with path and accepts it, and closes the message box whose text is done.
+    ''' </summary>
+    Private Shared Function AnswerFileDialog(ByVal path As String, Optional ByVal done As String = "Export Complete") As Func(Of Form, Boolean)
+        Return Function(f As Form)
+                   Dim fi As FieldInfo = f.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)
+                   If fi IsNot Nothing Then
+                       If CStr(fi.GetValue(f)) <> done Then Return False
+                       f.Close()
+                       Return True
+                   End If
+                   Dim box As ComboBox = Nothing
+                   Dim accept As Button = Nothing
+                   Dim todo As New Stack(Of Control)
+                   todo.Push(f)
+                   Do While todo.Count > 0
+                       Dim c As Control = todo.Pop()
+                       If TypeOf c Is ComboBox AndAlso DirectCast(c, ComboBox).DropDownStyle = ComboBoxStyle.DropDown Then box = DirectCast(c, ComboBox)
+                       If TypeOf c Is Button AndAlso (c.Text.Replace("&", "") = "Save" OrElse c.Text.Replace("&", "") = "Open") Then accept = DirectCast(c, Button)
+                       For Each child As Control In c.Controls
+                           todo.Push(child)
+                       Next
+                   Loop
+                   If box Is Nothing OrElse accept Is Nothing Then Return False
+                   box.Text = path
+                   accept.PerformClick()
+                   Return True
+               End Function
+    End Function
 
     ''' <summary>
     ''' Closes a device window whose grid the test edited, without its "save changes?" prompt.
