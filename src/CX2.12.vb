@@ -12,22 +12,7 @@ Partial Public Class CX2
     ''' padding. Returns 0, the send error code, or -9 on any exception, which is logged.
     ''' </summary>
     Public Overrides Function StationIDRead() As Integer
-        Try
-            m_CommTimeOut = g_Setting.TimeOutA
-
-            Dim retStr As String = ""
-            Dim ret As Integer = MakeCmdStrAndSendCmdStr("XS", "R", "", Chr(4), retStr, 10, "02")
-            If ret <> 0 Then
-                Return ret
-            End If
-
-            m_Station = retStr.Substring(10, 16)
-
-            Return 0
-        Catch ex As Exception
-            g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbNewLine & ex.StackTrace)
-            Return -9
-        End Try
+        Return IDInUse("XS", "R", "", m_Station)
     End Function
 
     ''' <summary>
@@ -45,21 +30,7 @@ Partial Public Class CX2
     ''' returns become m_Station.
     ''' </summary>
     Public Overloads Function StationIDWrite(ByVal Station As String) As Integer
-        Try
-            m_CommTimeOut = g_Setting.TimeOutA
-
-            Dim retStr As String = ""
-            Dim ret As Integer = MakeCmdStrAndSendCmdStr("XS", "W", Station.PadRight(16, " "c), Chr(4), retStr, 10, "02")
-            If ret <> 0 Then
-                Return ret
-            End If
-
-            m_Station = retStr.Substring(10, 16)
-
-            Return 0
-        Catch ex As Exception
-            Return -9
-        End Try
+        Return IDInUse("XS", "W", Station.PadRight(16, " "c), m_Station)
     End Function
 #End Region
 
@@ -68,21 +39,7 @@ Partial Public Class CX2
     ''' Reads the user ID in use (XZ) into m_User, with the same layout as the station ID.
     ''' </summary>
     Public Overrides Function UserIDRead() As Integer
-        Try
-            m_CommTimeOut = g_Setting.TimeOutA
-
-            Dim retStr As String = ""
-            Dim ret As Integer = MakeCmdStrAndSendCmdStr("XZ", "R", "", Chr(4), retStr, 10, "02")
-            If ret <> 0 Then
-                Return ret
-            End If
-
-            m_User = retStr.Substring(10, 16)
-
-            Return 0
-        Catch ex As Exception
-            Return -9
-        End Try
+        Return IDInUse("XZ", "R", "", m_User)
     End Function
 
     ''' <summary>
@@ -97,19 +54,29 @@ Partial Public Class CX2
     ''' returns become m_User.
     ''' </summary>
     Public Overloads Function UserIDWrite(ByVal user As String) As Integer
+        Return IDInUse("XZ", "W", user.PadRight(16, " "c), m_User)
+    End Function
+
+    ''' <summary>
+    ''' Shared by the reads and single writes of XS and XZ: sends the command once and keeps the
+    ''' 16 characters the detector returns in value. Returns 0, the send error code, or -9 on any
+    ''' exception, which is logged.
+    ''' </summary>
+    Private Function IDInUse(ByVal cmd As String, ByVal subcmd As String, ByVal parameter As String, ByRef value As String) As Integer
         Try
             m_CommTimeOut = g_Setting.TimeOutA
 
             Dim retStr As String = ""
-            Dim ret As Integer = MakeCmdStrAndSendCmdStr("XZ", "W", user.PadRight(16, " "c), Chr(4), retStr, 10, "02")
+            Dim ret As Integer = MakeCmdStrAndSendCmdStr(cmd, subcmd, parameter, Chr(4), retStr, 10, "02")
             If ret <> 0 Then
                 Return ret
             End If
 
-            m_User = retStr.Substring(10, 16)
+            value = retStr.Substring(10, 16)
 
             Return 0
         Catch ex As Exception
+            g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbNewLine & ex.StackTrace)
             Return -9
         End Try
     End Function
@@ -134,20 +101,10 @@ Partial Public Class CX2
 
             For i As Integer = 0 To lst.Length - 1
                 parameter = Hex(i).PadLeft(4, "0"c) & "," & lst(i).PadRight(16)
-                Dim reSendCounter As Integer = 1
-                Do
-                    ret = MakeCmdStrAndSendCmdStr(cmd, "W", parameter, Chr(4), retStr, 10, "02")
-                    If ret <> 0 Then
-                        Return ret
-                    End If
-                    If parameter = retStr.Substring(10, parameter.Length) Then
-                        Exit Do
-                    End If
-                    If reSendCounter > g_Setting.MaxRetry Then
-                        Return -5
-                    End If
-                    reSendCounter += 1
-                Loop
+                ret = WriteVerified(cmd, parameter, retStr)
+                If ret <> 0 Then
+                    Return ret
+                End If
 
                 ' The 5-character index prefix is skipped.
                 stored(i) = retStr.Substring(10 + 5, 16)
@@ -157,6 +114,28 @@ Partial Public Class CX2
         Catch ex As Exception
             Return -9
         End Try
+    End Function
+
+    ''' <summary>
+    ''' Writes parameter with cmd until the detector echoes it, at most MaxRetry + 1 times.
+    ''' Returns 0 with the answer in retStr, the send error code, or -5 when the echo never
+    ''' matches.
+    ''' </summary>
+    Private Function WriteVerified(ByVal cmd As String, ByVal parameter As String, ByRef retStr As String) As Integer
+        Dim reSendCounter As Integer = 1
+        Do
+            Dim ret As Integer = MakeCmdStrAndSendCmdStr(cmd, "W", parameter, Chr(4), retStr, 10, "02")
+            If ret <> 0 Then
+                Return ret
+            End If
+            If parameter = retStr.Substring(10, parameter.Length) Then
+                Return 0
+            End If
+            If reSendCounter > g_Setting.MaxRetry Then
+                Return -5
+            End If
+            reSendCounter += 1
+        Loop
     End Function
 #End Region
 
@@ -290,23 +269,11 @@ Partial Public Class CX2
         Try
             m_CommTimeOut = g_Setting.TimeOutA
 
-            Dim sendData As String = Hex(isOn).PadLeft(2, "0"c)
             Dim retStr As String = ""
-            Dim cnt As Integer = 1
-            Dim ret As Integer
-            Do
-                ret = MakeCmdStrAndSendCmdStr("WD", "W", sendData, Chr(4), retStr, 10, "02")
-                If ret <> 0 Then
-                    Return ret
-                End If
-                If sendData = retStr.Substring(10, sendData.Length) Then
-                    Exit Do
-                End If
-                If cnt > g_Setting.MaxRetry Then
-                    Return -5
-                End If
-                cnt += 1
-            Loop
+            Dim ret As Integer = WriteVerified("WD", Hex(isOn).PadLeft(2, "0"c), retStr)
+            If ret <> 0 Then
+                Return ret
+            End If
 
             m_DispWarmUpTime.Read = CInt("&H" & retStr.Substring(10, 2))
 

@@ -18,8 +18,7 @@ Partial Public Class DeviceTests
     Public Sub Eagle2Window_StationAndUserListsExportAndImportAsCsv()
         Dim dev As EAGLE2 = NewEagle2()
         Dim id As Integer = InsertLogRow(dev, "E2CSV000000000000001", "EAGLE2")
-        Dim folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "DockingE2.Csv." & Guid.NewGuid().ToString("N"))
-        IO.Directory.CreateDirectory(folder)
+        Dim folder As String = IO.Path.GetDirectoryName(m_LogDb)
         Dim stationCsv As String = IO.Path.Combine(folder, "Station.csv")
         Dim userCsv As String = IO.Path.Combine(folder, "User.csv")
 
@@ -85,8 +84,7 @@ Partial Public Class DeviceTests
             dev.UserID.Read.List(i) = ("GU" & (i + 1)).PadRight(16)
         Next
         Dim id As Integer = InsertLogRow(dev, "GX12CSV00000000001", "GX-2012")
-        Dim folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "DockingE2.Csv." & Guid.NewGuid().ToString("N"))
-        IO.Directory.CreateDirectory(folder)
+        Dim folder As String = IO.Path.GetDirectoryName(m_LogDb)
         Dim stationCsv As String = IO.Path.Combine(folder, "Station.csv")
         Dim userCsv As String = IO.Path.Combine(folder, "User.csv")
 
@@ -141,8 +139,7 @@ Partial Public Class DeviceTests
     Public Sub Eagle2Window_ImportedStationNamesTheDetectorCannotTakeAreMarkedRed()
         Dim dev As EAGLE2 = NewEagle2()
         Dim id As Integer = InsertLogRow(dev, "E2CSV000000000000002", "EAGLE2")
-        Dim folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "DockingE2.Csv." & Guid.NewGuid().ToString("N"))
-        IO.Directory.CreateDirectory(folder)
+        Dim folder As String = IO.Path.GetDirectoryName(m_LogDb)
         Dim stationCsv As String = IO.Path.Combine(folder, "Station.csv")
         IO.File.WriteAllText(stationCsv, "1,NORTH BAY" & vbCrLf & "2,SEVENTEEN CHARS.." & vbCrLf & "3,CAF" & ChrW(&HC9) & vbCrLf)
 

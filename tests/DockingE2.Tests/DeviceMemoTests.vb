@@ -16,7 +16,7 @@ Partial Public Class DeviceTests
         Dim id As Integer = InsertLogRow(dev, "E2MEMO00000000000001", "EAGLE2")
         Const NOTE As String = "Sensor 2 replaced"
 
-        Dim shown As Dictionary(Of String, Object) = SaveNoteThroughOk(Function() New frmDevice(id), NOTE, DialogResult.Yes)
+        Dim shown As Dictionary(Of String, Object) = SaveNoteThroughOk(id, NOTE, DialogResult.Yes)
 
         Assert.True(CBool(shown("readOnlyBefore")), "the note box is read-only until edit mode")
         Assert.False(CBool(shown("readOnlyInEdit")))
@@ -37,7 +37,7 @@ Partial Public Class DeviceTests
         Dim id As Integer = InsertLogRow(dev, "E2MEMO00000000000002", "EAGLE2")
         Dim before As String = ReadNote(id)
 
-        Dim shown As Dictionary(Of String, Object) = SaveNoteThroughOk(Function() New frmDevice(id), "Not kept", DialogResult.No)
+        Dim shown As Dictionary(Of String, Object) = SaveNoteThroughOk(id, "Not kept", DialogResult.No)
 
         Assert.Equal(1, CType(shown("asked"), List(Of String)).Count)
         Assert.True(CBool(shown("closed")), "No closes the window")
@@ -49,11 +49,12 @@ Partial Public Class DeviceTests
 #Region " Helpers for the note "
 
     ''' <summary>
-    ''' Opens the window made by open as the main window does for Edit (ShowDeviceForm(False):
-    ''' shown, then ToEditMode, with the parameter-setting right on), types note into its note box,
-    ''' presses OK and gives answer to the message box that asks. Returns what it saw.
+    ''' Opens the EAGLE2 window on device log row id as the main window does for Edit
+    ''' (ShowDeviceForm(False): shown, then ToEditMode, with the parameter-setting right on), types
+    ''' note into its note box, presses OK and gives answer to the message box that asks. Returns
+    ''' what it saw.
     ''' </summary>
-    Private Function SaveNoteThroughOk(ByVal open As Func(Of Form), ByVal note As String, ByVal answer As DialogResult) As Dictionary(Of String, Object)
+    Private Function SaveNoteThroughOk(ByVal id As Integer, ByVal note As String, ByVal answer As DialogResult) As Dictionary(Of String, Object)
         Dim shown As New Dictionary(Of String, Object)
         Dim asked As New List(Of String)
         shown("asked") = asked
@@ -70,16 +71,15 @@ Partial Public Class DeviceTests
         g_Setting.CanDeviceParameterSetting = True
         Try
             RunOnSta(Sub()
-                         Using f As Form = open()
+                         Using f As New frmDevice(id)
                              ShowWatched(f)
-                             Dim memo As TextBox = DirectCast(f.Controls.Find("txtMemo", True)(0), TextBox)
-                             shown("readOnlyBefore") = memo.ReadOnly
-                             CallPrivate(Of Object)(f, "ToEditMode")
-                             shown("readOnlyInEdit") = memo.ReadOnly
+                             shown("readOnlyBefore") = f.txtMemo.ReadOnly
+                             f.ToEditMode()
+                             shown("readOnlyInEdit") = f.txtMemo.ReadOnly
                              shown("flagBefore") = GetField(f, "m_IsModifyComment")
-                             memo.Text = note
+                             f.txtMemo.Text = note
                              shown("flagAfter") = GetField(f, "m_IsModifyComment")
-                             CallPrivate(Of Object)(f, "btnOK_Click", f.Controls.Find("btnOK", True)(0), EventArgs.Empty)
+                             CallPrivate(Of Object)(f, "btnOK_Click", f.btnOK, EventArgs.Empty)
                              Application.DoEvents()
                              shown("closed") = f.IsDisposed
                              If Not f.IsDisposed Then CloseUnsaved(f)

@@ -27,8 +27,7 @@ Partial Public Class DeviceTests
             dev.ConvInfo.Read(i + 30).type = If(i = 1, 1, 0)
         Next
         Dim id As Integer = InsertLogRow(dev, "E2TBL000000000000001", "EAGLE2")
-        Dim folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "DockingE2.Csv." & Guid.NewGuid().ToString("N"))
-        IO.Directory.CreateDirectory(folder)
+        Dim folder As String = IO.Path.GetDirectoryName(m_LogDb)
         Dim csv As String = IO.Path.Combine(folder, "UserConversion.csv")
 
         Dim before() As String = Nothing
@@ -91,8 +90,7 @@ Partial Public Class DeviceTests
             End With
         Next
         Dim id As Integer = InsertLogRow(dev, "E2TBL000000000000002", "EAGLE2")
-        Dim folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "DockingE2.Csv." & Guid.NewGuid().ToString("N"))
-        IO.Directory.CreateDirectory(folder)
+        Dim folder As String = IO.Path.GetDirectoryName(m_LogDb)
         Dim highCsv As String = IO.Path.Combine(folder, "PID_High17.csv")
         Dim lowCsv As String = IO.Path.Combine(folder, "PID_Low17.csv")
 
@@ -148,8 +146,7 @@ Partial Public Class DeviceTests
     Public Sub Eagle2Window_ImportedConversionsTheDetectorCannotTakeAreMarkedRed()
         Dim dev As EAGLE2 = NewEagle2()
         Dim id As Integer = InsertLogRow(dev, "E2TBL000000000000003", "EAGLE2")
-        Dim folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "DockingE2.Csv." & Guid.NewGuid().ToString("N"))
-        IO.Directory.CreateDirectory(folder)
+        Dim folder As String = IO.Path.GetDirectoryName(m_LogDb)
         Dim csv As String = IO.Path.Combine(folder, "UserConversion.csv")
         Dim lines As New List(Of String) From {"1,ABCD,GAS 1,30,200,500,1000,1.3", "2,U2,GAS 2,1.5,200,500,1000,Normal"}
         For i As Integer = 3 To 5
