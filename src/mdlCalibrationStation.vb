@@ -2472,6 +2472,7 @@ Public Module mdlCalibrationStation
             oleDbConLog.DDL(sql)
         End If
         '-- 2011.07.06 Add End ----------------------------------------------------------
+        oleDbConLog.Disconnect()
 
     End Sub
 
