@@ -14,6 +14,7 @@ Partial Public Class EAGLE2
         Dim i As Integer
         Dim nRelNo As Long
         Dim nChildRelNo As Long
+        Dim values As List(Of Object)
 
         nRelNo = CheckDuplicate(logOleDB, mdlCalibrationStation.HeaderTypeEnums.enumHeadBumpTest)
 
@@ -35,53 +36,54 @@ Partial Public Class EAGLE2
                 sSql = sSql & IIf(i = 6, "", ",")
             Next i
             sSql = sSql & ") Values ("
-            sSql = sSql & nRelNo & ","
+            values = New List(Of Object)
+            sSql = sSql & "?," : values.Add(nRelNo)
             sSql = sSql & "'Bump Test',"
-            sSql = sSql & "#" & Format(GasBase.Dates, mdlCalibrationStation.LocaleDateFormat) & "#,"
-            sSql = sSql & "#" & Format(GasBase.Last, mdlCalibrationStation.LocaleDateFormat) & "#,"
-            sSql = sSql & "'" & g_ClsOther.ChkNullsQuotes(GasBase.UserID, 16) & "',"
-            sSql = sSql & "'" & g_ClsOther.ChkNullsQuotes(GasBase.StationID, 16) & "',"
-            sSql = sSql & "'" & Replace(g_ClsOther.ChkNulls(GasBase.SerialNo, 20), "'", "''") & "',"
+            sSql = sSql & "?," : values.Add(GasBase.Dates)
+            sSql = sSql & "?," : values.Add(GasBase.Last)
+            sSql = sSql & "?," : values.Add(g_ClsOther.ChkNulls(GasBase.UserID, 16))
+            sSql = sSql & "?," : values.Add(g_ClsOther.ChkNulls(GasBase.StationID, 16))
+            sSql = sSql & "?," : values.Add(g_ClsOther.ChkNulls(GasBase.SerialNo, 20))
             sSql = sSql & mdlCalibrationStation.HeaderTypeEnums.enumHeadBumpTest & ","
-            sSql = sSql & "'" & Replace(Model, "'", "''") & "',"
-            sSql = sSql & RomNumber.Read & ","
-            sSql = sSql & GasBase.Interval & ","
-            sSql = sSql & GasBase.Sampling & ","
+            sSql = sSql & "?," : values.Add(If(Model, ""))
+            sSql = sSql & "?," : values.Add(CLng(RomNumber.Read))
+            sSql = sSql & "?," : values.Add(GasBase.Interval)
+            sSql = sSql & "?," : values.Add(GasBase.Sampling)
             sSql = sSql & "'-----',"
-            sSql = sSql & GasBase.Dcount & ","
-            sSql = sSql & GasBase.LunchBreak & ","
-            sSql = sSql & GasBase.LEL_lo & ","
-            sSql = sSql & GasBase.LEL_hi & ","
-            sSql = sSql & GasBase.ppm_lo & ","
-            sSql = sSql & GasBase.ppm_hi & ","
-            sSql = sSql & GasBase.vol_lo & ","
-            sSql = sSql & GasBase.vol_hi & ","
+            sSql = sSql & "?," : values.Add(GasBase.Dcount)
+            sSql = sSql & "?," : values.Add(GasBase.LunchBreak)
+            sSql = sSql & "?," : values.Add(GasBase.LEL_lo)
+            sSql = sSql & "?," : values.Add(GasBase.LEL_hi)
+            sSql = sSql & "?," : values.Add(GasBase.ppm_lo)
+            sSql = sSql & "?," : values.Add(GasBase.ppm_hi)
+            sSql = sSql & "?," : values.Add(GasBase.vol_lo)
+            sSql = sSql & "?," : values.Add(GasBase.vol_hi)
 
             ' Six gas groups, as in the calibration history header.
             For i = 0 To 5
-                sSql = sSql & "'" & Replace(IIf(Len(GasLists(i).Names) > 0, GasLists(i).Names, " "), "'", "''") & "',"
-                sSql = sSql & GasLists(i).FullScale & ","
-                sSql = sSql & GasLists(i).Digit & ","
-                sSql = sSql & IIf(GasLists(i).Enabled, "True", "False") & ","
-                sSql = sSql & GasLists(i).Points & ",'"
-                sSql = sSql & Replace(IIf(Len(GasLists(i).Units) > 0, GasLists(i).Units, " "), "'", "''") & "',"
-                sSql = sSql & GasLists(i).Max & ","
-                sSql = sSql & GasLists(i).Avr & ","
-                sSql = sSql & GasLists(i).Min & ","
-                sSql = sSql & "#" & Format(GasLists(i).MaxDate, mdlCalibrationStation.LocaleDateFormat) & "#,"
-                sSql = sSql & "#" & Format(GasLists(i).MinDate, mdlCalibrationStation.LocaleDateFormat) & "#,"
-                sSql = sSql & GasLists(i).Warning & ","
-                sSql = sSql & GasLists(i).Alarm & ","
-                sSql = sSql & GasLists(i).Stel & ","
-                sSql = sSql & GasLists(i).Twa & ","
-                sSql = sSql & GasLists(i).Ratio & ","
-                sSql = sSql & GasLists(i).IR_Hi_FullScale & ","
-                sSql = sSql & GasLists(i).IR_Hi_Chg & ","
-                sSql = sSql & GasLists(i).IR_Hi_Point & ",'"
-                sSql = sSql & Replace(GasLists(i).IR_Hi_Unit, "'", "''") & "'"
+                sSql = sSql & "?," : values.Add(IIf(Len(GasLists(i).Names) > 0, GasLists(i).Names, " "))
+                sSql = sSql & "?," : values.Add(GasLists(i).FullScale)
+                sSql = sSql & "?," : values.Add(GasLists(i).Digit)
+                sSql = sSql & "?," : values.Add(GasLists(i).Enabled)
+                sSql = sSql & "?," : values.Add(GasLists(i).Points)
+                sSql = sSql & "?," : values.Add(IIf(Len(GasLists(i).Units) > 0, GasLists(i).Units, " "))
+                sSql = sSql & "?," : values.Add(GasLists(i).Max)
+                sSql = sSql & "?," : values.Add(GasLists(i).Avr)
+                sSql = sSql & "?," : values.Add(GasLists(i).Min)
+                sSql = sSql & "?," : values.Add(GasLists(i).MaxDate)
+                sSql = sSql & "?," : values.Add(GasLists(i).MinDate)
+                sSql = sSql & "?," : values.Add(GasLists(i).Warning)
+                sSql = sSql & "?," : values.Add(GasLists(i).Alarm)
+                sSql = sSql & "?," : values.Add(GasLists(i).Stel)
+                sSql = sSql & "?," : values.Add(GasLists(i).Twa)
+                sSql = sSql & "?," : values.Add(GasLists(i).Ratio)
+                sSql = sSql & "?," : values.Add(GasLists(i).IR_Hi_FullScale)
+                sSql = sSql & "?," : values.Add(GasLists(i).IR_Hi_Chg)
+                sSql = sSql & "?," : values.Add(GasLists(i).IR_Hi_Point)
+                sSql = sSql & "?" : values.Add(If(GasLists(i).IR_Hi_Unit, ""))
                 sSql = sSql & IIf(i = 5, ");", ",")
             Next i
-            logOleDB.ExecuteSql(sSql)
+            logOleDB.ExecuteSql(sSql, values.ToArray())
         End If
 
         Dim vntChildValue As Object
@@ -89,10 +91,10 @@ Partial Public Class EAGLE2
 
             sSql = "SELECT count(*)"
             sSql = sSql & " FROM bump"
-            sSql = sSql & " Where RelNo=" & nRelNo
-            sSql = sSql & " And Dates=#" & Format(mDates(i), mdlCalibrationStation.LocaleDateFormat) & "#"
+            sSql = sSql & " Where RelNo=?"
+            sSql = sSql & " And Dates=?"
 
-            vntChildValue = logOleDB.SelectSqlScalar(sSql)
+            vntChildValue = logOleDB.SelectSqlScalar(sSql, nRelNo, mDates(i))
 
             If vntChildValue = 0 Then
 
@@ -111,41 +113,42 @@ Partial Public Class EAGLE2
                     sSql = sSql & IIf(j = 6, "", ",")
                 Next j
                 sSql = sSql & ") Values ("
-                sSql = sSql & nChildRelNo & ","
-                sSql = sSql & nRelNo & ",'"
-                sSql = sSql & g_ClsOther.ChkNullsQuotes(GasBase.UserID, 16) & "','"
-                sSql = sSql & g_ClsOther.ChkNullsQuotes(GasBase.StationID, 16) & "','"
-                sSql = sSql & Replace(g_ClsOther.ChkNulls(GasBase.SerialNo, 20), "'", "''") & "',"
-                sSql = sSql & "#" & Format(Now, mdlCalibrationStation.LocaleDateFormat) & "#,"
-                sSql = sSql & "#" & Format(mDates(i), mdlCalibrationStation.LocaleDateFormat) & "#,"
+                values = New List(Of Object)
+                sSql = sSql & "?," : values.Add(nChildRelNo)
+                sSql = sSql & "?," : values.Add(nRelNo)
+                sSql = sSql & "?," : values.Add(g_ClsOther.ChkNulls(GasBase.UserID, 16))
+                sSql = sSql & "?," : values.Add(g_ClsOther.ChkNulls(GasBase.StationID, 16))
+                sSql = sSql & "?," : values.Add(g_ClsOther.ChkNulls(GasBase.SerialNo, 20))
+                sSql = sSql & "?," : values.Add(Now)
+                sSql = sSql & "?," : values.Add(mDates(i))
                 ' Tests from this PC run (dated at or after calDatePc) carry the cradle, the PC
                 ' date and the process error; older ones get the empty markers.
                 If calDatePc <> #12/31/1899# AndAlso mDates(i) >= calDatePc Then
-                    sSql = sSql & GasBase.LunchBreak & ",'"
-                    sSql = sSql & Replace(cradle, "'", "''") & "',#"
-                    sSql = sSql & Format(calDatePc, mdlCalibrationStation.LocaleDateFormat) & "#,"
-                    sSql = sSql & err & ","
+                    sSql = sSql & "?," : values.Add(GasBase.LunchBreak)
+                    sSql = sSql & "?," : values.Add(If(cradle, ""))
+                    sSql = sSql & "?," : values.Add(calDatePc)
+                    sSql = sSql & "?," : values.Add(err)
                 Else
-                    sSql = sSql & GasBase.LunchBreak & ",'',#12/31/1899#, 0,"
+                    sSql = sSql & "?,'',#12/31/1899#, 0," : values.Add(GasBase.LunchBreak)
                 End If
                 For j As Integer = 0 To 5
-                    sSql = sSql & "'" & Replace(GasLists(j).Names, "'", "''") & "',"
-                    sSql = sSql & GasLists(j).FullScale & ","
-                    sSql = sSql & GasLists(j).Digit & ","
-                    sSql = sSql & GasLists(j).Points & ",'"
-                    sSql = sSql & Replace(GasLists(j).Units, "'", "''") & "',"
-                    sSql = sSql & GasLists(j).Ratio & ","
-                    sSql = sSql & GasLists(j).Enabled & ","
-                    sSql = sSql & GasDataHist(j, i).Before & ","
-                    sSql = sSql & GasDataHist(j, i).After & ","
-                    sSql = sSql & GasDataHist(j, i).BumpJudge & ","
-                    sSql = sSql & GasLists(j).IR_Hi_FullScale & ","
-                    sSql = sSql & GasLists(j).IR_Hi_Chg & ","
-                    sSql = sSql & GasLists(j).IR_Hi_Point & ",'"
-                    sSql = sSql & Replace(GasLists(j).IR_Hi_Unit, "'", "''") & "'"
+                    sSql = sSql & "?," : values.Add(If(GasLists(j).Names, ""))
+                    sSql = sSql & "?," : values.Add(GasLists(j).FullScale)
+                    sSql = sSql & "?," : values.Add(GasLists(j).Digit)
+                    sSql = sSql & "?," : values.Add(GasLists(j).Points)
+                    sSql = sSql & "?," : values.Add(If(GasLists(j).Units, ""))
+                    sSql = sSql & "?," : values.Add(GasLists(j).Ratio)
+                    sSql = sSql & "?," : values.Add(GasLists(j).Enabled)
+                    sSql = sSql & "?," : values.Add(GasDataHist(j, i).Before)
+                    sSql = sSql & "?," : values.Add(GasDataHist(j, i).After)
+                    sSql = sSql & "?," : values.Add(GasDataHist(j, i).BumpJudge)
+                    sSql = sSql & "?," : values.Add(GasLists(j).IR_Hi_FullScale)
+                    sSql = sSql & "?," : values.Add(GasLists(j).IR_Hi_Chg)
+                    sSql = sSql & "?," : values.Add(GasLists(j).IR_Hi_Point)
+                    sSql = sSql & "?" : values.Add(If(GasLists(j).IR_Hi_Unit, ""))
                     sSql = sSql & IIf(j = 5, ");", ",")
                 Next j
-                logOleDB.ExecuteSql(sSql)
+                logOleDB.ExecuteSql(sSql, values.ToArray())
             End If
         Next i
 

@@ -164,38 +164,21 @@ Partial Public Class GX2009
         sSql = sSql & "Gas4Name,Gas4Full,Gas4Desit,Gas4Enable,Gas4Point,Gas4Unit,"
         sSql = sSql & "Gas4Max,Gas4Avr,Gas4Min,Gas4MaxDate,Gas4MinDate,Gas4Warning,Gas4Alarm,Gas4Stel,Gas4Twa,Gas4Ratio,"
         sSql = sSql & "Gas4_IRHiFs, Gas4_IRHiChg, Gas4_IRHiPnt, Gas4_IRHiUnit"
-        sSql = sSql & ") Values ("
-        sSql = sSql & key & ","
-        sSql = sSql & "'" & names & "',"
-        sSql = sSql & "#" & Format(GasBase.Dates, LocaleDateFormat) & "#,"
-        sSql = sSql & "#" & Format(GasBase.Last, LocaleDateFormat) & "#,"
-        sSql = sSql & "'" & g_ClsOther.ChkNullsQuotes(GasBase.UserID, 16) & "',"
-        sSql = sSql & "'" & g_ClsOther.ChkNullsQuotes(GasBase.StationID, 16) & "',"
-        sSql = sSql & "'" & Replace(g_ClsOther.ChkNulls(GasBase.SerialNo, 20), "'", "''") & "',"
-        sSql = sSql & CInt(typ) & ","
-        sSql = sSql & "'" & Replace(Model, "'", "''") & "',"
-        sSql = sSql & RomNumber.Read & ","
-        sSql = sSql & GasBase.Interval & ","
-        sSql = sSql & GasBase.Sampling & ","
-        sSql = sSql & "'-----',"
-        sSql = sSql & GasBase.Dcount & ","
-        sSql = sSql & GasBase.LunchBreak & ","
-        sSql = sSql & GasBase.LEL_lo & ","
-        sSql = sSql & GasBase.LEL_hi & ","
-        sSql = sSql & GasBase.ppm_lo & ","
-        sSql = sSql & GasBase.ppm_hi & ","
-        sSql = sSql & GasBase.vol_lo & ","
-        sSql = sSql & GasBase.vol_hi & ","
+        sSql = sSql & ") Values (?,?,?,?,?,?,?,?,?,?,?,?,'-----',?,?,?,?,?,?,?,?"
+        Dim values As New List(Of Object) From {key, names, GasBase.Dates, GasBase.Last,
+            g_ClsOther.ChkNulls(GasBase.UserID, 16), g_ClsOther.ChkNulls(GasBase.StationID, 16), g_ClsOther.ChkNulls(GasBase.SerialNo, 20),
+            CInt(typ), Model, RomNumber.Read, GasBase.Interval, GasBase.Sampling, GasBase.Dcount, GasBase.LunchBreak,
+            GasBase.LEL_lo, GasBase.LEL_hi, GasBase.ppm_lo, GasBase.ppm_hi, GasBase.vol_lo, GasBase.vol_hi}
         For i As Integer = 0 To SensorCount - 1
-            sSql = sSql & "'" & IIf(Len(GasLists(i).Names) > 0, Replace(GasLists(i).Names, "'", "''"), " ") & "','" & GasLists(i).FullScale & "','" & GasLists(i).Digit & "'," & IIf(GasLists(i).Enabled, "True", "False") & ","
-            sSql = sSql & GasLists(i).Points & ",'" & IIf(Len(GasLists(i).Units) > 0, Replace(GasLists(i).Units, "'", "''"), " ") & "',"
-            sSql = sSql & "'" & GasLists(i).Max & "','" & GasLists(i).Avr & "','" & GasLists(i).Min & "',"
-            sSql = sSql & "#" & Format(GasLists(i).MaxDate, LocaleDateFormat) & "#,#" & Format(GasLists(i).MinDate, LocaleDateFormat) & "#,'"
-            sSql = sSql & GasLists(i).Warning & "','" & GasLists(i).Alarm & "','" & GasLists(i).Stel & "','" & GasLists(i).Twa & "'," & GasLists(i).Ratio & ","
-            sSql = sSql & GasLists(i).IR_Hi_FullScale & "," & GasLists(i).IR_Hi_Chg & "," & GasLists(i).IR_Hi_Point & ",'" & Replace(GasLists(i).IR_Hi_Unit, "'", "''") & "'"
-            sSql = sSql & IIf(i = SensorCount - 1, ");", ",")
+            sSql = sSql & ",?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?"
+            values.AddRange(New Object() {IIf(Len(GasLists(i).Names) > 0, GasLists(i).Names, " "), GasLists(i).FullScale, GasLists(i).Digit, GasLists(i).Enabled,
+                GasLists(i).Points, IIf(Len(GasLists(i).Units) > 0, GasLists(i).Units, " "),
+                GasLists(i).Max, GasLists(i).Avr, GasLists(i).Min, GasLists(i).MaxDate, GasLists(i).MinDate,
+                GasLists(i).Warning, GasLists(i).Alarm, GasLists(i).Stel, GasLists(i).Twa, GasLists(i).Ratio,
+                GasLists(i).IR_Hi_FullScale, GasLists(i).IR_Hi_Chg, GasLists(i).IR_Hi_Point, If(GasLists(i).IR_Hi_Unit, "")})
         Next
-        logOleDB.ExecuteSql(sSql)
+        sSql = sSql & ");"
+        logOleDB.ExecuteSql(sSql, values.ToArray())
 
         Return key
     End Function
@@ -209,16 +192,17 @@ Partial Public Class GX2009
         Dim sSql As String
         Dim o As Object
         Dim seqNo As Long
+        Dim gasName As String
         Dim j As Long
 
         For j = 0 To mDataCount - 1
             sSql = "SELECT count(*)"
             sSql = sSql & " FROM " & tableName
-            sSql = sSql & " Where RelNo=" & key
-            sSql = sSql & " And GasNo=" & GasDatas(j).GasNo
-            sSql = sSql & " And Dates=#" & Format(GasDatas(j).Dates, LocaleDateFormat) & "#"
-            sSql = sSql & " And Alarm_Type = " & GasDatas(j).Events & ";"
-            o = logOleDB.SelectSqlScalar(sSql)
+            sSql = sSql & " Where RelNo=?"
+            sSql = sSql & " And GasNo=?"
+            sSql = sSql & " And Dates=?"
+            sSql = sSql & " And Alarm_Type = ?;"
+            o = logOleDB.SelectSqlScalar(sSql, key, GasDatas(j).GasNo, GasDatas(j).Dates, GasDatas(j).Events)
             If o = 0 Then
                 sSql = "SELECT MAX(SEQNO)+1"
                 sSql = sSql & " FROM " & tableName
@@ -228,17 +212,13 @@ Partial Public Class GX2009
                 Else
                     seqNo = CLng(o)
                 End If
-                sSql = "Insert Into " & tableName & "(SeqNo,RelNo,GasNo,GasName,Alarm_Type,Dates) Values ("
-                sSql = sSql & seqNo & "," & key & ","
-                sSql = sSql & GasDatas(j).GasNo & ","
+                sSql = "Insert Into " & tableName & "(SeqNo,RelNo,GasNo,GasName,Alarm_Type,Dates) Values (?,?,?,?,?,?)"
                 If GasDatas(j).GasNo = 15 Then
-                    sSql = sSql & "'Body',"
+                    gasName = "Body"
                 Else
-                    sSql = sSql & "'" & Replace(g_ClsOther.GasNameAndUnitStr(GasLists(GasDatas(j).GasNo).Names, GasLists(GasDatas(j).GasNo).Units, GasLists(GasDatas(j).GasNo).FullScale, GasLists(GasDatas(j).GasNo).Points), "'", "''") & "',"
+                    gasName = g_ClsOther.GasNameAndUnitStr(GasLists(GasDatas(j).GasNo).Names, GasLists(GasDatas(j).GasNo).Units, GasLists(GasDatas(j).GasNo).FullScale, GasLists(GasDatas(j).GasNo).Points)
                 End If
-                sSql = sSql & GasDatas(j).Events & ","
-                sSql = sSql & "#" & Format(GasDatas(j).Dates, LocaleDateFormat) & "#)"
-                logOleDB.ExecuteSql(sSql)
+                logOleDB.ExecuteSql(sSql, seqNo, key, GasDatas(j).GasNo, gasName, GasDatas(j).Events, GasDatas(j).Dates)
             End If
         Next
     End Sub

@@ -18,7 +18,7 @@ Partial Public Class GX2012
         Dim objCount As Object
         Dim SQLCount As String
         Dim intHist As Long
-
+        Dim values As List(Of Object)
 
         intHist = CheckDuplicate(logOleDB, HeaderTypeEnums.enumHeadHistory)
 
@@ -55,13 +55,14 @@ Partial Public Class GX2012
             SQL += "Gas5_IRHiFs, Gas5_IRHiChg, Gas5_IRHiPnt, Gas5_IRHiUnit"
 
             SQL += ") Values ("
-            SQL &= intHist & ","
+            values = New List(Of Object)
+            SQL &= "?," : values.Add(intHist)
             SQL &= "'Calibration Histories',"
-            SQL &= "#" & Format$(GasBase.Dates, LocaleDateFormat) & "#,"
-            SQL &= "#" & Format$(GasBase.Last, LocaleDateFormat) & "#,"
-            SQL &= "'" & g_ClsOther.ChkNullsQuotes(GasBase.UserID, 16) & "',"
-            SQL &= "'" & g_ClsOther.ChkNullsQuotes(GasBase.StationID, 16) & "',"
-            SQL &= "'" & g_ClsOther.ChkNullsQuotes(GasBase.SerialNo, 20) & "',"
+            SQL &= "?," : values.Add(GasBase.Dates)
+            SQL &= "?," : values.Add(GasBase.Last)
+            SQL &= "?," : values.Add(g_ClsOther.ChkNulls(GasBase.UserID, 16))
+            SQL &= "?," : values.Add(g_ClsOther.ChkNulls(GasBase.StationID, 16))
+            SQL &= "?," : values.Add(g_ClsOther.ChkNulls(GasBase.SerialNo, 20))
             SQL &= HeaderTypeEnums.enumHeadHistory & ","
 
             If m_Customize.Read = 1 Then
@@ -70,45 +71,54 @@ Partial Public Class GX2012
                 SQL &= "'GX-2012',"
             End If
 
-            SQL &= RomNumber.Read & ","
-            SQL &= GasBase.Interval & ","
-            SQL &= GasBase.Sampling & ","
+            SQL &= "?," : values.Add(CLng(RomNumber.Read))
+            SQL &= "?," : values.Add(GasBase.Interval)
+            SQL &= "?," : values.Add(GasBase.Sampling)
             SQL &= "'-----',"
-            SQL &= GasBase.Dcount & ","
-            SQL &= GasBase.LunchBreak & ","
-            SQL &= GasBase.LEL_lo & ","
-            SQL &= GasBase.LEL_hi & ","
-            SQL &= GasBase.ppm_lo & ","
-            SQL &= GasBase.ppm_hi & ","
-            SQL &= GasBase.vol_lo & ","
-            SQL &= GasBase.vol_hi & ","
+            SQL &= "?," : values.Add(GasBase.Dcount)
+            SQL &= "?," : values.Add(GasBase.LunchBreak)
+            SQL &= "?," : values.Add(GasBase.LEL_lo)
+            SQL &= "?," : values.Add(GasBase.LEL_hi)
+            SQL &= "?," : values.Add(GasBase.ppm_lo)
+            SQL &= "?," : values.Add(GasBase.ppm_hi)
+            SQL &= "?," : values.Add(GasBase.vol_lo)
+            SQL &= "?," : values.Add(GasBase.vol_hi)
 
             For i = 0 To SensorCount - 1
-                SQL &= "'" & IIf(Len(GasLists(i).Names) > 0, Replace(GasLists(i).Names, "'", "''"), " ") & "','"
-                SQL &= Replace(GasLists(i).FullScale, "'", "''") & "','"
-                SQL &= Replace(GasLists(i).Digit, "'", "''") & "',"
-                SQL &= IIf(GasLists(i).Enabled, "True", "False") & ","
-                SQL &= GasLists(i).Points & ",'"
-                SQL &= IIf(Len(GasLists(i).Units) > 0, Replace(GasLists(i).Units, "'", "''"), " ") & "',"
-                SQL &= "'" & Replace(GasLists(i).Max, "'", "''") & "','" & Replace(GasLists(i).Avr, "'", "''") & "','" & Replace(GasLists(i).Min, "'", "''") & "',"
-                SQL &= "#" & Format$(GasLists(i).MaxDate, LocaleDateFormat) & "#,#" & Format$(GasLists(i).MinDate, LocaleDateFormat) & "#,'"
-                SQL &= Replace(GasLists(i).Warning, "'", "''") & "','" & Replace(GasLists(i).Alarm, "'", "''") & "','" & Replace(GasLists(i).Stel, "'", "''") & "','" & Replace(GasLists(i).Twa, "'", "''") & "',"
-                SQL &= GasLists(i).Ratio & ","
-                SQL &= GasLists(i).IR_Hi_FullScale & "," & GasLists(i).IR_Hi_Chg & "," & GasLists(i).IR_Hi_Point & ",'" & Replace(GasLists(i).IR_Hi_Unit, "'", "''") & "'"
+                SQL &= "?," : values.Add(IIf(Len(GasLists(i).Names) > 0, GasLists(i).Names, " "))
+                SQL &= "?," : values.Add(GasLists(i).FullScale)
+                SQL &= "?," : values.Add(GasLists(i).Digit)
+                SQL &= "?," : values.Add(GasLists(i).Enabled)
+                SQL &= "?," : values.Add(GasLists(i).Points)
+                SQL &= "?," : values.Add(IIf(Len(GasLists(i).Units) > 0, GasLists(i).Units, " "))
+                SQL &= "?," : values.Add(GasLists(i).Max)
+                SQL &= "?," : values.Add(GasLists(i).Avr)
+                SQL &= "?," : values.Add(GasLists(i).Min)
+                SQL &= "?," : values.Add(GasLists(i).MaxDate)
+                SQL &= "?," : values.Add(GasLists(i).MinDate)
+                SQL &= "?," : values.Add(GasLists(i).Warning)
+                SQL &= "?," : values.Add(GasLists(i).Alarm)
+                SQL &= "?," : values.Add(GasLists(i).Stel)
+                SQL &= "?," : values.Add(GasLists(i).Twa)
+                SQL &= "?," : values.Add(GasLists(i).Ratio)
+                SQL &= "?," : values.Add(GasLists(i).IR_Hi_FullScale)
+                SQL &= "?," : values.Add(GasLists(i).IR_Hi_Chg)
+                SQL &= "?," : values.Add(GasLists(i).IR_Hi_Point)
+                SQL &= "?" : values.Add(If(GasLists(i).IR_Hi_Unit, ""))
                 'Last Column
                 SQL &= IIf(i = SensorCount - 1, ");", ",")
             Next
 
-            logOleDB.ExecuteSql(SQL)
+            logOleDB.ExecuteSql(SQL, values.ToArray())
         End If
 
         '------------ Calibration history -------------------------
         For i = 0 To mCount - 1
             SQLCount = "SELECT count(*)"
             SQLCount += " FROM cHistory"
-            SQLCount &= " Where RelNo=" & intHist
-            SQLCount &= " And Dates=#" & Format$(mDates(i), LocaleDateFormat) & "#"
-            objCount = logOleDB.SelectSqlScalar(SQLCount)
+            SQLCount &= " Where RelNo=?"
+            SQLCount &= " And Dates=?"
+            objCount = logOleDB.SelectSqlScalar(SQLCount, intHist, mDates(i))
 
             If objCount = 0 Then
                 SQLCount = "SELECT MAX(SEQNO)+1"
@@ -137,46 +147,51 @@ Partial Public Class GX2012
                 SQL += "Gas5_IRHiFs, Gas5_IRHiChg, Gas5_IRHiPnt, Gas5_IRHiUnit"
 
                 SQL += ") Values ("
-                SQL &= intNos & "," & intHist & ",'"
-                SQL &= g_ClsOther.ChkNullsQuotes(GasBase.UserID, 16) & "','"
-                SQL &= g_ClsOther.ChkNullsQuotes(GasBase.StationID, 16) & "','"
-                SQL &= g_ClsOther.ChkNullsQuotes(GasBase.SerialNo, 20) & "',"
+                values = New List(Of Object)
+                SQL &= "?," : values.Add(intNos)
+                SQL &= "?," : values.Add(intHist)
+                SQL &= "?," : values.Add(g_ClsOther.ChkNulls(GasBase.UserID, 16))
+                SQL &= "?," : values.Add(g_ClsOther.ChkNulls(GasBase.StationID, 16))
+                SQL &= "?," : values.Add(g_ClsOther.ChkNulls(GasBase.SerialNo, 20))
 
                 If calDatePc <> #12/31/1899# Then
                     If mDates(i) >= calDatePc Then
-                        SQL &= "#" & Format$(Now, LocaleDateFormat) & "#,"
-                        SQL &= "#" & Format$(mDates(i), LocaleDateFormat) & "#,"
-                        SQL &= GasBase.LunchBreak & ",'"
-                        SQL &= Replace(cradle, "'", "''") & "',#"
-                        SQL &= Format$(calDatePc, LocaleDateFormat) & "#,"
-                        SQL &= err & ","
+                        SQL &= "?," : values.Add(Now)
+                        SQL &= "?," : values.Add(mDates(i))
+                        SQL &= "?," : values.Add(GasBase.LunchBreak)
+                        SQL &= "?," : values.Add(If(cradle, ""))
+                        SQL &= "?," : values.Add(calDatePc)
+                        SQL &= "?," : values.Add(err)
                     Else
-                        SQL &= "#" & Format$(Now, LocaleDateFormat) & "#,"
-                        SQL &= "#" & Format$(mDates(i), LocaleDateFormat) & "#,"
-                        SQL &= GasBase.LunchBreak & ",'',#12/31/1899#, 0,"
+                        SQL &= "?," : values.Add(Now)
+                        SQL &= "?," : values.Add(mDates(i))
+                        SQL &= "?,'',#12/31/1899#, 0," : values.Add(GasBase.LunchBreak)
                     End If
                 Else
-                    SQL &= "#" & Format$(Now, LocaleDateFormat) & "#,"
-                    SQL &= "#" & Format$(mDates(i), LocaleDateFormat) & "#,"
-                    SQL &= GasBase.LunchBreak & ",'',#12/31/1899#, 0,"
+                    SQL &= "?," : values.Add(Now)
+                    SQL &= "?," : values.Add(mDates(i))
+                    SQL &= "?,'',#12/31/1899#, 0," : values.Add(GasBase.LunchBreak)
                 End If
 
                 For j = 0 To SensorCount - 1
-                    SQL &= "'" & Replace(GasLists(j).Names, "'", "''") & "','"
-                    SQL &= Replace(GasLists(j).FullScale, "'", "''") & "','"
-                    SQL &= Replace(GasLists(j).Digit, "'", "''") & "','"
-                    SQL &= Replace(GasLists(j).Points, "'", "''") & "','"
-                    SQL &= Replace(GasLists(j).Units, "'", "''") & "','"
-                    SQL &= Replace(GasLists(j).Ratio, "'", "''") & "',"
-                    SQL &= GasLists(j).Enabled & ",'"
-                    SQL &= Replace(GasDataHist(j, i).Before, "'", "''") & "','"
-                    SQL &= Replace(GasDataHist(j, i).After, "'", "''") & "',"
-                    SQL &= GasLists(j).IR_Hi_FullScale & "," & GasLists(j).IR_Hi_Chg & "," & GasLists(j).IR_Hi_Point & ",'" & Replace(GasLists(j).IR_Hi_Unit, "'", "''") & "'"
+                    SQL &= "?," : values.Add(If(GasLists(j).Names, ""))
+                    SQL &= "?," : values.Add(GasLists(j).FullScale)
+                    SQL &= "?," : values.Add(GasLists(j).Digit)
+                    SQL &= "?," : values.Add(GasLists(j).Points)
+                    SQL &= "?," : values.Add(If(GasLists(j).Units, ""))
+                    SQL &= "?," : values.Add(GasLists(j).Ratio)
+                    SQL &= "?," : values.Add(GasLists(j).Enabled)
+                    SQL &= "?," : values.Add(GasDataHist(j, i).Before)
+                    SQL &= "?," : values.Add(GasDataHist(j, i).After)
+                    SQL &= "?," : values.Add(GasLists(j).IR_Hi_FullScale)
+                    SQL &= "?," : values.Add(GasLists(j).IR_Hi_Chg)
+                    SQL &= "?," : values.Add(GasLists(j).IR_Hi_Point)
+                    SQL &= "?" : values.Add(If(GasLists(j).IR_Hi_Unit, ""))
                     'Last Column
                     SQL &= IIf(j = SensorCount - 1, ");", ",")
                 Next
 
-                logOleDB.ExecuteSql(SQL)
+                logOleDB.ExecuteSql(SQL, values.ToArray())
 
             End If
         Next

@@ -133,8 +133,8 @@ Public Class frmSnap
             lvwSnap.Columns.Add(g_ClsAppMessage.GetMessage("String122"), 150, HorizontalAlignment.Left)
 
             con = New OleDbCon(g_Setting.DataLocation, MDB_PASSWORD, SQL_RETRY_INTERVAL, SQL_RETRY_TIMES)
-            ' LogID is the list's numeric ID column; CInt keeps anything else out of the SQL.
-            rd = con.SelectSql("SELECT * FROM " & table & " WHERE RELNO = " & con.Val2SqlStr(CInt(LogID)) & " ORDER BY DATES, SEQNO")
+            ' LogID is the list's numeric ID column, given as the number RELNO holds.
+            rd = con.SelectSql("SELECT * FROM " & table & " WHERE RELNO = ? ORDER BY DATES, SEQNO", CInt(LogID))
             Do While rd.Read()
                 Dim g As String
                 If no = 1 Then

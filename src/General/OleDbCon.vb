@@ -74,12 +74,13 @@ Public Class OleDbCon
         End Try
     End Function
 
-    Public Function SelectSql(ByVal sqlStr As String) As OleDb.OleDbDataReader
+    Public Function SelectSql(ByVal sqlStr As String, ByVal ParamArray values() As Object) As OleDb.OleDbDataReader
 
         Try
 
             g_AppLog.WriteLine(AppLog.EnumLogMode.DEBUG, sqlStr)
             Dim OleDbCmd As OleDb.OleDbCommand = New OleDb.OleDbCommand(sqlStr, m_DbCon)
+            AddParameters(OleDbCmd, values)
             ' Once a transaction is open, ADO.NET rejects commands on this connection unless they
             ' carry it. The nested transaction takes precedence over the outer one, and Nothing
             ' runs the command outside any transaction.
@@ -103,12 +104,13 @@ Public Class OleDbCon
 
     End Function
 
-    Public Function SelectSqlScalar(ByVal sqlStr As String) As Object
+    Public Function SelectSqlScalar(ByVal sqlStr As String, ByVal ParamArray values() As Object) As Object
 
         Try
 
             g_AppLog.WriteLine(AppLog.EnumLogMode.DEBUG, sqlStr)
             Dim OleDbCmd As OleDb.OleDbCommand = New OleDb.OleDbCommand(sqlStr, m_DbCon)
+            AddParameters(OleDbCmd, values)
             If m_subTransaction Is Nothing Then
                 OleDbCmd.Transaction = m_Transaction
             Else
@@ -128,7 +130,7 @@ Public Class OleDbCon
 
     End Function
 
-    Public Function ExecuteSql(ByVal sqlStr As String) As Integer
+    Public Function ExecuteSql(ByVal sqlStr As String, ByVal ParamArray values() As Object) As Integer
 
         ' The lock is shared by every instance, so writes from all connections are serialised.
         ' Reads do not take it.
@@ -136,6 +138,7 @@ Public Class OleDbCon
             Try
                 g_AppLog.WriteLine(AppLog.EnumLogMode.DEBUG, sqlStr)
                 Dim OleDbCmd As OleDb.OleDbCommand = New OleDb.OleDbCommand(sqlStr, m_DbCon)
+                AddParameters(OleDbCmd, values)
                 If m_subTransaction Is Nothing Then
                     OleDbCmd.Transaction = m_Transaction
                 Else
@@ -154,6 +157,19 @@ Public Class OleDbCon
         End SyncLock
     End Function
 
+
+    ''' <summary>
+    ''' Gives the values, in order, to the statement's ? placeholders, as their literals in the
+    ''' text gave them: dates cut to whole seconds, and a Single as the Double of its text (0.1,
+    ''' not the 0.100000001490116 a widened Single stores).
+    ''' </summary>
+    Private Sub AddParameters(ByVal OleDbCmd As OleDb.OleDbCommand, ByVal values() As Object)
+        For Each value As Object In values
+            If TypeOf value Is Date Then value = CDate(value).AddTicks(-(CDate(value).Ticks Mod TimeSpan.TicksPerSecond))
+            If TypeOf value Is Single Then value = CDbl(CStr(value))
+            OleDbCmd.Parameters.AddWithValue("?", value)
+        Next
+    End Sub
 
     Public Sub BeginTrans()
         g_AppLog.WriteLine(AppLog.EnumLogMode.DEBUG, "Begin Transaction")

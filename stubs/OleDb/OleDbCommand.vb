@@ -1,6 +1,6 @@
 ' Stand-in for the Jet OLE DB provider (System.Data.OleDb), which Mono lacks: OleDbCommand,
-' OleDbDataReader, OleDbDataAdapter and OleDbCommandBuilder. Commands run on SQLite after JetSql
-' translates them; values come back with Jet's types.
+' OleDbParameterCollection, OleDbDataReader, OleDbDataAdapter and OleDbCommandBuilder. Commands run
+' on SQLite after JetSql translates them; values come back with Jet's types.
 Imports System.Globalization
 Imports Mono.Data.Sqlite
 
@@ -24,8 +24,17 @@ Namespace Global.System.Data.OleDb
         ''' </summary>
         Public Property Transaction As OleDbTransaction
 
+        ''' <summary>The values of the statement's ? placeholders, in order.</summary>
+        Public ReadOnly Property Parameters As New OleDbParameterCollection
+
         Private Function Create() As SqliteCommand
-            Return New SqliteCommand(JetSql.Translate(m_Sql), m_Connection.Inner)
+            Dim cmd As New SqliteCommand(JetSql.Translate(m_Sql), m_Connection.Inner)
+            For Each value As Object In Parameters.Values
+                ' Dates are stored as the canonical text JetSql gives #date# literals.
+                If TypeOf value Is Date Then value = CDate(value).ToString(JetSql.IsoFormat, CultureInfo.InvariantCulture)
+                cmd.Parameters.Add(New SqliteParameter With {.Value = value})
+            Next
+            Return cmd
         End Function
 
         Public Function ExecuteReader() As OleDbDataReader
@@ -51,6 +60,19 @@ Namespace Global.System.Data.OleDb
                 Return cmd.ExecuteNonQuery()
             End Using
         End Function
+
+    End Class
+
+    ''' <summary>
+    ''' The positional values of an OleDbCommand; their names are not used.
+    ''' </summary>
+    Public Class OleDbParameterCollection
+
+        Friend ReadOnly Values As New List(Of Object)
+
+        Public Sub AddWithValue(ByVal parameterName As String, ByVal value As Object)
+            Values.Add(value)
+        End Sub
 
     End Class
 

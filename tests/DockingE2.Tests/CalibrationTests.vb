@@ -222,10 +222,10 @@ Public Class CalibrationTests
         Return Nothing
     End Function
 
-    Private Shared Function Scalar(ByVal sql As String) As Object
+    Private Shared Function Scalar(ByVal sql As String, ByVal ParamArray values() As Object) As Object
         Dim con As New OleDbCon(g_Setting.DataLocation, "", 1000, 10)
         Try
-            Return con.SelectSqlScalar(sql)
+            Return con.SelectSqlScalar(sql, values)
         Finally
             con.Disconnect()
         End Try
@@ -235,14 +235,10 @@ Public Class CalibrationTests
     Private Shared Function BumpRowsJudging(ByVal dev As BaseDevice, ByVal gas As String, ByVal judge As Integer) As Integer
         Dim n As Integer = 0
         For g As Integer = 1 To 6
-            n += CInt(Scalar("SELECT COUNT(*) FROM BUMP WHERE TRIM(SERIALNO) = " & Quote(dev.SerialNo.Trim()) &
-                             " AND TRIM(GAS" & g & "NAME) = " & Quote(gas) & " AND GAS" & g & "JUDGE = " & judge))
+            n += CInt(Scalar("SELECT COUNT(*) FROM BUMP WHERE TRIM(SERIALNO) = ?" &
+                             " AND TRIM(GAS" & g & "NAME) = ? AND GAS" & g & "JUDGE = ?", dev.SerialNo.Trim(), gas, judge))
         Next
         Return n
-    End Function
-
-    Private Shared Function Quote(ByVal text As String) As String
-        Return "'" & text.Replace("'", "''") & "'"
     End Function
 
 #End Region
@@ -268,8 +264,8 @@ Public Class CalibrationTests
         Assert.True(m_Main.pnlCommand.Visible)
 
         ' The new calibration is stored: the latest calibration rows and the sensors' dates.
-        Assert.True(CInt(Scalar("SELECT COUNT(*) FROM CLATESTHIST WHERE SERIALNO = " & Quote(dev.SerialNo.Trim()) & " OR SERIALNO = " & Quote(dev.SerialNo))) > 0)
-        Dim calDate As Date = CDate(Scalar("SELECT CAL_DATE3 FROM PORT WHERE ID = " & dev.ID))
+        Assert.True(CInt(Scalar("SELECT COUNT(*) FROM CLATESTHIST WHERE SERIALNO = ? OR SERIALNO = ?", dev.SerialNo.Trim(), dev.SerialNo)) > 0)
+        Dim calDate As Date = CDate(Scalar("SELECT CAL_DATE3 FROM PORT WHERE ID = ?", dev.ID))
         Assert.Equal(Today, calDate.Date)
         ' The detector now reads the cylinder's value in that gas.
         Assert.Equal(12.0F, dev.LastCalibration.Read.After(2))
@@ -322,9 +318,9 @@ Public Class CalibrationTests
         Assert.Equal("Bump Test Result", ResultWindow().Text)
 
         ' The bump test is stored: its header, one row per test, and the sensors' bump dates.
-        Assert.True(CInt(Scalar("SELECT COUNT(*) FROM LOG_HEAD WHERE NAMES = 'Bump Test' AND TRIM(SERIALNO) = " & Quote(dev.SerialNo.Trim()))) > 0)
-        Assert.True(CInt(Scalar("SELECT COUNT(*) FROM BUMP WHERE TRIM(SERIALNO) = " & Quote(dev.SerialNo.Trim()))) > 0)
-        Dim bumpDate As Date = CDate(Scalar("SELECT BUMP_DATE5 FROM PORT WHERE ID = " & dev.ID))
+        Assert.True(CInt(Scalar("SELECT COUNT(*) FROM LOG_HEAD WHERE NAMES = 'Bump Test' AND TRIM(SERIALNO) = ?", dev.SerialNo.Trim())) > 0)
+        Assert.True(CInt(Scalar("SELECT COUNT(*) FROM BUMP WHERE TRIM(SERIALNO) = ?", dev.SerialNo.Trim())) > 0)
+        Dim bumpDate As Date = CDate(Scalar("SELECT BUMP_DATE5 FROM PORT WHERE ID = ?", dev.ID))
         Assert.Equal(Today, bumpDate.Date)
         m_Guard.AssertNone()
     End Sub
@@ -399,7 +395,7 @@ Public Class CalibrationTests
         Assert.Equal(BaseDevice.EnumStatus.Standby, dev.Status)
         Assert.True(dev.Cradle.EnablePolling)
         Assert.Equal(-1, g_LoadTestInterval)
-        Assert.Equal(0, CInt(Scalar("SELECT COUNT(*) FROM BUMP WHERE TRIM(SERIALNO) = " & Quote(dev.SerialNo.Trim()))))
+        Assert.Equal(0, CInt(Scalar("SELECT COUNT(*) FROM BUMP WHERE TRIM(SERIALNO) = ?", dev.SerialNo.Trim())))
         m_Guard.AssertNone()
     End Sub
 
@@ -414,10 +410,14 @@ Public Class CalibrationTests
         Dim con As New OleDbCon(g_Setting.DataLocation, "", 1000, 10)
         Try
             Dim sql As String = "UPDATE PORT SET "
+            Dim values As New List(Of Object)
             For n As Integer = 1 To 7
-                sql &= If(n > 1, ",", "") & "BUMP_DATE" & n & " = " & con.Val2SqlStr(bumpDate) & ",CAL_DATE" & n & " = " & con.Val2SqlStr(calDate)
+                sql &= If(n > 1, ",", "") & "BUMP_DATE" & n & " = ?,CAL_DATE" & n & " = ?"
+                values.Add(bumpDate)
+                values.Add(calDate)
             Next
-            con.ExecuteSql(sql & " WHERE ID = " & con.Val2SqlStr(CInt(dev.ID)))
+            values.Add(dev.ID)
+            con.ExecuteSql(sql & " WHERE ID = ?", values.ToArray())
         Finally
             con.Disconnect()
         End Try
@@ -479,7 +479,7 @@ Public Class CalibrationTests
                 End Function, WAIT_CONNECT_SECONDS + WAIT_RUN_SECONDS, "the automatic bump test")
         Assert.Equal(BaseDevice.EnumStatus.BumpSuccess, dev.Status)
         Assert.Equal("PASS", ResultRow(dev)(3))
-        Assert.True(CInt(Scalar("SELECT COUNT(*) FROM BUMP WHERE TRIM(SERIALNO) = " & Quote(dev.SerialNo.Trim()))) > 0)
+        Assert.True(CInt(Scalar("SELECT COUNT(*) FROM BUMP WHERE TRIM(SERIALNO) = ?", dev.SerialNo.Trim())) > 0)
         ' With this bump stored, the next check finds nothing due.
         g_Setting.WaitingTimeForAutoProcess = 3600
         dev.Cradle.EnablePolling = False

@@ -217,12 +217,12 @@ Public Class ConfigTests
         StartWork(frm, exported, True)
         Assert.Equal(New String() {Msg("Message047"), Msg("Message046")}, m_Shown.ToArray())
         m_Guard.AssertNone()
-        Assert.Equal(1, LogTestEnv.Count("SELECT COUNT(*) FROM IDS WHERE SERIALNO = '" & SERIAL & "' AND [NOTE] = 'note " & SERIAL & "'"))
-        Assert.Equal(1, LogTestEnv.Count("SELECT COUNT(*) FROM PORT WHERE GASNAME1 = 'HC' AND ID IN (SELECT ID FROM IDS WHERE SERIALNO = '" & SERIAL & "')"))
-        Assert.Equal(4, LogTestEnv.Count("SELECT COUNT(*) FROM LOG_HEAD WHERE SERIALNO = '" & SERIAL & "'"))
-        Assert.Equal(2, LogTestEnv.Count("SELECT COUNT(*) FROM INTERVAL_EVENT WHERE RELNO IN (SELECT SEQNO FROM LOG_HEAD WHERE SERIALNO = '" & SERIAL & "' AND TYPES = 1)"))
-        Assert.Equal(2, LogTestEnv.Count("SELECT COUNT(*) FROM POWER_EVENT WHERE RELNO IN (SELECT SEQNO FROM LOG_HEAD WHERE SERIALNO = '" & SERIAL & "' AND TYPES = 7)"))
-        Assert.Equal(1, LogTestEnv.Count("SELECT COUNT(*) FROM CLATESTHIST WHERE SERIALNO = '" & SERIAL & "'"))
+        Assert.Equal(1, LogTestEnv.Count("SELECT COUNT(*) FROM IDS WHERE SERIALNO = ? AND [NOTE] = ?", SERIAL, "note " & SERIAL))
+        Assert.Equal(1, LogTestEnv.Count("SELECT COUNT(*) FROM PORT WHERE GASNAME1 = 'HC' AND ID IN (SELECT ID FROM IDS WHERE SERIALNO = ?)", SERIAL))
+        Assert.Equal(4, LogTestEnv.Count("SELECT COUNT(*) FROM LOG_HEAD WHERE SERIALNO = ?", SERIAL))
+        Assert.Equal(2, LogTestEnv.Count("SELECT COUNT(*) FROM INTERVAL_EVENT WHERE RELNO IN (SELECT SEQNO FROM LOG_HEAD WHERE SERIALNO = ? AND TYPES = 1)", SERIAL))
+        Assert.Equal(2, LogTestEnv.Count("SELECT COUNT(*) FROM POWER_EVENT WHERE RELNO IN (SELECT SEQNO FROM LOG_HEAD WHERE SERIALNO = ? AND TYPES = 7)", SERIAL))
+        Assert.Equal(1, LogTestEnv.Count("SELECT COUNT(*) FROM CLATESTHIST WHERE SERIALNO = ?", SERIAL))
         Assert.Equal(1, frm.lvwDevice.Items.Count)
         Assert.Equal(SERIAL, frm.lvwDevice.Items(0).Text)
         ' The trend files come back with the logs.
@@ -242,7 +242,7 @@ Public Class ConfigTests
 
         CallPrivate(frm, "ExportDataToMDB", "'" & SERIAL & "'", exported)
         CallPrivate(frm, "RemoveDevice", "'" & SERIAL & "'")
-        Assert.Equal(0, LogTestEnv.Count("SELECT COUNT(*) FROM IDS WHERE SERIALNO = '" & SERIAL & "'"))
+        Assert.Equal(0, LogTestEnv.Count("SELECT COUNT(*) FROM IDS WHERE SERIALNO = ?", SERIAL))
         Assert.Equal(0, CInt(CallPrivate(frm, "ImportDataFromMDB", exported)))
         Assert.Empty(m_Shown)
 
@@ -308,7 +308,7 @@ Public Class ConfigTests
             m_Guard.AssertNone()
             Dim sys As New OleDbCon(g_SysDataLocation, "", 1000, 10)
             Try
-                Dim rd As Object = sys.SelectSql("SELECT NAME, LOTNO, EXPIRATION, ACTIVE FROM T_CYLINDER WHERE CYLINDERNO = " & CStr(row + 1))
+                Dim rd As Object = sys.SelectSql("SELECT NAME, LOTNO, EXPIRATION, ACTIVE FROM T_CYLINDER WHERE CYLINDERNO = ?", row + 1)
                 Assert.True(rd.Read())
                 Assert.Equal(g_Setting.Cylinder(0), CStr(rd.GetValue(0)))
                 Assert.Equal(g_Setting.PartNo(0), CStr(rd.GetValue(1)))
@@ -404,19 +404,18 @@ Public Class ConfigTests
     ''' latest calibration row.
     ''' </summary>
     Private Shared Sub AddDevice(ByVal id As Integer, ByVal serial As String, ByVal seq As Integer, ByVal evSeq As Integer)
-        Dim d As String = "#" & Format(LOG_DATE, "yyyy-MM-dd HH:mm:ss") & "#"
         LogTestEnv.Exec("INSERT INTO IDS (ID, TYPE, MODEL, SERIALNO, STATIONID, USERID, STATION, [USER], DATE_TIME, LOAD_DATE, [NOTE]) VALUES (" & _
-            id & ", 1, 'EAGLE2', '" & serial & "', 1, 2, 'ST1', 'U1', " & d & ", " & d & ", 'note " & serial & "')")
-        LogTestEnv.Exec("INSERT INTO PORT (ID, GASNAME1, FULL_SCALE1, CAL_DATE1) VALUES (" & id & ", 'HC', 100, " & d & ")")
+            "?, 1, 'EAGLE2', ?, 1, 2, 'ST1', 'U1', ?, ?, ?)", id, serial, LOG_DATE, LOG_DATE, "note " & serial)
+        LogTestEnv.Exec("INSERT INTO PORT (ID, GASNAME1, FULL_SCALE1, CAL_DATE1) VALUES (?, 'HC', 100, ?)", id, LOG_DATE)
         For i As Integer = 0 To 1
             LogTestEnv.InsertLogHead(seq + i, "IV000" & CStr(i + 1), 1, LOG_DATE.AddHours(i), 5, serial)
             LogTestEnv.InsertIntervalEvent(evSeq + i, seq + i, LOG_DATE.AddHours(i))
             ' Power logs of one device differ only by date, which the duplicate check of type 7 ignores.
             LogTestEnv.InsertLogHead(seq + 2 + i, "PW000" & CStr(i + 1), 7, LOG_DATE.AddDays(i + 1), 1, serial)
-            LogTestEnv.Exec("INSERT INTO POWER_EVENT (SEQNO, RELNO, LOGCNT, DATES, POWER_TYPE) VALUES (" & _
-                CStr(evSeq + i) & ", " & CStr(seq + 2 + i) & ", " & CStr(i + 1) & ", #" & Format(LOG_DATE.AddDays(i + 1), "yyyy-MM-dd HH:mm:ss") & "#, True)")
+            LogTestEnv.Exec("INSERT INTO POWER_EVENT (SEQNO, RELNO, LOGCNT, DATES, POWER_TYPE) VALUES (?, ?, ?, ?, True)", _
+                evSeq + i, seq + 2 + i, i + 1, LOG_DATE.AddDays(i + 1))
         Next
-        LogTestEnv.Exec("INSERT INTO CLATESTHIST (SEQNO, USERID, STATIONID, SERIALNO, WRITEDATES) VALUES (" & id & ", 'U1', 'ST1', '" & serial & "', " & d & ")")
+        LogTestEnv.Exec("INSERT INTO CLATESTHIST (SEQNO, USERID, STATIONID, SERIALNO, WRITEDATES) VALUES (?, 'U1', 'ST1', ?, ?)", id, serial, LOG_DATE)
     End Sub
 
     ''' <summary>
@@ -424,20 +423,19 @@ Public Class ConfigTests
     ''' left out unless withKeys.
     ''' </summary>
     Private Shared Function DeviceRows(ByVal serial As String, Optional ByVal withKeys As Boolean = False) As Dictionary(Of String, List(Of String))
-        Dim s As String = "'" & serial & "'"
         Dim queries As New Dictionary(Of String, String) From {
-            {"IDS", "SELECT * FROM IDS WHERE SERIALNO = " & s},
-            {"PORT", "SELECT * FROM PORT WHERE ID IN (SELECT ID FROM IDS WHERE SERIALNO = " & s & ")"},
-            {"LOG_HEAD", "SELECT * FROM LOG_HEAD WHERE SERIALNO = " & s},
-            {"INTERVAL_EVENT", "SELECT * FROM INTERVAL_EVENT WHERE RELNO IN (SELECT SEQNO FROM LOG_HEAD WHERE SERIALNO = " & s & ")"},
-            {"POWER_EVENT", "SELECT * FROM POWER_EVENT WHERE RELNO IN (SELECT SEQNO FROM LOG_HEAD WHERE SERIALNO = " & s & ")"},
-            {"CLATESTHIST", "SELECT * FROM CLATESTHIST WHERE SERIALNO = " & s}}
+            {"IDS", "SELECT * FROM IDS WHERE SERIALNO = ?"},
+            {"PORT", "SELECT * FROM PORT WHERE ID IN (SELECT ID FROM IDS WHERE SERIALNO = ?)"},
+            {"LOG_HEAD", "SELECT * FROM LOG_HEAD WHERE SERIALNO = ?"},
+            {"INTERVAL_EVENT", "SELECT * FROM INTERVAL_EVENT WHERE RELNO IN (SELECT SEQNO FROM LOG_HEAD WHERE SERIALNO = ?)"},
+            {"POWER_EVENT", "SELECT * FROM POWER_EVENT WHERE RELNO IN (SELECT SEQNO FROM LOG_HEAD WHERE SERIALNO = ?)"},
+            {"CLATESTHIST", "SELECT * FROM CLATESTHIST WHERE SERIALNO = ?"}}
         Dim result As New Dictionary(Of String, List(Of String))
         Dim con As New OleDbCon(g_Setting.DataLocation, "", 1000, 10)
         Try
             For Each q As KeyValuePair(Of String, String) In queries
                 Dim rows As New List(Of String)
-                Dim rd As Object = con.SelectSql(q.Value)
+                Dim rd As Object = con.SelectSql(q.Value, serial)
                 While rd.Read()
                     Dim cells As New List(Of String)
                     For i As Integer = 0 To rd.FieldCount - 1
@@ -464,7 +462,7 @@ Public Class ConfigTests
     Private Shared Function ReadRight(ByVal name As String) As String
         Dim sys As New OleDbCon(g_SysDataLocation, "", 1000, 10)
         Try
-            Return CStr(sys.SelectSqlScalar("SELECT ADMIN FROM M_RIGHTUSE WHERE [OBJECT] = '" & name & "'"))
+            Return CStr(sys.SelectSqlScalar("SELECT ADMIN FROM M_RIGHTUSE WHERE [OBJECT] = ?", name))
         Finally
             sys.Disconnect()
         End Try
@@ -495,11 +493,7 @@ Public Class ConfigTests
         Try
             sys.ExecuteSql("DELETE FROM T_CYLINDER")
             For Each row As Object() In rows
-                Dim vals As New List(Of String)
-                For Each v As Object In row
-                    vals.Add(sys.Val2SqlStr(v))
-                Next
-                sys.ExecuteSql("INSERT INTO T_CYLINDER (CYLINDERNO, LOTNO, EXPIRATION, NAME, ACTIVE, EXTENT) VALUES (" & String.Join(",", vals) & ")")
+                sys.ExecuteSql("INSERT INTO T_CYLINDER (CYLINDERNO, LOTNO, EXPIRATION, NAME, ACTIVE, EXTENT) VALUES (?,?,?,?,?,?)", row)
             Next
         Finally
             sys.Disconnect()

@@ -89,11 +89,11 @@ Public Class CradleTests
         Assert.Equal(90, dev.CalibrationInterval.Read)
 
         ' Stored in the log database under the detector's ID.
-        Assert.Equal("EAGLE2", Scalar("SELECT MODEL FROM IDS WHERE ID = " & dev.ID))
-        Assert.Equal(dev.SerialNo.Trim(), CStr(Scalar("SELECT SERIALNO FROM IDS WHERE ID = " & dev.ID)).Trim())
-        Assert.Equal(30, CInt(Scalar("SELECT BACKLIGHT_TIME FROM SETUP WHERE ID = " & dev.ID)))
-        Assert.Equal(90, CInt(Scalar("SELECT CAL_LIMIT FROM SETUP WHERE ID = " & dev.ID)))
-        Assert.Equal(("MFG-EG2-" & standIn.Serial).PadRight(20), CStr(Scalar("SELECT FACTORY_SERIAL FROM OTHER WHERE ID = " & dev.ID)))
+        Assert.Equal("EAGLE2", Scalar("SELECT MODEL FROM IDS WHERE ID = ?", dev.ID))
+        Assert.Equal(dev.SerialNo.Trim(), CStr(Scalar("SELECT SERIALNO FROM IDS WHERE ID = ?", dev.ID)).Trim())
+        Assert.Equal(30, CInt(Scalar("SELECT BACKLIGHT_TIME FROM SETUP WHERE ID = ?", dev.ID)))
+        Assert.Equal(90, CInt(Scalar("SELECT CAL_LIMIT FROM SETUP WHERE ID = ?", dev.ID)))
+        Assert.Equal(("MFG-EG2-" & standIn.Serial).PadRight(20), CStr(Scalar("SELECT FACTORY_SERIAL FROM OTHER WHERE ID = ?", dev.ID)))
     End Sub
 
     <Fact>
@@ -227,10 +227,10 @@ Public Class CradleTests
         Return ret
     End Function
 
-    Private Shared Function Scalar(ByVal sql As String) As Object
+    Private Shared Function Scalar(ByVal sql As String, ByVal ParamArray values() As Object) As Object
         Dim con As New OleDbCon(g_Setting.DataLocation, "", 1000, 10)
         Try
-            Return con.SelectSqlScalar(sql)
+            Return con.SelectSqlScalar(sql, values)
         Finally
             con.Disconnect()
         End Try

@@ -31,8 +31,8 @@ Public Class DbTests
         Return New OleDbCon(path, "<MDB_PASSWORD>", 1000, 10)
     End Function
 
-    Private Function Count(ByVal con As OleDbCon, ByVal sql As String) As Integer
-        Return CInt(con.SelectSqlScalar(sql))
+    Private Function Count(ByVal con As OleDbCon, ByVal sql As String, ByVal ParamArray values() As Object) As Integer
+        Return CInt(con.SelectSqlScalar(sql, values))
     End Function
 
     <Fact>
@@ -45,12 +45,12 @@ Public Class DbTests
         Try
             ' Setting reads and updates these rows; none may be NULL.
             For Each right As String In {"Password", "CanDeviceParameterSetting", "CanDeviceSensorSetting", "CanCalibration", "CanBumpTest", "VisiblePowerEvent"}
-                Dim admin As Object = con.SelectSqlScalar("SELECT ADMIN FROM M_RIGHTUSE WHERE [OBJECT] = '" & right & "'")
+                Dim admin As Object = con.SelectSqlScalar("SELECT ADMIN FROM M_RIGHTUSE WHERE [OBJECT] = ?", right)
                 Assert.IsType(Of String)(admin)
             Next
             Assert.Equal("-1", con.SelectSqlScalar("SELECT MR.ADMIN FROM M_RIGHTUSE AS MR WHERE MR.OBJECT = 'CanCalibration'"))
             ' An UPDATE reports the rows it changed: 0 makes Setting insert the row.
-            Assert.Equal(1, con.ExecuteSql("UPDATE M_RIGHTUSE SET ADMIN = " & con.Val2SqlStr(0) & " WHERE OBJECT = 'CanBumpTest'"))
+            Assert.Equal(1, con.ExecuteSql("UPDATE M_RIGHTUSE SET ADMIN = ? WHERE OBJECT = 'CanBumpTest'", 0))
             Assert.Equal(0, con.ExecuteSql("UPDATE M_RIGHTUSE SET ADMIN = '0' WHERE OBJECT = 'NoSuchRight'"))
             Assert.Equal("0", con.SelectSqlScalar("SELECT ADMIN FROM M_RIGHTUSE WHERE OBJECT = 'CanBumpTest'"))
 
@@ -210,7 +210,7 @@ Public Class DbTests
                 Try
                     For i As Integer = 1 To 10
                         c.BeginTrans()
-                        c.ExecuteSql("INSERT INTO T VALUES (" & (id + i) & ", 0)")
+                        c.ExecuteSql("INSERT INTO T VALUES (?, 0)", id + i)
                         Thread.Sleep(10)
                         c.ExecuteSql("UPDATE T SET N = N + 1 WHERE ID = 0")
                         c.CommitTrans()
@@ -243,7 +243,7 @@ Public Class DbTests
         Dim con As OleDbCon = Open(path)
         con.DDL("CREATE TABLE T (ID LONG, S VARCHAR(50))")
         For i As Integer = 1 To 50
-            con.ExecuteSql("INSERT INTO T VALUES (" & i & ", 'row')")
+            con.ExecuteSql("INSERT INTO T VALUES (?, 'row')", i)
         Next
         con.ExecuteSql("DELETE FROM T WHERE ID > 5")
         con.Disconnect()

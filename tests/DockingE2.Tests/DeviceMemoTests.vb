@@ -98,7 +98,7 @@ Partial Public Class DeviceTests
     Private Function ReadNote(ByVal id As Integer) As String
         Dim con As New OleDbCon(m_LogDb, "", 1000, 10)
         Try
-            Return CStr(con.SelectSqlScalar("SELECT [NOTE] FROM IDS WHERE ID = " & id))
+            Return CStr(con.SelectSqlScalar("SELECT [NOTE] FROM IDS WHERE ID = ?", id))
         Finally
             con.Disconnect()
         End Try

@@ -258,8 +258,8 @@ Public Class DeviceTests
             Assert.NotEqual(firstId, e2.ID)
             Dim con As New OleDbCon(m_LogDb, "", 1000, 10)
             Try
-                Assert.Equal(newBacklight, CInt(con.SelectSqlScalar("SELECT BACKLIGHT_TIME FROM SETUP WHERE ID = " & e2.ID)))
-                Assert.Equal(newWarning, CSng(con.SelectSqlScalar("SELECT WARNING3 FROM PORT WHERE ID = " & e2.ID)))
+                Assert.Equal(newBacklight, CInt(con.SelectSqlScalar("SELECT BACKLIGHT_TIME FROM SETUP WHERE ID = ?", e2.ID)))
+                Assert.Equal(newWarning, CSng(con.SelectSqlScalar("SELECT WARNING3 FROM PORT WHERE ID = ?", e2.ID)))
             Finally
                 con.Disconnect()
             End Try
@@ -302,10 +302,10 @@ Public Class DeviceTests
             dev.InsertBumpHist(con, "CRADLE01", testDate.AddMinutes(-5))
             dev.InsertBumpHist(con, "CRADLE01", testDate.AddMinutes(-5))
 
-            Assert.Equal(1, CInt(con.SelectSqlScalar("SELECT COUNT(*) FROM LOG_HEAD WHERE TYPES = 10 AND SERIALNO = '" & serial & "'")))
-            Assert.Equal("Bump Test", CStr(con.SelectSqlScalar("SELECT [NAMES] FROM LOG_HEAD WHERE TYPES = 10 AND SERIALNO = '" & serial & "'")))
-            Assert.Equal(1, CInt(con.SelectSqlScalar("SELECT COUNT(*) FROM BUMP WHERE SERIALNO = '" & serial & "'")))
-            Dim rd = con.SelectSql("SELECT GAS1BEFORE, GAS1AFTER, GAS1JUDGE, CRADLE, DATES, DATE_PC FROM BUMP WHERE SERIALNO = '" & serial & "'")
+            Assert.Equal(1, CInt(con.SelectSqlScalar("SELECT COUNT(*) FROM LOG_HEAD WHERE TYPES = 10 AND SERIALNO = ?", serial)))
+            Assert.Equal("Bump Test", CStr(con.SelectSqlScalar("SELECT [NAMES] FROM LOG_HEAD WHERE TYPES = 10 AND SERIALNO = ?", serial)))
+            Assert.Equal(1, CInt(con.SelectSqlScalar("SELECT COUNT(*) FROM BUMP WHERE SERIALNO = ?", serial)))
+            Dim rd = con.SelectSql("SELECT GAS1BEFORE, GAS1AFTER, GAS1JUDGE, CRADLE, DATES, DATE_PC FROM BUMP WHERE SERIALNO = ?", serial)
             Try
                 Assert.True(rd.Read())
                 Assert.Equal(50.0, CDbl(rd.GetValue(0)))
@@ -343,10 +343,10 @@ Public Class DeviceTests
             dev.InsertCalHist(con, "CRADLE02", #12/31/1899#)
             dev.InsertCalHist(con, "CRADLE02", #12/31/1899#)
 
-            Assert.Equal(1, CInt(con.SelectSqlScalar("SELECT COUNT(*) FROM LOG_HEAD WHERE TYPES = 3 AND SERIALNO = '" & serial & "'")))
-            Assert.Equal("Calibration Histories", CStr(con.SelectSqlScalar("SELECT [NAMES] FROM LOG_HEAD WHERE TYPES = 3 AND SERIALNO = '" & serial & "'")))
-            Assert.Equal(1, CInt(con.SelectSqlScalar("SELECT COUNT(*) FROM CHISTORY WHERE SERIALNO = '" & serial & "'")))
-            Dim rd = con.SelectSql("SELECT GAS1BEFORE, GAS1AFTER, CRADLE, DATES FROM CHISTORY WHERE SERIALNO = '" & serial & "'")
+            Assert.Equal(1, CInt(con.SelectSqlScalar("SELECT COUNT(*) FROM LOG_HEAD WHERE TYPES = 3 AND SERIALNO = ?", serial)))
+            Assert.Equal("Calibration Histories", CStr(con.SelectSqlScalar("SELECT [NAMES] FROM LOG_HEAD WHERE TYPES = 3 AND SERIALNO = ?", serial)))
+            Assert.Equal(1, CInt(con.SelectSqlScalar("SELECT COUNT(*) FROM CHISTORY WHERE SERIALNO = ?", serial)))
+            Dim rd = con.SelectSql("SELECT GAS1BEFORE, GAS1AFTER, CRADLE, DATES FROM CHISTORY WHERE SERIALNO = ?", serial)
             Try
                 Assert.True(rd.Read())
                 Assert.Equal(19.8, CDbl(rd.GetValue(0)), 3)
@@ -393,12 +393,12 @@ Public Class DeviceTests
                 con.CommitTrans()
             Next
 
-            Dim relNo As Object = con.SelectSqlScalar("SELECT SEQNO FROM LOG_HEAD WHERE TYPES = 7 AND SERIALNO = '" & serial & "'")
+            Dim relNo As Object = con.SelectSqlScalar("SELECT SEQNO FROM LOG_HEAD WHERE TYPES = 7 AND SERIALNO = ?", serial)
             Assert.NotNull(relNo)
-            Assert.Equal("Power Events", CStr(con.SelectSqlScalar("SELECT [NAMES] FROM LOG_HEAD WHERE SEQNO = " & relNo.ToString())))
-            Assert.Equal(2, CInt(con.SelectSqlScalar("SELECT COUNT(*) FROM POWER_EVENT WHERE RELNO = " & relNo.ToString())))
-            Assert.Equal(1, CInt(con.SelectSqlScalar("SELECT COUNT(*) FROM POWER_EVENT WHERE POWER_TYPE <> 0 AND DATES = " & con.Val2SqlStr(New Date(2024, 5, 4, 8, 30, 0)))))
-            Assert.Equal(1, CInt(con.SelectSqlScalar("SELECT COUNT(*) FROM POWER_EVENT WHERE POWER_TYPE = 0 AND DATES = " & con.Val2SqlStr(New Date(2024, 5, 4, 17, 45, 10)))))
+            Assert.Equal("Power Events", CStr(con.SelectSqlScalar("SELECT [NAMES] FROM LOG_HEAD WHERE SEQNO = ?", relNo)))
+            Assert.Equal(2, CInt(con.SelectSqlScalar("SELECT COUNT(*) FROM POWER_EVENT WHERE RELNO = ?", relNo)))
+            Assert.Equal(1, CInt(con.SelectSqlScalar("SELECT COUNT(*) FROM POWER_EVENT WHERE POWER_TYPE <> 0 AND DATES = ?", New Date(2024, 5, 4, 8, 30, 0))))
+            Assert.Equal(1, CInt(con.SelectSqlScalar("SELECT COUNT(*) FROM POWER_EVENT WHERE POWER_TYPE = 0 AND DATES = ?", New Date(2024, 5, 4, 17, 45, 10))))
         Finally
             con.Disconnect()
         End Try

@@ -358,7 +358,7 @@ Public Class LogTests
         Assert.True(CBool(CallPrivate(header, "CertificateSet")))
         AssertQuiet()
         Assert.Equal(before + 1, LogTestEnv.CertificateCount())
-        Assert.Equal(1, LogTestEnv.Count("SELECT COUNT(*) FROM T_CERTIFICATE WHERE RELNO = 7 AND SEQNO = 3 AND C_NUMBER = " & CStr(before + 1)))
+        Assert.Equal(1, LogTestEnv.Count("SELECT COUNT(*) FROM T_CERTIFICATE WHERE RELNO = 7 AND SEQNO = 3 AND C_NUMBER = ?", before + 1))
 
         ' The same log again opens its stored certificate and issues no new number.
         Dim cert2 As New frmCertificate
@@ -692,19 +692,19 @@ Friend Module LogTestEnv
         End Try
     End Function
 
-    Public Sub Exec(ByVal sql As String)
+    Public Sub Exec(ByVal sql As String, ByVal ParamArray values() As Object)
         Dim con As New OleDbCon(g_Setting.DataLocation, "", 1000, 10)
         Try
-            con.ExecuteSql(sql)
+            con.ExecuteSql(sql, values)
         Finally
             con.Disconnect()
         End Try
     End Sub
 
-    Public Function Count(ByVal sql As String) As Integer
+    Public Function Count(ByVal sql As String, ByVal ParamArray values() As Object) As Integer
         Dim con As New OleDbCon(g_Setting.DataLocation, "", 1000, 10)
         Try
-            Return CInt(con.SelectSqlScalar(sql))
+            Return CInt(con.SelectSqlScalar(sql, values))
         Finally
             con.Disconnect()
         End Try
@@ -746,11 +746,7 @@ Friend Module LogTestEnv
                 add(g & "MAXDATE", dates) : add(g & "MINDATE", dates) : add(g & "RATIO", 0)
                 add(g & "_IRHIFS", -101) : add(g & "_IRHICHG", 0) : add(g & "_IRHIPNT", 0) : add(g & "_IRHIUNIT", "")
             Next
-            Dim sql As String = "INSERT INTO LOG_HEAD (" & String.Join(",", cols) & ") VALUES ("
-            For i As Integer = 0 To vals.Count - 1
-                sql &= If(i > 0, ",", "") & con.Val2SqlStr(vals(i))
-            Next
-            con.ExecuteSql(sql & ")")
+            con.ExecuteSql("INSERT INTO LOG_HEAD (" & String.Join(",", cols) & ") VALUES (" & String.Join(",", vals.Select(Function(v) "?")) & ")", vals.ToArray())
         Finally
             con.Disconnect()
         End Try
@@ -759,8 +755,8 @@ Friend Module LogTestEnv
     Public Sub InsertIntervalEvent(ByVal seq As Integer, ByVal relno As Integer, ByVal d As Date)
         Dim con As New OleDbCon(g_Setting.DataLocation, "", 1000, 10)
         Try
-            con.ExecuteSql("INSERT INTO INTERVAL_EVENT (SEQNO, RELNO, DATETIMES, BASEDATE, GAS1EVENT, GAS2EVENT, GAS3EVENT, GAS4EVENT, GAS5EVENT, GAS6EVENT, COMMONDATA) VALUES (" & _
-                seq & "," & relno & "," & con.Val2SqlStr(d) & "," & con.Val2SqlStr(d) & ",-101,-101,-101,-101,-101,-101,'')")
+            con.ExecuteSql("INSERT INTO INTERVAL_EVENT (SEQNO, RELNO, DATETIMES, BASEDATE, GAS1EVENT, GAS2EVENT, GAS3EVENT, GAS4EVENT, GAS5EVENT, GAS6EVENT, COMMONDATA) VALUES (?,?,?,?,-101,-101,-101,-101,-101,-101,'')", _
+                seq, relno, d, d)
         Finally
             con.Disconnect()
         End Try
@@ -771,13 +767,15 @@ Friend Module LogTestEnv
         Dim con As New OleDbCon(g_Setting.DataLocation, "", 1000, 10)
         Try
             Dim sql As String = "INSERT INTO SNAPSHOT (SEQNO, RELNO, USERID, STATIONID, SERIALNO, WRITEDATES, DATES"
-            Dim v As String = seq & "," & relno & ",'U1','ST1','SN0001'," & con.Val2SqlStr(d) & "," & con.Val2SqlStr(d)
+            Dim v As String = "?,?,'U1','ST1','SN0001',?,?"
+            Dim vals As New List(Of Object) From {seq, relno, d, d}
             For n As Integer = 1 To 5
                 Dim g As String = "GAS" & CStr(n)
                 sql &= "," & g & "NAME," & g & "FULL," & g & "DESIT," & g & "POINT," & g & "UNIT," & g & "ENABLE," & g & "VAL," & g & "STS"
-                v &= "," & con.Val2SqlStr(If(n = 1, "HC", "G" & CStr(n))) & ",100,1,1,'%LEL'," & con.Val2SqlStr(n = 1) & "," & con.Val2SqlStr(value) & ",0"
+                v &= ",?,100,1,1,'%LEL',?,?,0"
+                vals.AddRange({If(n = 1, "HC", "G" & CStr(n)), n = 1, value})
             Next
-            con.ExecuteSql(sql & ") VALUES (" & v & ")")
+            con.ExecuteSql(sql & ") VALUES (" & v & ")", vals.ToArray())
         Finally
             con.Disconnect()
         End Try

@@ -85,9 +85,8 @@ Public Class MainTests
         Dim con As New OleDbCon(g_Setting.DataLocation, "", 1000, 10)
         Try
             con.ExecuteSql("INSERT INTO IDS (ID, TYPE, MODEL, SERIALNO, STATIONID, USERID, STATION, [USER], DATE_TIME, LOAD_DATE, TREND_CYCLE, CRADLE_SERIALNO) VALUES (" & _
-                con.Val2SqlStr(id) & ", -1, 'EAGLE2', " & con.Val2SqlStr(serial) & ", 0, 0, " & con.Val2SqlStr(station) & ", 'USER', " & _
-                con.Val2SqlStr(loadDate) & ", " & con.Val2SqlStr(loadDate) & ", 0, 'CR0001')")
-            con.ExecuteSql("INSERT INTO SETUP (ID) VALUES (" & con.Val2SqlStr(id) & ")")
+                "?, -1, 'EAGLE2', ?, 0, 0, ?, 'USER', ?, ?, 0, 'CR0001')", id, serial, station, loadDate, loadDate)
+            con.ExecuteSql("INSERT INTO SETUP (ID) VALUES (?)", id)
         Finally
             con.Disconnect()
         End Try
@@ -416,10 +415,10 @@ Public Class MainTests
                End Function
     End Function
 
-    Private Shared Function CountRows(ByVal sql As String) As Integer
+    Private Shared Function CountRows(ByVal sql As String, ByVal ParamArray values() As Object) As Integer
         Dim con As New OleDbCon(g_Setting.DataLocation, "", 1000, 10)
         Try
-            Return CInt(con.SelectSqlScalar(sql))
+            Return CInt(con.SelectSqlScalar(sql, values))
         Finally
             con.Disconnect()
         End Try
@@ -563,7 +562,7 @@ Public Class MainTests
             Assert.True(WaitFor(Function() dev.Status = BaseDevice.EnumStatus.Standby, 30))
             Assert.True(logText("Message088"), "download done" & vbNewLine & LogTestEnv.AppLogText())
             Assert.True(IO.File.Exists(dat))
-            Assert.True(CountRows("SELECT COUNT(*) FROM Log_Head WHERE SerialNo = '" & dev.SerialNo.Replace("'", "''") & "'") > 0)
+            Assert.True(CountRows("SELECT COUNT(*) FROM Log_Head WHERE SerialNo = ?", dev.SerialNo) > 0)
 
             ' Clear logs.
             selectRow()
