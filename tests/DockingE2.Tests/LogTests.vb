@@ -448,6 +448,17 @@ Public Class LogTests
         AssertQuiet()
     End Sub
 
+    <Fact>
+    Public Sub Trend_StackedLayoutsKeepBothPanesInside()
+        Dim trend As frmTrend = OpenTrend()
+        ' Mono's Splitter keeps its designed height when docked on top (.NET's sets its thickness):
+        ' splGraph's designed 4 x 412 filled the panel and pushed the other pane below it.
+        CallPrivate(trend, "btnUpDown_Click", trend.btnUpDown, EventArgs.Empty)
+        Assert.True(trend.pnlListAndGraph.ClientRectangle.Contains(trend.pnlGraph.Bounds), trend.pnlGraph.Bounds.ToString())
+        CallPrivate(trend, "btnDownUp_Click", trend.btnDownUp, EventArgs.Empty)
+        Assert.True(trend.pnlListAndGraph.ClientRectangle.Contains(trend.pnlList.Bounds), trend.pnlList.Bounds.ToString())
+    End Sub
+
 #End Region
 
 #Region "Helpers"
