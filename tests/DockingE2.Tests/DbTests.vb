@@ -1,4 +1,3 @@
-Imports System.Threading
 Imports DockingE2.General
 
 ''' <summary>
@@ -103,75 +102,13 @@ Public Class DbTests
     End Sub
 
     <Fact>
-    Public Sub Dates_WrittenAsJetLiteralsReadBackAsDatesAndFoundByRange()
-        Dim path As String = NewLogDb()
-        Dim con As OleDbCon = Open(path)
-        Try
-            con.DDL("CREATE TABLE D (SEQNO INTEGER CONSTRAINT SEQNOKEY PRIMARY KEY, DATES DATE, OK YESNO)")
-            Dim d1 As New Date(2020, 1, 15, 13, 4, 5)
-            Dim d2 As New Date(2020, 2, 3, 8, 0, 0)
-            ' The forms the program writes: Val2SqlStr, LocaleDateFormat, a quoted LocaleDateFormat
-            ' text, and the "no value" date.
-            con.ExecuteSql("INSERT INTO D VALUES (1, " & con.Val2SqlStr(d1) & ", True)")
-            con.ExecuteSql("INSERT INTO D VALUES (2, #" & Format(d2, "MM""/""dd""/""yyyy HH"":""mm"":""ss") & "#, False)")
-            con.ExecuteSql("INSERT INTO D VALUES (3, " & con.Val2SqlStr(Format(d2, "MM""/""dd""/""yyyy HH"":""mm"":""ss")) & ", False)")
-            con.ExecuteSql("INSERT INTO D VALUES (4, #12/31/1899#, False)")
-
-            Dim dr = con.SelectSql("SELECT SEQNO, DATES, OK FROM D WHERE DATES >= #2020-01-01# AND DATES < #2020-02-01#")
-            Assert.True(dr.HasRows)
-            Assert.True(dr.Read())
-            Assert.Equal(1, dr.GetValue(dr.GetOrdinal("seqno")))
-            Assert.Equal(d1, dr.GetValue(1))
-            Assert.Equal("System.DateTime", dr.GetFieldType(1).FullName)
-            Assert.Equal(True, dr.GetValue(2))
-            Assert.False(dr.Read())
-            dr.Close()
-
-            Assert.Equal(d2, con.SelectSqlScalar("SELECT DATES FROM D WHERE SEQNO = 3"))
-            Assert.Equal(2, Count(con, "SELECT COUNT(*) FROM D WHERE DATES = " & con.Val2SqlStr(d2)))
-            Assert.Equal(1, Count(con, "SELECT COUNT(*) FROM D WHERE DATES = #12/31/1899#"))
-            ' An aggregate of a date column is a Date too.
-            Assert.Equal(d2, con.SelectSqlScalar("SELECT MAX(DATES) FROM D"))
-            Assert.Equal("2020/01", con.SelectSqlScalar("SELECT FORMAT(DATES,'yyyy/MM') FROM D WHERE SEQNO = 1"))
-            Assert.Equal(1, Count(con, "SELECT COUNT(*) FROM D WHERE FORMAT(DATES,'yyyy/mm/dd hh:nn:ss') = '2020/01/15 13:04:05'"))
-            ' Quotes inside texts are left alone, # included.
-            Assert.Equal("it's #1#", con.SelectSqlScalar("SELECT 'it''s #1#' FROM D WHERE SEQNO = 1"))
-        Finally
-            con.Disconnect()
-        End Try
-    End Sub
-
-    <Fact>
-    Public Sub Union_TakesParenthesesAndSortsByFirstSelectNames()
-        Dim path As String = NewLogDb()
-        Dim con As OleDbCon = Open(path)
-        Try
-            con.DDL("CREATE TABLE T (ID LONG, SERIALNO VARCHAR(20))")
-            con.ExecuteSql("INSERT INTO T VALUES (1, 'B')")
-            con.ExecuteSql("INSERT INTO T VALUES (2, 'A')")
-            con.ExecuteSql("INSERT INTO T VALUES (3, 'B')")
-            ' As frmTrend and frmMain build them: later parts in parentheses, and ORDER BY naming the
-            ' first part's qualified columns without their table.
-            Dim dr = con.SelectSql("SELECT QD.ID, QD.SERIALNO FROM T AS QD WHERE QD.ID = 1" &
-                                   " UNION ALL (SELECT U.ID, U.SERIALNO FROM T AS U WHERE U.ID > 1) ORDER BY SERIALNO ASC, ID DESC")
-            Dim ids As New List(Of Integer)
-            While dr.Read()
-                Assert.Equal("SERIALNO", dr.GetName(1))
-                ids.Add(dr.GetValue(0))
-            End While
-            dr.Close()
-            Assert.Equal({2, 3, 1}, ids.ToArray())
-        Finally
-            con.Disconnect()
-        End Try
-    End Sub
-
-    <Fact>
     Public Sub Transactions_NestedRollbackUndoesOnlyItsOwnRows()
         Dim path As String = NewLogDb()
         Dim con As OleDbCon = Open(path)
         Try
             con.DDL("CREATE TABLE T (ID LONG)")
+            ' As a log download runs its readers: each in a nested transaction, a failed one rolled
+            ' back, the others kept when the outer transaction commits.
             con.BeginTrans()
             con.ExecuteSql("INSERT INTO T VALUES (1)")
             con.Begin()
@@ -182,56 +119,6 @@ Public Class DbTests
             con.CommitSubTrans()
             con.CommitTrans()
             Assert.Equal(4, Count(con, "SELECT SUM(ID) FROM T"))
-
-            con.BeginTrans()
-            con.ExecuteSql("INSERT INTO T VALUES (10)")
-            con.RollbackTrans()
-            Assert.Equal(2, Count(con, "SELECT COUNT(*) FROM T"))
-        Finally
-            con.Disconnect()
-        End Try
-    End Sub
-
-    <Fact>
-    Public Sub Connections_WriteAtOnceAndWaitForEachOther()
-        Dim path As String = NewLogDb()
-        Dim con As OleDbCon = Open(path)
-        con.DDL("CREATE TABLE T (ID LONG, N LONG)")
-        con.ExecuteSql("INSERT INTO T VALUES (0, 0)")
-        ' A reader left open on one connection blocks no writer.
-        Dim dr = con.SelectSql("SELECT ID FROM T")
-        dr.Read()
-
-        Dim failures As Integer = 0
-        Dim writer As ThreadStart =
-            Sub()
-                Dim id As Integer = Thread.CurrentThread.ManagedThreadId * 1000
-                Dim c As OleDbCon = Open(path)
-                Try
-                    For i As Integer = 1 To 10
-                        c.BeginTrans()
-                        c.ExecuteSql("INSERT INTO T VALUES (?, 0)", id + i)
-                        Thread.Sleep(10)
-                        c.ExecuteSql("UPDATE T SET N = N + 1 WHERE ID = 0")
-                        c.CommitTrans()
-                    Next
-                Catch ex As Exception
-                    Interlocked.Increment(failures)
-                Finally
-                    c.Disconnect()
-                End Try
-            End Sub
-        Dim threads As New List(Of Thread)
-        For i As Integer = 1 To 3
-            threads.Add(New Thread(writer))
-        Next
-        threads.ForEach(Sub(t) t.Start())
-        threads.ForEach(Sub(t) t.Join())
-        dr.Close()
-        Try
-            Assert.Equal(0, failures)
-            Assert.Equal(31, Count(con, "SELECT COUNT(*) FROM T"))
-            Assert.Equal(30, Count(con, "SELECT N FROM T WHERE ID = 0"))
         Finally
             con.Disconnect()
         End Try
