@@ -191,8 +191,9 @@ Public Class Eagle2Detector
         For n As Integer = 0 To 16
             Dim nn As String = n.ToString("X2")
             Put("LS," & nn, nn & "," & SdmE2Cradle.Fit("VOC " & nn, 20) & "," & "V" & nn)
-            Put("LJ," & nn, nn & ",03E8,1,2,01,0032,0064,0032,000A,0000,0064")
-            Put("LI," & nn, nn & ",03E8,1,2,01,0032,0064,0032,000A,0000,0064")
+            ' High range 4000 ppm in steps of 2, low range 100.0 ppm in steps of 0.1, factor 2.00.
+            Put("LJ," & nn, nn & ",0FA0,0,2,02,0032,0064,0032,000A,0000,00C8")
+            Put("LI," & nn, nn & ",03E8,1,2,01,0032,0064,0032,000A,0000,00C8")
         Next
         ' Station IDs (128) and user IDs (32), 16 characters each, numbered from 1 in hex.
         For n As Integer = 1 To 128
