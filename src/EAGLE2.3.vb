@@ -324,7 +324,7 @@ Partial Public Class EAGLE2 : Inherits BaseDevice
 
     ''' <summary>
     ''' Reads user conversion No with LO. The number goes out as unpadded hex, unlike LB, which pads
-    ''' it to two digits.
+    ''' it to two digits. The short name is kept without the padding UserConvWrite gives it.
     ''' </summary>
     Public Overrides Function UserConvRead(ByVal No As Integer) As Integer
         Try
@@ -347,7 +347,7 @@ Partial Public Class EAGLE2 : Inherits BaseDevice
             Dim result() As String
             result = Split(RecPtr, ",")
             m_UserConv.Read(No).Lname = result(1)
-            m_UserConv.Read(No).Sname = result(2)
+            m_UserConv.Read(No).Sname = Trim(result(2))
             ' The factor is hex with 2 decimal places.
             m_UserConv.Read(No).factor = g_ClsOther.CheckToGasValuePoint("&H" + result(3), 2)
 
@@ -406,7 +406,7 @@ Partial Public Class EAGLE2 : Inherits BaseDevice
             ' These fixed offsets hold only when No is below 16 and the names fit their widths:
             ' number at 10, long name 12 to 31, short name 33 to 35, factor 37 to 40.
             m_UserConv.Read(No).Lname = ReadString.Substring(12, 20)
-            m_UserConv.Read(No).Sname = ReadString.Substring(33, 3)
+            m_UserConv.Read(No).Sname = Trim(ReadString.Substring(33, 3))
             m_UserConv.Read(No).factor = g_ClsOther.CheckToGasValuePoint("&H" + ReadString.Substring(37, 4), 2)
 
 

@@ -182,8 +182,10 @@ Public Class DeviceTests
     ''' <summary>
     ''' The EAGLE2 window writes its settings to the detector in a stand-in SDM-E2 cradle (as its
     ''' save timer does, with polling stopped), and a second detector object reads them back; the
-    ''' window's device log row holds them too. The detector's first log rows are written by the
-    ''' cradle's own polling, as at docking. Needs LD_PRELOAD=$(stubs/start --shim).
+    ''' window's device log row holds them too. The conversion and PID tables the detector sent
+    ''' pass the import's checks when exported and imported untouched. The detector's first log
+    ''' rows are written by the cradle's own polling, as at docking. Needs
+    ''' LD_PRELOAD=$(stubs/start --shim).
     ''' </summary>
     <Fact>
     Public Sub Eagle2Window_WritesSettingsThatReadBackFromTheDetector()
@@ -225,10 +227,19 @@ Public Class DeviceTests
             Dim newWarning As Single = 0
 
             Dim result As Integer = -99
+            Dim red As List(Of String) = Nothing
             RunOnSta(Sub()
                          Using f As New frmDevice(firstId)
                              ShowWatched(f)
                              f.ToEditMode()
+                             ' The conversion and PID tables the detector sent, exported and imported untouched.
+                             For Each b As String In New String() {"btnConvExport", "btnConvImport", "btnPIDHighExport", "btnPIDHighImport", "btnPIDLowExport", "btnPIDLowImport"}
+                                 m_OnModal = AnswerFileDialog(IO.Path.Combine(IO.Path.GetDirectoryName(m_LogDb), "Detector" & b.Substring(3, b.Length - 9) & ".csv"))
+                                 CallPrivate(Of Object)(f, b & "_Click", Nothing, EventArgs.Empty)
+                             Next
+                             m_OnModal = Nothing
+                             red = (From g In New DataGridView() {f.dgvUserdefine, f.dgvHighRange, f.dgvLowRange} From c In g.Rows.Cast(Of DataGridViewRow)().SelectMany(Function(r) r.Cells.Cast(Of DataGridViewCell)())
+                                    Where c.Style.BackColor = Drawing.Color.Red OrElse c.Style.ForeColor = Drawing.Color.Red Select g.Name & " " & c.RowIndex & "," & c.ColumnIndex).ToList()
                              f.nudBacklight.Value = newBacklight
                              ' A warning of the first sensor within its range and below its alarm.
                              Dim alarm As Single = CSng(f.dgvSensor.Item("Alarm", 2).Value)
@@ -239,6 +250,7 @@ Public Class DeviceTests
                              CloseUnsaved(f)
                          End Using
                      End Sub)
+            Assert.Empty(red)
             Assert.True(result = 0, "SettingDeviceAndInsertDeviceLog returned " & result & vbNewLine & AppLogText())
 
             ' A new detector object reads what the detector now holds.
