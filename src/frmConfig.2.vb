@@ -650,12 +650,9 @@ Partial Public Class frmConfig
 
         If ofdSelectDlg.ShowDialog() = DialogResult.OK Then
 
-            ' The chosen path is stored without the IDS check.
-            m_SettingForInput.DataLocation = ofdSelectDlg.FileName
-
-            txtLocation.Text = m_SettingForInput.DataLocation
+            txtLocation.Text = ofdSelectDlg.FileName
             ' Focus is moved to the box so that leaving it raises Validated, which checks the
-            ' file.
+            ' file and stores the path only if it passes.
             txtLocation.Focus()
         End If
     End Sub

@@ -561,6 +561,8 @@ Partial Public Class frmConfig
         nudWaitTime.Value = m_SettingForInput.WaitingTimeForAutoProcess
 
         chkEveryTime.Checked = m_SettingForInput.AutoCalibrationEveryTime
+
+        nudExpireNotice.Value = m_SettingForInput.CylinderWillExpireNotice
 #End Region
 
         ' Cleared only after every control has been filled. chkSetCylinder_CheckedChanged returns

@@ -146,7 +146,8 @@ Partial Public Class frmMain
 
     ''' <summary>
     ''' Shows frmConfig as a dialog owned by this window, so PollingEnable and RefreshDeviceList_
-    ''' see it while it is open. The list is rebuilt afterwards with the settings now in force.
+    ''' see it while it is open. The list is rebuilt afterwards with the settings now in force,
+    ''' and the commands a refresh turned off meanwhile come back once no owned form is open.
     ''' </summary>
     Private Sub btnConfig_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnConfig.Click
         Try
@@ -156,6 +157,7 @@ Partial Public Class frmMain
             Me.RemoveOwnedForm(fConfig)
             fConfig.Dispose()
             RefreshDeviceList()
+            EnableMenuCheck()
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
             Dim strMsg As String = g_ClsAppMessage.GetMessage("Message000")
@@ -743,8 +745,6 @@ Partial Public Class frmMain
                     tmpCode = setProcErrorLog(dtTestDate, BaseDevice.EnumStatus.Bump, OleDbCon, dtTestDate, dtbSolenoidAndGas.Rows.Count + 1)
 
                 Catch ex As Threading.ThreadAbortException
-                    str = g_ClsAppMessage.GetMessage("Message093")
-                    WriteLogList(1, str)
                     If bHaveOpened Then tmpCode = AirCal(2, AirTime(bShowResult, airSec, lElvolAirStart), -1)
                     restoreDevices()
 
@@ -763,8 +763,6 @@ Partial Public Class frmMain
                     Next
                     tmpCode = setProcErrorLog(dtTestDate, BaseDevice.EnumStatus.Bump, OleDbCon, dtTestDate, dtbSolenoidAndGas.Rows.Count + 1)
 
-                    str = g_ClsAppMessage.GetMessage("Message093")
-                    WriteLogList(1, str)
                     If bHaveOpened Then tmpCode = AirCal(2, AirTime(bShowResult, airSec, lElvolAirStart), -1)
                     restoreDevices()
                 End Try

@@ -853,13 +853,15 @@ Public Module mdlCalibrationStation
                 ' Because of not understood  StreamReader easily.
                 strLine = fio.ReadLine
 
+                Dim strHead As String = ""
                 If InStr(strLine, "/*") > 0 Then
-                    strLine = strLine.Substring(0, InStr(strLine, "/*") - 1)
+                    strHead = strLine.Substring(0, InStr(strLine, "/*") - 1)
+                    strLine = strLine.Substring(InStr(strLine, "/*") + 1)
                     CommentOn = True
                 End If
 
                 If CommentOn = True AndAlso InStr(strLine, "*/") > 0 Then
-                    strLine = strLine.Substring(0, InStr(strLine, "*/") - 1)
+                    strLine = strHead & strLine.Substring(InStr(strLine, "*/") + 1)
                     CommentOn = False
                 End If
 
@@ -929,7 +931,7 @@ Public Module mdlCalibrationStation
                                 blnOne = False
                             End If
                         ElseIf strLine.Substring(1, 4) = "CONF" Then
-                            Dim rt As Integer = l_iTable.chkTable("UPDATE_DATE", strLine.Substring(1, strLine.Length - 3))
+                            Dim rt As Integer = l_iTable.chkTable("UPDATE_DATE", strLine.Substring(1, strLine.Length - 2))
 
                             '更新を見る
                             If rt = 0 Then 'テーブルがなかったら

@@ -396,6 +396,8 @@ Public Class CalibrationTests
         Assert.True(dev.Cradle.EnablePolling)
         Assert.Equal(-1, g_LoadTestInterval)
         Assert.Equal(0, CInt(Scalar("SELECT COUNT(*) FROM BUMP WHERE TRIM(SERIALNO) = ?", dev.SerialNo.Trim())))
+        ' The log tells of a bump test cancelled, not a calibration.
+        Assert.DoesNotContain(m_Main.lstLog.Items.Cast(Of Object)(), Function(o) o.ToString().Contains(g_ClsAppMessage.GetMessage("Message093")))
         m_Guard.AssertNone()
     End Sub
 

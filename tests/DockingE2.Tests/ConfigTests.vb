@@ -60,6 +60,7 @@ Public Class ConfigTests
             ' Filling the controls from the settings is no edit.
             Assert.False(CBool(GetPrivate(frm, "m_IsModify")))
             Assert.Equal(CInt(before.BumpTestInterval), CInt(frm.nudAutoBumpInterval.Value))
+            Assert.Equal(CInt(before.CylinderWillExpireNotice), CInt(frm.nudExpireNotice.Value))
 
             frm.chkManualBump.Checked = Not before.CanBumpTest
             frm.chkAutoBump.Checked = Not before.AutoBumpTest
@@ -177,6 +178,46 @@ Public Class ConfigTests
         Dim ini As String = g_Setting.IniFileName
         Assert.Equal(CStr(interval), New IniFile().ReadValueFromIniFile("IntervalSetting", "BumpTestInterval", "", ini))
         Assert.Equal(before.MustReadLogs.ToString(), New IniFile().ReadValueFromIniFile("ParameterSetting", "MustReadLogs", "", ini))
+    End Sub
+
+#End Region
+
+#Region "Database tab"
+
+    <Fact>
+    Public Sub BrowsedFile_Refused_IsNotStored()
+        Dim location As String = g_Setting.DataLocation
+        Dim frm As New frmConfig
+        ' The open dialog is given the system database (no IDS table) and its Open button.
+        m_Guard.OnModal = Function(f As Form) As Boolean
+                              Dim stack As New Stack(Of Control)({f})
+                              Dim combo As ComboBox = Nothing, open As Button = Nothing
+                              While stack.Count > 0
+                                  Dim c As Control = stack.Pop()
+                                  If TypeOf c Is ComboBox AndAlso CType(c, ComboBox).DropDownStyle = ComboBoxStyle.DropDown Then combo = CType(c, ComboBox)
+                                  If TypeOf c Is Button AndAlso c.Text.Replace("&", "") = "Open" Then open = CType(c, Button)
+                                  For Each child As Control In c.Controls
+                                      stack.Push(child)
+                                  Next
+                              End While
+                              If combo Is Nothing OrElse open Is Nothing Then Return OnModal(f)
+                              combo.Text = g_SysDataLocation
+                              open.PerformClick()
+                              Return True
+                          End Function
+
+        RunDialog(frm, Sub()
+            frm.tabOption.SelectedTab = frm.tpgDatabase
+            CallPrivate(frm, "btnRef_Click", frm.btnRef, EventArgs.Empty)
+            ' Leaving the box checks the file.
+            frm.btnCancel.Focus()
+            Application.DoEvents()
+            Assert.Equal(location, CType(frm.GetType().GetProperty("m_SettingForInput", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(frm, Nothing), Setting).DataLocation)
+            frm.btnCancel.PerformClick()
+        End Sub)
+
+        Assert.Equal(New String() {Msg("Message090")}, m_Shown.ToArray())
+        m_Guard.AssertNone()
     End Sub
 
 #End Region

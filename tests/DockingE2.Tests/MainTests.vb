@@ -230,6 +230,8 @@ Public Class MainTests
         Assert.True(WaitFor(Function() f.lblDateTime.Text <> "", 5))
         Dim shown As Date = CDate(f.lblDateTime.Text)
         Assert.InRange(Math.Abs(Now.Subtract(shown).TotalSeconds), 0, 5)
+        ' Date and time both fit the box at the window's font.
+        Assert.InRange(TextRenderer.MeasureText(f.lblDateTime.Text, f.lblDateTime.Font).Width, 0, f.lblDateTime.ClientSize.Width)
         m_Guard.AssertNone()
     End Sub
 
@@ -373,6 +375,8 @@ Public Class MainTests
                                   seen.Add("frmConfig owned=" & (frm.Owner Is f))
                                   ' Polling stays refused while the settings are open.
                                   pollingWhileOpen = f.PollingEnable(True)
+                                  ' A refresh meanwhile (a detector docked) turns the commands off.
+                                  f.RefreshDeviceList()
                               End If
                               CallPrivate(frm, "btnCancel_Click", frm, EventArgs.Empty)
                               Return True
@@ -382,6 +386,7 @@ Public Class MainTests
         Assert.Equal(New List(Of String) From {"frmConfig owned=True"}, seen)
         Assert.Equal(-1, pollingWhileOpen)
         Assert.Empty(f.OwnedForms)
+        Assert.True(f.pnlCommand.Enabled)
         Assert.Equal(0, f.PollingEnable(True))
         m_Guard.AssertNone()
     End Sub

@@ -52,4 +52,23 @@ Public Class StartTests
         Assert.Equal(1, g_deviceID)
     End Sub
 
+    <Fact>
+    Public Sub UpdateScript_RunsItsSectionOnce_WithoutItsComments()
+        LogTestEnv.NewLogDb()
+        LogTestEnv.Exec("CREATE TABLE UPD_TEST (N INTEGER)")
+        Dim upd As String = IO.Path.Combine(Application.StartupPath, UPDATE_FILE_NAME)
+        IO.File.WriteAllLines(upd, {"[CONF1]", "/* one line */ INSERT INTO UPD_TEST (N) VALUES (1);",
+            "/* two", "INSERT INTO UPD_TEST (N) VALUES (2);", "lines */ INSERT INTO UPD_TEST (N) VALUES (3);"})
+        Try
+            ' Two starts: the second finds the section's marker table.
+            For i As Integer = 1 To 2
+                GetType(mdlCalibrationStation).GetMethod("updateMaster", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic).Invoke(Nothing, Nothing)
+            Next
+        Finally
+            IO.File.Delete(upd)
+        End Try
+        Assert.Equal(2, LogTestEnv.Count("SELECT COUNT(*) FROM UPD_TEST"))
+        Assert.Equal(4, LogTestEnv.Count("SELECT SUM(N) FROM UPD_TEST"))
+    End Sub
+
 End Class
