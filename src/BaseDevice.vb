@@ -1321,7 +1321,7 @@ Public MustInherit Class BaseDevice
             Dim w As BinaryWriter = New BinaryWriter(fs, System.Text.Encoding.ASCII)
 
             Dim s As String = "".PadLeft(FileSize, Chr(255))
-            Dim byteData() As Byte = System.Text.Encoding.GetEncoding(0).GetBytes(s)
+            Dim byteData() As Byte = System.Text.Encoding.GetEncoding(28591).GetBytes(s)
 
             w.Write(byteData)
             w.Close()
