@@ -102,7 +102,8 @@ Partial Public Class frmDevice
             Activate()
         End If
 
-        ' The form is never re-enabled here, because Close follows the dialog.
+        ' Disabled while the dialog counts down; enabled again before Close, which Mono ignores on a
+        ' disabled form.
         Me.Enabled = False
         Dim TimingDialog As frmTimingDialog
         ' The "10" in the message must match CloseSecond below, or the text and the countdown
@@ -120,6 +121,7 @@ Partial Public Class frmDevice
         ' sees no pending edits.
         m_IsModify = False
         m_IsModifyComment = False
+        Me.Enabled = True
         Me.Close()
     End Sub
 

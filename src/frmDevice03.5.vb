@@ -593,6 +593,7 @@ Partial Public Class frmDevice03
         m_IsModify = False
         m_IsModifyComment = False
 
+        Enabled = True
         Me.Close()
 
     End Sub

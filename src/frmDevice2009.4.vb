@@ -588,6 +588,7 @@ Partial Public Class frmDevice2009
         ' Both flags are cleared before Close, so whatever Close triggers sees them as False.
         m_IsModify = False
         m_IsModifyComment = False
+        Me.Enabled = True
         Me.Close()
 
     End Sub

@@ -689,6 +689,7 @@ Partial Public Class frmDevice2012
         m_IsModify = False
         m_IsModifyComment = False
 
+        Me.Enabled = True
         Me.Close()
 
     End Sub

@@ -109,6 +109,7 @@ Partial Public Class frmDeviceCX2
         ' edits.
         m_IsModify = False
         m_IsModifyComment = False
+        Me.Enabled = True
         Me.Close()
 
     End Sub

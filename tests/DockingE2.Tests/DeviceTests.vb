@@ -547,6 +547,23 @@ Public Class DeviceTests
         Assert.InRange(elapsed.TotalSeconds, 0.5, 10)
     End Sub
 
+    ''' <summary>
+    ''' A detector taken out of its cradle closes its window once the ten-second notice is gone.
+    ''' </summary>
+    <Fact>
+    Public Sub Eagle2Window_ClosesAfterTheEjectNotice()
+        Dim id As Integer = InsertLogRow(NewEagle2(), "E2TEST00000000000003", "EAGLE2")
+        Dim closed As Boolean
+        RunOnSta(Sub()
+                     Using f As New frmDevice(id)
+                         ShowWatched(f)
+                         f.CloseByDeviceEject()
+                         closed = f.IsDisposed OrElse Not f.Visible
+                     End Using
+                 End Sub)
+        Assert.True(closed)
+    End Sub
+
 #End Region
 
 #Region " Helpers "
