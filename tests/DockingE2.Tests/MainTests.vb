@@ -567,7 +567,8 @@ Public Class MainTests
             Assert.True(WaitFor(Function() dev.Status = BaseDevice.EnumStatus.Standby, 30))
             Assert.True(logText("Message088"), "download done" & vbNewLine & LogTestEnv.AppLogText())
             Assert.True(IO.File.Exists(dat))
-            Assert.True(CountRows("SELECT COUNT(*) FROM Log_Head WHERE SerialNo = ?", dev.SerialNo) > 0)
+            ' The stand-in's flash is blank (0xFF): no log is stored.
+            Assert.Equal(0, CountRows("SELECT COUNT(*) FROM Log_Head WHERE SerialNo = ?", dev.SerialNo))
 
             ' Clear logs.
             selectRow()
