@@ -7,11 +7,13 @@
 '                   [--undocked] [--flash FILE] [--set KEY=DATA]... [--parent PID] [--verbose]
 '
 ' Plugging in: socat makes a pty pair in FOLDER (FOLDER/ttySERIAL for the program, FOLDER/
-' ttySERIAL.cradle for this stand-in); the stand-in opens its end and writes the program's end as
-' PortName under HKLM\SYSTEM\CurrentControlSet\Enum\USB\VID_23B1&PID_0002\SERIAL\Device Parameters
-' of Mono's file-backed registry (MONO_REGISTRY_PATH, the same as the program's), then prints
-' "PLUGGED SERIAL PORT". Unplugging (SIGTERM, SIGINT, SIGHUP, the pty pair going away, or the
-' --parent process ending): the key is deleted, socat stopped, "UNPLUGGED SERIAL" printed.
+' ttySERIAL.cradle for this stand-in); the stand-in opens its end and writes the name of the
+' program's end, ttySERIAL, without folders as a COM port's name is, as PortName under
+' HKLM\SYSTEM\CurrentControlSet\Enum\USB\VID_23B1&PID_0002\SERIAL\Device Parameters of Mono's
+' file-backed registry (MONO_REGISTRY_PATH, the same as the program's), then prints
+' "PLUGGED SERIAL PORT". The program opens the port by that name, so it runs in FOLDER.
+' Unplugging (SIGTERM, SIGINT, SIGHUP, the pty pair going away, or the --parent process ending):
+' the key is deleted, socat stopped, "UNPLUGGED SERIAL" printed.
 ' SIGUSR1 docks the detector (and switches it on after a power-off), SIGUSR2 takes it out.
 ' Several stand-ins may run at once, each with its own --serial.
 '
@@ -174,9 +176,9 @@ Public Module Program
         m_Stream = New FileStream(m_StandInEnd, FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite, 1)
 
         Dim key As RegistryKey = Registry.LocalMachine.CreateSubKey(USB_KEY & m_Serial & "\Device Parameters")
-        key.SetValue("PortName", m_PortName)
+        key.SetValue("PortName", Path.GetFileName(m_PortName))
         key.Close()
-        Console.WriteLine("PLUGGED " & m_Serial & " " & m_PortName)
+        Console.WriteLine("PLUGGED " & m_Serial & " " & Path.GetFileName(m_PortName))
     End Sub
 
     ''' <summary>

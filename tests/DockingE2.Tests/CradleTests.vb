@@ -280,7 +280,8 @@ Friend Class StandInCradle
     End Sub
 
     Public Sub Start()
-        Dim folder As String = IO.Path.Combine(Environment.GetEnvironmentVariable("MONO_REGISTRY_PATH"), "ports")
+        ' The port's name has no folders: the program opens it from its working folder.
+        Dim folder As String = Environment.CurrentDirectory
         ' --parent: the stand-in unplugs itself should this process end without stopping it.
         Dim info As New ProcessStartInfo("mono", """" & Exe() & """ --serial " & Serial & " --dir """ & folder & """ --parent " &
                                          Process.GetCurrentProcess().Id & " " &
