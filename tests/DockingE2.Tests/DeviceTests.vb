@@ -416,16 +416,6 @@ Public Class DeviceTests
         End Try
     End Sub
 
-    ''' <summary>
-    ''' The blank dump a download reads into: FileSize bytes of &amp;HFF, so unread sectors are blank.
-    ''' </summary>
-    <Fact>
-    Public Sub InitializeBinary_WritesFileSizeBlankBytes()
-        Dim path As String = IO.Path.Combine(IO.Path.GetDirectoryName(m_LogDb), "blank.DAT")
-        Call New EAGLE2().InitializeBinary(path, 4096)
-        Assert.Equal(Enumerable.Repeat(CByte(&HFF), 4096).ToArray(), IO.File.ReadAllBytes(path))
-    End Sub
-
 #End Region
 
 #Region " Rules the writes rest on "

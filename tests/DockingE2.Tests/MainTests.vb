@@ -531,7 +531,8 @@ Public Class MainTests
         g_Cradles = New Cradles
         If g_deviceID < 1000 Then g_deviceID = 1000
         ' The ROM number is numeric, as CalibrationTests gives it: the log inserts write it unquoted.
-        Dim s As New StandInCradle("M" & Guid.NewGuid().ToString("N").Substring(0, 7).ToUpper(), New String() {"--set", "VP=20001"})
+        Dim s As New StandInCradle("M" & Guid.NewGuid().ToString("N").Substring(0, 7).ToUpper(), New String() {"--set", "VP=20001",
+            "--flash", IO.Path.Combine(Application.StartupPath, "TwoIntervalLogs.bin"), "--set", "UA=0001,0000,00,0400,00,0000,00,00,00,00,00,00,00,00"})
         Try
             s.Start()
             Dim f As frmMain = ShowMain()
@@ -567,8 +568,11 @@ Public Class MainTests
             Assert.True(WaitFor(Function() dev.Status = BaseDevice.EnumStatus.Standby, 30))
             Assert.True(logText("Message088"), "download done" & vbNewLine & LogTestEnv.AppLogText())
             Assert.True(IO.File.Exists(dat))
-            ' The stand-in's flash is blank (0xFF): no log is stored.
-            Assert.Equal(0, CountRows("SELECT COUNT(*) FROM Log_Head WHERE SerialNo = ?", dev.SerialNo))
+            Assert.Equal(4194304L, New IO.FileInfo(dat).Length)
+            ' The flash holds two interval logs of EG2-FLASH (TwoIntervalLogs.bin, made by genflash.py),
+            ' past which the write pointer stands, the overwrite flag off: both are stored with trends.
+            Assert.Equal(2, CountRows("SELECT COUNT(*) FROM Log_Head WHERE SerialNo = ? AND Types = 1", "EG2-FLASH".PadRight(20)))
+            Assert.Equal(2, IO.Directory.GetFiles(g_ClsStringHandler.GetMainFileName(g_Setting.DataLocation) & "_Trend/EG2-FLASH", "*.Dat", IO.SearchOption.AllDirectories).Length)
 
             ' Clear logs.
             selectRow()
