@@ -189,22 +189,7 @@ Public Class ConfigTests
         Dim location As String = g_Setting.DataLocation
         Dim frm As New frmConfig
         ' The open dialog is given the system database (no IDS table) and its Open button.
-        m_Guard.OnModal = Function(f As Form) As Boolean
-                              Dim stack As New Stack(Of Control)({f})
-                              Dim combo As ComboBox = Nothing, open As Button = Nothing
-                              While stack.Count > 0
-                                  Dim c As Control = stack.Pop()
-                                  If TypeOf c Is ComboBox AndAlso CType(c, ComboBox).DropDownStyle = ComboBoxStyle.DropDown Then combo = CType(c, ComboBox)
-                                  If TypeOf c Is Button AndAlso c.Text.Replace("&", "") = "Open" Then open = CType(c, Button)
-                                  For Each child As Control In c.Controls
-                                      stack.Push(child)
-                                  Next
-                              End While
-                              If combo Is Nothing OrElse open Is Nothing Then Return OnModal(f)
-                              combo.Text = g_SysDataLocation
-                              open.PerformClick()
-                              Return True
-                          End Function
+        m_Guard.OnModal = Function(f As Form) DeviceTests.AnswerFileDialog(g_SysDataLocation)(f) OrElse OnModal(f)
 
         RunDialog(frm, Sub()
             frm.tabOption.SelectedTab = frm.tpgDatabase

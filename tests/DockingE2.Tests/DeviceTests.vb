@@ -808,7 +808,7 @@ Public Class DeviceTests
     ''' Fills a file dialog (under Mono a Form with an editable file name box and a Save or Open
     ''' button) with path and accepts it, and closes the message box whose text is done.
     ''' </summary>
-    Private Shared Function AnswerFileDialog(ByVal path As String, Optional ByVal done As String = "Export Complete") As Func(Of Form, Boolean)
+    Friend Shared Function AnswerFileDialog(ByVal path As String, Optional ByVal done As String = "Export Complete") As Func(Of Form, Boolean)
         Return Function(f As Form)
                    Dim fi As FieldInfo = f.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)
                    If fi IsNot Nothing Then

@@ -435,24 +435,7 @@ Public Class MainTests
         Dim f As frmMain = ShowMain()
         Dim path As String = IO.Path.Combine(IO.Path.GetTempPath(), "DockingE2.MainTests." & Guid.NewGuid().ToString("N") & ".csv")
         ' The save dialog is answered with a file name and its Save button.
-        m_Guard.OnModal = Function(frm As Form) As Boolean
-                              Dim combo As ComboBox = Nothing
-                              Dim save As Button = Nothing
-                              Dim stack As New Stack(Of Control)
-                              stack.Push(frm)
-                              While stack.Count > 0
-                                  Dim c As Control = stack.Pop()
-                                  If TypeOf c Is ComboBox AndAlso combo Is Nothing AndAlso CType(c, ComboBox).DropDownStyle = ComboBoxStyle.DropDown Then combo = CType(c, ComboBox)
-                                  If TypeOf c Is Button AndAlso c.Text.Replace("&", "") = "Save" Then save = CType(c, Button)
-                                  For Each child As Control In c.Controls
-                                      stack.Push(child)
-                                  Next
-                              End While
-                              If combo Is Nothing OrElse save Is Nothing Then Return False
-                              combo.Text = path
-                              save.PerformClick()
-                              Return True
-                          End Function
+        m_Guard.OnModal = DeviceTests.AnswerFileDialog(path, Nothing)
         CallPrivate(f, "btnSave_Click", f.btnSave, EventArgs.Empty)
         m_Guard.OnModal = Nothing
         Assert.True(IO.File.Exists(path))
