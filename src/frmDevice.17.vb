@@ -136,8 +136,44 @@ Partial Public Class frmDevice
             mResult = dev.CatMeH2DAWrite(CInt(dgvME.Item("Normal", 1).Value), CInt(dgvME.Item("ME", 1).Value), CInt(dgvME.Item("H2", 1).Value))
             If mResult <> 0 Then Return -1
 
-            '---- Sensor alarms (rows 0 to 6 are the channels)
+            '---- Gas names (sensor choice), in the order they are read; before the alarms, which
+            ' must lie within the full scales
+            ' GN takes the names in the detector's order: CAT, CAT other, rows 1 to 6, TC other.
+            Dim mName(8) As String
+            mName(0) = CStr(dgvGasName.Item("Name", 0).Value).PadRight(3)
+            mName(1) = CStr(dgvGasNameOther.Item("Name", 0).Value).PadRight(3)
+            For mLoop As Integer = 2 To 7
+                mName(mLoop) = CStr(dgvGasName.Item("Name", mLoop - 1).Value).PadRight(3)
+            Next
+            mName(8) = CStr(dgvGasNameOther.Item("Name", 1).Value).PadRight(3)
+            mResult = dev.GasNameWrite(mName)
+            If mResult <> 0 Then Return -1
             ReDim mValue(dev.SensorCmdCount - 1)
+            mResult = dev.GasFullScaleWrite(SensorColumnValues("FULL_SCALE", mValue))
+            If mResult <> 0 Then Return -1
+            ' A PID choice sets the resolution of option rows 4 to 6 on the gas name grid.
+            SensorColumnValues("DIGIT", mValue)
+            For mLoop As Integer = 4 To 6
+                mValue(mLoop) = CellValue(dgvGasName.Item("DIGIT", mLoop).Value)
+            Next
+            mResult = dev.GasDigitWrite(mValue)
+            If mResult <> 0 Then Return -1
+            ' As the GASNAME row stores them: the CAT and CAT-other ratios in ppm, the TC-other
+            ' range in tenths of vol% and the CAT factor in hundredths.
+            mResult = dev.GasRatioWrite(New Integer() {CInt(CellValue(dgvGasName.Item(3, 0).Value)), CInt(CellValue(dgvGasNameOther.Item(3, 0).Value)), _
+                                                       CInt(CellValue(dgvGasNameOther.Item(3, 1).Value) * 10), CInt(CellValue(dgvGasNameOther.Item(4, 0).Value) * 100)})
+            If mResult <> 0 Then Return -1
+            ' Long names 0 to 5: CAT, CAT other, option rows 4 to 6, TC other.
+            mList = New String() {dgvGasName.Item("Long Name", 0).Value, dgvGasNameOther.Item("Long Name", 0).Value, dgvGasName.Item("Long Name", 4).Value, _
+                                  dgvGasName.Item("Long Name", 5).Value, dgvGasName.Item("Long Name", 6).Value, dgvGasNameOther.Item("Long Name", 1).Value}
+            For mLoop As Integer = 0 To 5
+                mResult = dev.LongNameWrite(mLoop, mList(mLoop))
+                If mResult <> 0 Then Return -1
+            Next
+            mResult = dev.isCATOtherWrite(IIf(m_CATOther, 1, 0))
+            If mResult <> 0 Then Return -1
+
+            '---- Sensor alarms (rows 0 to 6 are the channels)
             mResult = dev.FirstAlarmWrite(SensorColumnValues("Warning", mValue))
             If mResult <> 0 Then Return -1
             mResult = dev.SecondAlarmWrite(SensorColumnValues("Alarm", mValue))
@@ -213,9 +249,11 @@ Partial Public Class frmDevice
                 If mResult <> 0 Then Return -1
             Next
 
-            '---- PID high and low range tables
+            '---- PID names (one per index, kept alike in both tables), high and low range tables
             For mLoop As Integer = 0 To dgvHighRange.Rows.Count - 1
                 With dgvHighRange.Rows(mLoop)
+                    mResult = dev.PIDNameWrite(mLoop, CStr(.Cells(2).Value), CStr(.Cells(1).Value))
+                    If mResult <> 0 Then Return -1
                     mResult = dev.PIDHighWrite(mLoop, CellValue(.Cells(6).Value), PointOfResolution(.Cells(4).Value), g_ClsOther.StrUnitCode(CStr(.Cells(5).Value)), CellValue(.Cells(3).Value), _
                                                CellValue(.Cells(7).Value), CellValue(.Cells(8).Value), CellValue(.Cells(9).Value), CellValue(.Cells(10).Value), CellValue(.Cells(11).Value), CellValue(.Cells(12).Value))
                 End With

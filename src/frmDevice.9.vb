@@ -415,6 +415,8 @@ Partial Public Class frmDevice
                     Me.dgvHighRange.Item(k, i).Value = aryTmp(j)
                     j = j + 1
                 Next
+                vfgPID_AfterEdit(0, i, 1)
+                vfgPID_AfterEdit(0, i, 2)
 
                 i = i + 1
                 ' Exits after the first line.
@@ -490,6 +492,8 @@ Partial Public Class frmDevice
                     Me.dgvLowRange.Item(k, i).Value = aryTmp(j)
                     j = j + 1
                 Next
+                vfgPID_AfterEdit(1, i, 1)
+                vfgPID_AfterEdit(1, i, 2)
 
                 i = i + 1
                 If (i > 16) Then Exit Do

@@ -138,9 +138,9 @@ Partial Public Class frmDevice03
     End Function
 
     Private Function CheckFactoryValue(ByVal Row As Integer) As Integer
-        ' Row - 1 matches FactoryEnums directly. enumHcPattern (0) has no case here and
+        ' Row matches FactoryEnums directly. enumHcPattern (0) has no case here and
         ' returns -1.
-        Select Case Row - 1  '1行目ヘッダーなので
+        Select Case Row
 
             Case FactoryEnums.enumAlarmPattern
 

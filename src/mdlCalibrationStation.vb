@@ -855,7 +855,7 @@ Public Module mdlCalibrationStation
 
                 Dim strHead As String = ""
                 If InStr(strLine, "/*") > 0 Then
-                    strHead = strLine.Substring(0, InStr(strLine, "/*") - 1)
+                    If CommentOn = False Then strHead = strLine.Substring(0, InStr(strLine, "/*") - 1)
                     strLine = strLine.Substring(InStr(strLine, "/*") + 1)
                     CommentOn = True
                 End If
@@ -863,6 +863,9 @@ Public Module mdlCalibrationStation
                 If CommentOn = True AndAlso InStr(strLine, "*/") > 0 Then
                     strLine = strHead & strLine.Substring(InStr(strLine, "*/") + 1)
                     CommentOn = False
+                ElseIf CommentOn = True Then
+                    ' The comment goes on past this line: only the text before its "/*" is kept.
+                    strLine = strHead
                 End If
 
                 ' "--" ends the line wherever it appears, including inside a quoted SQL string.
@@ -872,7 +875,7 @@ Public Module mdlCalibrationStation
 
                 strLine = strLine.Trim
 
-                If CommentOn = False AndAlso strLine.Length <> 0 Then
+                If strLine.Length <> 0 Then
 
                     ' A line in square brackets is a section header. The previous active section
                     ' is committed and marked before the new one starts.
@@ -985,7 +988,7 @@ Public Module mdlCalibrationStation
                         End Try
 
                     End If ' strLine.Length <> 0 AndAlso strLine.Substring(0, 2) <> "--" Then
-                End If 'CommentOn = False AndAlso strLine.Length <> 0 Then
+                End If 'strLine.Length <> 0 Then
             End While
             ' At end of file the last active section is committed and marked the same way as at a
             ' header.

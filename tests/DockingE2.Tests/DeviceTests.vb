@@ -183,7 +183,9 @@ Public Class DeviceTests
     ''' The EAGLE2 window writes its settings to the detector in a stand-in SDM-E2 cradle (as its
     ''' save timer does, with polling stopped), and a second detector object reads them back; the
     ''' window's device log row holds them too. The conversion and PID tables the detector sent
-    ''' pass the import's checks when exported and imported untouched. The detector's first log
+    ''' pass the import's checks when exported and imported untouched; the names of a PID row
+    ''' imported again with new ones reach the detector, and so does a gas chosen for the CAT row on
+    ''' the gas name grid (sensor choice allowed). The detector's first log
     ''' rows are written by the cradle's own polling, as at docking. Needs
     ''' LD_PRELOAD=$(stubs/start --shim).
     ''' </summary>
@@ -202,6 +204,7 @@ Public Class DeviceTests
         g_Setting.MaxRetry = 2
         g_Setting.TimeOutA = 2
         g_Setting.InquiryInterval = 1
+        g_Setting.CanDeviceSensorChoice = True
         Dim standIn As New StandInCradle("D" & Guid.NewGuid().ToString("N").Substring(0, 7).ToUpper(), New String() {})
         Try
             standIn.Start()
@@ -237,6 +240,13 @@ Public Class DeviceTests
                                  m_OnModal = AnswerFileDialog(IO.Path.Combine(IO.Path.GetDirectoryName(m_LogDb), "Detector" & b.Substring(3, b.Length - 9) & ".csv"))
                                  CallPrivate(Of Object)(f, b & "_Click", Nothing, EventArgs.Empty)
                              Next
+                             ' PID Low row 17 again with new names, which the detector keeps once for both tables.
+                             Dim pidLow As String = IO.Path.Combine(IO.Path.GetDirectoryName(m_LogDb), "DetectorPIDLow.csv")
+                             Dim fields() As String = IO.File.ReadAllText(pidLow).Split(","c)
+                             fields(1) = "V1L" : fields(2) = "VOC LOW TEST"
+                             IO.File.WriteAllText(pidLow, String.Join(",", fields))
+                             m_OnModal = AnswerFileDialog(pidLow)
+                             CallPrivate(Of Object)(f, "btnPIDLowImport_Click", Nothing, EventArgs.Empty)
                              m_OnModal = Nothing
                              red = (From g In New DataGridView() {f.dgvUserdefine, f.dgvHighRange, f.dgvLowRange} From c In g.Rows.Cast(Of DataGridViewRow)().SelectMany(Function(r) r.Cells.Cast(Of DataGridViewCell)())
                                     Where c.Style.BackColor = Drawing.Color.Red OrElse c.Style.ForeColor = Drawing.Color.Red Select g.Name & " " & c.RowIndex & "," & c.ColumnIndex).ToList()
@@ -245,6 +255,13 @@ Public Class DeviceTests
                              Dim alarm As Single = CSng(f.dgvSensor.Item("Alarm", 2).Value)
                              newWarning = CSng(Math.Round(alarm / 2))
                              f.dgvSensor.Item("Warning", 2).Value = CStr(newWarning)
+                             ' The CAT row's gas: the user-defined one, renamed, chosen in the gas name grid's editor.
+                             f.dgvGasNameOther.Item("Name", 0).Value = "ABC"
+                             f.dgvGasNameOther.Item(3, 0).Value = "20000"
+                             f.dgvGasName.CurrentCell = f.dgvGasName.Item(1, 0)
+                             CallPrivate(Of Object)(f, "dgvGasName_CellBeginEdit", f.dgvGasName, New DataGridViewCellCancelEventArgs(1, 0))
+                             f.cmbGasName.SelectedIndex = f.cmbGasName.Items.Count - 1
+                             CallPrivate(Of Object)(f, "cmbGasName_Leave", f.cmbGasName, EventArgs.Empty)
                              f.cmbStationID.SelectedIndex = 1
                              result = CallPrivate(Of Integer)(f, "SettingDeviceAndInsertDeviceLog", e2)
                              CloseUnsaved(f)
@@ -265,6 +282,15 @@ Public Class DeviceTests
             Assert.Equal(0, again.UserIDRead())
             Assert.Equal(0, again.Station_UserRead())
             Assert.Equal(2, again.Station_User.Read.Station)
+            Assert.Equal(0, again.PIDNameRead(16))
+            Assert.Equal("V1L", again.PIDtable.Read(16).Name)
+            Assert.Equal("VOC LOW TEST", again.PIDtable.Read(16).LongName.TrimEnd())
+            Assert.Equal(0, again.GasNameRead())
+            Assert.Equal({"ABC", "CO ", "ABC"}, {again.Name.Read.Data(0), again.Name.Read.Data(4), again.Name.Read.Data(7)})
+            Assert.Equal(0, again.GasRatioRead())
+            Assert.Equal({20000.0F, 20000.0F, 100.0F, 100.0F}, again.Ratio.Read.Data.Take(4))
+            Assert.Equal(0, again.isCATOtherRead())
+            Assert.Equal(1S, again.isCATOther)
 
             ' The window's device log row: a new ID with the written values.
             Assert.NotEqual(firstId, e2.ID)
@@ -272,6 +298,7 @@ Public Class DeviceTests
             Try
                 Assert.Equal(newBacklight, CInt(con.SelectSqlScalar("SELECT BACKLIGHT_TIME FROM SETUP WHERE ID = ?", e2.ID)))
                 Assert.Equal(newWarning, CSng(con.SelectSqlScalar("SELECT WARNING3 FROM PORT WHERE ID = ?", e2.ID)))
+                Assert.Equal("ABC", CStr(con.SelectSqlScalar("SELECT CAT_NAME FROM GASNAME WHERE ID = ?", e2.ID)))
             Finally
                 con.Disconnect()
             End Try
@@ -419,6 +446,25 @@ Public Class DeviceTests
 #End Region
 
 #Region " Rules the writes rest on "
+
+    ''' <summary>
+    ''' The 03 window's write sends CheckFactoryValue(1) to AlarmPatternWrite and (2) to
+    ''' AlarmPattern2ndWrite: each is its own latching box.
+    ''' </summary>
+    <Fact>
+    Public Sub Series03Window_WritesEachAlarmLatchingToItsOwnCommand()
+        Dim sent(1) As Integer
+        RunOnSta(Sub()
+                     Using f As New frmDevice03()
+                         f.chkAlarmLatching.Checked = True
+                         f.chkAlarmLatching2nd.Checked = False
+                         sent(0) = CallPrivate(Of Integer)(f, "CheckFactoryValue", 1)
+                         sent(1) = CallPrivate(Of Integer)(f, "CheckFactoryValue", 2)
+                     End Using
+                 End Sub)
+
+        Assert.Equal(New Integer() {1, 0}, sent)
+    End Sub
 
     ''' <summary>
     ''' A warning above the sensor's full scale is refused before the detector is addressed:

@@ -58,7 +58,8 @@ Public Class StartTests
         LogTestEnv.Exec("CREATE TABLE UPD_TEST (N INTEGER)")
         Dim upd As String = IO.Path.Combine(Application.StartupPath, UPDATE_FILE_NAME)
         IO.File.WriteAllLines(upd, {"[CONF1]", "/* one line */ INSERT INTO UPD_TEST (N) VALUES (1);",
-            "/* two", "INSERT INTO UPD_TEST (N) VALUES (2);", "lines */ INSERT INTO UPD_TEST (N) VALUES (3);"})
+            "INSERT INTO UPD_TEST (N) VALUES (4); /* two", "INSERT INTO UPD_TEST (N) VALUES (2); /* not nested",
+            "lines */ INSERT INTO UPD_TEST (N) VALUES (3);"})
         Try
             ' Two starts: the second finds the section's marker table.
             For i As Integer = 1 To 2
@@ -67,8 +68,8 @@ Public Class StartTests
         Finally
             IO.File.Delete(upd)
         End Try
-        Assert.Equal(2, LogTestEnv.Count("SELECT COUNT(*) FROM UPD_TEST"))
-        Assert.Equal(4, LogTestEnv.Count("SELECT SUM(N) FROM UPD_TEST"))
+        Assert.Equal(3, LogTestEnv.Count("SELECT COUNT(*) FROM UPD_TEST"))
+        Assert.Equal(8, LogTestEnv.Count("SELECT SUM(N) FROM UPD_TEST"))
     End Sub
 
 End Class
