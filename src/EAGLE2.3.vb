@@ -287,9 +287,9 @@ Partial Public Class EAGLE2 : Inherits BaseDevice
     ''' </summary>
     Public Overrides Function LongNameWrite(ByVal typ As Integer, ByVal dat As String) As Integer
         Try
-            ' Sends only when an earlier G1 read got -3, or when m_invalidG1 is set and typ is 5.
+            ' Sends only when no G1 read got -3 and, for typ 5, when its read was valid.
             ' Otherwise it returns 0 without sending.
-            If NAK_G1 = False AndAlso (m_invalidG1 = False Or typ <> 5) Then Return 0
+            If (NAK_G1 = False AndAlso (m_invalidG1 = False Or typ <> 5)) = False Then Return 0
 
             m_CommTimeOut = g_Setting.TimeOutA
 

@@ -257,6 +257,7 @@ Public Class DeviceTests
                              f.dgvSensor.Item("Warning", 2).Value = CStr(newWarning)
                              ' The CAT row's gas: the user-defined one, renamed, chosen in the gas name grid's editor.
                              f.dgvGasNameOther.Item("Name", 0).Value = "ABC"
+                             f.dgvGasNameOther.Item("Long Name", 0).Value = "ABC TEST GAS"
                              f.dgvGasNameOther.Item(3, 0).Value = "20000"
                              f.dgvGasName.CurrentCell = f.dgvGasName.Item(1, 0)
                              CallPrivate(Of Object)(f, "dgvGasName_CellBeginEdit", f.dgvGasName, New DataGridViewCellCancelEventArgs(1, 0))
@@ -291,6 +292,8 @@ Public Class DeviceTests
             Assert.Equal({20000.0F, 20000.0F, 100.0F, 100.0F}, again.Ratio.Read.Data.Take(4))
             Assert.Equal(0, again.isCATOtherRead())
             Assert.Equal(1S, again.isCATOther)
+            Assert.Equal(0, again.LongNameRead(0))
+            Assert.Equal("ABC TEST GAS", again.LongName.Read.Data(0).TrimEnd())
 
             ' The window's device log row: a new ID with the written values.
             Assert.NotEqual(firstId, e2.ID)
@@ -299,6 +302,7 @@ Public Class DeviceTests
                 Assert.Equal(newBacklight, CInt(con.SelectSqlScalar("SELECT BACKLIGHT_TIME FROM SETUP WHERE ID = ?", e2.ID)))
                 Assert.Equal(newWarning, CSng(con.SelectSqlScalar("SELECT WARNING3 FROM PORT WHERE ID = ?", e2.ID)))
                 Assert.Equal("ABC", CStr(con.SelectSqlScalar("SELECT CAT_NAME FROM GASNAME WHERE ID = ?", e2.ID)))
+                Assert.Equal("ABC TEST GAS", CStr(con.SelectSqlScalar("SELECT CAT_LNAME FROM GASNAME WHERE ID = ?", e2.ID)).TrimEnd())
             Finally
                 con.Disconnect()
             End Try
