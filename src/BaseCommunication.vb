@@ -349,8 +349,8 @@ Public MustInherit Class BaseCommunication
                 ' last character received so far is tested, so a terminator followed by more bytes
                 ' in the same read does not end the wait.
                 While Now < endTime
-                    ' The test comes before the sleep and read, so a reply completed by the final
-                    ' read before endTime is counted as a timeout.
+                    ' The test comes before the sleep and read, so it is made once more after the
+                    ' loop for a reply completed by the final read before endTime.
                     If Right(retStr, 1) = ETB Or Right(retStr, 1) = EOT Or Right(retStr, 1) = CR Then
                         retF = False
                         Exit While
@@ -361,6 +361,9 @@ Public MustInherit Class BaseCommunication
                         retStr += m_Serial.ReadExisting()
                     End If
                 End While
+                If Right(retStr, 1) = ETB Or Right(retStr, 1) = EOT Or Right(retStr, 1) = CR Then
+                    retF = False
+                End If
 
                 'Logger
                 If g_AppLog.Mode = General.AppLog.EnumLogMode.DEBUG Then
