@@ -1316,8 +1316,9 @@ Public MustInherit Class BaseDevice
     ''' signal.
     ''' </summary>
     Public Sub InitializeBinary(ByVal FilePath As String, ByVal FileSize As Integer)
+        Dim fs As FileStream = Nothing
         Try
-            Dim fs As FileStream = New FileStream(FilePath, FileMode.Create)
+            fs = New FileStream(FilePath, FileMode.Create)
             Dim w As BinaryWriter = New BinaryWriter(fs, System.Text.Encoding.ASCII)
 
             Dim s As String = "".PadLeft(FileSize, Chr(255))
@@ -1327,6 +1328,8 @@ Public MustInherit Class BaseDevice
             w.Close()
         Catch ex As Exception
             g_AppLog.WriteLine(General.AppLog.EnumLogMode.RELEASE, ex.StackTrace)
+        Finally
+            If fs IsNot Nothing Then fs.Close()
         End Try
     End Sub
 
@@ -1380,11 +1383,11 @@ Public MustInherit Class BaseDevice
                 FileOpen(fno, fpath, OpenMode.Binary, OpenAccess.Read)
                 ' Steps one sector at a time from the first sector. It stops at the first sector
                 ' whose four leading bytes all equal BLANK, so eSec ends on that blank sector, not
-                ' on the last written one.
+                ' on the last written one. With no blank sector it stops at AlarmHeadSectorEp.
                 Do
                     eSec += AlarmHeadSectorSz
                     eEd = getFlashDump(fno, eSec, ln)
-                Loop Until eEd(0) = BLANK And eEd(1) = BLANK And eEd(2) = BLANK And eEd(3) = BLANK
+                Loop Until (eEd(0) = BLANK And eEd(1) = BLANK And eEd(2) = BLANK And eEd(3) = BLANK) Or eSec >= AlarmHeadSectorEp
                 FileClose(fno)
 
                 rec_type = 1
@@ -1518,11 +1521,11 @@ Public MustInherit Class BaseDevice
             End If
         Else
             ' Only the last sector is blank, so the search runs from the first sector through the
-            ' end of the highest written sector. A miss sets sp to 0, not to IntervalSectorSp.
+            ' end of the highest written sector. A miss sets sp to IntervalSectorSp.
             sp = search_EEEE(fno, _
                             IntervalSectorSp, _
                             next_blank + IntervalSectorSz - 1)
-            If sp = -1 Then sp = 0
+            If sp = -1 Then sp = IntervalSectorSp
             eSec = adr - IntervalSectorSz
             rec_type = 1
         End If
