@@ -467,12 +467,12 @@ Partial Public Class CX2
 #End Region
 #Region "プロパティ"
     Private Function ch2port(ByVal ch As Short) As Short
-        Dim port As Short
+        Dim port As Short = -1
         Dim tmpch As Short = -1
 
         ' An in-range channel returns itself, or -1 when its name is "---". When ch is at or above
-        ' m_SensorCmdCount, port keeps its default of 0. For example, with 4 sensors, ch 5 gives
-        ' 0.
+        ' m_SensorCmdCount, port keeps its initial -1. For example, with 4 sensors, ch 5 gives
+        ' -1.
         If ch <= m_SensorCmdCount - 1 Then
             If m_name.Read.Data(CInt(ch)) <> "---" Then tmpch = ch
 
