@@ -220,12 +220,12 @@ Partial Public Class CX2
             For i = 1 To SensorCmdCount
                 ' Fields are 10 characters apart, starting at index 10. The conversion uses
                 ' m_Point.Read.Point, which AllGasDataRead fills, so that read should come first.
-                daValue = "&H" & Receive.Substring(9 + 1 + (i - 1) * (4 + 1 + 1 + 3 + 1), 4)
+                daValue = Receive.Substring(9 + 1 + (i - 1) * (4 + 1 + 1 + 3 + 1), 4)
 
-                If daValue = "*****" Then
+                If daValue = "****" Then
                     m_AutoCALDensity.Read.SensorValue(i - 1) = -1
                 Else
-                    m_AutoCALDensity.Read.SensorValue(i - 1) = g_ClsOther.CheckToGasValuePoint(daValue, m_Point.Read.Point(i - 1))
+                    m_AutoCALDensity.Read.SensorValue(i - 1) = g_ClsOther.CheckToGasValuePoint("&H" & daValue, m_Point.Read.Point(i - 1))
                 End If
             Next
             Return 0
@@ -278,15 +278,17 @@ re:
 
             ' The readback is parsed from the echo, so m_AutoCALDensity.Read holds what the device
             ' returned.
+            ' Each field is 4 hex digits or "*****", so the echo is split at its commas.
             Dim i As Integer
             Dim daValue As String
+            Dim fields() As String = Receive.Substring(9 + 1, Data.Length).Split(","c)
             For i = 1 To SensorCmdCount
-                daValue = "&H" & Receive.Substring(9 + 1 + (i - 1) * (4 + 1), 4).Trim()
+                daValue = fields(i - 1).Trim()
 
                 If daValue = "*****" Then
                     m_AutoCALDensity.Read.SensorValue(i - 1) = -1
                 Else
-                    m_AutoCALDensity.Read.SensorValue(i - 1) = g_ClsOther.CheckToGasValuePoint(daValue, m_Point.Read.Point(i - 1))
+                    m_AutoCALDensity.Read.SensorValue(i - 1) = g_ClsOther.CheckToGasValuePoint("&H" & daValue, m_Point.Read.Point(i - 1))
                 End If
             Next
             Return 0
