@@ -348,9 +348,9 @@ g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbNewLine & ex.Stack
                     Downloaded = False
                     strMsg = g_ClsAppMessage.GetMessage("Message568")
                     g_MainForm.WriteLogList(1, strMsg)
-                    ' The Finally still runs after this Return, but the status, LED and auto
-                    ' power-off steps below are skipped on failure.
-                    Return -9
+                    ' The -9 is kept while the Finally and the status, LED and auto power-off
+                    ' steps below still run after a database failure.
+                    DownloadLogs = -9
 
                 End Try
             End SyncLock
@@ -360,8 +360,8 @@ g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbNewLine & ex.Stack
 
         End Try
 
-        ' This block runs only after a successful download. When it ends, the function reaches End
-        ' Function and returns the default 0.
+        ' This block runs after the download, also after a database failure. When it ends, the
+        ' function returns -9 after a database failure and the default 0 otherwise.
         Try
             Me.Status = EnumStatus.Standby
             g_MainForm.RefreshDeviceList()
@@ -457,7 +457,7 @@ g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbNewLine & ex.Stack
     End Sub
     Private Sub ClearEventBuffer()
         mDataCount = 0
-        For i As Integer = 0 To UBound(GasDatas) - 1
+        For i As Integer = 0 To UBound(GasDatas)
             GasDatas(i).SeqNo = 0
             GasDatas(i).Events = 0
             GasDatas(i).GasNo = 0
@@ -466,7 +466,7 @@ g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbNewLine & ex.Stack
     End Sub
     Private Sub ClearHistBuffer()
         mCount = 0
-        For i As Integer = 0 To UBound(GasDataHist, 2) - 1
+        For i As Integer = 0 To UBound(GasDataHist, 2)
             For j As Integer = 0 To 1
                 ' -101 marks a value as not present and -1 marks an unused sequence. Rows 0 and 1
                 ' are the two gas channels.
@@ -637,9 +637,9 @@ g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbNewLine & ex.Stack
         If chIdx = -1 Then Exit Sub
 
         ' The bump result goes into record 0, the single record that setHistBuffer prepares.
-        GasDataHist(chIdx, 0).After = after_result
-        GasDataHist(chIdx, 0).Before = defore_concentration
-        GasDataHist(chIdx, 0).BumpJudge = CInt(judge)
+        GasDataHist(gasNo, 0).After = after_result
+        GasDataHist(gasNo, 0).Before = defore_concentration
+        GasDataHist(gasNo, 0).BumpJudge = CInt(judge)
 
     End Sub
     Friend Overrides Sub setHistBuffer(ByVal dates As Date)
