@@ -64,8 +64,8 @@ Partial Public Class CX2
     ''' <summary>
     ''' Reads every setting the device exposes, sets the device clock, rewrites the device's rows in
     ''' the station database and downloads logs when Prepare_read marked them as due. It returns -9
-    ''' on a database failure or a thread abort and -10 on any other exception. Every other path,
-    ''' including the early exits, assigns nothing and so returns 0.
+    ''' on a database failure or a thread abort and -10 on any other exception or when the cradle
+    ''' reports no communication port. Every other path assigns nothing and so returns 0.
     ''' </summary>
     Friend Overrides Function getAllParameter() As Integer
         Dim bolThereWasError As Boolean = False
@@ -96,7 +96,8 @@ Partial Public Class CX2
                                 strMsg = g_ClsStringHandler.FormatMessage(strMsg, Cradle.Address)
                                 g_AppLog.WriteLine(String.Format("{0} - getAllParameter(1) - NO COMMUNICATION PORT {1}",
                                                                  Date.Now, Cradle.Address))
-                                Exit Function
+                                Cradle.CradleStatus = BaseCradle.EnumStatus.STS_FAILURE
+                                Return -10
                             End If
                         End If
                     End If
@@ -116,7 +117,8 @@ Partial Public Class CX2
                                 strMsg = g_ClsStringHandler.FormatMessage(strMsg, Cradle.Address)
                                 g_AppLog.WriteLine(String.Format("{0} - getAllParameter(2) - NO COMMUNICATION PORT {1}",
                                                                  Date.Now, Cradle.Address))
-                                Exit Function
+                                Cradle.CradleStatus = BaseCradle.EnumStatus.STS_FAILURE
+                                Return -10
                             End If
                         End If
                     End If
@@ -135,7 +137,8 @@ Partial Public Class CX2
                                 strMsg = g_ClsStringHandler.FormatMessage(strMsg, Cradle.Address)
                                 g_AppLog.WriteLine(String.Format("{0} - getAllParameter(3) - NO COMMUNICATION PORT {1}",
                                                                  Date.Now, Cradle.Address))
-                                Exit Function
+                                Cradle.CradleStatus = BaseCradle.EnumStatus.STS_FAILURE
+                                Return -10
                             End If
                         End If
                     End If
@@ -156,7 +159,8 @@ Partial Public Class CX2
                                 strMsg = g_ClsStringHandler.FormatMessage(strMsg, Cradle.Address)
                                 g_AppLog.WriteLine(String.Format("{0} - getAllParameter(4) - NO COMMUNICATION PORT {1}",
                                                                  Date.Now, Cradle.Address))
-                                Exit Function
+                                Cradle.CradleStatus = BaseCradle.EnumStatus.STS_FAILURE
+                                Return -10
                             End If
                         End If
                     End If
@@ -186,7 +190,8 @@ Partial Public Class CX2
                                 strMsg = g_ClsStringHandler.FormatMessage(strMsg, Cradle.Address)
                                 g_AppLog.WriteLine(String.Format("{0} - getAllParameter(5) - NO COMMUNICATION PORT {1}",
                                                                  Date.Now, Cradle.Address))
-                                Exit Function
+                                Cradle.CradleStatus = BaseCradle.EnumStatus.STS_FAILURE
+                                Return -10
                             End If
                         End If
                     End If
@@ -206,14 +211,17 @@ Partial Public Class CX2
                                 strMsg = g_ClsStringHandler.FormatMessage(strMsg, Cradle.Address)
                                 g_AppLog.WriteLine(String.Format("{0} - getAllParameter(6) - NO COMMUNICATION PORT {1}",
                                                                  Date.Now, Cradle.Address))
-                                Exit Function
+                                Cradle.CradleStatus = BaseCradle.EnumStatus.STS_FAILURE
+                                Return -10
                             End If
                         End If
                     End If
                 End If
+            Else
+                ' Channel 0 of the AD reading is kept as the base flow, only when ADValueRead
+                ' succeeded.
+                BaseFlow = ADValue.Read.Ch(0)
             End If
-            ' Channel 0 of the AD reading is the one kept as the base flow.
-            BaseFlow = ADValue.Read.Ch(0)
 
             intTmp = AlarmPatternRead()
             If intTmp <> 0 Then
@@ -228,7 +236,8 @@ Partial Public Class CX2
                                 strMsg = g_ClsStringHandler.FormatMessage(strMsg, Cradle.Address)
                                 g_AppLog.WriteLine(String.Format("{0} - getAllParameter(7) - NO COMMUNICATION PORT {1}",
                                                                  Date.Now, Cradle.Address))
-                                Exit Function
+                                Cradle.CradleStatus = BaseCradle.EnumStatus.STS_FAILURE
+                                Return -10
                             End If
                         End If
                     End If
@@ -248,7 +257,8 @@ Partial Public Class CX2
                                 strMsg = g_ClsStringHandler.FormatMessage(strMsg, Cradle.Address)
                                 g_AppLog.WriteLine(String.Format("{0} - getAllParameter(8) - NO COMMUNICATION PORT {1}",
                                                                  Date.Now, Cradle.Address))
-                                Exit Function
+                                Cradle.CradleStatus = BaseCradle.EnumStatus.STS_FAILURE
+                                Return -10
                             End If
                         End If
                     End If
@@ -268,7 +278,8 @@ Partial Public Class CX2
                                 strMsg = g_ClsStringHandler.FormatMessage(strMsg, Cradle.Address)
                                 g_AppLog.WriteLine(String.Format("{0} - getAllParameter(9) - NO COMMUNICATION PORT {1}",
                                                                  Date.Now, Cradle.Address))
-                                Exit Function
+                                Cradle.CradleStatus = BaseCradle.EnumStatus.STS_FAILURE
+                                Return -10
                             End If
                         End If
                     End If
@@ -288,7 +299,8 @@ Partial Public Class CX2
                                 strMsg = g_ClsStringHandler.FormatMessage(strMsg, Cradle.Address)
                                 g_AppLog.WriteLine(String.Format("{0} - getAllParameter(10) - NO COMMUNICATION PORT {1}",
                                                                  Date.Now, Cradle.Address))
-                                Exit Function
+                                Cradle.CradleStatus = BaseCradle.EnumStatus.STS_FAILURE
+                                Return -10
                             End If
                         End If
                     End If
@@ -308,7 +320,8 @@ Partial Public Class CX2
                                 strMsg = g_ClsStringHandler.FormatMessage(strMsg, Cradle.Address)
                                 g_AppLog.WriteLine(String.Format("{0} - getAllParameter(11) - NO COMMUNICATION PORT {1}",
                                                                  Date.Now, Cradle.Address))
-                                Exit Function
+                                Cradle.CradleStatus = BaseCradle.EnumStatus.STS_FAILURE
+                                Return -10
                             End If
                         End If
                     End If
@@ -328,7 +341,8 @@ Partial Public Class CX2
                                 strMsg = g_ClsStringHandler.FormatMessage(strMsg, Cradle.Address)
                                 g_AppLog.WriteLine(String.Format("{0} - getAllParameter(12) - NO COMMUNICATION PORT {1}",
                                                                  Date.Now, Cradle.Address))
-                                Exit Function
+                                Cradle.CradleStatus = BaseCradle.EnumStatus.STS_FAILURE
+                                Return -10
                             End If
                         End If
                     End If
@@ -348,7 +362,8 @@ Partial Public Class CX2
                                 strMsg = g_ClsStringHandler.FormatMessage(strMsg, Cradle.Address)
                                 g_AppLog.WriteLine(String.Format("{0} - getAllParameter(13) - NO COMMUNICATION PORT {1}",
                                                                  Date.Now, Cradle.Address))
-                                Exit Function
+                                Cradle.CradleStatus = BaseCradle.EnumStatus.STS_FAILURE
+                                Return -10
                             End If
                         End If
                     End If
@@ -368,7 +383,8 @@ Partial Public Class CX2
                                 strMsg = g_ClsStringHandler.FormatMessage(strMsg, Cradle.Address)
                                 g_AppLog.WriteLine(String.Format("{0} - getAllParameter(14) - NO COMMUNICATION PORT {1}",
                                                                  Date.Now, Cradle.Address))
-                                Exit Function
+                                Cradle.CradleStatus = BaseCradle.EnumStatus.STS_FAILURE
+                                Return -10
                             End If
                         End If
                     End If
@@ -390,7 +406,8 @@ Partial Public Class CX2
                                 strMsg = g_ClsStringHandler.FormatMessage(strMsg, Cradle.Address)
                                 g_AppLog.WriteLine(String.Format("{0} - getAllParameter(15) - NO COMMUNICATION PORT {1}",
                                                                  Date.Now, Cradle.Address))
-                                Exit Function
+                                Cradle.CradleStatus = BaseCradle.EnumStatus.STS_FAILURE
+                                Return -10
                             End If
                         End If
                     End If
@@ -414,7 +431,8 @@ Partial Public Class CX2
                                 strMsg = g_ClsStringHandler.FormatMessage(strMsg, Cradle.Address)
                                 g_AppLog.WriteLine(String.Format("{0} - getAllParameter(16) - NO COMMUNICATION PORT {1}",
                                                                  Date.Now, Cradle.Address))
-                                Exit Function
+                                Cradle.CradleStatus = BaseCradle.EnumStatus.STS_FAILURE
+                                Return -10
                             End If
                         End If
                     End If
@@ -434,7 +452,8 @@ Partial Public Class CX2
                                 strMsg = g_ClsStringHandler.FormatMessage(strMsg, Cradle.Address)
                                 g_AppLog.WriteLine(String.Format("{0} - getAllParameter(17) - NO COMMUNICATION PORT {1}",
                                                                  Date.Now, Cradle.Address))
-                                Exit Function
+                                Cradle.CradleStatus = BaseCradle.EnumStatus.STS_FAILURE
+                                Return -10
                             End If
                         End If
                     End If
@@ -454,7 +473,8 @@ Partial Public Class CX2
                                 strMsg = g_ClsStringHandler.FormatMessage(strMsg, Cradle.Address)
                                 g_AppLog.WriteLine(String.Format("{0} - getAllParameter(18) - NO COMMUNICATION PORT {1}",
                                                                  Date.Now, Cradle.Address))
-                                Exit Function
+                                Cradle.CradleStatus = BaseCradle.EnumStatus.STS_FAILURE
+                                Return -10
                             End If
                         End If
                     End If
@@ -474,7 +494,8 @@ Partial Public Class CX2
                                 strMsg = g_ClsStringHandler.FormatMessage(strMsg, Cradle.Address)
                                 g_AppLog.WriteLine(String.Format("{0} - getAllParameter(19) - NO COMMUNICATION PORT {1}",
                                                                  Date.Now, Cradle.Address))
-                                Exit Function
+                                Cradle.CradleStatus = BaseCradle.EnumStatus.STS_FAILURE
+                                Return -10
                             End If
                         End If
                     End If
@@ -494,7 +515,8 @@ Partial Public Class CX2
                                 strMsg = g_ClsStringHandler.FormatMessage(strMsg, Cradle.Address)
                                 g_AppLog.WriteLine(String.Format("{0} - getAllParameter(20) - NO COMMUNICATION PORT {1}",
                                                                  Date.Now, Cradle.Address))
-                                Exit Function
+                                Cradle.CradleStatus = BaseCradle.EnumStatus.STS_FAILURE
+                                Return -10
                             End If
                         End If
                     End If
@@ -514,7 +536,8 @@ Partial Public Class CX2
                                 strMsg = g_ClsStringHandler.FormatMessage(strMsg, Cradle.Address)
                                 g_AppLog.WriteLine(String.Format("{0} - getAllParameter(21) - NO COMMUNICATION PORT {1}",
                                                                  Date.Now, Cradle.Address))
-                                Exit Function
+                                Cradle.CradleStatus = BaseCradle.EnumStatus.STS_FAILURE
+                                Return -10
                             End If
                         End If
                     End If
@@ -534,7 +557,8 @@ Partial Public Class CX2
                                 strMsg = g_ClsStringHandler.FormatMessage(strMsg, Cradle.Address)
                                 g_AppLog.WriteLine(String.Format("{0} - getAllParameter(22) - NO COMMUNICATION PORT {1}",
                                                                  Date.Now, Cradle.Address))
-                                Exit Function
+                                Cradle.CradleStatus = BaseCradle.EnumStatus.STS_FAILURE
+                                Return -10
                             End If
                         End If
                     End If
@@ -554,7 +578,8 @@ Partial Public Class CX2
                                 strMsg = g_ClsStringHandler.FormatMessage(strMsg, Cradle.Address)
                                 g_AppLog.WriteLine(String.Format("{0} - getAllParameter(23) - NO COMMUNICATION PORT {1}",
                                                                  Date.Now, Cradle.Address))
-                                Exit Function
+                                Cradle.CradleStatus = BaseCradle.EnumStatus.STS_FAILURE
+                                Return -10
                             End If
                         End If
                     End If
@@ -576,7 +601,8 @@ Partial Public Class CX2
                                 strMsg = g_ClsStringHandler.FormatMessage(strMsg, Cradle.Address)
                                 g_AppLog.WriteLine(String.Format("{0} - getAllParameter(24) - NO COMMUNICATION PORT {1}",
                                                                  Date.Now, Cradle.Address))
-                                Exit Function
+                                Cradle.CradleStatus = BaseCradle.EnumStatus.STS_FAILURE
+                                Return -10
                             End If
                         End If
                     End If
@@ -602,7 +628,8 @@ Partial Public Class CX2
                                 strMsg = g_ClsStringHandler.FormatMessage(strMsg, Cradle.Address)
                                 g_AppLog.WriteLine(String.Format("{0} - getAllParameter(25) - NO COMMUNICATION PORT {1}",
                                                                  Date.Now, Cradle.Address))
-                                Exit Function
+                                Cradle.CradleStatus = BaseCradle.EnumStatus.STS_FAILURE
+                                Return -10
                             End If
                         End If
                     End If
@@ -671,11 +698,11 @@ Partial Public Class CX2
                 datetimeTmp = Now
                 g_AppLog.WriteLine(AppLog.EnumLogMode.DEBUG, "S " & Now)
                 intTmp = DownloadLogs()
-                ' Only the minute and second parts are logged. A download of 1 h 2 min 5 s appears
-                ' as "02:05".
+                ' Whole minutes, hours included, and seconds are logged. A download of 1 h 2 min 5 s
+                ' appears as "62:05".
                 dtTmp = Now.Subtract(datetimeTmp)
                 g_AppLog.WriteLine(AppLog.EnumLogMode.DEBUG, "E " & Now)
-                g_AppLog.WriteLine(AppLog.EnumLogMode.TRACE, "Download DM->PC (" & Trim(SerialNo) & ") " & Format(dtTmp.Minutes, "00") &
+                g_AppLog.WriteLine(AppLog.EnumLogMode.TRACE, "Download DM->PC (" & Trim(SerialNo) & ") " & Format(Int(dtTmp.TotalMinutes), "00") &
                                    ":" & Format(dtTmp.Seconds, "00"))
 
             End If
@@ -695,7 +722,7 @@ Partial Public Class CX2
     ''' <summary>
     ''' Prepares a newly docked device. It marks it as downloading, sets the cradle LEDs, reads its
     ''' IDs, decides whether logs are due and creates the initial device log row. Read failures here
-    ''' only format a message and do not stop the sequence.
+    ''' only log a message and do not stop the sequence.
     ''' </summary>
     Friend Overrides Sub Prepare_read()
         Dim intTmp As Integer
@@ -712,23 +739,28 @@ Partial Public Class CX2
         intTmp = Cradle.CradleLEDWrite(BaseCradle.EnumLED.BLINK_ORANGE, BaseCradle.EnumLEDPosition.CAL)
         If intTmp <> 0 Then
             strMsg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), Cradle.Address)
+            g_MainForm.WriteLogList(EnumLogType.ERR, strMsg)
         End If
         intTmp = Cradle.CradleLEDWrite(BaseCradle.EnumLED.BLINK_ORANGE, BaseCradle.EnumLEDPosition.BUMP)
         If intTmp <> 0 Then
             strMsg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), Cradle.Address)
+            g_MainForm.WriteLogList(EnumLogType.ERR, strMsg)
         End If
 
         intTmp = StationIDRead()
         If intTmp <> 0 Then
             strMsg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), Cradle.Address)
+            g_MainForm.WriteLogList(EnumLogType.ERR, strMsg)
         End If
         intTmp = UserIDRead()
         If intTmp <> 0 Then
             strMsg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), Cradle.Address)
+            g_MainForm.WriteLogList(EnumLogType.ERR, strMsg)
         End If
         intTmp = ManufactureNumberRead()
         If intTmp <> 0 Then
             strMsg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), Cradle.Address)
+            g_MainForm.WriteLogList(EnumLogType.ERR, strMsg)
         Else
             ' Start time kept in datetimeTmp. It is set only when the manufacture number read
             ' succeeds.
@@ -761,6 +793,7 @@ Partial Public Class CX2
         intTmp = FlowValueThresholdRead()
         If intTmp <> 0 Then
             strMsg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), Cradle.Address)
+            g_MainForm.WriteLogList(EnumLogType.ERR, strMsg)
         End If
 
         ' The cradle status and error count are reset whatever the reads above returned. A failure
