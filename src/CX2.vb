@@ -293,7 +293,7 @@ executeRetry:
 
 
         If retry > 1 Then
-            mdlCalibrationStation.g_MainForm.WriteLogList(2, "#" & chnl & " [ " & cmd & " " & subcmd & " (" & retry & ") ]")
+            mdlCalibrationStation.g_MainForm.WriteLogList(2, "#" & Cradle.CommPort & " [ " & cmd & " " & subcmd & " (" & retry & ") ]")
         End If
 
         mdlCalibrationStation.g_MainForm.SetPortSignal = True
@@ -367,7 +367,7 @@ executeRetry:
                     ' Each sensor field is 4 characters followed by a comma, so sensor 1 is read
                     ' from positions 10 to 13 and sensor 2 from 15 to 18.
                     sensorStr = retstr.Substring(10 + (i - 1) * 5, 4).Trim
-                    If sensorStr <> "*****" Then
+                    If sensorStr <> "****" Then
                         ' Parsed as a signed 16-bit hex value, so "FFFF" gives -1.
                         sensorValue = Int16.Parse(sensorStr, Globalization.NumberStyles.HexNumber)
                         ' Scaled by the sensor's decimal-point count: hex 00FA is 250, and with 1
