@@ -59,11 +59,9 @@ Public Class Cradle03
                 ' subcommand and its comma.
                 If retStr.Length < 10 Then
                     ret = -4
-                End If
-                If Not retStr.Substring(0, 1) = Chr(2) Then
+                ElseIf Not retStr.Substring(0, 1) = Chr(2) Then
                     ret = -4
-                End If
-                If Not retStr.Substring(0, 8) = cmdStr.Substring(0, 8) Then
+                ElseIf Not retStr.Substring(0, 8) = cmdStr.Substring(0, 8) Then
                     ret = -4
                 End If
             End If
@@ -296,7 +294,7 @@ Public Class Cradle03
                 If cnt > g_Setting.MaxRetry Then Return -5
                 cnt += 1
             Loop
-            m_CradleLED.Read = retstr.Substring(10, 1)
+            m_CradleLED.Read = retstr.Substring(10, data.Length).Split(","c)(1)
             Return 0
         Catch ex As Exception
             Return -9
@@ -549,9 +547,10 @@ Public Class Cradle03
                                     strTmp = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), SerialNumber.Read, "", "")
                                     g_MainForm.WriteLogList(1, strTmp)
                                 End If
-                                ' Exceptions in this branch are dropped without logging.
+                                ' Exceptions in this branch are written to the application log.
                                 Device.DownloadLogs()
                             Catch ex As Exception
+                                g_AppLog.WriteLine(DockingE2.General.AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
                             Finally
                                 m_Polling = True
                             End Try
@@ -609,7 +608,8 @@ Public Class Cradle03
                                     Device.Status = BaseDevice.EnumStatus.Standby
                                 End If
                                 ' This loop has no time limit. It checks once a second and ends
-                                ' only when Device.Status is no longer ClearLogs.
+                                ' only when Device.Status is no longer ClearLogs. A detector taken
+                                ' out (RC reads NOTUSED) ends it as a failed clear.
                                 Do
                                     If Device.CheckComplete("XC") Then
                                         strTmp = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message096"), Trim(Device.SerialNo), "", "")
@@ -628,12 +628,24 @@ Public Class Cradle03
                                             g_MainForm.WriteLogList(1, strTmp)
                                         End If
                                     End If
+                                    If Device.Status = BaseDevice.EnumStatus.ClearLogs AndAlso DeviceConnectionConfirmRead() = 0 AndAlso DeviceConnectionConfirm.Read = "NOTUSED" Then
+                                        strTmp = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message578"), Trim(Device.SerialNo), "", "")
+                                        g_MainForm.WriteLogList(1, strTmp)
+                                        Device.Status = BaseDevice.EnumStatus.Standby
+                                        g_MainForm.RefreshDeviceListStatus()
+                                    End If
                                     If Not Device.Status = BaseDevice.EnumStatus.ClearLogs Then
                                         Exit Do
                                     End If
                                     Threading.Thread.Sleep(1000)
                                 Loop
                             Catch ex As Exception
+                                g_AppLog.WriteLine(DockingE2.General.AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
+                                If Not Device Is Nothing Then
+                                    strTmp = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message578"), Trim(Device.SerialNo), "", "")
+                                    g_MainForm.WriteLogList(1, strTmp)
+                                    Device.Status = BaseDevice.EnumStatus.Standby
+                                End If
                             Finally
                                 m_Polling = True
                             End Try
@@ -758,7 +770,7 @@ Public Class Cradle03
                         dev3 = Nothing
                         If m_Polling And currentdev.Status = BaseDevice.EnumStatus.Download Then
                             Dim durationTmp = Now.Subtract(currentdev.datetimeTmp)
-                            g_AppLog.WriteLine(DockingE2.General.AppLog.EnumLogMode.DEBUG, "Download GX->DM (" & currentdev.SerialNo & ") " & Format(durationTmp.Minutes, "00") & ":" & Format(durationTmp.Seconds, "00"))
+                            g_AppLog.WriteLine(DockingE2.General.AppLog.EnumLogMode.DEBUG, "Download GX->DM (" & currentdev.SerialNo & ") " & Format(Int(durationTmp.TotalMinutes), "00") & ":" & Format(durationTmp.Seconds, "00"))
                             ' This must succeed before the parameter read, and a failure aborts
                             ' the pass.
                             ret = currentdev.BalvePompWrite(0)
@@ -788,10 +800,16 @@ Public Class Cradle03
                                         g_MainForm.WriteLogList(1, strTmp)
                                     Else
                                         ' This loop has no time limit. It waits, checking once a
-                                        ' second, until CheckComplete("XC") is true.
+                                        ' second, until CheckComplete("XC") is true or RC reads
+                                        ' NOTUSED because the detector was taken out.
                                         Do
                                             If currentdev.CheckComplete("XC") Then
                                                 strTmp = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message096"), currentdev.SerialNo, "", "")
+                                                g_MainForm.WriteLogList(1, strTmp)
+                                                Exit Do
+                                            End If
+                                            If DeviceConnectionConfirmRead() = 0 AndAlso DeviceConnectionConfirm.Read = "NOTUSED" Then
+                                                strTmp = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message578"), currentdev.SerialNo, "", "")
                                                 g_MainForm.WriteLogList(1, strTmp)
                                                 Exit Do
                                             End If
@@ -804,8 +822,8 @@ Public Class Cradle03
                                 AutoCheck(currentdev)
                             End If
                             ret = ChargeStateRead()
-                            ' A charge state of 2 moves the device to Charge.
-                            If ChargeState.State = 2 Then
+                            ' A charge state of 2 read just now moves the device to Charge.
+                            If ret = 0 AndAlso ChargeState.State = 2 Then
                                 currentdev.Status = BaseDevice.EnumStatus.Charge
                                 currentdev.intTmp = 0
                             End If
@@ -918,11 +936,12 @@ Public Class Cradle03
             Dim deviceLoc2 As Integer
 
             Try
-                Dim searcher As New System.Management.ManagementObjectSearcher("root\CIMV2", _
+                Using searcher As New System.Management.ManagementObjectSearcher("root\CIMV2", _
                     "SELECT * FROM Win32_USBControllerDevice")
                 ' Enumerate devices.
                 Dim ob As Management.ManagementObject
-                For Each ob In searcher.Get
+                Using results As Management.ManagementObjectCollection = searcher.Get
+                For Each ob In results
                     deviceName = CStr(ob("Dependent")).ToUpper
 
                     deviceLoc2 = InStr(deviceName, "\dummy03\")
@@ -954,6 +973,8 @@ Public Class Cradle03
                     End If
 
                 Next
+                End Using
+                End Using
             Catch UnauthorizedAccess As UnauthorizedAccessException
                 g_AppLog.WriteLine(DockingE2.General.AppLog.EnumLogMode.RELEASE, "Catch UnauthorizedAccessException")
 

@@ -6,6 +6,7 @@ Namespace Global.System.Management
     ''' A WMI object with its properties by name.
     ''' </summary>
     Public Class ManagementObject
+        Implements IDisposable
 
         Private ReadOnly m_Dependent As String
 
@@ -25,6 +26,12 @@ Namespace Global.System.Management
                 Throw New ManagementException("Not found")
             End Get
         End Property
+
+        ''' <summary>
+        ''' Nothing is held open, so there is nothing to release.
+        ''' </summary>
+        Public Sub Dispose() Implements IDisposable.Dispose
+        End Sub
 
     End Class
 

@@ -6,7 +6,7 @@ Namespace Global.System.Management
     ''' The objects a query found.
     ''' </summary>
     Public Class ManagementObjectCollection
-        Implements IEnumerable
+        Implements IEnumerable, IDisposable
 
         Private ReadOnly m_Items As New List(Of ManagementObject)
 
@@ -17,6 +17,12 @@ Namespace Global.System.Management
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
             Return m_Items.GetEnumerator()
         End Function
+
+        ''' <summary>
+        ''' Nothing is held open, so there is nothing to release.
+        ''' </summary>
+        Public Sub Dispose() Implements IDisposable.Dispose
+        End Sub
 
     End Class
 

@@ -12,6 +12,7 @@ Namespace Global.System.Management
     ''' made when Get is called.
     ''' </summary>
     Public Class ManagementObjectSearcher
+        Implements IDisposable
 
         Private Const USB_ENUM_KEY As String = "SYSTEM\CurrentControlSet\Enum\USB"
 
@@ -62,6 +63,12 @@ Namespace Global.System.Management
             End Try
             Return result
         End Function
+
+        ''' <summary>
+        ''' Nothing is held open, so there is nothing to release.
+        ''' </summary>
+        Public Sub Dispose() Implements IDisposable.Dispose
+        End Sub
 
     End Class
 
