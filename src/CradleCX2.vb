@@ -63,13 +63,11 @@ Public Class CradleCX2
             If Ret = 0 Then
                 If retStr.Length < 10 Then
                     Ret = -4
-                End If
-                If retStr.Substring(0, 1) <> Chr(2) Then
+                ElseIf retStr.Substring(0, 1) <> Chr(2) Then
                     Ret = -4
-                End If
                 ' The first 8 characters are STX, address, channel, command and the comma after
                 ' it, so this rejects a reply that answers a different command.
-                If retStr.Substring(0, 8) <> cmdStr.Substring(0, 8) Then
+                ElseIf retStr.Substring(0, 8) <> cmdStr.Substring(0, 8) Then
                     Ret = -4
                 End If
             End If
@@ -351,7 +349,7 @@ Public Class CradleCX2
                     i += 1
                 End If
             Loop
-            m_CradleLED.Read = retData.Substring(10, 1)
+            m_CradleLED.Read = retData.Substring(10, data.Length).Split(","c)(1)
             Return 0
 
         Catch ex As Exception
@@ -666,7 +664,10 @@ Public Class CradleCX2
                                 End If
                                 Device.DownloadLogs()
                             Catch ex As Exception
-                                'ignore errors 
+                                g_AppLog.WriteLine(General.AppLog.EnumLogMode.RELEASE, ex.Message & ControlChars.CrLf & ex.StackTrace)
+                                If Not Device Is Nothing Then
+                                    Device.Status = BaseDevice.EnumStatus.Standby
+                                End If
                             Finally
                                 ' Set in Finally so polling resumes even when the download throws.
                                 m_Polling = True
@@ -726,7 +727,8 @@ Public Class CradleCX2
                                     Device.Status = BaseDevice.EnumStatus.Standby
                                 End If
                                 ' Checks once a second until CheckComplete("XC") is True or the
-                                ' status is no longer ClearLogs.
+                                ' status is no longer ClearLogs. A detector taken out (RC reads
+                                ' NOTUSED) ends it as a failed clear.
                                 Do
                                     If Device.CheckComplete("XC") Then
                                         msg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message096"), Trim(Device.SerialNo), "", "")
@@ -748,6 +750,12 @@ Public Class CradleCX2
                                             g_MainForm.WriteLogList(1, msg)
                                         End If
                                     End If
+                                    If Device.Status = BaseDevice.EnumStatus.ClearLogs AndAlso DeviceConnectionConfirmRead() = 0 AndAlso DeviceConnectionConfirm.Read = "NOTUSED" Then
+                                        msg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message578"), Trim(Device.SerialNo), "", "")
+                                        g_MainForm.WriteLogList(1, msg)
+                                        Device.Status = BaseDevice.EnumStatus.Standby
+                                        g_MainForm.RefreshDeviceListStatus()
+                                    End If
                                     If Device.Status <> BaseDevice.EnumStatus.ClearLogs Then
                                         Exit Do
                                     End If
@@ -755,6 +763,10 @@ Public Class CradleCX2
                                 Loop
 
                             Catch ex As Exception
+                                g_AppLog.WriteLine(General.AppLog.EnumLogMode.RELEASE, ex.Message & ControlChars.CrLf & ex.StackTrace)
+                                If Not Device Is Nothing Then
+                                    Device.Status = BaseDevice.EnumStatus.Standby
+                                End If
                             Finally
                                 m_Polling = True
                             End Try
@@ -909,7 +921,7 @@ Public Class CradleCX2
                                 Dim yz As TimeSpan
 
                                 yz = Now.Subtract(currentDevice.datetimeTmp)
-                                g_AppLog.WriteLine(General.AppLog.EnumLogMode.DEBUG, "Download GX->DM (" & currentDevice.SerialNo & ") " & Format(yz.Minutes, "00") & ":" & Format(yz.Seconds, "00"))
+                                g_AppLog.WriteLine(General.AppLog.EnumLogMode.DEBUG, "Download GX->DM (" & currentDevice.SerialNo & ") " & Format(Int(yz.TotalMinutes), "00") & ":" & Format(yz.Seconds, "00"))
 
                                 ' The device's valve/pump value is set to 0 before its data is
                                 ' read.
@@ -942,10 +954,16 @@ Public Class CradleCX2
                                             g_MainForm.WriteLogList(1, msg)
                                         Else
                                             ' Checks once a second, with no time limit, until
-                                            ' CheckComplete("XC") reports completion.
+                                            ' CheckComplete("XC") reports completion or RC reads
+                                            ' NOTUSED because the detector was taken out.
                                             Do
                                                 If currentDevice.CheckComplete("XC") Then
                                                     msg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message096"), currentDevice.SerialNo, "", "")
+                                                    g_MainForm.WriteLogList(1, msg)
+                                                    Exit Do
+                                                End If
+                                                If Me.DeviceConnectionConfirmRead() = 0 AndAlso Me.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                                                    msg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message578"), currentDevice.SerialNo, "", "")
                                                     g_MainForm.WriteLogList(1, msg)
                                                     Exit Do
                                                 End If
@@ -1089,7 +1107,9 @@ Public Class CradleCX2
             Try
                 searchPort = New System.Management.ManagementObjectSearcher("root\CIMV2", _
                 "SELECT * FROM Win32_USBControllerDevice")
-                For Each m In searchPort.Get()
+                Using searchPort
+                Using results As System.Management.ManagementObjectCollection = searchPort.Get()
+                For Each m In results
                     dependent = CStr(m.Item("Dependent")).ToUpper
                     CX2 = InStr(dependent, "\dummyCX2\", CompareMethod.Binary)
                     If CX2 <> 0 Then
@@ -1119,6 +1139,8 @@ Public Class CradleCX2
                     End If
 
                 Next
+                End Using
+                End Using
             Catch ex As UnauthorizedAccessException
                 g_AppLog.WriteLine(General.AppLog.EnumLogMode.RELEASE, "Catch UnauthorizedAccessException")
 
