@@ -324,7 +324,7 @@ Public Class CradleEAGLE2
                 End If
                 iCnt += 1
             Loop
-            m_CradleLED.Read = CShort(strResponse.Substring(10, 1))
+            m_CradleLED.Read = CShort(strResponse.Substring(10 + strData.Length - CStr(Led).Length, CStr(Led).Length))
             CradleLEDWrite = 0
 
         Catch excpt As Exception
@@ -849,6 +849,12 @@ Public Class CradleEAGLE2
                                     Thread.Sleep(1000)
                                 Loop
                             Catch excpt As Exception
+                                g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, excpt.Message & vbCrLf & excpt.StackTrace)
+                                If Not Device Is Nothing Then
+                                    strMsg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message578"), Trim(Device.SerialNo), "", "")
+                                    g_MainForm.WriteLogList(1, strMsg)
+                                    Device.Status = BaseDevice.EnumStatus.Standby
+                                End If
                             Finally
                                 m_Polling = True
                             End Try
@@ -992,7 +998,7 @@ Public Class CradleEAGLE2
                             dt = Now
                             Dim dur As TimeSpan
                             dur = dt.Subtract(tmpDevice.datetimeTmp)
-                            g_AppLog.WriteLine(AppLog.EnumLogMode.DEBUG, "Download GX->DM (" & tmpDevice.SerialNo & ") " & Format(dur.Minutes, "00") & ":" & Format(dur.Seconds, "00"))
+                            g_AppLog.WriteLine(AppLog.EnumLogMode.DEBUG, "Download GX->DM (" & tmpDevice.SerialNo & ") " & Format(Int(dur.TotalMinutes), "00") & ":" & Format(dur.Seconds, "00"))
 
                             '繰り返し接続
                             iResult = tmpDevice.DeviceConnectionConfirmRead("SM-EG2")
@@ -1050,9 +1056,9 @@ Public Class CradleEAGLE2
                             End If
 
                             iResult = ChargeStateRead()
-                            ' State 2 sets Charge status. iResult is not checked, so a failed read
-                            ' leaves the previous State in place.
-                            If ChargeState.State = 2 Then
+                            ' State 2 sets Charge status, only after a successful read, so a
+                            ' failed read cannot act on the previous State.
+                            If iResult = 0 AndAlso ChargeState.State = 2 Then
                                 tmpDevice.Status = BaseDevice.EnumStatus.Charge
                                 tmpDevice.intTmp = 0
                             End If
@@ -1163,7 +1169,8 @@ Public Class CradleEAGLE2
     ''' query or registry read throws.
     ''' </summary>
     Friend Function ConfirmCommPort() As Boolean
-        Dim Searcher As ManagementObjectSearcher
+        Dim Searcher As ManagementObjectSearcher = Nothing
+        Dim Results As ManagementObjectCollection = Nothing
         Dim Queryobj As ManagementObject
         Dim Dvc As String
         Dim msg As String
@@ -1177,7 +1184,8 @@ Public Class CradleEAGLE2
 
         Try
             Searcher = New ManagementObjectSearcher("root\CIMV2", "SELECT * FROM Win32_USBControllerDevice")
-            For Each Queryobj In Searcher.Get()
+            Results = Searcher.Get()
+            For Each Queryobj In Results
                 Dvc = CStr(Queryobj("Dependent"))
                 ' The path is upper-cased so the search matches regardless of case in the WMI
                 ' path.
@@ -1204,6 +1212,7 @@ Public Class CradleEAGLE2
                         BaseKey.Close()
                     End If
                 End If
+                Queryobj.Dispose()
             Next
         Catch UnauthorizedAccessException As UnauthorizedAccessException
             'Access Denied
@@ -1215,6 +1224,9 @@ Public Class CradleEAGLE2
             g_MainForm.WriteLogList(1, msg)
         Catch excpt As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, excpt.Message & vbCrLf & excpt.StackTrace)
+        Finally
+            If Not Results Is Nothing Then Results.Dispose()
+            If Not Searcher Is Nothing Then Searcher.Dispose()
         End Try
         If found Then
         Else
