@@ -399,7 +399,7 @@ Public Class CradleGX2009
                 i = i + 1
             Loop
 
-            m_CradleLED.Read = getData.Substring(10, 1)
+            m_CradleLED.Read = getData.Substring(10, getsubCmdStr.Length).Split(","c)(1)
             retErr = ERR_NONE
 
         Catch ex As Exception
@@ -755,6 +755,9 @@ Public Class CradleGX2009
                             End If
                             Device.DownloadLogs()
                         Catch ex As Exception
+                            g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbNewLine & ex.StackTrace)
+                            msg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message570"), Trim(Device.SerialNo), "", "")
+                            g_MainForm.WriteLogList(1, msg)
                         Finally
                             ' Polling resumes whether the work succeeded or threw. The same holds
                             ' in the two branches below.
@@ -819,7 +822,8 @@ Public Class CradleGX2009
                             End If
 
                             ' Checks once a second, with no time limit, while the status stays
-                            ' ClearLogs.
+                            ' ClearLogs. A detector taken out (RC reads NOTUSED) ends it as a
+                            ' failed clear.
                             Do
                                 If Device.CheckComplete("XC") Then
                                     msg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message096"), Trim(Device.SerialNo), "", "")
@@ -839,12 +843,24 @@ Public Class CradleGX2009
                                         g_MainForm.WriteLogList(1, msg)
                                     End If
                                 End If
+                                If Device.Status = BaseDevice.EnumStatus.ClearLogs AndAlso DeviceConnectionConfirmRead() = ERR_NONE AndAlso DeviceConnectionConfirm.Read = "NOTUSED" Then
+                                    msg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message578"), Trim(Device.SerialNo), "", "")
+                                    g_MainForm.WriteLogList(1, msg)
+                                    Device.Status = BaseDevice.EnumStatus.Standby
+                                    g_MainForm.RefreshDeviceListStatus()
+                                End If
                                 If Device.Status <> BaseDevice.EnumStatus.ClearLogs Then
                                     Exit Do
                                 End If
                                 Thread.Sleep(1000)
                             Loop
                         Catch ex As Exception
+                            g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbNewLine & ex.StackTrace)
+                            If Device IsNot Nothing Then
+                                msg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message578"), Trim(Device.SerialNo), "", "")
+                                g_MainForm.WriteLogList(1, msg)
+                                Device.Status = BaseDevice.EnumStatus.Standby
+                            End If
                         Finally
                             m_Polling = True
                         End Try
@@ -1002,7 +1018,7 @@ Public Class CradleGX2009
                         If m_Polling And DataDevice.Status = BaseDevice.EnumStatus.Download Then
 
                             spanT = Now.Subtract(DataDevice.datetimeTmp)
-                            g_AppLog.WriteLine(AppLog.EnumLogMode.DEBUG, "Download GX->DM (" & DataDevice.SerialNo & ") " & Format(spanT.Minutes, "00") & ":" & Format(spanT.Seconds, "00"))
+                            g_AppLog.WriteLine(AppLog.EnumLogMode.DEBUG, "Download GX->DM (" & DataDevice.SerialNo & ") " & Format(Int(spanT.TotalMinutes), "00") & ":" & Format(spanT.Seconds, "00"))
 
                             errRet = DataDevice.BalvePompWrite(0)
                             If errRet Then
@@ -1030,7 +1046,7 @@ Public Class CradleGX2009
 
                                     DataDevice.Status = BaseDevice.EnumStatus.ClearLogs
                                     ' The status stays ClearLogs if the clear fails. It returns to
-                                    ' Standby only after XC completes.
+                                    ' Standby after XC completes or the detector is taken out.
                                     errRet = DataDevice.DataLogClearExec()
                                     If errRet Then
                                         errMsg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message578"), DataDevice.SerialNo, "", "")
@@ -1040,9 +1056,14 @@ Public Class CradleGX2009
                                         'WAIT UNTIL XC COMPLETE
                                         Do
                                             ' No time limit: waits once a second until XC
-                                            ' completes.
+                                            ' completes or RC reads NOTUSED.
                                             If DataDevice.CheckComplete("XC") Then
                                                 errMsg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message096"), DataDevice.SerialNo, "", "")
+                                                g_MainForm.WriteLogList(1, errMsg)
+                                                Exit Do
+                                            End If
+                                            If DeviceConnectionConfirmRead() = ERR_NONE AndAlso DeviceConnectionConfirm.Read = "NOTUSED" Then
+                                                errMsg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message578"), DataDevice.SerialNo, "", "")
                                                 g_MainForm.WriteLogList(1, errMsg)
                                                 Exit Do
                                             End If
@@ -1058,9 +1079,9 @@ Public Class CradleGX2009
 
                             'CHECK CHARGE or DISCHARGE
                             errRet = ChargeStateRead()
-                            ' The result of ChargeStateRead is not checked before State is
-                            ' compared.
-                            If ChargeState.State = 2 Then
+                            ' Only a successful read is compared, so a failed read cannot leave
+                            ' an old State of 2 in effect.
+                            If errRet = ERR_NONE AndAlso ChargeState.State = 2 Then
                                 DataDevice.Status = BaseDevice.EnumStatus.Charge
                                 DataDevice.intTmp = 0
                             End If
@@ -1196,9 +1217,10 @@ Public Class CradleGX2009
         Try
             'CHECK EXISTANCE OF PORT (COMMPORTNUMBER)
             'IF EXIST RETURN TRUE ELSE FALSE
-            Dim searcherport As New ManagementObjectSearcher("root\CIMV2", "SELECT * FROM Win32_USBControllerDevice")
+            Using searcherport As New ManagementObjectSearcher("root\CIMV2", "SELECT * FROM Win32_USBControllerDevice")
+            Using results As ManagementObjectCollection = searcherport.Get()
             Dim i, n As Integer
-            For Each mng As ManagementObject In searcherport.Get()
+            For Each mng As ManagementObject In results
                 ' Dependent is a WMI object path in which backslashes are doubled and the device
                 ' ID ends with a closing quote.
                 Dim Antecedent As String = CStr(mng("Dependent")).ToUpper()
@@ -1230,6 +1252,8 @@ Public Class CradleGX2009
             Next
 
 
+            End Using
+            End Using
         Catch ex As UnauthorizedAccessException
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, "Catch UnauthorizedAccessException")
         Catch ex1 As ManagementException
