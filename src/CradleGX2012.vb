@@ -95,12 +95,12 @@ Public Class CradleGX2012
 			If intRtn = 0 Then
 				'header key confirm - ok
 				If retStr.Length < 10 Then intRtn = -4
-				If retStr.Substring(0, 1) <> ChrW(2) Then intRtn = -4
+				If intRtn = 0 AndAlso retStr.Substring(0, 1) <> ChrW(2) Then intRtn = -4
 				' The first 8 characters are STX, "00", "01", the two-letter command and a
 				' comma, so the reply must echo address, message number and command code. With
 				' a one-letter subcommand, reply data starts at index 10, and every caller
 				' reads from there.
-				If retStr.Substring(0, 8) <> tmpCmd.Substring(0, 8) Then intRtn = -4
+				If intRtn = 0 AndAlso retStr.Substring(0, 8) <> tmpCmd.Substring(0, 8) Then intRtn = -4
 			End If
 
 			If intRtn = 0 Then
@@ -378,7 +378,7 @@ Public Class CradleGX2012
 				Cnt += 1
 			Loop
 
-			Me.m_CradleLED.Read = CShort(ReceiveData.Substring(10, 1))
+			Me.m_CradleLED.Read = CShort(ReceiveData.Substring(10, CommandData.Length).Split(","c)(1))
 			CradleLEDWrite = 0
 
 		Catch ex As Exception
@@ -724,6 +724,8 @@ Public Class CradleGX2012
 
 								Device.DownloadLogs()
 							Catch e As Exception
+								g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, e.Message & vbNewLine & e.StackTrace)
+								g_MainForm.WriteLogList(1, g_ClsAppMessage.GetMessage("Message000"))
 							Finally
 								m_Polling = True
 							End Try
@@ -799,7 +801,8 @@ Public Class CradleGX2012
 
 								' Checks once per second. It leaves only when the status is no
 								' longer ClearLogs: either after completion, or after a failed
-								' DataLogClearExec has set Standby.
+								' DataLogClearExec has set Standby, or when RC reads NOTUSED
+								' because the detector was taken out.
 								Do
 									If Device.CheckComplete("XC") Then
 										strTmp = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message096"), Trim(Device.SerialNo), "", "")
@@ -823,11 +826,23 @@ Public Class CradleGX2012
 											g_MainForm.WriteLogList(1, strTmp)
 										End If
 									End If
+									If Device.Status = BaseDevice.EnumStatus.ClearLogs AndAlso DeviceConnectionConfirmRead() = 0 AndAlso DeviceConnectionConfirm.Read = "NOTUSED" Then
+										strTmp = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message578"), Trim(Device.SerialNo), "", "")
+										g_MainForm.WriteLogList(1, strTmp)
+										Device.Status = BaseDevice.EnumStatus.Standby
+										g_MainForm.RefreshDeviceListStatus()
+									End If
 									If Not Device.Status = BaseDevice.EnumStatus.ClearLogs Then Exit Do
 									Threading.Thread.Sleep(1000)
 								Loop
 
 							Catch e As Exception
+								g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, e.Message & vbNewLine & e.StackTrace)
+								If Not Device Is Nothing Then
+									strTmp = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message578"), Trim(Device.SerialNo), "", "")
+									g_MainForm.WriteLogList(1, strTmp)
+									Device.Status = BaseDevice.EnumStatus.Standby
+								End If
 							Finally
 								m_Polling = True
 							End Try
@@ -970,7 +985,7 @@ Public Class CradleGX2012
 
 							Dim Now3 As DateTime = Now
 							span = Now3.Subtract(tmpDev.datetimeTmp)
-							g_AppLog.WriteLine(AppLog.EnumLogMode.DEBUG, "Download GX->DM (" & tmpDev.SerialNo & ") " & Format(span.Minutes, "00") & ":" & Format(span.Seconds, "00"))
+							g_AppLog.WriteLine(AppLog.EnumLogMode.DEBUG, "Download GX->DM (" & tmpDev.SerialNo & ") " & Format(Int(span.TotalMinutes), "00") & ":" & Format(span.Seconds, "00"))
 
 							intRtn = tmpDev.BalvePompWrite(0)
 
@@ -1005,11 +1020,17 @@ Public Class CradleGX2012
 										strTmp = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message578"), tmpDev.SerialNo, "", "")
 										g_MainForm.WriteLogList(1, strTmp)
 									Else
-										' Leaves only when CheckComplete("XC") returns True,
+										' Leaves when CheckComplete("XC") returns True, or when RC
+										' reads NOTUSED because the detector was taken out,
 										' checking once per second.
 										Do
 											If tmpDev.CheckComplete("XC") Then
 												strTmp = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message096"), tmpDev.SerialNo, "", "")
+												g_MainForm.WriteLogList(1, strTmp)
+												Exit Do
+											End If
+											If DeviceConnectionConfirmRead() = 0 AndAlso DeviceConnectionConfirm.Read = "NOTUSED" Then
+												strTmp = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message578"), tmpDev.SerialNo, "", "")
 												g_MainForm.WriteLogList(1, strTmp)
 												Exit Do
 											End If
@@ -1028,7 +1049,7 @@ Public Class CradleGX2012
 							intRtn = ChargeStateRead()
 							With m_ChargeState
 								' Charge state 2 marks the device as charging.
-								If .State = 2 Then
+								If intRtn = 0 AndAlso .State = 2 Then
 									tmpDev.Status = BaseDevice.EnumStatus.Charge
 									tmpDev.intTmp = 0
 								End If
@@ -1151,9 +1172,10 @@ Public Class CradleGX2012
 		' USB デバイス番号を変換する
 		usbCradleRegistryKeyString = ""
 		Try
-			Dim managementObjectSearcherSerialNo As New Management.ManagementObjectSearcher("root\CIMV2", "SELECT * FROM Win32_USBControllerDevice")
+			Using managementObjectSearcherSerialNo As New Management.ManagementObjectSearcher("root\CIMV2", "SELECT * FROM Win32_USBControllerDevice")
+			Using managementObjectCollection As Management.ManagementObjectCollection = managementObjectSearcherSerialNo.Get
 
-			For Each oReturn As Management.ManagementObject In managementObjectSearcherSerialNo.Get
+			For Each oReturn As Management.ManagementObject In managementObjectCollection
 				' Upper-casing lets the binary search for "\DUMMY2012\" match regardless of
 				' case.
 				tmpStr2 = CStr(oReturn("Dependent")).ToUpper
@@ -1188,7 +1210,10 @@ Public Class CradleGX2012
 
 				End If
 
+				oReturn.Dispose()
 			Next
+			End Using
+			End Using
 
 		Catch ex4 As UnauthorizedAccessException
 			g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, "Catch UnauthorizedAccessException")
