@@ -94,9 +94,9 @@ Partial Public Class EAGLE2
                 Exit Function
             End If
 
-            ' IsNumeric accepts only 0 to 9 here, so a reply of A to F leaves Data1 at the 0 set
-            ' above.
-            If IsNumeric(RcvString.Substring(10, 1)) = True Then
+            ' Only a hex digit 0 to F is taken here; any other character leaves Data1 at the 0
+            ' set above.
+            If System.Uri.IsHexDigit(RcvString.Chars(10)) = True Then
                 m_MEDispAliveDisp.Data1 = "&H" & RcvString.Substring(10, 1)
             End If
 
@@ -325,6 +325,9 @@ Partial Public Class EAGLE2
                     ' back from that file, not from memory. Swapping these two calls would test
                     ' stale bytes.
                     RetunCode = GetBinDump2(FilePath, troundwork, 1)
+                    If RetunCode <> 0 Then
+                        Return RetunCode
+                    End If
                     ' inRecord returns 1 only when the header is all &HFF. Any other result means
                     ' the page holds a header, so its trend data is fetched.
                     If inRecord(troundwork, LG_ALARM_HEAD_SZ) <> 1 Then
