@@ -474,7 +474,7 @@ Partial Public Class EAGLE2
             Return m_Complete.Complete
         Catch ex As Exception
             g_AppLog.WriteLine(General.AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return True
+            Return False
         End Try
     End Function
     Friend Overrides Function DownloadLogs() As Integer
@@ -564,21 +564,24 @@ Partial Public Class EAGLE2
                     Downloaded = False
                     Msg = g_ClsAppMessage.GetMessage("Message568")
                     g_MainForm.WriteLogList(1, Msg)
-                    ' Returning here skips the standby and LED block below, so Status stays Busy.
-                    ' The Finally still disconnects.
-                    Return -9
+                    ' The -9 is kept while the standby and LED block below still runs. The Finally
+                    ' still disconnects.
+                    DownloadLogs = -9
                 End Try
             End SyncLock
         Catch ex As Exception
             g_AppLog.WriteLine(General.AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
+            Downloaded = False
+            DownloadLogs = -9
         Finally
             If Not mOleDbCon Is Nothing Then
                 mOleDbCon.Disconnect()
                 mOleDbCon = Nothing
             End If
         End Try
-        ' This is reached after success or after a logged outer exception. The function then ends
-        ' with no explicit Return, so it yields 0 in both cases.
+        ' This is reached after success, and after a database failure or a logged outer
+        ' exception, which have set the result to -9 and Downloaded to False. The device still
+        ' goes back to Standby.
         Try
 
             Status = BaseDevice.EnumStatus.Standby
@@ -637,11 +640,12 @@ Partial Public Class EAGLE2
 
             mOleDbCon = New General.OleDbCon(g_Setting.DataLocation, General.g_CSKey, 1000, 10)
             ' Ret from this call is not returned. The function yields 0 here whatever the history
-            ' read reports; only dump failures reach the caller.
+            ' read reports; only dump failures and exceptions reach the caller.
             Ret = Me.CalibrationHistoryFileRead(cradle, calDatePc, mOleDbCon, FilePath, False)
 
         Catch ex As Exception
             g_AppLog.WriteLine(General.AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
+            Return -9
         Finally
             If Not mOleDbCon Is Nothing Then
                 mOleDbCon.Disconnect()
