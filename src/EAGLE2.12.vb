@@ -12,6 +12,7 @@ Partial Public Class EAGLE2
     ''' <param name="fpath">檔案路徑</param>
     Private Function IntervalTrendFileRead(ByVal id As Integer, ByVal logOleDB As General.OleDbCon, ByVal fpath As String) As Integer
         Dim FNo As Integer
+        Dim FNo2 As Integer
         Dim Address As Long, RcdNo As Long
         Dim DataByte() As Byte
         Dim GasBaseAddress As Long, tmp1 As Long, tmp2 As Long
@@ -82,7 +83,7 @@ Partial Public Class EAGLE2
                                 ' This is the same folder layout that GetHeader creates for
                                 ' typ 0 and 1, with the file named from GasBase.Names.
                                 Dim path As String = pathData & "_Trend\" & ValideName(Trim(GasBase.SerialNo)) & "\" & g_ClsOther.SwitchRL(GasBase.FolderID) & "\" & GasBase.Names & ".Dat"
-                                Dim FNo2 As Integer = FreeFile()
+                                FNo2 = FreeFile()
                                 FileOpen(FNo2, path, OpenMode.Binary, OpenAccess.Write)
                                 ' Step over the EE EE marker to the first data record.
                                 ByteIdx = ByteIdx + 2
@@ -129,6 +130,7 @@ Partial Public Class EAGLE2
                                     End If
                                 Loop
                                 FileClose(FNo2)
+                                FNo2 = 0
                             Else
                                 ByteIdx = ByteIdx + 1
                             End If
@@ -171,6 +173,7 @@ Partial Public Class EAGLE2
             ' Callers get 0 on success and -9 on failure.
             Return -9
         Finally
+            If FNo2 <> 0 Then FileClose(FNo2)
             FileClose(FNo)
         End Try
     End Function
