@@ -341,7 +341,7 @@ ErrorInfo:
                 GasLists(index).Min = (CLng(vData(st + 11)) * 256 + vData(st + 12)) / (10 ^ GasLists(index).Points)
             End If
 
-            If Not (vData(st + 13) = 221 And vData(st + 13) = 221) Then
+            If Not (vData(st + 13) = 221 And vData(st + 14) = 221) Then
                 GasLists(index).MinDate = logDate(vData, st + 13)
             Else
                 GasLists(index).MinDate = #1/1/1900#
@@ -381,6 +381,7 @@ ErrorInfo:
             Next
         End If
 
+        DnV = True
         Return DnV
     End Function
 
@@ -411,7 +412,7 @@ ErrorInfo:
         Dim mCount As Integer
 
         mDataCount = 0
-        For mCount = 0 To UBound(GasDatas) - 1
+        For mCount = 0 To UBound(GasDatas)
             With GasDatas(mCount)
                 .SeqNo = 0
                 .Events = 0
