@@ -212,7 +212,7 @@ Partial Public Class EAGLE2
                         If bData(pos) = 238 And bData(pos + 1) = 238 Then pos += 2
                         If bData(pos) = 255 Then Exit Do
 
-                        SetCalData(bData, pos, logOleDB)
+                        If Not SetCalData(bData, pos, logOleDB) Then Exit Do
                         ' A page ends when its records fill it exactly or a 255 byte follows the
                         ' last record.
                         If pos = LG_CALIBRATION_SZ Then Exit Do
