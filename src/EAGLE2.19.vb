@@ -168,19 +168,19 @@ Partial Public Class EAGLE2
                         sSql = sSql & "#" & Format(mDates(i), mdlCalibrationStation.LocaleDateFormat) & "#,"
                         sSql = sSql & GasBase.LunchBreak & ",'"
                         sSql = sSql & Replace(cradle, "'", "''") & "',#"
-                        sSql = sSql & calDatePc & "#,"
+                        sSql = sSql & Format(calDatePc, mdlCalibrationStation.LocaleDateFormat) & "#,"
                         sSql = sSql & err & ","
                     Else
                         sSql = sSql & "#" & Format(Now, mdlCalibrationStation.LocaleDateFormat) & "#,"
                         sSql = sSql & "#" & Format(mDates(i), mdlCalibrationStation.LocaleDateFormat) & "#,"
                         sSql = sSql & GasBase.LunchBreak & ",'',#"
-                        sSql = sSql & #12/31/1899# & "#, 0,"
+                        sSql = sSql & Format(#12/31/1899#, mdlCalibrationStation.LocaleDateFormat) & "#, 0,"
                     End If
                 Else
                     sSql = sSql & "#" & Format(Now, mdlCalibrationStation.LocaleDateFormat) & "#,"
                     sSql = sSql & "#" & Format(mDates(i), mdlCalibrationStation.LocaleDateFormat) & "#,"
                     sSql = sSql & GasBase.LunchBreak & ",'',#"
-                    sSql = sSql & #12/31/1899# & "#, 0,"
+                    sSql = sSql & Format(#12/31/1899#, mdlCalibrationStation.LocaleDateFormat) & "#, 0,"
                 End If
                 For j As Integer = 0 To 5
                     ' Unlike Log_Head, names and units are written here without the single-space
