@@ -428,6 +428,7 @@ Partial Public Class EAGLE2
             Return 0
 
         Catch ex As Exception
+            g_AppLog.WriteLine(EnumLogMode.RELEASE, ex.Message + ControlChars.NewLine + ex.StackTrace)
             Return -9
         End Try
 
