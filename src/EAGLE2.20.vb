@@ -45,8 +45,10 @@ Partial Public Class EAGLE2
                 End If
             Next
 
-            strListField = strListField & " WHERE ID = " & logOleDB.Val2SqlStr(ID)
-            logOleDB.ExecuteSql(strListField)
+            If strComma <> "" Then
+                strListField = strListField & " WHERE ID = " & logOleDB.Val2SqlStr(ID)
+                logOleDB.ExecuteSql(strListField)
+            End If
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
         End Try
