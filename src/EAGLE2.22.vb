@@ -16,26 +16,32 @@ Partial Public Class EAGLE2
         Err = Cradle.CradleLEDWrite(BaseCradle.EnumLED.BLINK_ORANGE, BaseCradle.EnumLEDPosition.CAL)
         If Err Then
             ErrMsg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), CStr(Cradle.Address), "", "")
+            g_MainForm.WriteLogList(1, ErrMsg)
         End If
         Err = Cradle.CradleLEDWrite(BaseCradle.EnumLED.BLINK_ORANGE, BaseCradle.EnumLEDPosition.BUMP)
         If Err Then
             ErrMsg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), CStr(Cradle.Address), "", "")
+            g_MainForm.WriteLogList(1, ErrMsg)
         End If
         Err = StationIDRead()
         If Err Then
             ErrMsg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), CStr(Cradle.Address), "", "")
+            g_MainForm.WriteLogList(1, ErrMsg)
         End If
         Err = UserIDRead()
         If Err Then
             ErrMsg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), CStr(Cradle.Address), "", "")
+            g_MainForm.WriteLogList(1, ErrMsg)
         End If
         Err = Station_UserRead()
         If Err Then
             ErrMsg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), CStr(Cradle.Address), "", "")
+            g_MainForm.WriteLogList(1, ErrMsg)
         End If
         Err = ManufactureNumberRead()
         If Err Then
             ErrMsg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), CStr(Cradle.Address), "", "")
+            g_MainForm.WriteLogList(1, ErrMsg)
         Else
             ' datetimeTmp is taken only when the manufacture number was read.
             datetimeTmp = Now
