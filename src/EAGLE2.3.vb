@@ -151,21 +151,21 @@ Partial Public Class EAGLE2 : Inherits BaseDevice
 
                 If m_SensorType.Read.Type(3 + 0 + 1) = SensorTypePID.Ir Then
                     m_IRAutoRange.Read.SubAutoRange(0) = CInt(strTmp)
-                ElseIf m_SensorType.Read.Type(0) = SensorTypePID.PID Then
+                ElseIf m_SensorType.Read.Type(3 + 0 + 1) = SensorTypePID.PID Then
                     m_IRAutoRange.Read.PIDLowRange(0) = CInt(strTmp)
                 End If
 
                 strTmp = ReadString.Substring(14, 1).Trim
                 If m_SensorType.Read.Type(3 + 1 + 1) = SensorTypePID.Ir Then
                     m_IRAutoRange.Read.SubAutoRange(1) = CInt(strTmp)
-                ElseIf m_SensorType.Read.Type(1) = SensorTypePID.PID Then
+                ElseIf m_SensorType.Read.Type(3 + 1 + 1) = SensorTypePID.PID Then
                     m_IRAutoRange.Read.PIDLowRange(1) = CInt(strTmp)
                 End If
 
                 strTmp = ReadString.Substring(16, 1).Trim
                 If m_SensorType.Read.Type(3 + 2 + 1) = SensorTypePID.Ir Then
                     m_IRAutoRange.Read.SubAutoRange(2) = CInt(strTmp)
-                ElseIf m_SensorType.Read.Type(2) = SensorTypePID.PID Then
+                ElseIf m_SensorType.Read.Type(3 + 2 + 1) = SensorTypePID.PID Then
                     m_IRAutoRange.Read.PIDLowRange(2) = CInt(strTmp)
                 End If
 
