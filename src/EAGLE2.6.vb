@@ -169,6 +169,7 @@ Partial Public Class EAGLE2
             Return 0
 
         Catch ex As Exception
+            g_AppLog.WriteLine(General.AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
             Return enumErr.ERR_PortSys
         End Try
     End Function
