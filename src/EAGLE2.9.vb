@@ -288,9 +288,9 @@ Partial Public Class EAGLE2
         Dim Data As String = ""
 
         Dim RData() As Byte
-        ' ReDim takes the upper bound, so the buffer holds 8193 bytes, and the whole array is
+        ' ReDim takes the upper bound, so the buffer holds 8192 bytes, and the whole array is
         ' written to the file.
-        ReDim RData(8192)
+        ReDim RData(8191)
 
         mBinDumpPath = FilePath
         'バイナリをスルーする
@@ -510,7 +510,7 @@ Partial Public Class EAGLE2
         Dim Data As String = ""
 
         Dim RData() As Byte
-        ReDim RData(CInt(FLASH_SIZE))
+        ReDim RData(CInt(FLASH_SIZE) - 1)
 
         Dim iRtn As Integer = SendStrReceiveBin(Command, Com, Data, Chr(4), RData, CInt(FLASH_SIZE))
         If iRtn <> 0 Then
@@ -664,9 +664,9 @@ Partial Public Class EAGLE2
                 Return iRtn
             End If
 
-            ' Data1 is taken only when the character is a decimal digit. A hex letter A to F
+            ' Data1 is taken only when the character is a hex digit 0 to F; any other character
             ' leaves it at 0.
-            If IsNumeric(RData.Substring(10, 1)) Then
+            If System.Uri.IsHexDigit(RData.Chars(10)) Then
                 m_DemandZeroSpanFCDisp.Data1 = CInt("&H" & RData.Substring(10, 1))
             End If
             m_DemandZeroSpanFCDisp.Data2 = CInt("&H" & RData.Substring(12, 1))
