@@ -233,11 +233,11 @@ Partial Public Class EAGLE2
             End If
             If ret = 0 Then   'OK
                 If retStr.Length < 10 Then ret = -4
-                If retStr.Substring(0, 1) <> Chr(&H2) Then ret = -4
+                If ret = 0 AndAlso retStr.Substring(0, 1) <> Chr(&H2) Then ret = -4
                 ' A reply counts as well-formed only if it starts with STX and repeats the sent
                 ' frame's first 8 characters, so a reply meant for another command or address is
                 ' rejected as a header error (-4).
-                If retStr.Substring(0, 8) <> sndData.Substring(0, 8) Then ret = -4
+                If ret = 0 AndAlso retStr.Substring(0, 8) <> sndData.Substring(0, 8) Then ret = -4
             End If
             If ret = 0 Then
                 If Not ChechSum(retStr) Then
@@ -311,7 +311,7 @@ Partial Public Class EAGLE2
             ElseIf i > 1 Then
                 g_MainForm.WriteLogList(
                 2,
-                "#" & RecvAddress & " [ " & cmd & " " & subcmd & " (" & i & ") ]"
+                "#" & Cradle.CommPort & " [ " & cmd & " " & subcmd & " (" & i & ") ]"
                 )
             End If
 
@@ -580,15 +580,15 @@ Partial Public Class EAGLE2
             Dim i As Integer
 
             Dim delim As String = ""
-            ' Values are written in decimal but read back as hex. These agree only for 0–9, and a
-            ' value of 10 or more would also break the 2-character stride.
-            data &= delim & sensorValue(0)
+            ' Values are written as one hex digit, with 16 sent as "@", matching how they are read
+            ' back, so the 2-character stride holds.
+            data &= delim & If(sensorValue(0) = 16, "@", Hex(sensorValue(0)))
             delim = ","
             ' Position 1 is always sent as "@", whatever sensorValue(1) holds, so the echo at
             ' index 12 reads back as 16.
             data &= delim & "@"  'comb=?  0=no 1=com 2=diff 3=ratio
             For i = 2 To SensorCmdCount - 1
-                data &= delim & sensorValue(i)
+                data &= delim & If(sensorValue(i) = 16, "@", Hex(sensorValue(i)))
             Next
             i = 1
             Do
