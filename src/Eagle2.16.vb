@@ -355,9 +355,10 @@ Partial Public Class EAGLE2
                 End If
             Next
         Catch ex As Exception
-            ' Errors are logged and not rethrown. The caller's transaction therefore still commits
-            ' the rows inserted before the failure.
+            ' Errors are logged and rethrown, so the caller's transaction rolls back the rows
+            ' inserted before the failure.
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
+            Throw
         End Try
 
     End Sub
