@@ -17,7 +17,7 @@ Partial Public Class GX2009
     ''' replaces this device's error data in the database.
     ''' </summary>
     Friend Overrides Function getAllParameter() As Integer
-        Dim result As Integer
+        Dim result As Integer = -9
         Dim boolFlag As Boolean = False
         Dim iResult As Integer = 0
         Dim message As String
@@ -28,8 +28,8 @@ Partial Public Class GX2009
                 boolFlag = True
                 'Check the response, if cradle error then abort this function
                 iResult = Cradle.DeviceConnectionConfirmRead
-                ' Exit Try here leaves result at 0, so a lost or unused cradle returns the same
-                ' value as success. It also skips the database update and the log download.
+                ' Exit Try here leaves result at its initial failure value. It also skips the
+                ' database update and the log download.
                 If iResult <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then Exit Try
             End If
 
@@ -84,9 +84,10 @@ Partial Public Class GX2009
 
                 iResult = Cradle.DeviceConnectionConfirmRead
                 If iResult <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then Exit Try
+            Else
+                ' Runs only when ADValueRead succeeded.
+                Me.BaseFlow = Me.ADValue.Read.Ch(0)
             End If
-            ' Runs whether or not ADValueRead succeeded, provided the cradle still answered.
-            Me.BaseFlow = Me.ADValue.Read.Ch(0)
 
             iResult = AlarmPatternRead()
             If iResult <> 0 Then
@@ -367,10 +368,11 @@ Partial Public Class GX2009
                 iResult = DownloadLogs()
                 Dim timeElapsed As TimeSpan = System.DateTime.Now().Subtract(datetimeTmp)
                 Call g_AppLog.WriteLine(AppLog.EnumLogMode.DEBUG, "E " & System.DateTime.Now)
-                ' Only the Minutes and Seconds parts are shown. For example, 1 h 2 min 5 s prints
-                ' "02:05".
-                Call g_AppLog.WriteLine(AppLog.EnumLogMode.INFO_L2, "Download DM->PC (" & Trim(Me.SerialNo) & ") " & Format(timeElapsed.Minutes, "00") & ":" & Format(timeElapsed.Seconds, "00"))
+                ' Whole minutes, hours included, and seconds are shown. For example, 1 h 2 min 5 s
+                ' prints "62:05".
+                Call g_AppLog.WriteLine(AppLog.EnumLogMode.INFO_L2, "Download DM->PC (" & Trim(Me.SerialNo) & ") " & Format(Int(timeElapsed.TotalMinutes), "00") & ":" & Format(timeElapsed.Seconds, "00"))
             End If
+            result = 0
 
         Catch ex As ThreadAbortException
             message = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message571"), g_ClsAppMessage.GetMessage("String171"), "", "")
@@ -384,7 +386,7 @@ Partial Public Class GX2009
             result = -10
             Exit Try
         End Try
-        ' Returns 0 on success and when a failed read finds the cradle gone. Returns -9 on a
+        ' Returns 0 on success. Returns -9 when a failed read finds the cradle gone, on a
         ' database error or a thread abort, and -10 on any other exception.
         Return result
     End Function
@@ -406,27 +408,32 @@ Partial Public Class GX2009
         iResult = Cradle.CradleLEDWrite(BaseCradle.EnumLED.BLINK_ORANGE, BaseCradle.EnumLEDPosition.CAL)
         If iResult <> 0 Then
             Message = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), Cradle.Address, "", "")
+            g_MainForm.WriteLogList(1, Message)
         End If
 
         'Blink the bump nozzel
         iResult = Cradle.CradleLEDWrite(BaseCradle.EnumLED.BLINK_ORANGE, BaseCradle.EnumLEDPosition.BUMP)
         If iResult <> 0 Then
             Message = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), Cradle.Address, "", "")
+            g_MainForm.WriteLogList(1, Message)
         End If
 
         iResult = StationIDRead()
         If iResult <> 0 Then
             Message = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), Cradle.Address, "", "")
+            g_MainForm.WriteLogList(1, Message)
         End If
 
         iResult = UserIDRead()
         If iResult <> 0 Then
             Message = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), Cradle.Address, "", "")
+            g_MainForm.WriteLogList(1, Message)
         End If
 
         iResult = ManufactureNumberRead()
         If iResult <> 0 Then
             Message = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), Cradle.Address, "", "")
+            g_MainForm.WriteLogList(1, Message)
         Else
             ' The start time is set only when the manufacture number was read, and it is reset
             ' again before the log download.
@@ -456,6 +463,7 @@ Partial Public Class GX2009
         iResult = FlowValueThresholdRead()
         If iResult <> 0 Then
             Message = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), Cradle.Address, "", "")
+            g_MainForm.WriteLogList(1, Message)
         End If
 
         ' The cradle is reset to normal with a zero error count whatever the reads above returned.
