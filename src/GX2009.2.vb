@@ -503,7 +503,7 @@ Partial Public Class GX2009
                     cmdDataSend &= strSplit & "*****"
                 Else
                     strGasValue = g_ClsOther.GasValueAtFormatSendPoint(True, sensorValue(i), m_Point.Read.Point(i))
-                    cmdDataSend &= strSplit & strGasValue
+                    cmdDataSend &= strSplit & strGasValue.PadLeft(5, " "c)
                 End If
                 strSplit = ","
             Next
