@@ -539,10 +539,10 @@ Partial Public Class GX2009
         '// check 1byte
         stp = 0
         ' recsize must be nonzero: a Step of 0 never advances the loop.
-        For i = 0 To IRDA_GETN - 1 Step recsize
+        For i = 0 To IRDA_GETN - recsize Step recsize
             c = False
             For j = 0 To recsize - 1
-                If &HFF& <> read_buf(j) Then
+                If &HFF& <> read_buf(i + j) Then
                     c = True
                     Exit For
                 End If
