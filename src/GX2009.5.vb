@@ -507,9 +507,9 @@ Partial Public Class GX2009
                     Downloaded = False
                     log1 = g_ClsAppMessage.GetMessage("Message568")
                     g_MainForm.WriteLogList(1, log1)
-                    ' Returning here skips the Standby status, LED writes and auto power-off step
-                    ' below, so Status stays Busy after a database failure.
-                    Return -9
+                    ' The -9 is kept while the Standby status, LED writes and auto power-off step
+                    ' below still run after a database failure.
+                    DownloadLogs = -9
                 End Try
             End SyncLock
 
@@ -548,8 +548,7 @@ Partial Public Class GX2009
     End Function
 
     ''' <summary>
-    ''' No return value is assigned and exceptions are swallowed, so callers always get 0 whatever
-    ''' CalibrationHistoryFileRead returned.
+    ''' Returns what CalibrationHistoryFileRead returned, or -9 when an exception is raised.
     ''' </summary>
     Friend Overrides Function FlashMemoryPartRead(ByVal FilePath As String, ByVal cradle As String, ByVal calDatePc As DateTime) As Integer
 
@@ -583,8 +582,10 @@ Partial Public Class GX2009
 
             Dim overwrite As Boolean = False
             ret = CalibrationHistoryFileRead(cradle, calDatePc, cls, FilePath, overwrite)
+            FlashMemoryPartRead = ret
 
         Catch ex As Exception
+            FlashMemoryPartRead = -9
 
         Finally
             If cls IsNot Nothing Then
@@ -719,6 +720,7 @@ Partial Public Class GX2009
                                 ReDim file(0)
                                 file(0) = outFile
                                 FileClose(file)
+                                outFile = 0
                             Else
                                 If Not NextOne(sz, fNo, ep, st, ofs, sectorSize, buf) Then
                                     Exit While
@@ -762,6 +764,9 @@ Partial Public Class GX2009
             IntervalTrendFileRead = -9
 
         Finally
+            If outFile <> 0 Then
+                FileClose(outFile)
+            End If
             ReDim file(0)
             file(0) = fNo
             FileClose(file)
