@@ -451,6 +451,8 @@ NoData:
             Next I
         End If
 
+        Return True
+
     End Function
 
 #End Region
@@ -489,7 +491,7 @@ NoData:
     Private Sub ClearEventBuffer()
 
         mDataCount = 0
-        For I As Integer = 0 To UBound(GasDatas) - 1
+        For I As Integer = 0 To UBound(GasDatas)
             GasDatas(I).SeqNo = Nothing
             GasDatas(I).Events = Nothing
             GasDatas(I).GasNo = Nothing
@@ -500,7 +502,7 @@ NoData:
     Private Sub ClearHistBuffer()
 
         mCount = 0
-        For I As Integer = 0 To UBound(GasDataHist) - 1
+        For I As Integer = 0 To UBound(GasDataHist, 2)
             For J As Integer = 0 To 5
                 GasDataHist(J, I).SeqNo = -1
                 GasDataHist(J, I).After = -101
