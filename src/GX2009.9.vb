@@ -277,7 +277,7 @@ Partial Public Class GX2009
                         ' An 0xFF byte marks the erased rest of the page, so the page ends there.
                         If buffer(sCount) = &HFFUI Then Exit Do
 
-                        SetCalData(buffer, sCount, logOleDB)
+                        If Not SetCalData(buffer, sCount, logOleDB) Then Exit Do
 
                         ' Stop exactly at the page size; SetCalData moves sCount forward by 5 or 6
                         ' each call.
