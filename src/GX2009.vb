@@ -227,16 +227,13 @@ Partial Public Class GX2009
                 ' offset 10.
                 If retStr.Length < 10 Then
                     res = -4
-                End If
-
-                If retStr.Substring(0, 1) <> STX Then
+                ElseIf retStr.Substring(0, 1) <> STX Then
                     res = -4
-                End If
 
-                ' The reply must echo the first eight characters of the request: STX, the
-                ' two-character station, the two-character channel and the three characters
-                ' after them. A reply to a different command or channel is marked -4.
-                If retStr.Substring(0, 8) <> cmdStr.Substring(0, 8) Then
+                    ' The reply must echo the first eight characters of the request: STX, the
+                    ' two-character station, the two-character channel and the three characters
+                    ' after them. A reply to a different command or channel is marked -4.
+                ElseIf retStr.Substring(0, 8) <> cmdStr.Substring(0, 8) Then
                     res = -4
                 End If
             End If
