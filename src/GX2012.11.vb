@@ -25,7 +25,6 @@ Partial Public Class GX2012
         strSQL = strSQL & " And UserID='" & g_ClsOther.ChkNullsQuotes(GasBase.UserID, 16) & "'"
         strSQL = strSQL & " And StationID ='" & g_ClsOther.ChkNullsQuotes(GasBase.StationID, 16) & "'"
         Select Case typ
-            Case HeaderTypeEnums.enumHeadAlarm
             Case HeaderTypeEnums.enumInterval
                 strSQL = strSQL & " And Dates=#" & Format(GasBase.Dates, LocaleDateFormat) & "#"
                 ' Interval headers are stored as Types 1 without sampling and as Types 9 with
@@ -35,7 +34,7 @@ Partial Public Class GX2012
                 Else
                     strSQL = strSQL & " And Types=" & CStr(9) & ";"
                 End If
-            Case HeaderTypeEnums.enumZeroSetting
+            Case HeaderTypeEnums.enumHeadAlarm, HeaderTypeEnums.enumZeroSetting
                 strSQL = strSQL & " And Dates=#" & Format(GasBase.Dates, LocaleDateFormat) & "#"
                 strSQL = strSQL & " And Types=" & CStr(2) & ";"
             Case HeaderTypeEnums.enumCalibration
@@ -235,8 +234,8 @@ Partial Public Class GX2012
 
     Private Sub InsertAlarmTrend(ByVal logOleDB As OleDbCon)
 
-        ' For enumHeadAlarm, CheckDuplicate compares only SerialNo, UserID and StationID. Any
-        ' earlier header for the same device, user and station therefore stops this insert.
+        ' For enumHeadAlarm, CheckDuplicate compares SerialNo, UserID, StationID, Dates and Types 2.
+        ' An earlier alarm trend header with the same date therefore stops this insert.
         If CheckDuplicate(logOleDB, HeaderTypeEnums.enumHeadAlarm) >= 0 Then Return
 
         Dim strSQL, strWhere As String
