@@ -202,7 +202,7 @@ Partial Public Class GX2012
                         ' into the following records.
                         If lg_buf(logdp) = &HEE And lg_buf(logdp + 1) = &HEE Then logdp = logdp + 2
                         If lg_buf(logdp) = &HFFUL Then Exit While   '未使用の場合は先頭がChr(255)
-                        SetCalData(lg_buf, logdp, logOleDB)
+                        If Not SetCalData(lg_buf, logdp, logOleDB) Then Exit While
                         ' Ends the block when the records fill it exactly. A block with no &HFF
                         ' terminator relies on this check.
                         If logdp = LG_CALIBRATION_SZ Then Exit While
