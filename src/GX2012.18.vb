@@ -107,10 +107,10 @@ Partial Public Class GX2012
                 If intRet <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
                     GoTo ReadFail
                 End If
+            Else
+                ' BaseFlow is copied from channel 0 only when ADValueRead succeeded.
+                BaseFlow = ADValue.Read.Ch(0)
             End If
-            ' BaseFlow is copied from channel 0 even if ADValueRead failed with the detector still
-            ' connected. In that case it takes whatever ADValue.Read already held.
-            BaseFlow = ADValue.Read.Ch(0)
 
             intRet = FlammablePatternRead()
             If intRet <> 0 Then
@@ -643,10 +643,10 @@ Partial Public Class GX2012
                 intRet = DownloadLogs()
                 tsElapsed = Now.Subtract(datetimeTmp)
                 g_AppLog.WriteLine(General.AppLog.EnumLogMode.DEBUG, "E " & Now)
-                ' Only the Minutes and Seconds parts of the TimeSpan are shown, e.g. 75 seconds
-                ' prints as 01:15.
+                ' Whole minutes, hours included, and seconds are shown, e.g. 75 seconds prints as
+                ' 01:15 and 1 h 2 min 5 s as 62:05.
                 g_AppLog.WriteLine(General.AppLog.EnumLogMode.DEBUG, "Download DM->PC (" & Trim(SerialNo) & ") " & _
-                Format(tsElapsed.Minutes, "00") & ":" & Format(tsElapsed.Seconds, "00"))
+                Format(Int(tsElapsed.TotalMinutes), "00") & ":" & Format(tsElapsed.Seconds, "00"))
             End If
         Catch exThread As System.Threading.ThreadAbortException
             ' A ThreadAbortException caught in the inner block is raised again by the runtime at
@@ -665,10 +665,14 @@ Partial Public Class GX2012
             getAllParameter = -10
             Exit Function
         End Try
+        Exit Function
 ' Every jump for a lost or NOTUSED connection lands here. That path skips the serial check, the
-' clock write, the database replacement and the log download. The normal path also falls through
-' to this label.
+' clock write, the database replacement and the log download. The normal path exits before
+' this label.
 ReadFail:
+        Cradle.CradleStatus = BaseCradle.EnumStatus.STS_FAILURE
+        strMessageShow = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message598"), Trim(SerialNo), "", "")
+        g_MainForm.WriteLogList(1, strMessageShow)
 
     End Function
 
