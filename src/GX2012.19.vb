@@ -26,24 +26,29 @@ Partial Public Class GX2012
 		If lngReturnValue <> 0 Then
 			' Message573 is filled with the cradle address converted to an integer.
 			ErrorMessage = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), CStr(CInt(Cradle.Address)), "", "")
+			g_MainForm.WriteLogList(1, ErrorMessage)
 		End If
 		lngReturnValue = Cradle.CradleLEDWrite(BaseCradle.EnumLED.BLINK_ORANGE, BaseCradle.EnumLEDPosition.BUMP)
 		If lngReturnValue <> 0 Then
 			ErrorMessage = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), CStr(CInt(Cradle.Address)), "", "")
+			g_MainForm.WriteLogList(1, ErrorMessage)
 		End If
 		
 		'*********************************************************
 		lngReturnValue = StationIDRead(True)
 		If lngReturnValue <> 0 Then
 			ErrorMessage = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), CStr(CInt(Cradle.Address)), "", "")
+			g_MainForm.WriteLogList(1, ErrorMessage)
 		End If
 		lngReturnValue = UserIDRead(True)
 		If lngReturnValue <> 0 Then
 			ErrorMessage = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), CStr(CInt(Cradle.Address)), "", "")
+			g_MainForm.WriteLogList(1, ErrorMessage)
 		End If
 		lngReturnValue = ManufactureNumberRead()
 		If lngReturnValue <> 0 Then
 			ErrorMessage = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), CStr(CInt(Cradle.Address)), "", "")
+			g_MainForm.WriteLogList(1, ErrorMessage)
 		Else
 			' datetimeTmp is set only when the manufacture number was read successfully.
 			datetimeTmp = Now
@@ -204,8 +209,8 @@ Partial Public Class GX2012
 			
 			Insert_ids(typ, newID, logOleDB, GetTime)
 			
-			' When BumpFunc reads 0, the last bump values are taken from the first PORT row in
-			' descending ID order. This must run before Insert_port, which writes LastBump into
+			' When BumpFunc reads 0, the last bump values are taken from this serial's first PORT
+			' row in descending ID order. This must run before Insert_port, which writes LastBump into
 			' the new row.
 			If BumpFunc.Read = 0 Then
 				logs = "SELECT "
@@ -215,8 +220,9 @@ Partial Public Class GX2012
 					logs = logs & "BUMP_CONCENTRATION" & intcount & IIf(intcount = SensorCmdCount, "", ",")
 				Next intcount
 				logs = logs & " FROM PORT"
+				logs = logs & " WHERE ID IN (SELECT ID FROM IDS WHERE SERIALNO = ?)"
 				logs = logs & "  ORDER BY ID DESC"
-				rs = logOleDB.SelectSql(logs)
+				rs = logOleDB.SelectSql(logs, SerialNo)
 				If rs.Read Then
 					For intcount = 1 To SensorCmdCount
 						' Each sensor has three columns in the SELECT, so sensor n reads index
