@@ -579,10 +579,10 @@ Partial Public Class GX2012
 
             m_CommTimeOut = g_Setting.TimeOutA
             For sens As Integer = 0 To SensorCmdCount - 1
-                ' Unlike the alarm writes, the formatted values are not padded to 5 characters
+                ' As in the alarm writes, the formatted values are left-padded to 5 characters
                 ' here. The echo check still needs the reply to repeat the string exactly as
                 ' built.
-                itemData &= curItem & g_ClsOther.GasValueAtFormatSendPoint(True, sensorValue(sens), m_Point.Read.Point(sens))
+                itemData &= curItem & g_ClsOther.GasValueAtFormatSendPoint(True, sensorValue(sens), m_Point.Read.Point(sens)).PadLeft(5, " ")
                 curItem = ","
             Next
             readData = ""
