@@ -189,8 +189,8 @@ Partial Public Class GX2012
         If (ch > m_SensorCmdCount - 1) Then
         Else
             If Not (m_name.Read.Data(ch) = "---") Then port = ch
-            ch2port = port
         End If
+        ch2port = port
     End Function
 
     ''' <summary>
