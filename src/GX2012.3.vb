@@ -775,7 +775,7 @@ Partial Public Class GX2012
             startINHex = Right("0000" & Hex(readString), 4)
             nResult = SendStrReceiveBin(readAddress, code, startINHex, ChrW(4), readFlash, IRDA_GETN)
             If nResult <> 0 Then
-                Return CBool(nResult)
+                Return False
             End If
 
             ' The writer is closed before inRecord opens the same file below, so the block just
@@ -826,10 +826,10 @@ Partial Public Class GX2012
 
         Result = 0
         lFlag = 0
-        For pos = 0 To IRDA_GETN - 1 Step recsize
+        For pos = 0 To IRDA_GETN - recsize Step recsize
             Dim Flag As Boolean = False
             For i = 0 To recsize - 1
-                If sFlash(i) <> &HFF Then
+                If sFlash(pos + i) <> &HFF Then
                     Flag = True
                     Exit For
                 End If
