@@ -536,6 +536,7 @@ Partial Public Class GX2012
     '================================================================================
     Public Overrides Function OxyAlarmTypeWrite(ByVal OxyAlarmType As Integer) As Integer
 
+        Try
         'Changed to receive timeout value.
         m_CommTimeOut = g_Setting.TimeOutA
 
@@ -543,8 +544,8 @@ Partial Public Class GX2012
         'Send Write cmd
         '--------------------------------------------------------------------------------
         Dim cmd As String = "AT"
-        ' This method has no Try block, unlike the other writers. A reply shorter than the echo,
-        ' or a non-numeric echo, raises to the caller instead of returning Others.
+        ' As in the other writers, a reply shorter than the echo, or a non-numeric echo,
+        ' returns Others.
         Dim cmdMode = "W"
         ' Only the first echoed character is stored back, so the stored value is a single digit
         ' 0-9.
@@ -576,6 +577,9 @@ Partial Public Class GX2012
         m_OxyAlarmType.Read = CInt(ReceivedStr.Substring(10, 1))
         Return Cls_DockingE2.Ret.Success
 
+        Catch ex As Exception
+            Return Cls_DockingE2.Ret.Others
+        End Try
     End Function
 
 #End Region
