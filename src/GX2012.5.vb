@@ -143,8 +143,8 @@ Partial Public Class GX2012
     ''' Aݒ
     ''' </summary>
     Public Function BumpCondWrite(ByVal BumpTime As Integer, ByVal threshold As Integer, ByVal BumpFailCalTime As Integer, ByVal BumpFailCal As Integer) As Integer
-        ' There is no Try here, so a short or non-numeric reply throws to the caller instead of
-        ' returning -9.
+        ' A short or non-numeric reply returns -9 instead of throwing to the caller.
+        Try
         m_CommTimeOut = g_Setting.TimeOutA
         Dim strCmd As String = "BU"
         Dim strOpt, strCmdData, strRes As String
@@ -205,6 +205,9 @@ Partial Public Class GX2012
         End Select
         m_BumpCond.BumpFailCal = CInt(strRes.Substring(16, 1).Trim())
         Return 0
+        Catch ex As Exception
+            Return -9
+        End Try
     End Function
 
     ''' <summary>
