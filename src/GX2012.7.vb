@@ -97,10 +97,10 @@ Partial Public Class GX2012
             sAdj = sSndData.Substring(10, 8).Trim
             ' This exact reply is stored as -1 instead of being converted.
             If sAdj = "DDDDDDDD" Then
-                m_ShDry.Read = -1
+                m_ShDryAir.Read = -1
             Else
                 ' CInt rounds the Single half to even, so 2.5 becomes 2 and 3.5 becomes 4.
-                m_ShDry.Read = CInt(Hex2Single(sAdj))
+                m_ShDryAir.Read = CInt(Hex2Single(sAdj))
             End If
             Return 0
         Catch ex As System.Exception
@@ -831,7 +831,7 @@ Partial Public Class GX2012
                 Downloaded = False
                 strLog = g_ClsAppMessage.GetMessage("Message568")
                 g_MainForm.WriteLogList(1, strLog)
-                Return -9
+                DownloadLogs = -9
             Finally
                 Monitor.Exit(strlock)
             End Try
@@ -842,8 +842,7 @@ Partial Public Class GX2012
         'reset status
         Try
 
-            ' This block runs only when neither the dump-failure return nor the rollback return
-            ' was taken.
+            ' This block runs unless the dump-failure return was taken.
             Status = EnumStatus.Standby
             g_MainForm.RefreshDeviceList()
 
@@ -862,7 +861,7 @@ Partial Public Class GX2012
 
     ''' <summary>
     ''' This reads the calibration sectors from the instrument into the file and loads the
-    ''' calibration history from it. Any exception is swallowed after the connection is closed.
+    ''' calibration history from it. Any exception gives -9 after the connection is closed.
     ''' </summary>
     Friend Overrides Function FlashMemoryPartRead(ByVal FilePath As String, ByVal cradle As String, ByVal calDatePc As Date) As Integer
         Dim intRet As Integer
@@ -900,10 +899,11 @@ Partial Public Class GX2012
             intRet = CalibrationHistoryFileRead(cradle, calDatePc, tmpCon, sTempFilePath, tblBinary)
 
         Catch ex As Exception
-
+            intRet = -9
         Finally
             If tmpCon IsNot Nothing Then tmpCon.Disconnect() : tmpCon = Nothing
         End Try
+        Return intRet
     End Function
 
 #End Region
