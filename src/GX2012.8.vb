@@ -133,6 +133,7 @@ Partial Public Class GX2012
                                     End If
                                 Loop
                                 FileClose(errC)
+                                errC = 0
                             Else
                                 If Not NextOne(GasPtr, fileno, ending, CurrentPtr, Terr, BufferSz, Vdata) Then
                                     Exit Do
@@ -177,6 +178,9 @@ Partial Public Class GX2012
             IntervalTrendFileRead = -9
 
         Finally
+            If errC <> 0 Then
+                FileClose(errC)
+            End If
             FileClose(fileno)
 
         End Try
