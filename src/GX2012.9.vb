@@ -480,7 +480,7 @@ ErrF:
                 GasLists(pointer).Min = (vData(st + 11) * 256 + vData(st + 12)) / (10 ^ (GasLists(pointer).Points))
             End If
 
-            If Not (vData(st + 13) = &HDD And vData(st + 13) = &HDD) Then
+            If Not (vData(st + 13) = &HDD And vData(st + 14) = &HDD) Then
                 'GasDate 必ずセットされる
                 GasLists(pointer).MinDate = logDate(vData, st + 13)
             Else
@@ -531,6 +531,8 @@ ErrF:
                 End If
             Next i
         End If
+
+        SetTrailer = True
 
     End Function
 
