@@ -307,11 +307,15 @@ Partial Public Class GX2012
 
             ' check string
             If ComRet = 0 Then
-                If retStr.Length < 10 Then ComRet = -4
-                If retStr.Substring(0, 1) <> Chr(&H2) Then ComRet = -4
-                ' The first 8 characters are STX, "00", "02", the two-character command and its
-                ' comma, so a reply that belongs to another command counts as a header error (-4).
-                If retStr.Substring(0, 8) <> SndStr.Substring(0, 8) Then ComRet = -4 ' Check Bd and Ex1
+                If retStr.Length < 10 Then
+                    ComRet = -4
+                ElseIf retStr.Substring(0, 1) <> Chr(&H2) Then
+                    ComRet = -4
+                    ' The first 8 characters are STX, "00", "02", the two-character command and its
+                    ' comma, so a reply that belongs to another command counts as a header error (-4).
+                ElseIf retStr.Substring(0, 8) <> SndStr.Substring(0, 8) Then
+                    ComRet = -4 ' Check Bd and Ex1
+                End If
             End If
 
             ' If the command is correct response string
