@@ -60,6 +60,11 @@ Public Class OleDbCon
             Dim DbAdp As New System.Data.OleDb.OleDbDataAdapter
             g_AppLog.WriteLine(AppLog.EnumLogMode.DEBUG, sqlStr)
             DbAdp.SelectCommand = New OleDb.OleDbCommand(sqlStr, m_DbCon)
+            If m_subTransaction Is Nothing Then
+                DbAdp.SelectCommand.Transaction = m_Transaction
+            Else
+                DbAdp.SelectCommand.Transaction = m_subTransaction
+            End If
             ' The builder attaches itself to the adapter, so Update on the returned adapter can
             ' generate insert, update and delete commands.
             Dim cb As OleDb.OleDbCommandBuilder = New OleDb.OleDbCommandBuilder(DbAdp)
@@ -223,12 +228,14 @@ Public Class OleDbCon
         g_AppLog.WriteLine(AppLog.EnumLogMode.DEBUG, "Commit Transaction")
         m_Transaction.Commit()
         m_Transaction = Nothing
+        m_subTransaction = Nothing
     End Sub
 
     Public Sub RollbackTrans()
         g_AppLog.WriteLine(AppLog.EnumLogMode.DEBUG, "Rollback Transaction")
         m_Transaction.Rollback()
         m_Transaction = Nothing
+        m_subTransaction = Nothing
     End Sub
 
 
