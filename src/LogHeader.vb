@@ -293,6 +293,14 @@ Public Class LogHeader
         'ヘッダ部(基本情報)
         DrawReportHeader(cnt_r, e)
 
+        fntTitle.Dispose()
+        fntDate.Dispose()
+        fntItem.Dispose()
+        fntVal.Dispose()
+        brsPrint.Dispose()
+        sfLeft.Dispose()
+        sfRight.Dispose()
+
     End Sub
 
     ''' <summary>
@@ -469,6 +477,12 @@ Public Class LogHeader
         sy = CType(sy + fntPrint.GetHeight(e.Graphics) * 2, Single)
         e.Graphics.DrawLine(penWide, e.MarginBounds.Left, sy, e.MarginBounds.Right, sy)
         cnt_r = cnt_r + 2
+
+        penThin.Dispose()
+        penWide.Dispose()
+        brsPrint.Dispose()
+        sfLeft.Dispose()
+        sfRight.Dispose()
 
 
     End Sub
@@ -705,6 +719,7 @@ Public Class LogHeader
             sql = sql & "OBSERVATIONS,"
             sql = sql & "EXECUTOR"
             sql = sql & " FROM T_CERTIFICATE WHERE C_NUMBER = (SELECT MAX(C_NUMBER) FROM T_CERTIFICATE)"
+            objectReader.Close()
 
             objectReader = objConn.SelectSql(sql)
             ret = True
@@ -769,6 +784,10 @@ Public Class LogHeader
         ' Returning here skips every write, so both the counter and T_CERTIFICATE stay as they
         ' were.
         If m_frmCertificate.ShowDialog() = Windows.Forms.DialogResult.Cancel Then
+            If ret = True Then
+                objConn2.Disconnect()
+            End If
+            objConn.Disconnect()
             Return False
         End If
 
@@ -826,6 +845,7 @@ Public Class LogHeader
     ''' happens before Finally clears the reference.
     ''' </summary>
     Private Sub btnCertificate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCertificate.Click
+        Dim prevCulture As CultureInfo = Thread.CurrentThread.CurrentUICulture
         Try
             m_frmCertificate = New frmCertificate
             ' On Cancel, Exit Try skips printing, and Finally still clears the form.
@@ -853,7 +873,7 @@ Public Class LogHeader
 
 
             ' The UI culture follows the language chosen on the form while printing. Afterwards it
-            ' is set to en-US, whatever it was before.
+            ' is set back to what it was before.
             If m_frmCertificate.rdoEng.Checked Then
                 Thread.CurrentThread.CurrentUICulture = New CultureInfo("en-US")
             Else
@@ -870,13 +890,17 @@ Public Class LogHeader
                 Debug.WriteLine(oEx.ErrorCode)
             End Try
 
-            Thread.CurrentThread.CurrentUICulture = New CultureInfo("en-US")
+            Thread.CurrentThread.CurrentUICulture = prevCulture
 
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
             Dim ErrMsg As String = g_ClsAppMessage.GetMessage("Message000")
             MessageBox.Show(ErrMsg, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
+            Thread.CurrentThread.CurrentUICulture = prevCulture
+            If m_frmCertificate IsNot Nothing Then
+                m_frmCertificate.Dispose()
+            End If
             m_frmCertificate = Nothing
         End Try
     End Sub
