@@ -244,14 +244,15 @@ Public Class Setting
         ' Initialize whether it reads an tools file CylinderList.Ini
 
         cylList = Mid(m_IniFileName, 1, InStrRev(m_IniFileName, "\")) & CYLINDER_LIST_FILENAME
-        ' On first run the defaults are written and 0 is returned without reading any INI keys.
-        ' The rights loaded from the database above are kept.
+        ' On first run the defaults are written. When the cylinder list is also built, 0 is
+        ' returned without reading any INI keys; otherwise the new INI is read below and the
+        ' existing list is loaded. The rights loaded from the database above are kept.
         If Not File.Exists(m_IniFileName) Then
             MakeIniFile()
             If Not File.Exists(cylList) Then
                 MakeCylinderListFile()
+                Return 0
             End If
-            Return 0
         End If
 
         objIniFile = New IniFile
@@ -476,9 +477,9 @@ Public Class Setting
         m_FlowCheckStartTime = DEFAULT_FLOW_CHECK_START_TIME
 
         m_ValveOpenTimeAirCalibration = CType(objIniFile.ReadValueFromIniFile("ParameterSetting", "ValveOpenTimeAirCalibration",
-        DEFAULT_VALVE_OPEN_TIME_BUMP_TEST, m_IniFileName), Int16)
+        CStr(DEFAULT_VALVE_OPEN_TIME_AIR_CALIBRATION), m_IniFileName), Int16)
         m_ValveOpenTimeAirBumpTest = CType(objIniFile.ReadValueFromIniFile("ParameterSetting", "ValveOpenTimeAirBumpTest",
-        DEFAULT_VALVE_OPEN_TIME_BUMP_TEST, m_IniFileName), Int16)
+        CStr(DEFAULT_VALVE_OPEN_TIME_AIR_BUMP_TEST), m_IniFileName), Int16)
         ' Kept as a string because the time list offers "Auto" besides numbers.
         m_ValveOpenTimeCalibration = CType(objIniFile.ReadValueFromIniFile("ParameterSetting", "ValveOpenTimeCalibration", "-1", m_IniFileName), String)
         If m_ValveOpenTimeCalibration = "-1" Then
@@ -489,7 +490,7 @@ Public Class Setting
         ' Read without the 0 or 1 check the MixGasType setter applies.
         m_MixGasType = CType(objIniFile.ReadValueFromIniFile("ParameterSetting", "MixGasType", "0", m_IniFileName), Int16)
         m_BumpTestThreshold = CType(objIniFile.ReadValueFromIniFile("ParameterSetting", "BumpTestThreshold",
-        DEFAULT_VALVE_OPEN_TIME_BUMP_TEST, m_IniFileName), Int16)
+        CStr(DEFAULT_BUMP_TEST_THRESHOLD), m_IniFileName), Int16)
 
         'マネージメントコード
         buf2 = objIniFile.ReadValueFromIniFile("ParameterSetting", "VisibleManagementCode", "", m_IniFileName)
@@ -815,6 +816,7 @@ Public Class Setting
                 Try
                     If Not File.Exists(cylList) Then
                         MakeCylinderListFile()
+                        WriteIniFile()
                         Return 0
                     End If
 
@@ -1984,6 +1986,7 @@ Public Class Setting
         newSetting.LogListRows = g_Setting.LogListRows
         newSetting.LogListSaveFile = g_Setting.LogListSaveFile
         newSetting.LastCertificateType = g_Setting.LastCertificateType
+        newSetting.m_CylinderListVersion = g_Setting.m_CylinderListVersion
         '-----------------------------------
 
         Return newSetting
