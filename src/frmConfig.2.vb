@@ -389,17 +389,22 @@ Partial Public Class frmConfig
             End If
 
             Rtn = ApplySetting()
-            ' This runs whether or not ApplySetting succeeded. The running setting, which is now
-            ' the same object as m_SettingForInput, goes back to the old data path.
+            ' This runs whether or not ApplySetting succeeded. The running setting, which after a
+            ' successful write is the same object as m_SettingForInput, goes back to the old data path.
             g_Setting.DataLocation = TmpDataLocation
-            ' ApplySetting returns 0 on success and -1 when WriteSetting fails.
+            ' ApplySetting returns 0 on success, -1 when WriteSetting fails and -2 when the display
+            ' order reset fails.
             If Rtn <> 0 Then
                 Select Case Rtn
                     Case -1
                         Msg = g_ClsAppMessage.GetMessage("Message012")
+                    Case -2
+                        Msg = g_ClsAppMessage.GetMessage("Message000")
                 End Select
                 System.Windows.Forms.MessageBox.Show(Msg, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
-                Exit Sub
+                ' After -2 the settings are already written and in use, so the dialog closes as
+                ' after a save.
+                If Rtn <> -2 Then Exit Sub
             Else
                 ' The display-order notice takes precedence over the data-location notice; only
                 ' one is shown.
@@ -451,10 +456,12 @@ Partial Public Class frmConfig
 
         ' g_Setting now refers to the edited object itself, because Setting is a class. Any later
         ' change through m_SettingForInput also changes g_Setting.
+        Dim PrevSetting As Setting = g_Setting
         g_Setting = m_SettingForInput
 
-        ' On a failed write, the main window is not updated.
+        ' On a failed write, the previous setting is kept and the main window is not updated.
         If g_Setting.WriteSetting() <> 0 Then
+            g_Setting = PrevSetting
             Return -1
         End If
         g_MainForm.Font = g_Setting.Font
@@ -470,7 +477,7 @@ Partial Public Class frmConfig
         End If
 
         ' Resetting the display order deletes every M_CRADLE row in the system data file. Errors
-        ' from the delete are not reported, and the function still returns 0.
+        ' from the delete are logged, and the function returns -2.
         If m_SettingForInput.InitializeDisplayOrder = True Then
             Dim OleDbCon As OleDbCon = Nothing
             Try
@@ -479,7 +486,8 @@ Partial Public Class frmConfig
                 Sql += " FROM M_CRADLE"
                 OleDbCon.ExecuteSql(Sql)
             Catch ex As Exception
-
+                g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message + vbCrLf + ex.StackTrace)
+                Return -2
             Finally
                 If OleDbCon Is Nothing = False Then
                     OleDbCon.Disconnect()
@@ -680,9 +688,10 @@ Partial Public Class frmConfig
 
             m_SettingForInput.DataLocation = txtLocation.Text
         Catch ex As Exception
-            ' On any failure the text goes back to the saved location and m_SettingForInput keeps
-            ' its previous value.
+            ' On any failure the text and m_SettingForInput both go back to the saved location.
+            ' The setter marks the dialog modified, so it runs only when an earlier file was stored.
             txtLocation.Text = g_Setting.DataLocation
+            If m_SettingForInput.DataLocation <> g_Setting.DataLocation Then m_SettingForInput.DataLocation = g_Setting.DataLocation
             System.Windows.Forms.MessageBox.Show(Msg, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
             If OleDbCon Is Nothing = False Then
