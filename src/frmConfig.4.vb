@@ -544,7 +544,7 @@ Partial Public Class frmConfig
                     wrtFile.Write(Chr(34) & Chr(34))
                 Else
                     If datReader.GetFieldType(i).FullName = "System.String" Then
-                        wrtFile.Write(Chr(34) & datReader.GetValue(i) & Chr(34))
+                        wrtFile.Write(Chr(34) & CStr(datReader.GetValue(i)).Replace(Chr(34), Chr(34) & Chr(34)) & Chr(34))
                     Else
                         If datReader.GetFieldType(i).FullName = "System.DateTime" Then
                             ' Dates use the sortable pattern with the T replaced by a space,
