@@ -305,6 +305,16 @@ Partial Public Class frmConfig
         Try
             OleDbCon = New OleDbCon(g_Setting.DataLocation, "<db-password>", 1000, 10)
 
+            ' Trend folders are looked up before the log rows are deleted.
+            Dim trendSerials As New System.Collections.Generic.List(Of String)
+            If OleDbCon.SelectSqlScalar("SELECT count(*) FROM LOG_HEAD WHERE SERIALNO IN (" & serialNoStr & ") AND FOLDERID <> '-----' ") > 0 Then
+                Dim folderReader As OleDb.OleDbDataReader = OleDbCon.SelectSql("SELECT DISTINCT FOLDERID, [NAMES], SERIALNO FROM LOG_HEAD WHERE SERIALNO IN (" & serialNoStr & ") AND FOLDERID <> '-----' ")
+                Do While folderReader.Read()
+                    trendSerials.Add(CStr(folderReader.GetValue(2)))
+                Loop
+                folderReader.Close()
+            End If
+
             OleDbCon.BeginTrans()
 
             Try
@@ -348,6 +358,27 @@ Partial Public Class frmConfig
                 sqlStr += " ID IN (SELECT ID FROM IDS WHERE SERIALNO IN (" & serialNoStr & "))"
                 OleDbCon.ExecuteSql(sqlStr)
 
+                '=== GX2012 ==
+                sqlStr = "DELETE FROM SETUP2012 WHERE"
+                sqlStr += " ID IN (SELECT ID FROM IDS WHERE SERIALNO IN (" & serialNoStr & "))"
+                OleDbCon.ExecuteSql(sqlStr)
+
+                sqlStr = "DELETE FROM FACTORY2012 WHERE"
+                sqlStr += " ID IN (SELECT ID FROM IDS WHERE SERIALNO IN (" & serialNoStr & "))"
+                OleDbCon.ExecuteSql(sqlStr)
+
+                sqlStr = "DELETE FROM OTHER2012 WHERE"
+                sqlStr += " ID IN (SELECT ID FROM IDS WHERE SERIALNO IN (" & serialNoStr & "))"
+                OleDbCon.ExecuteSql(sqlStr)
+
+                sqlStr = "DELETE FROM INTERNAL2012 WHERE"
+                sqlStr += " ID IN (SELECT ID FROM IDS WHERE SERIALNO IN (" & serialNoStr & "))"
+                OleDbCon.ExecuteSql(sqlStr)
+
+                sqlStr = "DELETE FROM TABLE_DATA2012 WHERE"
+                sqlStr += " ID IN (SELECT ID FROM IDS WHERE SERIALNO IN (" & serialNoStr & "))"
+                OleDbCon.ExecuteSql(sqlStr)
+
                 sqlStr = "DELETE FROM IDS WHERE"
                 sqlStr += " SERIALNO IN (" & serialNoStr & ")"
                 OleDbCon.ExecuteSql(sqlStr)
@@ -381,6 +412,18 @@ Partial Public Class frmConfig
                 sqlStr += " SERIALNO IN (" & serialNoStr & ")"
                 OleDbCon.ExecuteSql(sqlStr)
 
+                sqlStr = "DELETE FROM CLATESTBUMPHIST WHERE"
+                sqlStr += " SERIALNO IN (" & serialNoStr & ")"
+                OleDbCon.ExecuteSql(sqlStr)
+
+                sqlStr = "DELETE FROM SNAPSHOT WHERE"
+                sqlStr += " SERIALNO IN (" & serialNoStr & ")"
+                OleDbCon.ExecuteSql(sqlStr)
+
+                sqlStr = "DELETE FROM LEAK WHERE"
+                sqlStr += " SERIALNO IN (" & serialNoStr & ")"
+                OleDbCon.ExecuteSql(sqlStr)
+
                 sqlStr = "DELETE FROM ALARM_EVENT WHERE"
                 sqlStr += " RELNO IN (SELECT SEQNO FROM LOG_HEAD WHERE SERIALNO IN (" & serialNoStr & "))"
                 OleDbCon.ExecuteSql(sqlStr)
@@ -399,22 +442,19 @@ Partial Public Class frmConfig
 
                 OleDbCon.CommitTrans()
 
-                If OleDbCon.SelectSqlScalar("SELECT count(*) FROM LOG_HEAD WHERE SERIALNO IN (" & serialNoStr & ") AND FOLDERID <> '-----' ") > 0 Then
+                If trendSerials.Count > 0 Then
 
                     Dim dataFolderPath As String = g_ClsStringHandler.GetMainFileName(g_Setting.DataLocation) & "_Trend"
 
-                    Dim datReader As OleDb.OleDbDataReader = OleDbCon.SelectSql("SELECT DISTINCT FOLDERID, [NAMES], SERIALNO FROM LOG_HEAD WHERE SERIALNO IN (" & serialNoStr & ") AND FOLDERID <> '-----' ")
-
-                    Do While datReader.Read()
-                        If Dir(dataFolderPath & "\" & datReader.GetValue(2), vbDirectory) = "" Then
+                    For Each trendSerial As String In trendSerials
+                        If Dir(dataFolderPath & "\" & trendSerial, vbDirectory) = "" Then
                             'not exist data folder
                             'no data
                         Else
-                            My.Computer.FileSystem.DeleteDirectory(dataFolderPath & "\" & datReader.GetValue(2), FileIO.DeleteDirectoryOption.DeleteAllContents)
+                            My.Computer.FileSystem.DeleteDirectory(dataFolderPath & "\" & trendSerial, FileIO.DeleteDirectoryOption.DeleteAllContents)
 
                         End If
-                    Loop
-                    datReader.Close()
+                    Next
 
                 End If
 
@@ -439,14 +479,14 @@ Partial Public Class frmConfig
             Dim sqlStr As String, datReader As OleDb.OleDbDataReader
             ' The query returns one row per serial number. T2 holds each serial's latest
             ' LOAD_DATE, and T keeps, per serial, the highest ID among IDS rows whose LOAD_DATE
-            ' equals one of those dates, which breaks ties between equal dates. The select order
+            ' equals that serial's latest date, which breaks ties between equal dates. The select order
             ' SERIALNO, MODEL, STATION, USER, LOAD_DATE, NOTE, ID matches the GetValue indexes 0
             ' to 6 used below.
             sqlStr = "SELECT IDS.SERIALNO, MODEL, STATION, USER,"
             sqlStr += " LOAD_DATE, NOTE, IDS.ID"
             sqlStr += " FROM IDS ,"
             sqlStr += " (SELECT MAX(T1.ID) AS ID, T1.SERIALNO"
-            sqlStr += "  FROM IDS AS T1 INNER JOIN (SELECT SERIALNO, MAX(LOAD_DATE) AS MAX_LOAD_DATE FROM IDS GROUP BY SERIALNO) AS T2 ON T1.LOAD_DATE = T2.MAX_LOAD_DATE GROUP BY T1.SERIALNO) AS T"
+            sqlStr += "  FROM IDS AS T1 INNER JOIN (SELECT SERIALNO, MAX(LOAD_DATE) AS MAX_LOAD_DATE FROM IDS GROUP BY SERIALNO) AS T2 ON (T1.SERIALNO = T2.SERIALNO AND T1.LOAD_DATE = T2.MAX_LOAD_DATE) GROUP BY T1.SERIALNO) AS T"
             sqlStr += " WHERE IDS.ID = T.ID"
             datReader = OleDbCon.SelectSql(sqlStr)
 
