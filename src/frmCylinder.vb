@@ -317,7 +317,7 @@ Public Class frmCylinder
                             query &= " LOTNO = " & dbcon.Val2SqlStr(nothing2null(Me.dgvCylinder.Item(2, row).Value)) & ","
 
                             'expiration setting null case.
-                            If Me.dgvCylinder.Item(3, row).Value Is Nothing Then
+                            If nothing2null(Me.dgvCylinder.Item(3, row).Value) Is DBNull.Value Then
                                 'Expiration is null
                                 query &= " EXPIRATION = " & dbcon.Val2SqlStr(DBNull.Value) & ","
                             Else
@@ -347,7 +347,7 @@ Public Class frmCylinder
                                 query &= dbcon.Val2SqlStr(nothing2null(Me.dgvCylinder.Item(2, row).Value)) & ","
 
                                 'expiration setting null case.
-                                If Me.dgvCylinder.Item(3, row).Value Is Nothing Then
+                                If nothing2null(Me.dgvCylinder.Item(3, row).Value) Is DBNull.Value Then
                                     'Expiration is null
                                     query &= dbcon.Val2SqlStr(DBNull.Value) & ","
                                 Else
@@ -373,9 +373,13 @@ Public Class frmCylinder
                     Me.Close()
                 Catch exp As Exception
                     g_AppLog.WriteLine(General.AppLog.EnumLogMode.RELEASE, exp.Message & vbCrLf & exp.StackTrace)
-                    ' No message is shown here. m_IsModify stays True, so closing afterwards still
+                    ' An error message is shown here. m_IsModify stays True, so closing afterwards still
                     ' asks about unsaved changes.
                     dbcon.RollbackTrans()
+                    MessageBox.Show(g_ClsAppMessage.GetMessage("Message000"), _
+                                    Application.ProductName, _
+                                    MessageBoxButtons.OK, _
+                                    MessageBoxIcon.Error)
                 End Try
             Finally
                 ' Runs on every path, including after Close, so the connection is released whether
@@ -505,6 +509,7 @@ Public Class frmCylinder
             If GridX <> 1 And GridX <> 4 Then
                 m_dgvOrgStr = Me.dgvCylinder.Item(GridX, GridY).Value
                 Dim ctrl As TextBox = CType(e.Control, TextBox)
+                RemoveHandler ctrl.Validating, AddressOf dgvCylinder_Validating
                 AddHandler ctrl.Validating, AddressOf dgvCylinder_Validating
             End If
         End If
@@ -562,7 +567,7 @@ Public Class frmCylinder
             ' midnight today, so Now is already past it and isExpiration paints the cell red at
             ' once.
             If Me.cmbCylinder.Text <> "" Then
-                If Me.dgvCylinder.Item(3, mRow).Value Is DBNull.Value Then
+                If nothing2null(Me.dgvCylinder.Item(3, mRow).Value) Is DBNull.Value Then
                     Me.dgvCylinder.Item(3, mRow).Value = Format(Today, "Short Date")
                     isExpiration(3, mRow)   '有効期限チェック
 
