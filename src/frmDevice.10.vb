@@ -79,12 +79,14 @@ Partial Public Class frmDevice
                                 ' check, so the list must hold formatted forms. For example, 500
                                 ' at "1/10" becomes "500.0". Later columns in this row read this
                                 ' rewritten value.
-                                strText = g_ClsOther.GasValueAtFormat(CLng(strText), iLen)
-                                dgvHighRange.Item(iCol, iRow).Value = strText
+                                If IsNumeric(strText) Then
+                                    strText = g_ClsOther.GasValueAtFormat(CLng(strText), iLen)
+                                    dgvHighRange.Item(iCol, iRow).Value = strText
+                                End If
                                 If index = 0 Then
                                     ' The formatted full scale must appear in the pipe-separated
                                     ' list of allowed high-range values.
-                                    If InStr("500.0|1000|1500|2000|2500|3000|4000|5000|10000|15000|20000|30000|50000", strText) = 0 Then
+                                    If InStr("|500.0|1000|1500|2000|2500|3000|4000|5000|10000|15000|20000|30000|50000|", "|" & strText & "|") = 0 Then
                                         bError = True
                                     End If
                                 Else
@@ -129,12 +131,12 @@ Partial Public Class frmDevice
                                 End If
 
                             Case 12
-                                getFcMaxMin(index, dgvHighRange.Item(3, iRow).Value, fUplimit, fInterval)
+                                If IsNumeric(strText) AndAlso IsNumeric(dgvHighRange.Item(3, iRow).Value) Then getFcMaxMin(index, dgvHighRange.Item(3, iRow).Value, fUplimit, fInterval)
                                 ' getFcMaxMin puts the lower bound in fUplimit and the upper bound
                                 ' in fInterval; vfgPID_AfterEdit makes the same call with szMin
                                 ' and szMax. Values inside the range are rewritten with two
                                 ' decimals.
-                                If CSng(strText) >= (fUplimit) And CSng(strText) <= (fInterval) Then
+                                If IsNumeric(strText) AndAlso IsNumeric(dgvHighRange.Item(3, iRow).Value) AndAlso (CSng(strText) >= (fUplimit) And CSng(strText) <= (fInterval)) Then
                                     dgvHighRange.Item(iCol, iRow).Value = Format(CSng(strText), "0.00")
                                 Else
                                     bError = True
@@ -145,16 +147,16 @@ Partial Public Class frmDevice
                                 ' lie between 0 and the full scale in column 3. It is then passed
                                 ' through CreateDenstSend with the step in column 6 and rewritten
                                 ' with the row's decimal places.
-                                If CSng(strText) >= 0 And CSng(strText) <= dgvHighRange.Item(3, iRow).Value Then
+                                If IsNumeric(strText) AndAlso IsNumeric(dgvHighRange.Item(3, iRow).Value) AndAlso IsNumeric(dgvHighRange.Item(6, iRow).Value) AndAlso (CSng(strText) >= 0 And CSng(strText) <= dgvHighRange.Item(3, iRow).Value) Then
                                     fDenst = g_ClsOther.CreateDenstSend(CSng(strText), CSng(dgvHighRange.Item(6, iRow).Value))
                                     iLen = (Len(Mid(dgvHighRange.Item(4, iRow).Value, 3))) - 1
                                     dgvHighRange.Item(iCol, iRow).Value = g_ClsOther.GasValueAtFormat(fDenst, iLen)
-                                    ' Column 7 may not exceed column 8. They are compared as whole
-                                    ' numbers after CLng rounding, and only when both are numeric,
+                                    ' Column 7 may not exceed column 8. They are compared as
+                                    ' Single values, and only when both are numeric,
                                     ' so a "*****" in either one skips the check.
                                     If iCol = 7 Or iCol = 8 Then
                                         If (IsNumeric(dgvHighRange.Item(7, iRow).Value) And IsNumeric(dgvHighRange.Item(8, iRow).Value)) Then
-                                            If (CLng(dgvHighRange.Item(7, iRow).Value) > CLng(dgvHighRange.Item(8, iRow).Value)) Then
+                                            If (CSng(dgvHighRange.Item(7, iRow).Value) > CSng(dgvHighRange.Item(8, iRow).Value)) Then
                                                 bError = True
                                             End If
                                         End If
@@ -233,14 +235,16 @@ Partial Public Class frmDevice
                                     End If
                                 End If
                                 iLen = (Len(Mid(dgvLowRange.Item(4, iRow).Value, 3))) - 1
-                                strText = g_ClsOther.GasValueAtFormat(CLng(strText), iLen)
-                                dgvLowRange.Item(iCol, iRow).Value = strText
+                                If IsNumeric(strText) Then
+                                    strText = g_ClsOther.GasValueAtFormat(CLng(strText), iLen)
+                                    dgvLowRange.Item(iCol, iRow).Value = strText
+                                End If
                                 If index = 0 Then
                                     If InStr("500.0|1000|1500|2000|2500|3000|4000|5000|10000|15000|20000|30000|50000", strText) = 0 Then
                                         bError = True
                                     End If
                                 Else
-                                    If InStr("10.00|15.00|20.00|25.00|30.00|40.00|50.00|100.0|150.0|200.0|300.0|400.0|500.0", strText) = 0 Then
+                                    If InStr("|10.00|15.00|20.00|25.00|30.00|40.00|50.00|100.0|150.0|200.0|300.0|400.0|500.0|", "|" & strText & "|") = 0 Then
                                         bError = True
                                     End If
                                 End If
@@ -276,21 +280,21 @@ Partial Public Class frmDevice
                                 End If
 
                             Case 12
-                                getFcMaxMin(index, dgvLowRange.Item(3, iRow).Value, fUplimit, fInterval)
-                                If CSng(strText) >= (fUplimit) And CSng(strText) <= (fInterval) Then
+                                If IsNumeric(strText) AndAlso IsNumeric(dgvLowRange.Item(3, iRow).Value) Then getFcMaxMin(index, dgvLowRange.Item(3, iRow).Value, fUplimit, fInterval)
+                                If IsNumeric(strText) AndAlso IsNumeric(dgvLowRange.Item(3, iRow).Value) AndAlso (CSng(strText) >= (fUplimit) And CSng(strText) <= (fInterval)) Then
                                     dgvLowRange.Item(iCol, iRow).Value = Format(CSng(strText), "0.00")
                                 Else
                                     bError = True
                                 End If
 
                             Case Else
-                                If CSng(strText) >= 0 And CSng(strText) <= dgvLowRange.Item(3, iRow).Value Then
+                                If IsNumeric(strText) AndAlso IsNumeric(dgvLowRange.Item(3, iRow).Value) AndAlso IsNumeric(dgvLowRange.Item(6, iRow).Value) AndAlso (CSng(strText) >= 0 And CSng(strText) <= dgvLowRange.Item(3, iRow).Value) Then
                                     fDenst = g_ClsOther.CreateDenstSend(CSng(strText), CSng(dgvLowRange.Item(6, iRow).Value))
                                     iLen = (Len(Mid(dgvLowRange.Item(4, iRow).Value, 3))) - 1
                                     dgvLowRange.Item(iCol, iRow).Value = g_ClsOther.GasValueAtFormat(fDenst, iLen)
                                     If iCol = 7 Or iCol = 8 Then
                                         If (IsNumeric(dgvLowRange.Item(7, iRow).Value) And IsNumeric(dgvLowRange.Item(8, iRow).Value)) Then
-                                            If (CLng(dgvLowRange.Item(7, iRow).Value) > CLng(dgvLowRange.Item(8, iRow).Value)) Then
+                                            If (CSng(dgvLowRange.Item(7, iRow).Value) > CSng(dgvLowRange.Item(8, iRow).Value)) Then
                                                 bError = True
                                             End If
                                         End If
