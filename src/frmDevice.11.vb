@@ -119,7 +119,7 @@ Partial Public Class frmDevice
         If g_ClsOther.checkE2string(sTemp, True, True) = False Then
                 sender.Item(e.ColumnIndex, e.RowIndex).Style.BackColor = Color.Red
             Else
-                If Len(sTemp) > 16 Then
+                If Len(sender.Item(e.ColumnIndex, e.RowIndex).Value) > 16 Then
                     sender.Item(e.ColumnIndex, e.RowIndex).Style.BackColor = Color.Red
                 Else
                     sender.Item(e.ColumnIndex, e.RowIndex).Style.BackColor = Color.White
@@ -129,6 +129,13 @@ Partial Public Class frmDevice
 
     Private Sub dgvStationUser_EditingControlShowing(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewEditingControlShowingEventArgs) Handles dgvUser.EditingControlShowing, dgvStation.EditingControlShowing
         Dim objTextBox As TextBox
+
+        objTextBox = TryCast(e.Control, TextBox)
+        If Not objTextBox Is Nothing Then
+            RemoveHandler objTextBox.KeyPress, AddressOf StationUserChrCheck
+            RemoveHandler objTextBox.TextChanged, AddressOf lblSpaceCountUpdate
+            RemoveHandler objTextBox.LostFocus, AddressOf lblSpaceCountClear
+        End If
 
         ' The key, text and focus handlers are attached only when the editing cell is in column 1,
         ' so other columns get no character or length limits.
