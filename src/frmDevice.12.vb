@@ -9,6 +9,8 @@ Partial Public Class frmDevice
 
     Private Sub dgv_SelectionChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles dgvUser.SelectionChanged, dgvStation.SelectionChanged
 
+        If sender.CurrentCell Is Nothing Then Exit Sub
+
         If sender.CurrentCell.Value <> "" Then
             If Trim(sender.CurrentCell.Value) <> "" Then
                 ' InStr of the trimmed text, less one, counts the leading spaces; for "  CO " it
@@ -64,12 +66,20 @@ Partial Public Class frmDevice
 
             ' CType throws if this grid's editing control is not a TextBox.
             Dim edit As TextBox = CType(e.Control, TextBox)
+            ' CellEndEdit finds no editing control (EditingControl is Nothing there), so the handlers
+            ' of the previous edit are removed here before any are added.
+            RemoveHandler edit.Validating, AddressOf dgvHighRange_Validating
+            RemoveHandler edit.KeyPress, AddressOf GasNameChrCheck
+            RemoveHandler edit.KeyPress, AddressOf LongGasNameChrCheck
+            RemoveHandler edit.Click, AddressOf lblSpaceCountUpdate
+            RemoveHandler edit.TextChanged, AddressOf lblSpaceCountUpdate
+            RemoveHandler edit.LostFocus, AddressOf lblSpaceCountClear
 
             ' Column 3 gets no handlers here; it only hides cmbHighRange.
             If sender.CurrentCell.ColumnIndex <> 3 Then
 
-                ' The grid reuses its editing control, so each handler added here is removed in
-                ' CellEndEdit or it would fire more than once on later edits.
+                ' The grid reuses its editing control, so each handler added here is removed above
+                ' on the next edit or it would fire more than once on later edits.
                 AddHandler edit.Validating, AddressOf dgvHighRange_Validating
 
                 If sender.CurrentCell.ColumnIndex = 1 Then
@@ -350,6 +360,7 @@ vwes:
                 ElseIf sender.CurrentCell.ColumnIndex = 2 Then
 
                     RemoveHandler edit.KeyPress, AddressOf LongGasNameChrCheck
+                    RemoveHandler edit.Click, AddressOf lblSpaceCountUpdate
                     RemoveHandler edit.TextChanged, AddressOf lblSpaceCountUpdate
 
                 End If
@@ -403,6 +414,13 @@ vwes:
         If Not e.Control Is Nothing Then
 
             Dim edit As TextBox = CType(e.Control, TextBox)
+            ' The handlers of the previous edit are removed first, as in the high-range grid.
+            RemoveHandler edit.Validating, AddressOf dgvLowRange_Validating
+            RemoveHandler edit.KeyPress, AddressOf GasNameChrCheck
+            RemoveHandler edit.KeyPress, AddressOf LongGasNameChrCheck
+            RemoveHandler edit.Click, AddressOf lblSpaceCountUpdate
+            RemoveHandler edit.TextChanged, AddressOf lblSpaceCountUpdate
+            RemoveHandler edit.LostFocus, AddressOf lblSpaceCountClear
             ' Column 3 in this grid is also left without handlers.
             If Not dgvLowRange.CurrentCell.ColumnIndex = 3 Then
 
