@@ -318,7 +318,7 @@ Partial Public Class frmDevice
             MessageBox.Show(Message, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
             e.Cancel = True
 
-        ElseIf sender.text <> 0 And sender.text <> 1 And sender.text <> 2 And sender.text <> 3 Then
+        ElseIf Not IsNumeric(sender.Text) OrElse (CDbl(sender.Text) <> 0 And CDbl(sender.Text) <> 1 And CDbl(sender.Text) <> 2 And CDbl(sender.Text) <> 3) Then
             Message = g_ClsAppMessage.GetMessage("Message631")
 
             MessageBox.Show(Message, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
