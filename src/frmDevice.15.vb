@@ -87,7 +87,11 @@ Partial Public Class frmDevice
             e.Cancel = True
         End If
 
-        ' The combo placement below still runs when e.Cancel has been set above.
+        ' The combo placement below is skipped when e.Cancel has been set above.
+        If e.Cancel Then
+            Me.cmbGasName.Visible = False
+            Exit Sub
+        End If
         mCol = Me.dgvGasName.CurrentCell.ColumnIndex
         mRow = Me.dgvGasName.CurrentCell.RowIndex
         If sender.CurrentCell.ColumnIndex = 1 Then
@@ -376,6 +380,10 @@ Partial Public Class frmDevice
             ' Keeps the cell value as it was before editing starts.
             Me.m_dgvGasNameOrgStr = dgvGasName.Item(y, x).Value
             Dim t As TextBox = CType(e.Control, TextBox)
+            RemoveHandler t.Validating, AddressOf dgvGasName_Validating
+            RemoveHandler t.TextChanged, AddressOf txt_TextChanged
+            RemoveHandler t.GotFocus, AddressOf txt_TextChanged
+            RemoveHandler t.LostFocus, AddressOf txt_LostFocus
             AddHandler t.Validating, AddressOf dgvGasName_Validating
 
 
