@@ -58,12 +58,16 @@ Partial Public Class frmDevice
 
         Dim itemText As TextBox = CType(e.Control, TextBox)
         ' イベントハンドラ設定
+        RemoveHandler itemText.Validating, AddressOf dgvGasNameOther_Validating
         AddHandler itemText.Validating, AddressOf dgvGasNameOther_Validating
         ' テキスト数変更
+        RemoveHandler itemText.TextChanged, AddressOf txt_TextChanged
         AddHandler itemText.TextChanged, AddressOf txt_TextChanged
         ' ＧＯＴＦＯＣＵＳイベント時にメッセージ表示
+        RemoveHandler itemText.GotFocus, AddressOf txt_TextChanged
         AddHandler itemText.GotFocus, AddressOf txt_TextChanged
         ' ＬＯＳＴＦＯＣＵＳ時にメッセージを消す
+        RemoveHandler itemText.LostFocus, AddressOf txt_LostFocus
         AddHandler itemText.LostFocus, AddressOf txt_LostFocus
     End Sub
     Private Sub txt_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs)
