@@ -69,9 +69,9 @@ Partial Public Class frmDevice
 
 		'Sensor Grid
 		initSensor()
-		' This needs initSensor to have added row 0. The chkME box stays enabled only when the
-		' first channel's gas is "HEX".
-		If dgvSensor.Rows(0).Cells("GASNAME").Value <> "HEX" Then chkME.Enabled = False
+		' The chkME box stays enabled only when initSensor added row 0 and the first channel's
+		' gas is "HEX".
+		If dgvSensor.Rows.Count = 0 OrElse dgvSensor.Rows(0).Cells("GASNAME").Value <> "HEX" Then chkME.Enabled = False
 
 		initChannelGas()
 		initGasName()
@@ -308,6 +308,7 @@ Partial Public Class frmDevice
 			mstrSQL &= " WHERE CAT_ALARM.ID = " & Me.m_ID
 			mstrSQL &= " AND CAT_ALARM.ID=GASNAME.ID"
 
+			dr.Close()
 			dr = obj.SelectSql(mstrSQL)
 			dr.Read()
 
