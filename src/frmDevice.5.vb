@@ -285,6 +285,8 @@ Partial Public Class frmDevice
             setRow(dgvFactory, 10, rd.GetValue(9), g_ClsAppMessage.GetMessage("Factory10cmb"))
             setRow(dgvFactory, 11, rd.GetValue(10), g_ClsAppMessage.GetMessage("Factory11cmb"))
 
+            rd.Close()
+
             'Other
             strSQL = "SELECT "
             strSQL = strSQL + "FACTORY_SERIAL,"
@@ -304,6 +306,8 @@ Partial Public Class frmDevice
             setRow(dgvOther, 2, rd.GetValue(1), g_ClsAppMessage.GetMessage("Other02cmb"))
             setRow(dgvOther, 3, rd.GetValue(2), g_ClsAppMessage.GetMessage("Other03cmb"))
             setRow(dgvOther, 4, rd.GetValue(3), g_ClsAppMessage.GetMessage("Other04cmb"))
+
+            rd.Close()
 
 
             ' Internal
