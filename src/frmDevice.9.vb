@@ -21,7 +21,7 @@ Partial Public Class frmDevice
         If OpenFileDialog1.ShowDialog = Windows.Forms.DialogResult.OK Then
             ' Cleared before reading so the list holds only names from this file, in file order.
             Me.cmbStationID.Items.Clear()
-            Dim sr As StreamReader = File.OpenText(OpenFileDialog1.FileName)
+            Using sr As StreamReader = File.OpenText(OpenFileDialog1.FileName)
             i = 0
             Do
                 strLine = sr.ReadLine()
@@ -30,6 +30,7 @@ Partial Public Class frmDevice
                 ' Split breaks names that contain commas; the loop below joins fields 1 onward
                 ' back with commas, so "1,North,Bay" gives "North,Bay".
                 aryTmp = aryStr.Split(",")
+                If aryTmp.Length < 2 Then Continue Do
                 Me.dgvStation.Item(1, i).Value = aryTmp(1)
                 For j = 2 To aryTmp.Length - 1
                     Me.dgvStation.Item(1, i).Value = Me.dgvStation.Item(1, i).Value & "," & aryTmp(j)
@@ -41,8 +42,8 @@ Partial Public Class frmDevice
                 ' ignored.
                 If (i > 127) Then Exit Do
             Loop
-            sr.Close()
-            Me.cmbStationID.SelectedIndex = 0
+            End Using
+            If Me.cmbStationID.Items.Count > 0 Then Me.cmbStationID.SelectedIndex = 0
             ' Checks every grid row, not only those read, so rows left from before the import are
             ' coloured too. Red marks a name that fails checkE2string or is longer than 16
             ' characters.
@@ -99,13 +100,14 @@ Partial Public Class frmDevice
         OpenFileDialog1.RestoreDirectory = True
         If OpenFileDialog1.ShowDialog = Windows.Forms.DialogResult.OK Then
             Me.cmbUserID.Items.Clear()
-            Dim sr As StreamReader = File.OpenText(OpenFileDialog1.FileName)
+            Using sr As StreamReader = File.OpenText(OpenFileDialog1.FileName)
             i = 0
             Do
                 strLine = sr.ReadLine()
                 If strLine Is Nothing Then Exit Do
                 aryStr = strLine
                 aryTmp = aryStr.Split(",")
+                If aryTmp.Length < 2 Then Continue Do
                 Me.dgvUser.Item(1, i).Value = aryTmp(1)
                 For j = 2 To aryTmp.Length - 1
                     Me.dgvUser.Item(1, i).Value = Me.dgvUser.Item(1, i).Value & "," & aryTmp(j)
@@ -116,8 +118,8 @@ Partial Public Class frmDevice
                 ' Stops after row index 31.
                 If (i > 31) Then Exit Do
             Loop
-            sr.Close()
-            Me.cmbUserID.SelectedIndex = 0
+            End Using
+            If Me.cmbUserID.Items.Count > 0 Then Me.cmbUserID.SelectedIndex = 0
             For i = 0 To Me.dgvUser.Rows.Count - 1
                 If Not g_ClsOther.checkE2string(Me.dgvUser.Item(1, i).Value, True, True) Or Len(Me.dgvUser.Item(1, i).Value) > 16 Then sf = Color.Red Else sf = Color.White
                 Me.dgvUser.Item(1, i).Style.BackColor = sf
@@ -144,13 +146,14 @@ Partial Public Class frmDevice
         OpenFileDialog1.FilterIndex = 2
         OpenFileDialog1.RestoreDirectory = True
         If OpenFileDialog1.ShowDialog = Windows.Forms.DialogResult.OK Then
-            Dim sr As StreamReader = File.OpenText(OpenFileDialog1.FileName)
+            Using sr As StreamReader = File.OpenText(OpenFileDialog1.FileName)
             i = 0
             Do
                 strLine = sr.ReadLine()
                 If strLine Is Nothing Then Exit Do
                 aryStr = strLine
                 aryTmp = aryStr.Split(",")
+                If aryTmp.Length < 8 Then Continue Do
                 If i < 5 Then    ' USER 5 group
                     Me.dgvUserdefine.Item(1, i).Value = aryTmp(1)
                     Me.dgvUserdefine.Item(2, i).Value = aryTmp(2)
@@ -188,7 +191,7 @@ Partial Public Class frmDevice
                 ' Stops once five lines have been read.
                 If (i > 4) Then Exit Do
             Loop
-            sr.Close()
+            End Using
             ' Validation runs only after all rows are written, since the density check reads
             ' column 6 of the same row.
             CheckConvImport()
@@ -245,7 +248,7 @@ Partial Public Class frmDevice
                                 ' the bound is the raw imported value. The scale passed to
                                 ' CreateDenstSend is 250 when column 6 is 25000 or more, and 100
                                 ' otherwise.
-                                If (CSng(sConv) >= 0) And CSng(sConv) <= Me.dgvUserdefine.Item(6, i).Value Then
+                                If IsNumeric(Me.dgvUserdefine.Item(6, i).Value) AndAlso (CSng(sConv) >= 0 And CSng(sConv) <= Me.dgvUserdefine.Item(6, i).Value) Then
                                     If Me.dgvUserdefine.Item(6, i).Value >= 25000 Then
                                         iDensty = g_ClsOther.CreateDenstSend(CSng(sConv), 250)
                                     Else
@@ -392,13 +395,14 @@ Partial Public Class frmDevice
         OpenFileDialog1.FilterIndex = 2
         OpenFileDialog1.RestoreDirectory = True
         If OpenFileDialog1.ShowDialog = Windows.Forms.DialogResult.OK Then
-            Dim sr As StreamReader = File.OpenText(OpenFileDialog1.FileName)
+            Using sr As StreamReader = File.OpenText(OpenFileDialog1.FileName)
             i = 16
             Do
                 strLine = sr.ReadLine()
                 If strLine Is Nothing Then Exit Do
                 aryStr = strLine
                 aryTmp = aryStr.Split(",")
+                If aryTmp.Length < 13 Then Continue Do
                 Me.dgvHighRange.Item(1, i).Value = aryTmp(1)
                 Me.dgvHighRange.Item(2, i).Value = aryTmp(2)
                 ' Thirteen fields is the base count; extra fields are joined back into column 2.
@@ -422,7 +426,7 @@ Partial Public Class frmDevice
                 ' Exits after the first line.
                 If (i > 16) Then Exit Do
             Loop
-            sr.Close()
+            End Using
             ' The high table passes 0 to CheckPIDImport; the low table passes 1.
             CheckPIDImport(0)
             Me.m_IsModify = True
@@ -472,13 +476,14 @@ Partial Public Class frmDevice
         OpenFileDialog1.FilterIndex = 2
         OpenFileDialog1.RestoreDirectory = True
         If OpenFileDialog1.ShowDialog = Windows.Forms.DialogResult.OK Then
-            Dim sr As StreamReader = File.OpenText(OpenFileDialog1.FileName)
+            Using sr As StreamReader = File.OpenText(OpenFileDialog1.FileName)
             i = 16
             Do
                 strLine = sr.ReadLine()
                 If strLine Is Nothing Then Exit Do
                 aryStr = strLine
                 aryTmp = aryStr.Split(",")
+                If aryTmp.Length < 13 Then Continue Do
                 Me.dgvLowRange.Item(1, i).Value = aryTmp(1)
                 Me.dgvLowRange.Item(2, i).Value = aryTmp(2)
                 If aryTmp.Length > 13 Then
@@ -498,7 +503,7 @@ Partial Public Class frmDevice
                 i = i + 1
                 If (i > 16) Then Exit Do
             Loop
-            sr.Close()
+            End Using
             CheckPIDImport(1)
             Me.m_IsModify = True
         End If
