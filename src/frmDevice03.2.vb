@@ -46,11 +46,15 @@ Partial Public Class frmDevice03
         RefreshDevice()
 
         ' Bump date visibility is applied again once loading has finished.
-        Me.dgvSensor.Columns(13).Visible = Me.chkBumpFunction.Checked
+        If Me.dgvSensor.Columns.Count > 13 Then
+            Me.dgvSensor.Columns(13).Visible = Me.chkBumpFunction.Checked
+        End If
 
         ' This needs at least one row from initSensor. Column 0 is skipped, so focus starts on
         ' Warning.
-        dgvSensor.CurrentCell = dgvSensor.Item(1, 0)
+        If dgvSensor.Rows.Count > 0 Then
+            dgvSensor.CurrentCell = dgvSensor.Item(1, 0)
+        End If
 
         Me.Icon = New System.Drawing.Icon(Application.StartupPath & "\bmp\GP-03.ico")
         Me.Text = txtHeaderSerialNo.Text
