@@ -77,6 +77,8 @@ Partial Public Class frmDevice03
             ' zero-padded length. For example, "04149" hides the option and "04150" shows it.
             If Trim(txtRomNo.Text) <= "04149" Then
                 rdoH_HH.Visible = False
+            Else
+                rdoH_HH.Visible = True
             End If
             txtSUM.Text = g_ClsStringHandler.DBNull2NullStr(dr.GetValue(20))
 
@@ -281,6 +283,12 @@ Partial Public Class frmDevice03
         ' The ID must be set before the refresh, because the query filters on it.
         m_ID = id
         RefreshDevice()
+        dgvSensor.Rows.Clear()
+        initSensor()
+        If dgvSensor.Columns.Count > 13 Then dgvSensor.Columns(13).Visible = chkBumpFunction.Checked
+        If dgvSensor.Rows.Count > 0 Then dgvSensor.CurrentCell = dgvSensor.Item(1, 0)
+        ' initSensor locks the grid again, so the edit mode set before the reload is restored.
+        If btnOK.Enabled Then ToEditMode()
 
     End Sub
 
