@@ -191,12 +191,17 @@ Partial Public Class frmDevice03
                 End If
 
                 Cursor.Current = Cursors.WaitCursor
-                ' Polling stays off for the cradle until tmrSave_Tick turns it back on, which
-                ' happens only if the device is still found there.
+                ' Polling stays off for the cradle until tmrSave_Tick turns it back on, whether
+                ' or not the device is still found there.
                 oDevice.Cradle.EnablePolling = False
-                ' The comment is logged before the device write, and its result is not checked on
-                ' this path.
-                InsertCommentLog()
+                m_PollingDevice = oDevice
+                ' The comment is logged before the device write. If it fails, polling is turned
+                ' back on and the form stays open.
+                If InsertCommentLog() <> 0 Then
+                    oDevice.Cradle.EnablePolling = True
+                    MessageBox.Show(g_ClsAppMessage.GetMessage("Message567"), Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    Exit Sub
+                End If
                 m_fmWaiting = New frmWaiting
                 Me.AddOwnedForm(m_fmWaiting)
                 m_fmWaiting.Show()
@@ -217,6 +222,8 @@ Partial Public Class frmDevice03
 #End Region
 
 #Region " tmrSave "
+    Private m_PollingDevice As BaseDevice
+
     Private Sub tmrSave_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tmrSave.Tick
         Dim strMessage As String
 
@@ -271,13 +278,15 @@ Partial Public Class frmDevice03
             m_IsModify = False
             m_IsModifyComment = False
 
-            If oDevice IsNot Nothing Then oDevice.Cradle.EnablePolling = True
+            If m_PollingDevice IsNot Nothing Then m_PollingDevice.Cradle.EnablePolling = True
 
             Me.Close()
 
 
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message + ControlChars.NewLine + ex.StackTrace)
+            m_fmWaiting.Dispose()
+            If m_PollingDevice IsNot Nothing Then m_PollingDevice.Cradle.EnablePolling = True
             strMessage = g_ClsAppMessage.GetMessage("Message000")
             MessageBox.Show(strMessage, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
