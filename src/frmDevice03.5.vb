@@ -669,20 +669,21 @@ Partial Public Class frmDevice03
     ''' </summary>
     Private Sub nudBacklight_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles nudBacklight.Validating, nudCalTime.Validating
         Dim strMsg As String
+        Dim nud As NumericUpDown = CType(sender, NumericUpDown)
 
-        If g_ClsOther.IsAlphaNumeric(nudBacklight.Text, 4) = False Then
+        If g_ClsOther.IsAlphaNumeric(nud.Text, 4) = False Then
             strMsg = g_ClsAppMessage.GetMessage("Message073")
 
             MessageBox.Show(strMsg, Application.ProductName, _
                             MessageBoxButtons.OK, MessageBoxIcon.Error)
 
-            nudBacklight.Text = nudBacklight.Minimum
+            nud.Text = nud.Minimum
 
             e.Cancel = True
-        ElseIf CInt(nudBacklight.Text) < nudBacklight.Minimum Then
-            nudBacklight.Text = nudBacklight.Minimum
-        ElseIf CInt(nudBacklight.Text) > nudBacklight.Maximum Then
-            nudBacklight.Text = nudBacklight.Maximum
+        ElseIf CInt(nud.Text) < nud.Minimum Then
+            nud.Text = nud.Minimum
+        ElseIf CInt(nud.Text) > nud.Maximum Then
+            nud.Text = nud.Maximum
         End If
     End Sub
 
