@@ -625,6 +625,7 @@ Partial Public Class frmDevice03
             ' This cast assumes every editable column uses a TextBox editor. Any other editing
             ' control type throws InvalidCastException here.
             Dim tb As TextBox = CType(e.Control, TextBox)
+            RemoveHandler tb.Validating, AddressOf Me.dgvSensor_Validating
             AddHandler tb.Validating, AddressOf Me.dgvSensor_Validating
         End If
     End Sub
