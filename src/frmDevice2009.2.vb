@@ -49,10 +49,11 @@ Partial Public Class frmDevice2009
 		initSensor()
 
 		' Column 13 must be set again here: SensorSetup ran before RefreshDevice's value for
-		' chkBumpFunction was final, and the grid's bump-date column has to follow it.
-		dgvSensor.Columns(13).Visible = chkBumpFunction.Checked
-		' Needs at least one row; initSensor always adds four, one per sensor slot.
-		dgvSensor.CurrentCell = dgvSensor(1, 0)
+		' chkBumpFunction was final, and the grid's bump-date column has to follow it. Skipped
+		' when initSensor failed before SensorSetup added the columns.
+		If dgvSensor.Columns.Count > 13 Then dgvSensor.Columns(13).Visible = chkBumpFunction.Checked
+		' Skipped when initSensor added no rows; the Item call throws on an empty grid.
+		If dgvSensor.Rows.Count > 0 Then dgvSensor.CurrentCell = dgvSensor(1, 0)
 
 		Icon = New Icon(Application.StartupPath & "\bmp\" & "GX2009.ico")
 		Text = txtHeaderSerialNo.Text
@@ -536,6 +537,12 @@ Partial Public Class frmDevice2009
 		' IDの注意
 		m_ID = id
 		RefreshDevice()
+		dgvSensor.Rows.Clear()
+		initSensor()
+		If dgvSensor.Columns.Count > 13 Then dgvSensor.Columns(13).Visible = chkBumpFunction.Checked
+		If dgvSensor.Rows.Count > 0 Then dgvSensor.CurrentCell = dgvSensor(1, 0)
+		' initSensor locks the grid again, so the edit mode set before the reload is restored.
+		If btnOK.Enabled Then ToEditMode()
 	End Sub
 
 	''' <summary>
