@@ -393,6 +393,7 @@ Partial Public Class frmDevice2009
 
         Catch ex As Exception
             g_AppLog.WriteLine(General.AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
+            Return -1
         Finally
             ' Runs on every exit, including the early returns. oleCon is still Nothing on the
             ' returns that happen before the connection is opened.
