@@ -343,7 +343,7 @@ Partial Public Class frmDevice2009
     Private Sub dgvSensor_CurrentCellChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles dgvSensor.CurrentCellChanged
         ' Column 0 is edited through cmbSensor laid over the cell, not through the grid's own
         ' editor.
-        If sender.CurrentCell.ColumnIndex = 0 Then
+        If sender.CurrentCell IsNot Nothing AndAlso sender.CurrentCell.ColumnIndex = 0 Then
             Dim workRecT As Rectangle, workCombo As ComboBox
             mCol = dgvSensor.CurrentCell.ColumnIndex
             mRow = dgvSensor.CurrentCell.RowIndex
