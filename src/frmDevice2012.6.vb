@@ -289,7 +289,11 @@ Partial Public Class frmDevice2012
             'MODIFY 2010.07.21 START
             '=================================================================================
             'oR[g̏Ƀo쐬
-            Me.InsertCommentLog()
+            If Me.InsertCommentLog() <> 0 Then
+                device.Cradle.EnablePolling = True
+                MessageBox.Show(g_ClsAppMessage.GetMessage("Message567"), Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Exit Sub
+            End If
             '=================================================================================
             'MODIFY 2010.07.21 END
             '=================================================================================
@@ -405,6 +409,10 @@ Partial Public Class frmDevice2012
         Catch ex As Exception
 
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
+            Me.m_fmWaiting.Dispose()
+            If device IsNot Nothing Then
+                device.Cradle.EnablePolling = True
+            End If
             Defcme = g_ClsAppMessage.GetMessage("Message000")
             MessageBox.Show(Defcme, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
 
