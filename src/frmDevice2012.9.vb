@@ -229,6 +229,7 @@ Partial Public Class frmDevice2012
         ' Saved before editing so a cancelled validation can restore it.
         m_dgvSensorOrgStr = dgvSensor.Item(col, row).Value 'cancelの時にもどすため
         tb = CType(e.Control, TextBox)
+        RemoveHandler tb.Validating, AddressOf dgvSensor_Validating
         AddHandler tb.Validating, AddressOf dgvSensor_Validating
 
     End Sub
