@@ -3,6 +3,9 @@ Imports DockingE2.General
 Partial Public Class frmDeviceCX2
     Inherits System.Windows.Forms.Form
 
+    ' Cradle whose polling was switched off in btnOK_Click for the pending save.
+    Private m_SaveCradle As BaseCradle
+
     Private Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click
 
         Dim objBaseDevice As BaseDevice
@@ -246,10 +249,17 @@ Partial Public Class frmDeviceCX2
             ' Polling stays off during the device write. tmrSave_Tick turns it back on once the
             ' save attempt returns.
             objBaseDevice.Cradle.EnablePolling = False
+            m_SaveCradle = objBaseDevice.Cradle
 
             ' The comment is stored before any device write, so it is kept even when the write
             ' later fails.
-            InsertCommentLog()
+            If InsertCommentLog() <> 0 Then
+                objBaseDevice.Cradle.EnablePolling = True
+                Dim srDMsg As String = g_ClsAppMessage.GetMessage("Message567")
+
+                MessageBox.Show(srDMsg, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Exit Sub
+            End If
 
             m_fmWaiting = New frmWaiting
             Me.AddOwnedForm(m_fmWaiting)
@@ -284,6 +294,13 @@ Partial Public Class frmDeviceCX2
 
             ' The device is looked up again because it may have left the cradles since the click.
             objBaseDevice = g_Cradles.DeviceBySerialNo(txtHeaderSerialNo.Text)
+
+            If objBaseDevice Is Nothing Then
+                m_fmWaiting.Dispose()
+                m_SaveCradle.EnablePolling = True
+                CloseByDeviceEject()
+                Return
+            End If
 
             srMsg = g_ClsAppMessage.GetMessage("Message082")
             srMsg = g_ClsStringHandler.FormatMessage(srMsg, _
@@ -349,6 +366,8 @@ Partial Public Class frmDeviceCX2
 
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
+            m_fmWaiting.Dispose()
+            m_SaveCradle.EnablePolling = True
             srMsg = g_ClsAppMessage.GetMessage("Message000")
 
             MessageBox.Show(srMsg, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -648,6 +667,7 @@ Partial Public Class frmDeviceCX2
 
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
+            Return -1
         Finally
             ' The connection is closed whenever it was opened, including after an exception.
             If clsDB IsNot Nothing Then
