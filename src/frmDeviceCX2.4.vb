@@ -184,7 +184,7 @@ Partial Public Class frmDeviceCX2
 
         ' Column 0 is edited through cmbSensor laid over the cell, not through the grid's own
         ' editor.
-        If sender.CurrentCell.ColumnIndex = 0 Then
+        If sender.CurrentCell IsNot Nothing AndAlso sender.CurrentCell.ColumnIndex = 0 Then
             mCol = dgvSensor.CurrentCell.ColumnIndex
             mRow = dgvSensor.CurrentCell.RowIndex
 
@@ -240,6 +240,7 @@ Partial Public Class frmDeviceCX2
             ' DirectCast throws if a column uses an editor that is not a TextBox.
             Dim tb As TextBox = DirectCast(e.Control, TextBox)
 
+            RemoveHandler tb.Validating, AddressOf dgvSensor_Validating
             AddHandler tb.Validating, AddressOf dgvSensor_Validating
         End If
 
@@ -401,8 +402,8 @@ Partial Public Class frmDeviceCX2
                             dgvSensor.Rows(r).Cells(2).Style.BackColor = Color.White
                         End If
                     End If
-                    If r <= 6 Then   't`FbN
-                        ' CSng of "*****" throws, which also ends the loop through the Catch.
+                    If r <= 6 AndAlso IsNumeric(dgvSensor("AUTO_CAL", r).Value) Then   't`FbN
+                        ' A blank auto-cal cell ("*****") is skipped, since CSng of it would throw.
                         If CheckAutoCalRange(r, CSng(dgvSensor("AUTO_CAL", r).Value)) = False Then
                             dgvSensor.Rows(r).Cells(5).Style.BackColor = Color.Red
                         Else
@@ -583,14 +584,14 @@ Partial Public Class frmDeviceCX2
                     Case 1  'OXY
                         dgvSensor.Item("GASNAME", mRow).Value = "OXY"
                         dgvSensor.Item("UNIT", mRow).Value = 0      '%
-                        ' The OXY defaults, 19.5 and 23.5, match the H-mode pair. The full scale
-                        ' and drift columns are blanked.
+                        ' The OXY defaults follow the alarm mode: 19.5 and 23.5 in H mode, 19.5
+                        ' and 18.0 in LowLow mode. The full scale and drift columns are blanked.
                         dgvSensor.Item("FULL_SCALE", mRow).Value = 40.0
                         dgvSensor.Item("DIGIT", mRow).Value = 0.1   '0.1
                         dgvSensor.Item("POINT", mRow).Value = 1
                         dgvSensor.Item("SENSOR_TYPE", mRow).Value = SensorTypeEnum.enumSensorOXY
                         dgvSensor(1, mRow).Value = g_ClsOther.GasValueAtFormat(19.5, 1)
-                        dgvSensor(2, mRow).Value = g_ClsOther.GasValueAtFormat(23.5, 1)
+                        dgvSensor(2, mRow).Value = g_ClsOther.GasValueAtFormat(IIf(rdoL_LL.Checked, 18, 23.5), 1)
                         dgvSensor(3, mRow).Value = "*****"
                         dgvSensor(4, mRow).Value = "*****"
                         dgvSensor(5, mRow).Value = g_ClsOther.GasValueAtFormat(12, 1)
