@@ -42,8 +42,8 @@ Partial Public Class frmDeviceCX2
         ' resets the modified flags.
         RefreshDevice()
         initSensor()
-        ' Needs initSensor to have added at least one row; the Item call throws on an empty grid.
-        dgvSensor.CurrentCell = dgvSensor.Item(1, 0)
+        ' Skipped when initSensor added no rows; the Item call throws on an empty grid.
+        If dgvSensor.Rows.Count > 0 Then dgvSensor.CurrentCell = dgvSensor.Item(1, 0)
 
         Me.Icon = New Icon(Application.StartupPath & "\bmp\CX2HX2.ico")
         Text = txtHeaderSerialNo.Text
@@ -398,12 +398,17 @@ Partial Public Class frmDeviceCX2
     End Sub
 
     ''' <summary>
-    ''' Re-reads only the fields filled by RefreshDevice. dgvSensor keeps the rows loaded at form
-    ''' load. Any pending-change flags are cleared.
+    ''' Re-reads the fields filled by RefreshDevice and the sensor rows of dgvSensor. Any
+    ''' pending-change flags are cleared.
     ''' </summary>
     Public Sub ReloadDevice(ByVal id As Integer)
         m_ID = id
         RefreshDevice()
+        dgvSensor.Rows.Clear()
+        initSensor()
+        If dgvSensor.Rows.Count > 0 Then dgvSensor.CurrentCell = dgvSensor.Item(1, 0)
+        ' initSensor locks the grid again, so the edit mode set before the reload is restored.
+        If btnOK.Enabled Then ToEditMode()
     End Sub
 
     Public Sub ToEditMode()
