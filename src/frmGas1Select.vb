@@ -156,6 +156,7 @@ Public Class frmGas1Select
                         DataRowSource = dtbGasGroup.Rows(iIndex1)
 
                         If DataRowSource.Item(iIndex2) IsNot DBNull.Value Then
+                            Dim iGasRow As Integer = .Rows.Count - 1
                             If DataRowSource.Item(iIndex2) <> "" Then
                                 Dim b_GasExist As Boolean = False
                                 For i As Integer = 0 To .Rows.Count - 1
@@ -163,12 +164,14 @@ Public Class frmGas1Select
                                     ' several columns.
                                     If .Rows(i).Cells(0).Value = DataRowSource.Item(iIndex2) Then
                                         b_GasExist = True
+                                        iGasRow = i
                                     End If
 
                                 Next
                                 If Not b_GasExist Then
 
                                     .Rows.Add()
+                                    iGasRow = .Rows.Count - 1
                                     .Rows(.Rows.Count - 1).Cells(0).Value = DataRowSource.Item(iIndex2)
                                     If STD_Check AndAlso InStr(dtbGasGroup.Columns(iIndex2).Caption, "STD=") <> 0 Then
                                         .Rows(.Rows.Count - 1).Cells(1).Value = True
@@ -180,8 +183,8 @@ Public Class frmGas1Select
                                 ' Gases already in use on a single-solenoid cradle are forced on
                                 ' and locked.
                                 If InStr(CalibrationValue_New, CStr(DataRowSource.Item(iIndex2))) <> 0 Then
-                                    .Rows(.Rows.Count - 1).Cells(1).Value = True
-                                    .Rows(.Rows.Count - 1).Cells(1).ReadOnly = True
+                                    .Rows(iGasRow).Cells(1).Value = True
+                                    .Rows(iGasRow).Cells(1).ReadOnly = True
                                 End If
                             End If
 
@@ -191,8 +194,8 @@ Public Class frmGas1Select
                             ' either is found.
                             If (InStr(CStr(DataRowSource.Item(iIndex2)), "CH4") Or InStr(CStr(DataRowSource.Item(iIndex2)), "i-C4H10")) <> 0 AndAlso _
                                 InStr(CStr(DataRowSource.Item(iIndex2)), "ppm") <> 0 Then
-                                .Rows(.Rows.Count - 1).Cells(1).Value = False
-                                .Rows(.Rows.Count - 1).Cells(1).ReadOnly = True
+                                .Rows(iGasRow).Cells(1).Value = False
+                                .Rows(iGasRow).Cells(1).ReadOnly = True
                             Else ' To Check only HC
                                 If STD_Check Then
                                     Dim pCalibrationCylinder As String = ""
@@ -201,7 +204,7 @@ Public Class frmGas1Select
                                     ' An HC(%LEL) cylinder is pre-checked only when nothing is
                                     ' stored in the database.
                                     If pCalibrationCylinder = "HC(%LEL)" Then
-                                        .Rows(.Rows.Count - 1).Cells(1).Value = True
+                                        .Rows(iGasRow).Cells(1).Value = True
                                     End If
                                 End If
 
@@ -214,8 +217,8 @@ Public Class frmGas1Select
                                 ' Applies when any docked device has the model above. CH4 over 5
                                 ' vol% is then locked off.
                                 If pCalibrationCylinder = "CH4(vol%)" AndAlso pCalibrationCylinderVal > 5 Then
-                                    .Rows(.Rows.Count - 1).Cells(1).ReadOnly = True
-                                    .Rows(.Rows.Count - 1).Cells(1).Value = False
+                                    .Rows(iGasRow).Cells(1).ReadOnly = True
+                                    .Rows(iGasRow).Cells(1).Value = False
                                 End If
                             End If
                         End If
@@ -571,9 +574,9 @@ Public Class frmGas1Select
             ClsSQL = New OleDbCon(g_SysDataLocation, "<db-password>", 1000, 10)
             For iIndex As Integer = 0 To dgvGas1Select.Rows.Count - 1
 
-                ' Rows that initGrid already checked are kept. Only the others take the stored
+                ' Rows that initGrid already checked or locked are kept. Only the others take the stored
                 ' choice or the default.
-                If dgvGas1Select.Rows(iIndex).Cells("Check").Value <> True Then
+                If dgvGas1Select.Rows(iIndex).Cells("Check").Value <> True AndAlso Not dgvGas1Select.Rows(iIndex).Cells("Check").ReadOnly Then
 
                     Gas = CStr(dgvGas1Select.Rows(iIndex).Cells("Gas").Value)
                     If Gas <> "---(---)" Then
