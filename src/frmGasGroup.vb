@@ -319,16 +319,21 @@ Public Class frmGasGroup
             If Not lblGas Is Nothing Then
                 tmp = lblGas.Text
                 Me.Controls.Remove(lblGas)
+                lblGas.Dispose()
             End If
             chkGas = CType(Me.Controls.Item("chk" & col), CheckBox)
             If Not chkGas Is Nothing Then
                 tmp = chkGas.Text
                 Me.Controls.Remove(chkGas)
+                chkGas.Dispose()
             End If
         Next col
     End Sub
     Private Sub btnOK_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnOK.Click
         Dim msg As String
+        Dim savedCaps(dgvGasGroup.Columns.Count - 1) As String
+        Dim savedZero As Object = mdlCalibrationStation.g_SHisDryGasZero
+        Dim savedSpan As Object = mdlCalibrationStation.g_SHisDryGasSpan
 
         Try
             Dim Index1 As Int16 = 0
@@ -364,11 +369,12 @@ Public Class frmGasGroup
 
             For col As Int16 = 1 To dgvGasGroup.Columns.Count - 1
                 Dim chkGas As CheckBox = CType(Me.Controls.Item("chk" & col), CheckBox)
+                savedCaps(col) = mdlCalibrationStation.dtbGasGroup.Columns(col).Caption
 
                 ' An unchecked gas is passed on by blanking its caption in the shared dtbGasGroup
                 ' before setSolenoidGas runs. These caption changes and the -1 flags above are
-                ' made before the confirmation prompt, so answering Cancel there leaves them in
-                ' place and the dialog open.
+                ' made before the confirmation prompt; answering Cancel there restores them and
+                ' leaves the dialog open.
                 If chkGas.Checked = False Then
                     '气体未选择
 
@@ -390,6 +396,11 @@ Public Class frmGasGroup
             msg = mdlCalibrationStation.g_ClsAppMessage.GetMessage("Message032")
         End If
         If MessageBox.Show(msg, Application.ProductName, MessageBoxButtons.OKCancel, MessageBoxIcon.Question) = System.Windows.Forms.DialogResult.Cancel Then
+            For col As Int16 = 1 To dgvGasGroup.Columns.Count - 1
+                mdlCalibrationStation.dtbGasGroup.Columns(col).Caption = savedCaps(col)
+            Next
+            mdlCalibrationStation.g_SHisDryGasZero = savedZero
+            mdlCalibrationStation.g_SHisDryGasSpan = savedSpan
             Return
         End If
 
