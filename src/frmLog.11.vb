@@ -255,6 +255,15 @@ Partial Public Class frmLog
                 nRecO = nRecO + 1
             End While
 
+            m_fntTitle.Dispose()
+            m_fntDateTime.Dispose()
+            m_Brush.Dispose()
+            m_Pen.Dispose()
+            m_PenBold.Dispose()
+            svfAlignNear.Dispose()
+            svfAlignFar.Dispose()
+            svfAlignCenter.Dispose()
+
             m_CountPage = m_CountPage + 1
             ' Peek returns -1 only at end of stream, which ends the job.
             If m_SRforPrint.Peek > -1 Then
@@ -317,6 +326,14 @@ Partial Public Class frmLog
         cnt_r = cnt_r + 2
         lnPos = lnPos + (m_fntCalTest.GetHeight(e.Graphics) * 2)
         e.Graphics.DrawLine(m_Pen, e.MarginBounds.Left, lnPos, e.MarginBounds.Right, lnPos)
+
+        ' m_fntTitle is the shared m_fntCalTest and stays alive.
+        m_Brush.Dispose()
+        m_Pen.Dispose()
+        m_fntLine.Dispose()
+        svfAlignNear.Dispose()
+        svfAlignFar.Dispose()
+        svfAlignCenter.Dispose()
 
     End Sub
 
@@ -486,7 +503,10 @@ Partial Public Class frmLog
                 Dim oPasswordDlg As New frmPassword
                 dlgResult = oPasswordDlg.ShowDialog()
                 ' Cancel aborts; any other result goes on to the confirmation.
-                If dlgResult = Windows.Forms.DialogResult.Cancel Then Exit Sub
+                If dlgResult = Windows.Forms.DialogResult.Cancel Then
+                    oPasswordDlg.Dispose()
+                    Exit Sub
+                End If
                 Dim isAdmin As Boolean
                 If dlgResult = Windows.Forms.DialogResult.Yes Then
                     isAdmin = True
