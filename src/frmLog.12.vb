@@ -394,7 +394,7 @@ Partial Public Class frmLog
                             cnt.ExecuteSql(SelStr)
                             SelStr = "DELETE"
                             SelStr = SelStr & " FROM INTERVAL_EVENT"
-                            SelStr = SelStr & " WHERE RELNO IN (" & SeqList & ")"
+                            SelStr = SelStr & " WHERE RELNO IN (" & SeqList & ")" & " AND DATETIMES >= #" & Format(New Date(s2.Substring(0, 4), s2.Substring(5, 2), 1), "s").Substring(0, 10) & "# AND DATETIMES < #" & Format(New Date(s2.Substring(0, 4), s2.Substring(5, 2), 1).AddMonths(1), "s").Substring(0, 10) & "#"
                             cnt.ExecuteSql(SelStr)
                         Case 22
                             SelStr = "DELETE"
@@ -420,6 +420,12 @@ Partial Public Class frmLog
                             SelStr = "DELETE"
                             SelStr = SelStr & " FROM BUMP"
                             SelStr = SelStr & " WHERE RELNO IN (" & SeqList & ")" & " AND DATES >= #" & Format(New Date(s2.Substring(0, 4), s2.Substring(5, 2), 1), "s").Substring(0, 10) & "# AND DATES < #" & Format(New Date(s2.Substring(0, 4), s2.Substring(5, 2), 1).AddMonths(1), "s").Substring(0, 10) & "#"
+                            SelStr = SelStr & " AND DATE_PC = #12/31/1899#"
+                            cnt.ExecuteSql(SelStr)
+                            SelStr = "DELETE"
+                            SelStr = SelStr & " FROM BUMP"
+                            SelStr = SelStr & " WHERE RELNO IN (" & SeqList & ")" & " AND DATE_PC >= #" & Format(New Date(s2.Substring(0, 4), s2.Substring(5, 2), 1), "s").Substring(0, 10) & "# AND DATE_PC < #" & Format(New Date(s2.Substring(0, 4), s2.Substring(5, 2), 1).AddMonths(1), "s").Substring(0, 10) & "#"
+                            SelStr = SelStr & " AND DATE_PC <> #12/31/1899#"
                             cnt.ExecuteSql(SelStr)
                         Case 24
                             SelStr = "DELETE"
