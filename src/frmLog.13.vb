@@ -95,7 +95,10 @@ Partial Public Class frmLog
                 Dim l_Password As New frmPassword
 
                 Dim l_Result As DialogResult = l_Password.ShowDialog()
-                If l_Result = Windows.Forms.DialogResult.Cancel Then Exit Sub
+                If l_Result = Windows.Forms.DialogResult.Cancel Then
+                    l_Password.Dispose()
+                    Exit Sub
+                End If
                 Dim ReloadHistory As Boolean
                 If l_Result = Windows.Forms.DialogResult.Yes Then
                     ReloadHistory = True
