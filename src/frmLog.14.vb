@@ -258,14 +258,17 @@ Partial Public Class frmLog
 					strSQL = "DELETE"
 					strSQL = strSQL & " FROM POWER_EVENT"
 					strSQL = strSQL & " WHERE RELNO IN (" & strNames & ")"
+					objOleDbCon.ExecuteSql(strSQL)
 					
 					strSQL = "DELETE"
 					strSQL = strSQL & " FROM SNAPSHOT"
 					strSQL = strSQL & " WHERE RELNO IN (" & strNames & ")"
+					objOleDbCon.ExecuteSql(strSQL)
 					
 					strSQL = "DELETE"
 					strSQL = strSQL & " FROM LEAK"
 					strSQL = strSQL & " WHERE RELNO IN (" & strNames & ")"
+					objOleDbCon.ExecuteSql(strSQL)
 				ElseIf delType = 2 Then
 					Select Case msgType
 						Case 6
@@ -359,7 +362,8 @@ Partial Public Class frmLog
 							
 							strSQL = "DELETE"
 							strSQL = strSQL & " FROM INTERVAL_EVENT"
-							strSQL = strSQL & " WHERE RELNO IN (" & strNames & ") "
+							strSQL = strSQL & " WHERE RELNO IN (" & strNames & ")"
+							strSQL = strSQL & " AND DATETIMES >= #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1), "s").Substring(0, 10) & "# AND DATETIMES < #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1).AddMonths(1), "s").Substring(0, 10) & "#"
 							objOleDbCon.ExecuteSql(strSQL)
 							
 						Case 7
@@ -420,7 +424,8 @@ Partial Public Class frmLog
 							
 							strSQL = "DELETE"
 							strSQL = strSQL & " FROM SNAPSHOT"
-							strSQL = strSQL & " WHERE RELNO IN (" & strNames & ") "
+							strSQL = strSQL & " WHERE RELNO IN (" & strNames & ")"
+							strSQL = strSQL & " AND DATES >= #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1), "s").Substring(0, 10) & "# AND DATES < #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1).AddMonths(1), "s").Substring(0, 10) & "#"
 							objOleDbCon.ExecuteSql(strSQL)
 							
 						Case 30
@@ -433,7 +438,8 @@ Partial Public Class frmLog
 							
 							strSQL = "DELETE"
 							strSQL = strSQL & " FROM LEAK"
-							strSQL = strSQL & " WHERE RELNO IN (" & strNames & ") "
+							strSQL = strSQL & " WHERE RELNO IN (" & strNames & ")"
+							strSQL = strSQL & " AND DATES >= #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1), "s").Substring(0, 10) & "# AND DATES < #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1).AddMonths(1), "s").Substring(0, 10) & "#"
 							objOleDbCon.ExecuteSql(strSQL)
 					End Select
 					
@@ -612,57 +618,57 @@ Partial Public Class frmLog
 					
 					strSQL = "DELETE"
 					strSQL = strSQL & " FROM INTERVAL_EVENT"
-					strSQL = strSQL & " WHERE DATES >= #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1), "s").Substring(0, 10) & "# AND DATES < #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1).AddMonths(1), "s").Substring(0, 10) & "#"
+					strSQL = strSQL & " WHERE DATETIMES >= #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1), "s").Substring(0, 10) & "# AND DATETIMES < #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1).AddMonths(1), "s").Substring(0, 10) & "#"
 					objOleDbCon.ExecuteSql(strSQL)
 					
 					strSQL = "DELETE"
-					strSQL = strSQL & " FROM CHISTRORY"
+					strSQL = strSQL & " FROM CHISTORY"
 					strSQL = strSQL & " WHERE "
-					strSQL = strSQL & " AND DATES >= #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1), "s").Substring(0, 10) & "# AND DATES < #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1).AddMonths(1), "s").Substring(0, 10) & "#"
+					strSQL = strSQL & " DATES >= #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1), "s").Substring(0, 10) & "# AND DATES < #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1).AddMonths(1), "s").Substring(0, 10) & "#"
 					strSQL = strSQL & " AND CAL_DATE_PC = #12/31/1899#"
 					objOleDbCon.ExecuteSql(strSQL)
 					
 					strSQL = "DELETE"
-					strSQL = strSQL & " FROM CHISTRORY"
+					strSQL = strSQL & " FROM CHISTORY"
 					strSQL = strSQL & " WHERE "
-					strSQL = strSQL & " AND CAL_DATE_PC >= #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1), "s").Substring(0, 10) & "# AND CAL_DATE_PC < #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1).AddMonths(1), "s").Substring(0, 10) & "#"
+					strSQL = strSQL & " CAL_DATE_PC >= #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1), "s").Substring(0, 10) & "# AND CAL_DATE_PC < #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1).AddMonths(1), "s").Substring(0, 10) & "#"
 					strSQL = strSQL & " AND CAL_DATE_PC <> #12/31/1899#"
 					objOleDbCon.ExecuteSql(strSQL)
 					
 					strSQL = "DELETE"
 					strSQL = strSQL & " FROM BUMP"
-					strSQL = strSQL & " WHERE DATES >= #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1), "s").Substring(0, 10) & "# AND TEST_DATE < #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1).AddMonths(1), "s").Substring(0, 10) & "#"
+					strSQL = strSQL & " WHERE DATES >= #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1), "s").Substring(0, 10) & "# AND DATES < #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1).AddMonths(1), "s").Substring(0, 10) & "#"
 					strSQL = strSQL & " AND DATE_PC = #12/31/1899#"
 					objOleDbCon.ExecuteSql(strSQL)
 					
 					strSQL = "DELETE"
 					strSQL = strSQL & " FROM BUMP"
-					strSQL = strSQL & " WHERE DATE_PC >= #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1), "s").Substring(0, 10) & "# AND TEST_DATE < #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1).AddMonths(1), "s").Substring(0, 10) & "#"
+					strSQL = strSQL & " WHERE DATE_PC >= #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1), "s").Substring(0, 10) & "# AND DATE_PC < #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1).AddMonths(1), "s").Substring(0, 10) & "#"
 					strSQL = strSQL & " AND DATE_PC <> #12/31/1899#"
 					objOleDbCon.ExecuteSql(strSQL)
 					
 					strSQL = "DELETE"
 					strSQL = strSQL & " FROM ALARM_EVENT"
-					strSQL = strSQL & " WHERE DATES >= #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1), "s").Substring(0, 10) & "# AND EVENT_DATE < #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1).AddMonths(1), "s").Substring(0, 10) & "#"
+					strSQL = strSQL & " WHERE DATES >= #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1), "s").Substring(0, 10) & "# AND DATES < #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1).AddMonths(1), "s").Substring(0, 10) & "#"
 					objOleDbCon.ExecuteSql(strSQL)
 					strSQL = "DELETE"
 					strSQL = strSQL & " FROM TROUBLE_EVENT"
-					strSQL = strSQL & " WHERE DATES >= #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1), "s").Substring(0, 10) & "# AND EVENT_DATE < #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1).AddMonths(1), "s").Substring(0, 10) & "#"
+					strSQL = strSQL & " WHERE DATES >= #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1), "s").Substring(0, 10) & "# AND DATES < #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1).AddMonths(1), "s").Substring(0, 10) & "#"
 					objOleDbCon.ExecuteSql(strSQL)
 					
 					strSQL = "DELETE"
 					strSQL = strSQL & " FROM POWER_EVENT"
-					strSQL = strSQL & " WHERE DATES >= #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1), "s").Substring(0, 10) & "# AND EVENT_DATE < #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1).AddMonths(1), "s").Substring(0, 10) & "#"
+					strSQL = strSQL & " WHERE DATES >= #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1), "s").Substring(0, 10) & "# AND DATES < #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1).AddMonths(1), "s").Substring(0, 10) & "#"
 					objOleDbCon.ExecuteSql(strSQL)
 					
 					strSQL = "DELETE"
 					strSQL = strSQL & " FROM SNAPSHOT"
-					strSQL = strSQL & " WHERE DATES >= #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1), "s").Substring(0, 10) & "# AND EVENT_DATE < #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1).AddMonths(1), "s").Substring(0, 10) & "#"
+					strSQL = strSQL & " WHERE DATES >= #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1), "s").Substring(0, 10) & "# AND DATES < #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1).AddMonths(1), "s").Substring(0, 10) & "#"
 					objOleDbCon.ExecuteSql(strSQL)
 					
 					strSQL = "DELETE"
 					strSQL = strSQL & " FROM LEAK"
-					strSQL = strSQL & " WHERE DATES >= #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1), "s").Substring(0, 10) & "# AND EVENT_DATE < #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1).AddMonths(1), "s").Substring(0, 10) & "#"
+					strSQL = strSQL & " WHERE DATES >= #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1), "s").Substring(0, 10) & "# AND DATES < #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1).AddMonths(1), "s").Substring(0, 10) & "#"
 					objOleDbCon.ExecuteSql(strSQL)
 				End If
 			Else
@@ -738,7 +744,7 @@ Partial Public Class frmLog
 						strSQL = "DELETE"
 						strSQL = strSQL & " FROM LOG_HEAD"
 						strSQL = strSQL & " WHERE [NAMES] LIKE 'SS%'"
-						strSQL = strSQL & " AND DATES >= #" & Format(dtSnapshotStart, "G") & "# AND DATES <= #" & Format(dtSnapshotEnd, "G") & "#"
+						strSQL = strSQL & " AND DATES >= #" & Format(dtSnapshotStart, "s").Replace("T", " ") & "# AND DATES <= #" & Format(dtSnapshotEnd, "s").Replace("T", " ") & "#"
 						
 						getTrendFolder(objOleDbCon, strSQL, strRemoveList)
 						objOleDbCon.ExecuteSql(strSQL)
@@ -746,7 +752,7 @@ Partial Public Class frmLog
 						strSQL = "DELETE"
 						strSQL = strSQL & " FROM SNAPSHOT"
 						strSQL = strSQL & " WHERE "
-						strSQL = strSQL & " DATES >= #" & Format(dtSnapshotStart, "G") & "# AND DATES <= #" & Format(dtSnapshotEnd, "G") & "#"
+						strSQL = strSQL & " DATES >= #" & Format(dtSnapshotStart, "s").Replace("T", " ") & "# AND DATES <= #" & Format(dtSnapshotEnd, "s").Replace("T", " ") & "#"
 						objOleDbCon.ExecuteSql(strSQL)
 						
 					Case 9
@@ -755,7 +761,7 @@ Partial Public Class frmLog
 						strSQL = "DELETE"
 						strSQL = strSQL & " FROM LOG_HEAD"
 						strSQL = strSQL & " WHERE [NAMES] LIKE 'LK%'"
-						strSQL = strSQL & " AND DATES >= #" & Format(dtLeakStart, "G") & "# AND DATES <= #" & Format(dtLeakEnd, "G") & "#"
+						strSQL = strSQL & " AND DATES >= #" & Format(dtLeakStart, "s").Replace("T", " ") & "# AND DATES <= #" & Format(dtLeakEnd, "s").Replace("T", " ") & "#"
 						
 						getTrendFolder(objOleDbCon, strSQL, strRemoveList)
 						objOleDbCon.ExecuteSql(strSQL)
@@ -763,7 +769,7 @@ Partial Public Class frmLog
 						strSQL = "DELETE"
 						strSQL = strSQL & " FROM LEAK"
 						strSQL = strSQL & " WHERE "
-						strSQL = strSQL & " DATES >= #" & Format(dtLeakStart, "G") & "# AND DATES <= #" & Format(dtLeakEnd, "G") & "#"
+						strSQL = strSQL & " DATES >= #" & Format(dtLeakStart, "s").Replace("T", " ") & "# AND DATES <= #" & Format(dtLeakEnd, "s").Replace("T", " ") & "#"
 						objOleDbCon.ExecuteSql(strSQL)
 				End Select
 			End If
