@@ -94,7 +94,10 @@ Partial Public Class frmLog
                 Case Bitmaps.LOG.DAY
                     btnReport.Enabled = True
                     ' A root-level day node keeps the report button enabled and returns here.
-                    If tvwHistory.SelectedNode.Parent Is Nothing Then Exit Sub
+                    If tvwHistory.SelectedNode.Parent Is Nothing Then
+                        m_lastSelectedTree = e.Node
+                        Exit Sub
+                    End If
                     Select Case tvwHistory.SelectedNode.Parent.ImageIndex
                         Case Bitmaps.LOG.ORGANIZATION
                             'nop
@@ -206,6 +209,7 @@ Partial Public Class frmLog
             m_DoNotExec = False
 
         Catch ex As Exception
+            m_DoNotExec = False
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
             strMsg = g_ClsAppMessage.GetMessage("Message000")
             MessageBox.Show(strMsg, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -247,6 +251,7 @@ Partial Public Class frmLog
             End If
 
         Catch ex As Exception
+            m_DoNotExec = False
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
             strMsg = g_ClsAppMessage.GetMessage("Message000")
             MessageBox.Show(strMsg, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
