@@ -51,6 +51,7 @@ Partial Public Class frmLog
         Dim ColNO_Count As Short
         Dim tmp_prc_dt As DateTime
         Dim tmp_prd_dt As DateTime
+        Dim bUpdating As Boolean = False
         ' ‚e‚h‚e‚k‚c–³‚µ
 
         '¡‘î‚Ь³‚µ‚Ü‚¹‚ñ
@@ -317,6 +318,7 @@ Partial Public Class frmLog
 
             ' ListView‚ðXV
             lvwHistory.BeginUpdate()
+            bUpdating = True
             ' Clear removes the columns as well as the items, so the header set is rebuilt for
             ' each list type.
             lvwHistory.Clear()
@@ -419,6 +421,8 @@ Partial Public Class frmLog
                                 lvItem = lvwHistory.Items.Add(Format(ItemCount, "0000"), 33)
                             Case "GP-03", "OX-03", "HS-03", "CO-03"
                                 lvItem = lvwHistory.Items.Add(Format(ItemCount, "0000"), 35)
+                            Case Else
+                                lvItem = lvwHistory.Items.Add(Format(ItemCount, "0000"))
                         End Select
                     Else
                         Select Case Trim(CStr(MyReader.GetValue(M_FIELD)))
@@ -438,6 +442,8 @@ Partial Public Class frmLog
                                 lvItem = lvwHistory.Items.Add(Format(ItemCount, "0000"), 32)
                             Case "GP-03", "OX-03", "HS-03", "CO-03"
                                 lvItem = lvwHistory.Items.Add(Format(ItemCount, "0000"), 34)
+                            Case Else
+                                lvItem = lvwHistory.Items.Add(Format(ItemCount, "0000"))
                         End Select
 
                     End If
@@ -663,6 +669,7 @@ Partial Public Class frmLog
             End If
 
             lvwHistory.EndUpdate()
+            bUpdating = False
 
             ' Items.Count is one past the last valid index, and 0 when no rows were read.
             m_lastSelectedIndex = lvwHistory.Items.Count
@@ -673,6 +680,10 @@ Partial Public Class frmLog
                 lhdHeader.Visible = True
             End If
         Finally
+            ' A list left frozen by a failed fill would no longer repaint.
+            If bUpdating Then
+                lvwHistory.EndUpdate()
+            End If
             If MyDBCon IsNot Nothing Then
                 MyDBCon.Disconnect()
             End If
