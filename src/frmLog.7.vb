@@ -700,11 +700,11 @@ Partial Public Class frmLog
                 ' after-calibration value.
                 ii1 = 0
                 Do While lRS.Read()
-                    ' Type 8's query has no RATIO column, so it never sets CalcFlag. CalcFlag is
-                    ' the RATIO value only for EAGLE2 sensors with a positive full scale, and 0
+                    ' The type 8 and 9 queries have no RATIO column, so they never set CalcFlag.
+                    ' CalcFlag is the RATIO value only for EAGLE2 sensors with a positive full scale, and 0
                     ' otherwise. The full-scale test also keeps error rows, whose RATIO is '' and
                     ' FULLSCALE negative, away from CInt.
-                    If iType <> 8 Then
+                    If iType <> 8 And iType <> 9 Then
                         If strModel = "EAGLE2" Then
                             If lRS.GetValue(iPosFullscale) > 0 Then
                                 CalcFlag = CInt(lRS.GetValue(iPosRatio))
@@ -891,8 +891,11 @@ Partial Public Class frmLog
                             ' GASNO selects which sensor's value GetData reads. The value shown
                             ' next is sngStelRawdata, which goes through the same full-scale and
                             ' unit formatting as the measured values.
-                            modTrendFile.GetData(iRecLen, intFn, CInt(lRS.GetValue(iPosGasNo)), sngStelRawdata)
-                            FileClose(intFn)
+                            Try
+                                modTrendFile.GetData(iRecLen, intFn, CInt(lRS.GetValue(iPosGasNo)), sngStelRawdata)
+                            Finally
+                                FileClose(intFn)
+                            End Try
 
                             strResult = g_ClsOther.CheckGasFullScale_(g_ClsOther.catData(CAT_MEASURE, g_ClsOther.GasValueAtFormat(sngStelRawdata, CInt(lRS.GetValue(iPosPoint)) _
                                 , g_ClsOther.catFS(lRS.GetValue(iPosFullscale), CalcFlag), lRS.GetValue(iPosInstRangeCh), CInt(lRS.GetValue(iPosInstRangeDgt)), _
@@ -1123,8 +1126,8 @@ Partial Public Class frmLog
                 ' 100vol% CH4 or i-C4H10 row, it is either moved to the top or, if the first row
                 ' is a 5.00vol% or %LEL row, merged into it; in both cases the trailing row is
                 ' removed.
-                If strModel = "GX-2012" Or strModel = "Gas Tracer" Then
-                    ' Requires at least one sensor row, because Items(Count - 1) raises an
+                If (strModel = "GX-2012" Or strModel = "Gas Tracer") AndAlso lhdHeader.lvwSensor.Items.Count > 0 Then
+                    ' Skipped when there is no sensor row, because Items(Count - 1) raises an
                     ' exception on an empty list. Clone is needed because a ListViewItem that
                     ' already belongs to the list cannot be inserted a second time.
                     _itemHead = lhdHeader.lvwSensor.Items(lhdHeader.lvwSensor.Items.Count - 1).Clone
