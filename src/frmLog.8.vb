@@ -531,6 +531,15 @@ Partial Public Class frmLog
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
             msg = g_ClsAppMessage.GetMessage("Message000")
             MessageBox.Show(msg, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+        Finally
+            If fntHeaderTitle IsNot Nothing Then fntHeaderTitle.Dispose()
+            If fntHeaderDate IsNot Nothing Then fntHeaderDate.Dispose()
+            If fntBody IsNot Nothing Then fntBody.Dispose()
+            If BR IsNot Nothing Then BR.Dispose()
+            If BorderPen IsNot Nothing Then BorderPen.Dispose()
+            If LinePen IsNot Nothing Then LinePen.Dispose()
+            If stf IsNot Nothing Then stf.Dispose()
+            If stf2 IsNot Nothing Then stf2.Dispose()
         End Try
 
     End Sub
