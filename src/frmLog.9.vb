@@ -43,6 +43,7 @@ Partial Public Class frmLog
         Dim ncol As Integer
         Dim nFlag As Short
         Dim AlignFlag As HorizontalAlignment
+        Dim bUpdating As Boolean = False
 
         Try
             '////////////////////////////////////////
@@ -163,6 +164,7 @@ Partial Public Class frmLog
             ' settings already stored there.
             ReDim Preserve m_PrintAttr(objLst.Columns.Count - 1)
             objLst.BeginUpdate()
+            bUpdating = True
             objLst.Items.Clear()
             While m_DataReader.Read = True
                 ' Each record fills three list rows: gas names with full scale, calibration
@@ -324,10 +326,14 @@ Partial Public Class frmLog
                 End Select
             Next
             objLst.EndUpdate()
+            bUpdating = False
             objLst = Nothing
 
         Finally
             ' The connection is closed whether or not the read succeeded.
+            If bUpdating Then
+                lvwPrintTest.EndUpdate()
+            End If
             If m_DBcn IsNot Nothing Then
                 m_DBcn.Disconnect()
             End If
