@@ -59,12 +59,12 @@ Partial Public Class frmMain
             Thread.Sleep(10)
         Next
 
-        ' A single pass. A device's booleanTmp is cleared only if at least 3000 ms have passed
-        ' since its datetimeTmp. For example, a device stamped 2.5 s ago keeps booleanTmp True.
+        ' Passes repeat until no device is left waiting. A device's booleanTmp is cleared only if at least 3000 ms have passed
+        ' since its datetimeTmp. For example, a device stamped 2.5 s ago is waited for about 0.5 s more.
+        ' Each pass counts again only the devices still waiting, so one that left meanwhile does not hold the wait.
+        Do While iCnt > 0
+        iCnt = 0
         For Each cradle In g_Cradles
-            If iCnt = 0 Then
-                Exit For
-            End If
             device = cradle.Device
             If Not device Is Nothing Then
                 If device.Model = "EAGLE2" Then
@@ -73,7 +73,8 @@ Partial Public Class frmMain
                             dtSpan = Now.Subtract(device.datetimeTmp)
                             If dtSpan.TotalMilliseconds >= 3000 Then
                                 device.booleanTmp = False
-                                iCnt -= 1
+                            Else
+                                iCnt += 1
                             End If
                         End If
                     End If
@@ -81,6 +82,7 @@ Partial Public Class frmMain
             End If
             Thread.Sleep(10)
         Next
+        Loop
 
 
 
