@@ -245,8 +245,8 @@ L0001:
                             End If
                             clsDvc.booleanTmp2 = False
                             clsDvc.booleanTmp = True
-                            ' Each device counted here must later leave through one of the
-                            ' decrements below, or the While loop below does not end.
+                            ' The count is taken again after each pass of the While loop below,
+                            ' from the devices that are still docked and still waiting.
                             iCountResetZeroCalibration = iCountResetZeroCalibration + 1
 L0003:
                         End If
@@ -335,6 +335,15 @@ L0003:
                         End Try
                     End If
                 Next clsCrd
+                ' Only devices still docked, still in a calibration status and still waiting
+                ' are counted for the next pass.
+                iCountResetZeroCalibration = 0
+                For Each clsCrd As BaseCradle In g_Cradles
+                    Dim clsDvc As BaseDevice = clsCrd.Device
+                    If Not clsDvc Is Nothing AndAlso ((clsDvc.Status = BaseDevice.EnumStatus.Bump Or clsDvc.Status = BaseDevice.EnumStatus.Calibration) And clsDvc.err = 0 And clsDvc.booleanTmp = True) Then
+                        iCountResetZeroCalibration = iCountResetZeroCalibration + 1
+                    End If
+                Next clsCrd
             End While
 
             ' There is no timeout here. EEPROM_Check is repeated until it returns True for each
@@ -365,6 +374,16 @@ L0003:
                         End Try
                     End If
                 Next clsCrd
+                ' Only GX-2012 devices still docked, still in a calibration status and still
+                ' waiting are counted for the next pass.
+                iCountAirCalibrator = 0
+                For Each clsCrd As BaseCradle In g_Cradles
+                    Dim clsDvc As BaseDevice = clsCrd.Device
+                    If Not clsDvc Is Nothing AndAlso (clsDvc.Model = "GX-2012" And _
+                        ((clsDvc.Status = BaseDevice.EnumStatus.Bump Or clsDvc.Status = BaseDevice.EnumStatus.Calibration) And clsDvc.err = 0 And clsDvc.booleanTmp2 = True)) Then
+                        iCountAirCalibrator = iCountAirCalibrator + 1
+                    End If
+                Next clsCrd
             End While
         End If
         ' The result is 0 even when devices failed. Failures are reported only through each
@@ -376,7 +395,7 @@ L0003:
     ''' Returns 0 when every gas to calibrate has a cylinder. Returns -2 when some enabled sensor
     ''' has no cylinder. Returns -1 when some cylinder row has an Application count of 0; this is
     ''' checked last, so it replaces -2. The "Application" column is only incremented here, so it
-    ''' must be zero on entry. If an exception occurs, the status reached so far is returned.
+    ''' must be zero on entry. If an exception occurs, -2 is returned unless -1 was already reached.
     ''' </summary>
     Friend Function getSolenoid(ByVal serialNoStr As String, ByVal dtbSolenoidAndGas As DataTable, ByVal Standby As Boolean) As Integer
         'Get solenoid status (0/1) for pumpping gases into the probe under calibration.
@@ -472,9 +491,11 @@ L0003:
             Next j
 
         Catch ex As Exception
-            ' The exception is only logged, so the caller cannot tell it apart from a normal
-            ' result.
+            ' The exception is logged, and the maps are treated as incomplete.
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
+            If solenoidRtnStatus = 0 Then
+                solenoidRtnStatus = -2
+            End If
         End Try
 
         getSolenoid = solenoidRtnStatus
