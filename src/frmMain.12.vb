@@ -168,6 +168,15 @@ Partial Public Class frmMain
         If showMessage Then
             dr = frmGas2Purge.ShowDialog()
             If dr = System.Windows.Forms.DialogResult.Abort Then
+                For Each item In lvwDevice.SelectedItems
+                    dev = g_Cradles.DeviceBySerialNo(item.SubItems(chdSerialNo.Index).Text)
+                    If dev IsNot Nothing Then
+                        If dev.Status = BaseDevice.EnumStatus.BumpStandby Then dev.Status = dev.intTmp
+                    End If
+                Next
+                RefreshDeviceListStatus()
+                m_EnableAutoProcess = True
+                Me.PollingEnable(True)
                 Return
             End If
         End If
@@ -286,16 +295,16 @@ Partial Public Class frmMain
                         Next
                     End If
                 End If
-                StatusButtonText(0)
             Catch ea As ThreadAbortException
-                ' An abort still reaches Finally, which restores STANDBY and turns the COM check
-                ' back on.
+                ' An abort still reaches Finally, which restores the button text and STANDBY and
+                ' turns the COM check back on.
                 ret = -2
             Catch ex As Exception
                 g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message + vbCrLf + ex.StackTrace)
                 Dim strMsg As String = g_ClsAppMessage.GetMessage("Message000")
                 WriteLogList(1, strMsg)
             Finally
+                StatusButtonText(0)
                 Status = frmMain.EnumStatus.STANDBY
                 Me.Invoke(New DelegateShort(AddressOf BackProcess_ui), CShort(0))
                 g_EnableComCheck = True
