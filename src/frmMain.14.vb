@@ -49,20 +49,22 @@ Partial Public Class frmMain
             If g_EnableComCheck AndAlso Now >= tsPortCheck Then
                 Try
                     i = g_Cradles.Count
+                    Dim bRemoved As Boolean = False
                     ' Repeats the scan every 10 ms until a pass removes nothing, so several
                     ' instruments pulled at once are all gone before the list is redrawn.
                     Do While True
                         If GetCommPort() Then
                             Exit Do
                         End If
+                        bRemoved = True
 
                         Application.DoEvents()
                         Thread.Sleep(10)
                     Loop
                     tsPortCheck = Now.AddSeconds(1)
-                    ' The list is redrawn only when the count changes. Adding one cradle and
-                    ' losing another within one call leaves the count the same.
-                    If i <> g_Cradles.Count Then
+                    ' The list is redrawn when the count changes or a cradle was removed, so
+                    ' adding one cradle and losing another still redraws it.
+                    If i <> g_Cradles.Count OrElse bRemoved Then
                         RefreshDeviceList()
                     End If
                 Catch ex3 As UnauthorizedAccessException
@@ -92,9 +94,9 @@ Partial Public Class frmMain
         Dim Result As Boolean = True
         Dim USBDeviceWMIInfo As String
         Dim Device As BaseCradle
-        Dim QueryCollection As ManagementObjectCollection
+        Dim QueryCollection As ManagementObjectCollection = Nothing
         Dim ManagementObject As ManagementObject
-        Dim Searcher As ManagementObjectSearcher
+        Dim Searcher As ManagementObjectSearcher = Nothing
         Dim DeviceKey As Microsoft.Win32.RegistryKey
         Dim valueList() As String
         Try
@@ -110,7 +112,8 @@ Partial Public Class frmMain
             "SELECT * FROM Win32_USBControllerDevice")
 
             'Loop through all USB ports with the search criteria.
-            For Each ManagementObject In Searcher.Get
+            QueryCollection = Searcher.Get
+            For Each ManagementObject In QueryCollection
 
                 'Get the PNPDeviceID for each USB port, sample "USB\Vid_0403&Pid_6001\A60047X0".
                 USBDeviceWMIInfo = CStr(ManagementObject.Item("Dependent")).ToUpper
@@ -229,6 +232,7 @@ Partial Public Class frmMain
                         DeviceKey.Close()
                     End If
                 End If
+                ManagementObject.Dispose()
             Next
 
             ' Runs backwards because removing by port shrinks g_Cradles while it is being indexed.
@@ -252,6 +256,9 @@ Partial Public Class frmMain
         Catch ex2 As Threading.ThreadAbortException
         Catch ex As Exception
             g_AppLog.WriteLine(EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
+        Finally
+            If Not QueryCollection Is Nothing Then QueryCollection.Dispose()
+            If Not Searcher Is Nothing Then Searcher.Dispose()
         End Try
         Return Result
 
@@ -376,6 +383,7 @@ Partial Public Class frmMain
                                 Next
                             End With
                         Catch ex As Exception
+                            g_AppLog.WriteLine(EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
                         Finally
                             m_EnableAutoProcess = True
                         End Try
@@ -443,6 +451,7 @@ Partial Public Class frmMain
                                 Next
                             End With
                         Catch ex As Exception
+                            g_AppLog.WriteLine(EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
                         Finally
                             m_EnableAutoProcess = True
                         End Try
@@ -512,6 +521,8 @@ Partial Public Class frmMain
             Call RefreshDeviceListStatus()
             ' Auto processing is switched back on only on this cancel or error path.
             m_EnableAutoProcess = True
+        Finally
+            frmNew.Dispose()
         End Try
 
     End Sub
