@@ -39,7 +39,7 @@ Partial Public Class frmMain
             strSQL += " SELECT "
             strSQL += " MAX(LOAD_DATE),MODEL,ID"
             strSQL += " FROM IDS "
-            strSQL += " WHERE SERIALNO = " & odbc.Val2SqlStr(serialno) & " GROUP BY MODEL,ID"
+            strSQL += " WHERE SERIALNO = " & odbc.Val2SqlStr(serialno) & " GROUP BY MODEL,ID ORDER BY MAX(LOAD_DATE)"
 
             dtr = odbc.SelectSql(strSQL)
 
@@ -150,7 +150,7 @@ Partial Public Class frmMain
             strSQL += " SELECT "
             strSQL += " MAX(LOAD_DATE),MODEL,ID"
             strSQL += " FROM IDS "
-            strSQL += " WHERE SERIALNO = " & odbc.Val2SqlStr(serialno) & " GROUP BY MODEL,ID"
+            strSQL += " WHERE SERIALNO = " & odbc.Val2SqlStr(serialno) & " GROUP BY MODEL,ID ORDER BY MAX(LOAD_DATE)"
 
             dtr = odbc.SelectSql(strSQL)
 
@@ -478,8 +478,8 @@ Partial Public Class frmMain
                 '前面幾個return values
                 Dim intCountReturn As Integer = 0
                 Dim intCurLine As Integer = 0
-                ' Each page uses 4 lines: title, page number and two blank or header lines.
-                intCurLine += 3
+                ' Each page uses 5 lines: title, page number, a blank line, the header line and the rule line.
+                intCurLine += 4
                 intCurLine += 1  'space line
                 l = intCurLine
                 Do
@@ -488,7 +488,7 @@ Partial Public Class frmMain
                     intCountReturn += 1
                     l += 1
                     If l > max_lines - 1 And m_SRforPrint.Peek > -1 Then
-                        intCurLine += 3
+                        intCurLine += 4
                         intCurLine += 1  'space line
                         l = 5
                         m_TotalPage += 1
@@ -496,7 +496,7 @@ Partial Public Class frmMain
 
                 Loop
                 ' -Int(-x) is a ceiling, and it replaces the count from the loop. Example: 50 rows
-                ' plus 8 header lines on 30-line pages gives 58/30, rounded up to 2 pages.
+                ' plus 10 header lines on 30-line pages gives 60/30, which is 2 pages.
                 m_TotalPage = - Int(-((intCountReturn + intCurLine) / max_lines))
                 ' Rewinds to the start so the title and header can be read again for printing.
                 m_SRforPrint.BaseStream.Seek(0, SeekOrigin.Begin)
@@ -583,6 +583,13 @@ Partial Public Class frmMain
             Else
                 e.HasMorePages = False
             End If
+            fontHead.Dispose()
+            fontSubHead.Dispose()
+            fontArtical.Dispose()
+            Brush1.Dispose()
+            Pen1.Dispose()
+            Pen2.Dispose()
+            Pen3.Dispose()
         Catch ex As System.Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbNewLine & ex.StackTrace)
             strMsg = g_ClsAppMessage.GetMessage("Message000")
