@@ -381,7 +381,7 @@ Partial Public Class frmMain
                                 Case "03-Series", "GP-03", "HS-03", "CO-03", "OX-03"
                                     lvItem = New System.Windows.Forms.ListViewItem(strCradleId, 37)
                                 Case Else
-                                    lvItem = New System.Windows.Forms.ListViewItem(strCradleId, 16)
+                                    lvItem = New System.Windows.Forms.ListViewItem(strCradleId, 15)
                             End Select
                         End If
                     Else
@@ -870,7 +870,7 @@ Partial Public Class frmMain
                     ' strCalStrVal lists the comm ports of cradles whose device produced a row.
                     ' Any cradle whose port is not found in that list gets its own idle row, with
                     ' "-" in the device columns. g_Cradles is zero-based, hence nIndex - 1.
-                    If InStr(strCalStrVal, g_Cradles(nIndex - 1).CommPort) = 0 Then
+                    If InStr("," & strCalStrVal, "," & g_Cradles(nIndex - 1).CommPort & ",") = 0 Then
                         ' The icon for an idle cradle depends on STS_ERROR versus any other status
                         ' and on the cradle model.
                         If g_Cradles(nIndex - 1).CradleStatus = BaseCradle.EnumStatus.STS_ERROR Then
@@ -991,6 +991,7 @@ Partial Public Class frmMain
             Cursor.Current = System.Windows.Forms.Cursors.Default
 
         Catch ex As Exception
+            lvwDevice.EndUpdate()
             ' Any failure is logged with its stack trace, and the user sees only the generic
             ' Message000 text.
             g_AppLog.WriteLine(General.AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
