@@ -562,6 +562,15 @@ Partial Public Class frmMain
             If g_SHisDryGasZero <> -1 AndAlso InStr(g_Setting.LastGas, "CH4") > 0 AndAlso InStr(g_Setting.LastGas, "vol%") > 0 Then
                 result = frmGas2Purge.ShowDialog()
                 If result = Windows.Forms.DialogResult.Abort Then
+                    For Each aItem In lvwDevice.SelectedItems
+                        CDevice = g_Cradles.DeviceBySerialNo(aItem.SubItems(chdSerialNo.Index).Text)
+                        If CDevice IsNot Nothing Then
+                            If CDevice.Status = BaseDevice.EnumStatus.CalibrationStandby Then CDevice.Status = CDevice.intTmp
+                        End If
+                    Next
+                    Call RefreshDeviceListStatus()
+                    m_EnableAutoProcess = True
+                    Call PollingEnable(True)
                     Exit Sub
                 End If
             End If
