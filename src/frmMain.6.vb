@@ -151,8 +151,6 @@ Partial Public Class frmMain
           Next
         End If
 
-        StatusButtonText(0)     'Change EXECUTE button text
-
       Catch tae As ThreadAbortException
         'Thread calibration is aborted
         f = -2
@@ -161,6 +159,7 @@ Partial Public Class frmMain
         msg = g_ClsAppMessage.GetMessage("Message000")
         Me.WriteLogList(1, msg)
       Finally
+        StatusButtonText(0)     'Change EXECUTE button text
         ' Set before the Invoke so BackProcess_ui re-enables commands and the menu.
         Status = EnumStatus.STANDBY
         shortArg = 0
