@@ -245,7 +245,7 @@ Partial Public Class frmMain
                     Next
 
                     If g_SHisDryGasSpan <> -1 Then
-                        SHwet_dry(1, g_SHisDryGasSpan)
+                        tmpCode = SHwet_dry(1, g_SHisDryGasSpan)
 
                         If tmpCode <> 0 Then
                             str = g_ClsAppMessage.GetMessage("Message061")
@@ -760,14 +760,14 @@ Partial Public Class frmMain
                                 End If
                             Finally
 
-                                If bIsEAGLE2_EnableCat Then
+                                If bIsEAGLE2_EnableCat AndAlso deviceInProcess.Model = "EAGLE2" Then
                                     CatOnOff(True, deviceInProcess, 1)
-                                    bIsEAGLE2_EnableCat = False
                                 End If
 
                             End Try
                         End If
                     Next
+                    bIsEAGLE2_EnableCat = False
                     While bDone > 0
                         For Each pCradle As BaseCradle In g_Cradles
                             deviceInProcess = pCradle.Device
@@ -821,9 +821,8 @@ Partial Public Class frmMain
 
                             End If
 
-                            If bIsEAGLE2_EnableCat Then
+                            If bIsEAGLE2_EnableCat AndAlso deviceInProcess.Model = "EAGLE2" Then
                                 CatOnOff(True, deviceInProcess, 1)
-                                bIsEAGLE2_EnableCat = False
                             End If
 
                             ' An Err.Raise here has no enclosing Try. It leaves this handler for
@@ -868,6 +867,7 @@ Partial Public Class frmMain
                             End If
                         End If
                     Next
+                    bIsEAGLE2_EnableCat = False
                     While bDone > 0
                         For Each pCradle As BaseCradle In g_Cradles
                             deviceInProcess = pCradle.Device
@@ -935,9 +935,8 @@ Partial Public Class frmMain
 
                             End If
 
-                            If bIsEAGLE2_EnableCat Then
+                            If bIsEAGLE2_EnableCat AndAlso deviceInProcess.Model = "EAGLE2" Then
                                 CatOnOff(True, deviceInProcess, 1)
-                                bIsEAGLE2_EnableCat = False
                             End If
 
                             ' An Err.Raise here has no enclosing Try. It leaves this handler, runs
@@ -983,6 +982,7 @@ Partial Public Class frmMain
                             End If
                         End If
                     Next
+                    bIsEAGLE2_EnableCat = False
                     While bDone > 0
                         For Each pCradle As BaseCradle In g_Cradles
                             deviceInProcess = pCradle.Device
