@@ -24,7 +24,7 @@ Partial Public Class frmMain
                 Threading.Thread.Sleep(1000)
                 System.Windows.Forms.Application.DoEvents()
             End While
-            If Now > WaitTo Then
+            If Not Success Then
                 dev.err = -7
                 InterruptMessage = g_ClsAppMessage.GetMessage("Message576")
                 ' The raise jumps to the Catch below, which tells it apart from real failures.
