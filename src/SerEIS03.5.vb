@@ -199,10 +199,11 @@ Partial Public Class sereis03
     End Function
 
     ''' <summary>
-    ''' This method has no Try, unlike the others here. A short or unparsable response raises an
-    ''' exception to the caller instead of returning -9.
+    ''' As in the others here, a short or unparsable response returns -9 instead of raising an
+    ''' exception to the caller.
     ''' </summary>
     Public Function BumpCondWrite(ByVal BumpTime As Integer, ByVal threshold As Integer, ByVal BumpFailCalTime As Integer, ByVal BumpFailCal As Integer) As Integer
+        Try
         Dim i As Integer
         m_CommTimeOut = g_Setting.TimeOutA        'Change for Compatibility
         Dim strCmd As String = "BU"
@@ -237,6 +238,9 @@ Partial Public Class sereis03
         m_BumpCond.BumpFailCalTime = CInt("&H" + strRecvData.Substring(16, 2).Trim)
         m_BumpCond.BumpFailCal = CInt(strRecvData.Substring(19, 1).Trim)
         Return 0
+        Catch ex As Exception
+            Return -9
+        End Try
     End Function
 
     Public Overrides Function BumpFuncRead() As Integer

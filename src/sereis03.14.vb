@@ -86,7 +86,7 @@ Partial Public Class sereis03
                         End If
                         ' An &HFF byte marks unwritten flash, ending the records on this page.
                         If CalBuff(Cnt) = &HFF& Then Exit Do
-                        Call SetCalData(CalBuff, Cnt, logOleDB)
+                        If Not SetCalData(CalBuff, Cnt, logOleDB) Then Exit Do
                         If (Cnt = LG_CALIBRATION_SZ) Then
                             Exit Do
                         End If

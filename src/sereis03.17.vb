@@ -87,10 +87,11 @@ Partial Public Class sereis03
                 If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
                     Exit Function
                 End If
+            Else
+                ' Channel 0 of the values from ADValueRead becomes BaseFlow, only when that read
+                ' succeeded.
+                BaseFlow = ADValue.Read.Ch(0)
             End If
-            ' Channel 0 of the values from ADValueRead becomes BaseFlow, so this line has to stay
-            ' after that read.
-            BaseFlow = ADValue.Read.Ch(0)
             IDTmp = AlarmPatternRead()
             If IDTmp <> 0 Then
                 blnRetryErr = True
@@ -515,9 +516,9 @@ Partial Public Class sereis03
                 datetime2 = Now
                 spantmp = datetime2.Subtract(datetimeTmp)
                 g_AppLog.WriteLine(General.AppLog.EnumLogMode.DEBUG, "E " & CStr(Now))
-                ' Only the minute and second parts are printed. A 75 second download prints
-                ' "01:15", and one of 1 h 2 min 5 s prints "02:05".
-                g_AppLog.WriteLine(General.AppLog.EnumLogMode.DEBUG, "Download DM->PC (" & Trim(SerialNo) & ") " & Format(spantmp.Minutes, "00") & ":" & Format(spantmp.Seconds, "00"))
+                ' Whole minutes, hours included, and seconds are printed. A 75 second download
+                ' prints "01:15", and one of 1 h 2 min 5 s prints "62:05".
+                g_AppLog.WriteLine(General.AppLog.EnumLogMode.DEBUG, "Download DM->PC (" & Trim(SerialNo) & ") " & Format(Int(spantmp.TotalMinutes), "00") & ":" & Format(spantmp.Seconds, "00"))
             End If
 
         Catch eAbort As Threading.ThreadAbortException

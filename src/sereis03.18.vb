@@ -14,24 +14,25 @@ Partial Public Class sereis03
         Dim funReturn As Integer
 
         funReturn = AllGasDataRead()
-        If funReturn <> NO_ERROR Then Errormessage = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), Cradle.Address, "", "")
+        If funReturn <> NO_ERROR Then Errormessage = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), Cradle.Address, "", "") : g_MainForm.WriteLogList(1, Errormessage)
         g_MainForm.RefreshDeviceList()
 
         funReturn = Cradle.CradleLEDWrite(BaseCradle.EnumLED.BLINK_ORANGE, BaseCradle.EnumLEDPosition.CAL)
-        If funReturn <> NO_ERROR Then Errormessage = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), Cradle.Address, "", "")
+        If funReturn <> NO_ERROR Then Errormessage = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), Cradle.Address, "", "") : g_MainForm.WriteLogList(1, Errormessage)
 
         funReturn = Cradle.CradleLEDWrite(BaseCradle.EnumLED.BLINK_ORANGE, BaseCradle.EnumLEDPosition.BUMP)
-        If funReturn <> NO_ERROR Then Errormessage = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), Cradle.Address, "", "")
+        If funReturn <> NO_ERROR Then Errormessage = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), Cradle.Address, "", "") : g_MainForm.WriteLogList(1, Errormessage)
 
         funReturn = StationIDRead()
-        If funReturn <> NO_ERROR Then Errormessage = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), Cradle.Address, "", "")
+        If funReturn <> NO_ERROR Then Errormessage = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), Cradle.Address, "", "") : g_MainForm.WriteLogList(1, Errormessage)
 
         funReturn = UserIDRead()
-        If funReturn <> NO_ERROR Then Errormessage = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), Cradle.Address, "", "")
+        If funReturn <> NO_ERROR Then Errormessage = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), Cradle.Address, "", "") : g_MainForm.WriteLogList(1, Errormessage)
 
         funReturn = ManufactureNumberRead()
         If funReturn <> NO_ERROR Then
             Errormessage = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), Cradle.Address, "", "")
+            g_MainForm.WriteLogList(1, Errormessage)
         Else
             datetimeTmp = Now '20130703-1
         End If
@@ -52,7 +53,7 @@ Partial Public Class sereis03
         If funReturn <> NO_ERROR Then Debug.WriteLine("???")
 
         funReturn = FlowValueThresholdRead()
-        If funReturn <> NO_ERROR Then Errormessage = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), Cradle.Address, "", "")
+        If funReturn <> NO_ERROR Then Errormessage = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), Cradle.Address, "", "") : g_MainForm.WriteLogList(1, Errormessage)
         Cradle.CradleStatus = BaseCradle.EnumStatus.STS_NORMAL
         Cradle.CradleErrorCount = 0
         g_MainForm.RefreshDeviceList()
@@ -167,10 +168,11 @@ Partial Public Class sereis03
                     strSQL = strSQL & "BUMP_CONCENTRATION" & i & IIf(i = SensorCmdCount, "", ",")
                 Next
                 strSQL = strSQL & " FROM PORT"
+                strSQL = strSQL & " WHERE ID IN (SELECT ID FROM IDS WHERE SERIALNO = ?)"
                 strSQL = strSQL & "  ORDER BY ID DESC"
                 Dim rdrL As OleDbDataReader
 
-                rdrL = logOleDB.SelectSql(strSQL)
+                rdrL = logOleDB.SelectSql(strSQL, SerialNo)
                 If rdrL.Read Then
                     For i = 1 To SensorCmdCount
                         LastBump.Read.CalDate(i - 1) = g_ClsStringHandler.DBNull2InitialDate(rdrL.GetValue(0 + (i - 1) * 3))

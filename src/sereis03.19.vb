@@ -193,8 +193,8 @@ Partial Public Class sereis03
         If (ch > m_SensorCmdCount - 1) Then
         Else
             If (m_name.Read.Data(ch) <> "---") Then port = ch
-            ch2port = port
         End If
+        ch2port = port
     End Function
 
 #Region "CSV操作"

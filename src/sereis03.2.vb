@@ -720,9 +720,9 @@ Partial Public Class sereis03
             Dim i As Integer
             Dim parameterTmp As String = ""
             For i = 0 To SensorCmdCount - 1
-                ' Unlike the alarm writes, values are not padded to 5 characters here. The sent
-                ' and compared text has whatever width the formatter returns.
-                parameter = parameter & parameterTmp + g_ClsOther.GasValueAtFormatSendPoint(True, sensorValue(i), m_Point.Read.Point(i))
+                ' As in the alarm writes, values are left-padded to 5 characters, matching the
+                ' 6-character stride the reply is parsed with.
+                parameter = parameter & parameterTmp + g_ClsOther.GasValueAtFormatSendPoint(True, sensorValue(i), m_Point.Read.Point(i)).PadLeft(5, " ")
                 parameterTmp = ","
             Next
 

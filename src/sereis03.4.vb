@@ -290,10 +290,11 @@ Partial Public Class sereis03
     End Function
 
     ''' <summary>
-    ''' There is no Try block here, so an exception such as a short reply reaches the caller instead
-    ''' of becoming -9.
+    ''' As in the other writers, an exception such as a short reply becomes -9 instead of reaching
+    ''' the caller.
     ''' </summary>
     Public Overrides Function OxyAlarmTypeWrite(ByVal OxyAlarmType As Integer) As Integer
+        Try
         'Set command time out for programming
         m_CommTimeOut = g_Setting.TimeOutA
         'Prepare command header and data field
@@ -315,6 +316,9 @@ Partial Public Class sereis03
         Loop
         m_OxyAlarmType.Read = ReturnData.Substring(10, 1)
         Return 0
+        Catch Ex As Exception
+            Return -9
+        End Try
     End Function
 
     Public Overrides Function AutoZeroRead() As Integer

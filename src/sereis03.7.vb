@@ -129,14 +129,16 @@ Partial Public Class sereis03
                     cmd = g_ClsAppMessage.GetMessage("Message568")
                     g_MainForm.WriteLogList(1, cmd)
 
-                    Return -9
+                    ' The -9 is kept while the Standby status, LED writes and auto power-off step
+                    ' below still run after a database failure.
+                    DownloadLogs = -9
 
                 End Try
 
             End SyncLock
 
         Finally
-            ' Runs on every exit, including the early returns, so the connection is always
+            ' Runs on every exit, including the early return, so the connection is always
             ' released.
             If dbCon IsNot Nothing Then
                 dbCon.Disconnect
@@ -144,8 +146,8 @@ Partial Public Class sereis03
             End If
         End Try
 
-        ' Reached only when the dump succeeded and the readers raised no exception. LED failures
-        ' here are logged only and do not change the result.
+        ' Reached only when the dump succeeded. LED failures here are logged only and do not
+        ' change the result.
         Try
 
             Status = EnumStatus.Standby
@@ -209,6 +211,7 @@ Partial Public Class sereis03
 
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
+            sttResult = -9
 
         Finally
 
@@ -217,6 +220,7 @@ Partial Public Class sereis03
                 dbCon = Nothing
             End If
         End Try
+        Return sttResult
     End Function
 
 

@@ -150,7 +150,7 @@ exit_label:
             Else
                 GasLists(ch).Min = CLng(vData(st + 11) * 256 + vData(st + 12)) / 10 ^ GasLists(ch).Points
             End If
-            If Not (vData(st + 13) = &HDD And vData(st + 13) = &HDD) Then
+            If Not (vData(st + 13) = &HDD And vData(st + 14) = &HDD) Then
                 GasLists(ch).MinDate = logDate(vData, st + 13)
             Else
                 GasLists(ch).MinDate = #1/1/1900#
