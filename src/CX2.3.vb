@@ -196,8 +196,9 @@ Partial Public Class CX2
     Public Overrides Function OxyAlarmTypeWrite(ByVal OxyAlarmType As Integer) As Integer
 
 
-        ' This method has no Try block. A reply too short for Substring, or a field that is not
-        ' numeric, throws to the caller instead of returning -9.
+        ' A reply too short for Substring, or a field that is not numeric, returns -9 instead of
+        ' throwing to the caller.
+        Try
         Me.m_CommTimeOut = g_Setting.TimeOutA
         Dim cmd As String = "AP"
         Dim CMode As String = "W"
@@ -224,6 +225,9 @@ Partial Public Class CX2
         ' As with the other writes, Read is refreshed from the matched echo.
         Me.m_OxyAlarmType.Read = CType(strRcv.Substring(10, 2), Integer)
         Return 0
+        Catch ex As Exception
+            Return -9
+        End Try
 
     End Function
 

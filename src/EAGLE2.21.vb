@@ -848,9 +848,9 @@ Partial Public Class EAGLE2
                 lRet = DownloadLogs()
                 Dim toOK As TimeSpan = Now.Subtract(datetimeTmp)
                 g_AppLog.WriteLine(General.AppLog.EnumLogMode.DEBUG, "E " & Now)
-                ' Only the minutes and seconds parts are shown, e.g. a download of 2 min 7 s logs
-                ' "02:07". TimeSpan.Minutes stays within 0 to 59, so whole hours are left out.
-                g_AppLog.WriteLine(General.AppLog.EnumLogMode.INFO, "Download DM->PC (" & Trim(SerialNo) & ") " & Format(toOK.Minutes, "00") & ":" & Format(toOK.Seconds, "00"))
+                ' Whole minutes, hours included, and seconds are shown, e.g. a download of 2 min 7 s
+                ' logs "02:07" and one of 1 h 2 min 5 s logs "62:05".
+                g_AppLog.WriteLine(General.AppLog.EnumLogMode.INFO, "Download DM->PC (" & Trim(SerialNo) & ") " & Format(Int(toOK.TotalMinutes), "00") & ":" & Format(toOK.Seconds, "00"))
             End If
         Catch ex As Threading.ThreadAbortException
             ' Logs Message571 with String171 and returns -9. Any open database connection was

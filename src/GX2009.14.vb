@@ -115,13 +115,14 @@ Partial Public Class GX2009
                     ' only when SensorCmdCount is 4.
                     sSql = sSql & "BUMP_CONCENTRATION" & i & IIf(i = 4, "", ",")
                 Next i
-                ' The newest PORT row by ID is taken, with no filter on serial number.
+                ' The newest PORT row by ID for this serial number is taken.
                 sSql = sSql & " FROM PORT"
+                sSql = sSql & " WHERE ID IN (SELECT ID FROM IDS WHERE SERIALNO = ?)"
                 sSql = sSql & "  ORDER BY ID DESC"
 
-                Dim oleDR As System.Data.OleDb.OleDbDataReader = logOleDB.SelectSql(sSql)
+                Dim oleDR As System.Data.OleDb.OleDbDataReader = logOleDB.SelectSql(sSql, SerialNo)
 
-                ' If PORT has no rows, LastBump keeps the values it already held.
+                ' If this serial has no PORT rows, LastBump keeps the values it already held.
                 If oleDR.Read Then
 
                     For i As Integer = 1 To SensorCmdCount
@@ -569,7 +570,7 @@ Partial Public Class GX2009
     Private Function ch2port(ByVal ch As Short) As Short
         Dim nResult As Short = -1
 
-        If ch > m_SensorCmdCount - 1 Then Exit Function
+        If ch > m_SensorCmdCount - 1 Then Return nResult
 
         If m_name.Read.Data(ch) <> "---" Then
             nResult = ch

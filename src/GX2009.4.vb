@@ -151,10 +151,10 @@ Partial Public Class GX2009
     End Function
 
     ''' <summary>
-    ''' This method has no Try block, so a short or non-numeric reply throws to the caller instead
-    ''' of returning -9.
+    ''' A short or non-numeric reply returns -9 instead of throwing to the caller.
     ''' </summary>
     Public Overrides Function OxyAlarmTypeWrite(ByVal OxyAlarmType As Integer) As Integer
+        Try
         m_CommTimeOut = g_Setting.TimeOutA
 
         Dim CommandName As String = "AT"
@@ -184,6 +184,9 @@ Partial Public Class GX2009
         m_OxyAlarmType.Read = CInt(ReadData.Substring(10, 1))
 
         Return 0
+        Catch ex As Exception
+            Return -9
+        End Try
     End Function
 
 #End Region
@@ -602,11 +605,12 @@ Partial Public Class GX2009
     ''' <summary>
     ''' Only the listed values are encoded: BumpTime 30/45/60/90, threshold 10 to 50 in steps of 10,
     ''' and BumpFailCalTime 90/120. Any other value adds no code for that field and shifts the later
-    ''' ones. This method has no Try block, so parse errors reach the caller.
+    ''' ones. A short or non-numeric reply returns -9 instead of throwing to the caller.
     ''' </summary>
     Public Function BumpCondWrite(ByVal BumpTime As Integer, ByVal threshold As Integer, _
                                     ByVal BumpFailCalTime As Integer, ByVal BumpFailCal As Integer) As Integer
 
+        Try
         m_CommTimeOut = g_Setting.TimeOutA
 
         Dim CommandName As String = "BU"
@@ -718,6 +722,9 @@ Partial Public Class GX2009
         m_BumpCond.BumpFailCal = CInt(RecvData.Substring(16, 1).Trim)
 
         Return 0
+        Catch ex As Exception
+            Return -9
+        End Try
     End Function
 
     Public ReadOnly Property BumpReminder() As BaseCommunication.StructureCommandResponse4
