@@ -10,6 +10,11 @@ Partial Public Class frmDevice
     Public Sub ReloadDevice(ByVal id As Integer)
         m_ID = id
         RefreshDevice()
+        dgvSensor.Rows.Clear()
+        initSensor()
+        If dgvSensor.Rows.Count = 0 OrElse dgvSensor.Rows(0).Cells("GASNAME").Value <> "HEX" Then chkME.Enabled = False
+        ' initSensor locks the grid again, so the edit mode set before the reload is restored.
+        If btnOK.Enabled Then ToEditMode()
     End Sub
     Private Sub RefreshDevice()
         Dim rs As OleDb.OleDbDataReader

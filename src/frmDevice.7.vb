@@ -7,6 +7,8 @@ Partial Public Class frmDevice
     Inherits System.Windows.Forms.Form
 
     '內部變數
+    ' Cradle whose polling was switched off in btnOK_Click for the pending save.
+    Private m_SaveCradle As BaseCradle
 
     '================================================================
     '描述:檢視設備的操作記錄
@@ -325,9 +327,15 @@ Partial Public Class frmDevice
             ' Polling is paused for the duration of the device write and is turned back on in
             ' tmrSave_Tick.
             objDev.Cradle.EnablePolling = False
+            m_SaveCradle = objDev.Cradle
 
             '寫入資料庫
-            InsertCommentLog()
+            ' If the comment is not stored, polling is turned back on and the form stays open.
+            If InsertCommentLog() <> 0 Then
+                objDev.Cradle.EnablePolling = True
+                MessageBox.Show(g_ClsAppMessage.GetMessage("Message567"), Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Exit Sub
+            End If
 
             ' The write itself runs on the timer tick rather than here. This lets the waiting form
             ' finish showing before the blocking write starts.
@@ -417,6 +425,8 @@ Partial Public Class frmDevice
 
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
+            m_fmWaiting.Dispose()
+            m_SaveCradle.EnablePolling = True
             Dim strMsg As String = g_ClsAppMessage.GetMessage("Message000")
             MessageBox.Show(strMsg, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try

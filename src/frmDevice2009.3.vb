@@ -3,6 +3,9 @@ Imports DockingE2.General
 Partial Public Class frmDevice2009
     Inherits System.Windows.Forms.Form
 
+    ' Cradle whose polling was switched off in btnOK_Click for the pending save.
+    Private m_SaveCradle As BaseCradle
+
     Private Sub btnViewLogs_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnViewLogs.Click
         Try
             Dim frmLogExist As Boolean = False
@@ -238,9 +241,15 @@ Partial Public Class frmDevice2009
 
             'ポーリングを停止
             myDevice.Cradle.EnablePolling = False
+            m_SaveCradle = myDevice.Cradle
 
-            ' The comment is logged before the device save starts.
-            InsertCommentLog()
+            ' The comment is logged before the device save starts. If it fails, polling is turned
+            ' back on and the form stays open.
+            If InsertCommentLog() <> 0 Then
+                myDevice.Cradle.EnablePolling = True
+                MessageBox.Show(g_ClsAppMessage.GetMessage("Message567"), Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Exit Sub
+            End If
 
             ' The save runs on a later timer tick, so this handler returns first and the waiting
             ' form can be shown before the save runs on the UI thread.
@@ -318,6 +327,8 @@ Partial Public Class frmDevice2009
 
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
+            m_fmWaiting.Dispose()
+            m_SaveCradle.EnablePolling = True
             Dim msg As String = g_ClsAppMessage.GetMessage("Message000")
             MessageBox.Show(msg, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try

@@ -280,8 +280,9 @@ Partial Public Class frmDevice2009
                             dgvSensor.Rows(n).Cells(2).Style.BackColor = Color.White
                         End If
                     End If
-                    ' Column 5 is the auto-cal cell. It is checked only for rows 0 to 6.
-                    If n <= 6 Then
+                    ' Column 5 is the auto-cal cell. It is checked only for rows 0 to 6, and a blank
+                    ' auto-cal cell ("*****") is skipped, since converting it would throw.
+                    If n <= 6 AndAlso IsNumeric(dgvSensor.Item("AUTO_CAL", n).Value) Then
                         If Not CheckAutoCalRange(n, dgvSensor.Item("AUTO_CAL", n).Value) Then
                             dgvSensor.Rows(n).Cells(5).Style.BackColor = Color.Red
                         Else

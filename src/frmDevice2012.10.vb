@@ -157,9 +157,9 @@ Partial Public Class frmDevice2012
                     End If
 
                     '자동영점보정 체크
-                    If I <= 6 Then
+                    If I <= 6 AndAlso IsNumeric(dgvSensor.Item("AUTO_CAL", I).Value) Then
                         ' Only rows 0 to 6 get an auto-zero check. Column 5 holds the auto-zero
-                        ' value.
+                        ' value; a blank one ("*****") is skipped, since CType of it would throw.
                         If Me.CheckAutoCalRange(I, CType(dgvSensor.Item("AUTO_CAL", I).Value, Single)) = False Then
                             dgvSensor.Rows(I).Cells(5).Style.BackColor = Color.Red
                         Else

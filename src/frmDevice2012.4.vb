@@ -30,18 +30,18 @@ Partial Public Class frmDevice2012
         tabInstrument.TabPages.Add(tpgSensorSetting)
         tabInstrument.TabPages.Add(tpgStationUser)
 
-        ' initSensor must run first. initTableData edits row 0, and the CurrentCell line below
-        ' needs row 0 to exist.
+        ' initSensor must run first, because initTableData edits row 0.
         Call initSensor()
         Call initTableData()
 
         RefreshDevice()
 
         ' This runs again after RefreshDevice. SensorSetup can only hide this column, but this
-        ' line can also show it.
-        dgvSensor.Columns(13).Visible = chkBumpFunction.Checked
+        ' line can also show it. Both lines are skipped when initSensor failed before adding the
+        ' columns or rows; indexing them would throw.
+        If dgvSensor.Columns.Count > 13 Then dgvSensor.Columns(13).Visible = chkBumpFunction.Checked
 
-        dgvSensor.CurrentCell = dgvSensor.Item(1, 0)
+        If dgvSensor.Rows.Count > 0 Then dgvSensor.CurrentCell = dgvSensor.Item(1, 0)
 
         If txtHeaderModel.Text = "GX-2012" Then Icon = New Icon(Application.StartupPath & "\bmp\GX2012.ico")
 

@@ -344,7 +344,18 @@ Partial Public Class frmDevice2012
 #Region "機器一覧からダブルクリック"
     Public Sub ReloadDevice(ByVal id As Integer)
         m_ID = id
+        ' Same order as Load: initTableData edits sensor row 0 and refills the station and user
+        ' grids, and RefreshDevice picks from their lists.
+        dgvSensor.Rows.Clear()
+        dgvStation.Rows.Clear()
+        dgvUser.Rows.Clear()
+        initSensor()
+        initTableData()
         RefreshDevice()
+        If dgvSensor.Columns.Count > 13 Then dgvSensor.Columns(13).Visible = chkBumpFunction.Checked
+        If dgvSensor.Rows.Count > 0 Then dgvSensor.CurrentCell = dgvSensor.Item(1, 0)
+        ' initSensor locks the grid again, so the edit mode set before the reload is restored.
+        If btnOK.Enabled Then ToEditMode()
     End Sub
 
 #End Region

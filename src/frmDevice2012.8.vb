@@ -402,7 +402,8 @@ Partial Public Class frmDevice2012
                 ' Everything after the first comma goes into column 1, and any further fields are
                 ' joined back with commas. The first field is ignored, and rows are filled in file
                 ' order. Export writes names unquoted, so a name that contains commas comes back
-                ' whole.
+                ' whole. A line without a comma has no name and is skipped.
+                If strB.Length < 2 Then Continue Do
                 dgvStation(1, x).Value = strB(1)
                 For y = 2 To strB.Length - 1
                     dgvStation(1, x).Value = dgvStation(1, x).Value & "," & strB(y)
@@ -471,6 +472,7 @@ Partial Public Class frmDevice2012
                     Exit Do
                 End If
                 strB = strA.Split(",")
+                If strB.Length < 2 Then Continue Do
                 dgvUser(1, x).Value = strB(1)
                 For y = 2 To strB.Length - 1
                     dgvUser(1, x).Value = dgvUser(1, x).Value & "," & strB(y)
@@ -501,7 +503,7 @@ Partial Public Class frmDevice2012
         ' This only colours the cell. The edited value is kept even when it is invalid.
         If Not g_ClsOther.checkE2string(Strings.Left(sender.Item(e.ColumnIndex, e.RowIndex).Value, 16), True, True) Then
             sender.Item(e.ColumnIndex, e.RowIndex).Style.BackColor = Color.Red
-        ElseIf Len(Strings.Left(sender.Item(e.ColumnIndex, e.RowIndex).Value, 16)) > 16 Then
+        ElseIf Len(sender.Item(e.ColumnIndex, e.RowIndex).Value) > 16 Then
             sender.Item(e.ColumnIndex, e.RowIndex).Style.BackColor = Color.Red
         Else
             sender.Item(e.ColumnIndex, e.RowIndex).Style.BackColor = Color.White
