@@ -24,6 +24,7 @@ Partial Public Class frmLog
         Dim cmdString As String
         Dim strCmdCal As String
         Dim strWhere As String = ""
+        Dim bUpdating As Boolean = False
 
         Try
 
@@ -136,6 +137,7 @@ Partial Public Class frmLog
             ' exists.
             ReDim Preserve Me.m_PrintAttr(lvw.Columns.Count - 1)
             lvw.BeginUpdate()
+            bUpdating = True
             lvw.Items.Clear()
             While I_ODR.Read
                 ' Each record fills three list rows: gas names with full scale, BEFORE readings,
@@ -331,9 +333,13 @@ Partial Public Class frmLog
             Next Ch
 
             lvw.EndUpdate()
+            bUpdating = False
 
             lvw = Nothing
         Finally
+            If bUpdating Then
+                lvwPrint.EndUpdate()
+            End If
             ' The connection is closed even when the query or list fill throws.
             If Not (I_O Is Nothing) Then
                 I_O.Disconnect()

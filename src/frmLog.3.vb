@@ -23,6 +23,7 @@ Partial Public Class frmLog
         Dim strTemp As String
         Dim strType As String
         Dim strDevice As String
+        Dim bUpdating As Boolean = False
 
         Try
             ' In Visual Basic a Nothing string compares equal to "", so an unset serial number
@@ -423,8 +424,9 @@ Partial Public Class frmLog
             reader = dbcon.SelectSql(strSQL)
 
             ' Suspends drawing while the whole tree is cleared and refilled. EndUpdate below
-            ' resumes it.
+            ' resumes it, or the one in Finally when the refill throws.
             tvwHistory.BeginUpdate()
+            bUpdating = True
             tvwHistory.Nodes.Clear()
 
             ' MODEL is selected in every branch but never becomes a tree level. Its ordinal is
@@ -566,8 +568,12 @@ Partial Public Class frmLog
             reader.Close()
 
             tvwHistory.EndUpdate()
+            bUpdating = False
 
         Finally
+            If bUpdating Then
+                tvwHistory.EndUpdate()
+            End If
             ' Disconnect runs even when building or reading the query throws. The check covers
             ' failure before the connection object was created.
             If dbcon IsNot Nothing Then

@@ -611,7 +611,10 @@ Partial Public Class frmMain
             'Close application if cancel else allow user to delete device data
             drResult = frmPwd.ShowDialog()
             ' Cancel ends the delete before any database connection is made.
-            If drResult = Windows.Forms.DialogResult.Cancel Then Exit Sub
+            If drResult = Windows.Forms.DialogResult.Cancel Then
+                frmPwd.Dispose()
+                Exit Sub
+            End If
             ' Any result other than Cancel goes on to the delete.
             If drResult = DialogResult.Yes Then bDelPwd = True Else bDelPwd = False
             frmPwd.Dispose()
