@@ -401,6 +401,63 @@ Public Class CalibrationTests
         m_Guard.AssertNone()
     End Sub
 
+    <Fact>
+    Public Sub WarmUp_WaitsThreeSecondsAfterTheCatIsSwitchedOn()
+        Dim dev As BaseDevice = Dock(GasOptions)
+        dev.Cradle.EnablePolling = False
+        Dim oldStatus As BaseDevice.EnumStatus = dev.Status
+        Try
+            ' A calibrating EAGLE2 whose sensor 1 takes the first cylinder; its cat was just
+            ' switched on (as CatOnOff does).
+            dev.CylinderGasMapRedim(0)
+            dev(0) = "1"
+            dev.Status = BaseDevice.EnumStatus.Calibration
+            dev.datetimeTmp = Now
+            dev.booleanTmp = True
+            Dim mi As MethodInfo = GetType(frmMain).GetMethod("WarmUpWait", BindingFlags.Instance Or BindingFlags.NonPublic)
+            Dim started As Date = Now
+            mi.Invoke(m_Main, New Object() {1, frmMain.EnumStatus.CANCEL})
+            Assert.False(dev.booleanTmp)
+            Assert.True(Now.Subtract(started).TotalMilliseconds >= 2900, "the warm-up was not waited for")
+        Finally
+            dev.Status = oldStatus
+            dev.Cradle.EnablePolling = True
+        End Try
+        m_Guard.AssertNone()
+    End Sub
+
+    <Fact>
+    Public Sub ManualBump_PurgeAbort_PutsTheDetectorBack()
+        Dim dev As BaseDevice = Dock(GasOptions)
+        RowOf(dev).Selected = True
+        Save("LastGas", "CH4 50vol%")
+        m_Guard.OnModal = Function(frm As Form) As Boolean
+                              If TypeOf frm Is frmGas1Select OrElse TypeOf frm Is frmGasGroup Then
+                                  ' Both gas dialogs answer OK, with a dry-gas zero chosen, so the
+                                  ' purge question follows.
+                                  g_SHisDryGasZero = 0
+                                  frm.DialogResult = DialogResult.OK
+                                  Return True
+                              End If
+                              If TypeOf frm Is frmGas2Purge Then
+                                  DirectCast(frm, frmGas2Purge).btnAbort.PerformClick()
+                                  Return True
+                              End If
+                              Return False
+                          End Function
+        Try
+            GetType(frmMain).GetMethod("btnBump_Click", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(m_Main, New Object() {m_Main.btnBump, EventArgs.Empty})
+        Finally
+            m_Guard.OnModal = Nothing
+            g_SHisDryGasZero = -1
+            g_SHisDryGasSpan = -1
+        End Try
+        Assert.Equal(BaseDevice.EnumStatus.Standby, dev.Status)
+        Assert.True(CBool(Field("m_EnableAutoProcess").GetValue(m_Main)))
+        Assert.Null(Field("m_CommandThread").GetValue(m_Main))
+        m_Guard.AssertNone()
+    End Sub
+
 #End Region
 
 #Region "Automatic runs and their schedule"

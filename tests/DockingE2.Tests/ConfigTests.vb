@@ -131,6 +131,18 @@ Public Class ConfigTests
     End Sub
 
     <Fact>
+    Public Sub SavedSettings_KeepTheCylinderListVersion_SoTheNextReadAppendsNoCylinders()
+        Dim count As Integer = g_Setting.CylinderCount
+        ' The settings window saves a Clone of the running settings.
+        Dim copy As Setting = g_Setting.Clone()
+        Assert.Equal(0, copy.WriteSetting())
+        Assert.Equal("1", New IniFile().ReadValueFromIniFile("Last", "CylinderListVersion", "", copy.IniFileName))
+        Dim reread As New Setting(copy.IniFileName)
+        Assert.Equal(0, reread.ReadSetting())
+        Assert.Equal(count, reread.CylinderCount)
+    End Sub
+
+    <Fact>
     Public Sub Password_TooShort_IsRefused()
         Dim before As Setting = g_Setting
         Dim password As String = ReadRight("Password")

@@ -175,6 +175,36 @@ Partial Public Class DeviceTests
         Assert.Equal(New Color() {Color.Red, Color.Red, Color.White, Color.White, Color.White}, colours.ToArray())
     End Sub
 
+    <Fact>
+    Public Sub Eagle2Window_ConversionWithEmptyPpm_IsMarkedRedNotCrashing()
+        Dim dev As EAGLE2 = NewEagle2()
+        Dim id As Integer = InsertLogRow(dev, "E2TBL000000000000004", "EAGLE2")
+        Dim csv As String = IO.Path.Combine(IO.Path.GetDirectoryName(m_LogDb), "UserConversion.csv")
+        Dim lines As New List(Of String) From {"1,U1,GAS 1,1.00,200,500,,Normal"}
+        For i As Integer = 2 To 5
+            lines.Add(i & ",U" & i & ",GAS " & i & ",1.00,200,500,1000,Normal")
+        Next
+        IO.File.WriteAllLines(csv, lines)
+
+        Dim colours As New List(Of Color)
+        RunOnSta(Sub()
+                     Using f As New frmDevice(id)
+                         ShowWatched(f)
+                         f.ToEditMode()
+                         m_OnModal = AnswerFileDialog(csv)
+                         CallPrivate(Of Object)(f, "btnConvImport_Click", f.btnConvImport, EventArgs.Empty)
+                         m_OnModal = Nothing
+                         For c As Integer = 4 To 6
+                             colours.Add(f.dgvUserdefine.Item(c, 0).Style.BackColor)
+                         Next
+                         colours.Add(f.dgvUserdefine.Item(4, 1).Style.BackColor)
+                         CloseUnsaved(f)
+                     End Using
+                 End Sub)
+
+        Assert.Equal(New Color() {Color.Red, Color.Red, Color.Red, Color.White}, colours.ToArray())
+    End Sub
+
     ''' <summary>Each row of a grid as its cells' texts joined by "|".</summary>
     Private Shared Function GridText(ByVal grid As DataGridView) As String()
         Return grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) String.Join("|", r.Cells.Cast(Of DataGridViewCell)().Select(Function(c) CStr(c.Value)))).ToArray()

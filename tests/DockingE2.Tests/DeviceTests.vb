@@ -98,6 +98,54 @@ Public Class DeviceTests
         Assert.True(CBool(shown("found")))
     End Sub
 
+    ''' <summary>
+    ''' Reopening an open GX-2009 window for Edit (the main window calls ToEditMode and then
+    ''' ReloadDevice with the newer log row) shows the sensors of that row, once each, and the grid
+    ''' stays editable.
+    ''' </summary>
+    <Fact>
+    Public Sub Gx2009Window_ReloadShowsTheSensorsOfTheNewerRow()
+        Dim dev As New GX2009
+        Dim alarms() As Single = dev.FirstAlarm.Read.SensorValue
+        alarms(0) = 10
+        Dim oldId As Integer = InsertLogRow(dev, "GX09TEST0000000002", "GX-2009")
+        alarms(0) = 20
+        Dim newId As Integer = InsertLogRow(dev, "GX09TEST0000000002", "GX-2009")
+
+        Dim shown As New Dictionary(Of String, Object)
+        Dim oldRight As Boolean = g_Setting.CanDeviceParameterSetting
+        Dim oldSensor As Boolean = g_Setting.CanDeviceSensorSetting
+        g_Setting.CanDeviceParameterSetting = True
+        Try
+            RunOnSta(Sub()
+                         Using f As New frmDevice2009(newId)
+                             ShowWatched(f)
+                             shown("expected") = f.dgvSensor("Warning", 0).Value
+                             f.Close()
+                         End Using
+                         Using f As New frmDevice2009(oldId)
+                             ShowWatched(f)
+                             shown("before") = f.dgvSensor("Warning", 0).Value
+                             f.ToEditMode()
+                             f.ReloadDevice(newId)
+                             shown("after") = f.dgvSensor("Warning", 0).Value
+                             shown("rows") = f.dgvSensor.Rows.Count
+                             shown("readOnly") = f.dgvSensor.ReadOnly
+                             CloseUnsaved(f)
+                         End Using
+                     End Sub)
+        Finally
+            ' Through the fields: each property sets both rights.
+            SetField(g_Setting, "m_CanDeviceParameterSetting", oldRight)
+            SetField(g_Setting, "m_CanDeviceSensorSetting", oldSensor)
+        End Try
+
+        Assert.NotEqual(CStr(shown("expected")), CStr(shown("before")))
+        Assert.Equal(CStr(shown("expected")), CStr(shown("after")))
+        Assert.Equal(4, CInt(shown("rows")))
+        Assert.False(CBool(shown("readOnly")))
+    End Sub
+
     <Fact>
     Public Sub Cx2Window_OpensReadOnlyFromItsOwnLogRow()
         Dim dev As New CX2
@@ -361,6 +409,33 @@ Public Class DeviceTests
                 rd.Close()
             End Try
         Finally
+            con.Disconnect()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' EAGLE2.InsertCalHist: the PC's calibration date (cal_Date_Pc) is stored as that date
+    ''' whatever the PC's culture writes first, day or month.
+    ''' </summary>
+    <Fact>
+    Public Sub Eagle2_CalibrationPcDateIsStoredAsThatDateUnderADayFirstCulture()
+        Dim dev As EAGLE2 = NewEagle2()
+        Dim serial As String = "E2CALPC0000000000001"
+        PrepareForHistory(dev, serial, "EAGLE2")
+        Dim calDate As New Date(2024, 5, 3, 11, 0, 0)
+        dev.setHeaderBuffer()
+        dev.setHistBuffer(calDate)
+        dev.setBumpBuffer(0, 20.5F, 19.8F, 0)
+        Dim oldCulture As Globalization.CultureInfo = Thread.CurrentThread.CurrentCulture
+        Dim con As New OleDbCon(m_LogDb, "", 1000, 10)
+        Try
+            Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-GB")
+            dev.InsertCalHist(con, "CRADLE01", calDate.AddMinutes(-5))
+            Thread.CurrentThread.CurrentCulture = oldCulture
+            Assert.Equal(1, CInt(con.SelectSqlScalar("SELECT COUNT(*) FROM CHISTORY WHERE SERIALNO = ?", serial)))
+            Assert.Equal(calDate.AddMinutes(-5), CDate(con.SelectSqlScalar("SELECT CAL_DATE_PC FROM CHISTORY WHERE SERIALNO = ?", serial)))
+        Finally
+            Thread.CurrentThread.CurrentCulture = oldCulture
             con.Disconnect()
         End Try
     End Sub

@@ -329,6 +329,54 @@ Public Class LogTests
         Assert.True(IO.File.Exists(datFile2))
     End Sub
 
+    <Fact>
+    Public Sub DeleteMonth_FromTheTreeBySerial_KeepsOtherMonthsEvents()
+        LogTestEnv.InsertLogHead(1, "IV0001", 1, LOG_DATE, SAMPLES)
+        LogTestEnv.InsertLogHead(2, "IV0002", 1, LOG_DATE.AddMonths(1), SAMPLES)
+        LogTestEnv.InsertIntervalEvent(1, 1, LOG_DATE.AddMinutes(1))
+        LogTestEnv.InsertIntervalEvent(2, 2, LOG_DATE.AddMonths(1).AddMinutes(1))
+        Dim frm As frmLog = OpenLog()
+        frm.chkSerialNo.Checked = True
+        Dim typeNode As TreeNode = FindNode(FindNode(frm.tvwHistory.Nodes, SERIAL).Nodes, g_ClsAppMessage.GetMessage("String061"))
+        frm.tvwHistory.SelectedNode = FindNode(typeNode.Nodes, Format(LOG_DATE, "yyyy/MM"))
+
+        ' mniDeleteTree_Click asks for the password and a confirmation, then runs this, which
+        ' ends with its "deleted" message.
+        CallPrivate(frm, "deleteHistoryTree")
+        Application.DoEvents()
+        Assert.Equal(1, m_Guard.Closed.Count)
+        Assert.Contains(g_ClsAppMessage.GetMessage("Message593"), m_Guard.Closed(0))
+        m_Guard.Closed.Clear()
+        AssertQuiet()
+
+        Assert.Equal(0, LogTestEnv.Count("SELECT COUNT(*) FROM LOG_HEAD WHERE SEQNO = 1"))
+        Assert.Equal(0, LogTestEnv.Count("SELECT COUNT(*) FROM INTERVAL_EVENT WHERE RELNO = 1"))
+        ' The other month's log keeps its events.
+        Assert.Equal(1, LogTestEnv.Count("SELECT COUNT(*) FROM LOG_HEAD WHERE SEQNO = 2"))
+        Assert.Equal(1, LogTestEnv.Count("SELECT COUNT(*) FROM INTERVAL_EVENT WHERE RELNO = 2"))
+    End Sub
+
+    <Fact>
+    Public Sub DeleteMonth_FromTheListBySerial_KeepsOtherMonthsEvents()
+        LogTestEnv.InsertLogHead(1, "IV0001", 1, LOG_DATE, SAMPLES)
+        LogTestEnv.InsertLogHead(2, "IV0002", 1, LOG_DATE.AddMonths(1), SAMPLES)
+        LogTestEnv.InsertIntervalEvent(1, 1, LOG_DATE.AddMinutes(1))
+        LogTestEnv.InsertIntervalEvent(2, 2, LOG_DATE.AddMonths(1).AddMinutes(1))
+        Dim frm As frmLog = OpenLog()
+        frm.chkSerialNo.Checked = True
+        ' The type node under the serial lists its months; one month is deleted from that list.
+        frm.tvwHistory.SelectedNode = FindNode(FindNode(frm.tvwHistory.Nodes, SERIAL).Nodes, g_ClsAppMessage.GetMessage("String061"))
+        Assert.Equal(2, frm.lvwHistory.Items.Count)
+        FindItem(frm.lvwHistory, Format(LOG_DATE, "yyyy/MM")).Selected = True
+        CallPrivate(frm, "deleteHistoryList")
+        AssertQuiet()
+
+        Assert.Equal(0, LogTestEnv.Count("SELECT COUNT(*) FROM LOG_HEAD WHERE SEQNO = 1"))
+        Assert.Equal(0, LogTestEnv.Count("SELECT COUNT(*) FROM INTERVAL_EVENT WHERE RELNO = 1"))
+        Assert.Equal(1, LogTestEnv.Count("SELECT COUNT(*) FROM LOG_HEAD WHERE SEQNO = 2"))
+        Assert.Equal(1, LogTestEnv.Count("SELECT COUNT(*) FROM INTERVAL_EVENT WHERE RELNO = 2"))
+    End Sub
+
 #End Region
 
 #Region "Certificate"
