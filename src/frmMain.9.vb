@@ -181,6 +181,7 @@ Partial Public Class frmMain
                 ' booleanTmp is cleared for every device, so only devices whose values were sent
                 ' in this call are waited on below.
                 device.booleanTmp = False
+                device.booleanTmp2 = False
                 Try
                     If device.Status = BaseDevice.EnumStatus.Calibration AndAlso InStr(device(cylinderCnt - 1), "1") <> 0 AndAlso device.err = 0 Then
                         Dim sensorVoltArray(device.SensorCmdCount - 1) As Single
@@ -244,7 +245,7 @@ Partial Public Class frmMain
                 device = cradle.Device
                 If Not device Is Nothing Then
                     Try
-                        device.booleanTmp2 = False
+                        If device.booleanTmp Then device.booleanTmp2 = False
                         If device.Status = BaseDevice.EnumStatus.Calibration AndAlso InStr(device(cylinderCnt - 1), "1") <> 0 AndAlso device.booleanTmp AndAlso device.err = 0 Then
                             If device.Model = "CX-2" Then
                                 enumRtn = device.GasCalibrationCheck()
@@ -310,22 +311,26 @@ Partial Public Class frmMain
                             device.ErrDescription = "6181:doCal() " & procInst.Message
                             g_AppLog.WriteLine(General.AppLog.EnumLogMode.RELEASE, procInst.Message & vbCrLf & procInst.StackTrace)
                         End If
-                        ' Every exception counts as a finished device, so one that keeps failing
-                        ' cannot hold the result loop open.
-                        runningLoopCount -= 1
+                        ' An exception for a device that owes a result counts it as finished, so
+                        ' one that keeps failing cannot hold the result loop open.
+                        If device.booleanTmp Then
+                            device.booleanTmp = False
+                            runningLoopCount -= 1
+                        End If
                     End Try
                 End If
             Next
         End While
         While isAirCalibrationDone
+            isAirCalibrationDone = False
             For Each cradle In g_Cradles
                 device = cradle.Device
                 If Not device Is Nothing Then
                     Try
-                        ' Only devices in calibration status are served here. The loop ends when
-                        ' RemainAirRefresh returns False, and exceptions are dropped without
-                        ' logging.
-                        If device.Status = BaseDevice.EnumStatus.Calibration AndAlso InStr(device(cylinderCnt - 1), "1") = 0 AndAlso device.err = 0 Then
+                        ' Only devices in calibration or bump status are served here. The loop
+                        ' ends when RemainAirRefresh returns False or no device still waits for
+                        ' air, and exceptions are dropped without logging.
+                        If (device.Status = BaseDevice.EnumStatus.Calibration Or device.Status = BaseDevice.EnumStatus.Bump) AndAlso InStr(device(cylinderCnt - 1), "1") = 0 AndAlso device.err = 0 Then
                             If device.BalvePomp.Read = 1 Then
                                 If Now.CompareTo(dateCalibrationEndTime2) >= 0 Then
                                     enumRtn = device.BalvePompWrite(0)
@@ -339,6 +344,8 @@ Partial Public Class frmMain
                                     If Not isAirCalibrationDone Then
                                         Exit For
                                     End If
+                                Else
+                                    isAirCalibrationDone = True
                                 End If
                             End If
                         End If
@@ -346,6 +353,9 @@ Partial Public Class frmMain
                     End Try
                 End If
             Next
+            If isAirCalibrationDone AndAlso Now < dateCalibrationEndTime2 Then
+                System.Threading.Thread.Sleep(1000)
+            End If
         End While
         While runningLoopCount2 > 0
             For Each cradle In g_Cradles
