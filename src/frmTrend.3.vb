@@ -482,6 +482,9 @@ Partial Public Class frmTrend
 
         Catch ex As Exception
             g_AppLog.WriteLine(General.AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
+            ' An empty folder stops the file load, and Load then closes the form.
+            Me.m_folder = ""
+            MessageBox.Show(g_ClsAppMessage.GetMessage("Message000"), Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
             If oCon IsNot Nothing Then oCon.Disconnect()
         End Try
