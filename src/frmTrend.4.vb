@@ -253,10 +253,10 @@ Partial Public Class frmTrend
 
                                         ' The padding gives the second row one cell per channel
                                         ' column, so its data index lands where DrawGraph reads
-                                        ' it. That only holds with four channel columns.
-                                        itmX.SubItems.Add("-----")   'Chデータ
-                                        itmX.SubItems.Add("-----")   'Chデータ
-                                        itmX.SubItems.Add("-----")   'Chデータ
+                                        ' it.
+                                        Do While itmX.SubItems.Count < lvwLogList.Columns.Count
+                                            itmX.SubItems.Add("-----")   'Chデータ
+                                        Loop
                                     End If
                                     itmX.SubItems(2).BackColor = g_ClsOther.EventColor(CInt(dblValue))
                                 End If
@@ -291,15 +291,15 @@ Partial Public Class frmTrend
                 ' A width of -2 makes the ListView auto-size the column to its heading.
                 lvwLogList.Columns(intCount).Width = -2 '列幅を自動調整
             Next
-            lvwLogList.EndUpdate()
 
-            ' Selection is applied after EndUpdate, when every row exists and the numbering is
+            ' Selection is applied when every row exists and the numbering is
             ' final.
             If nSelectIndex > -1 Then
                 lvwLogList.Items(nSelectIndex).Selected = True
             End If
 
         Finally
+            lvwLogList.EndUpdate()
             ' Disconnects even when an event lookup throws part way through the rows.
             If Not con Is Nothing Then
                 con.Disconnect()
