@@ -359,6 +359,15 @@ Partial Public Class frmTrend
                 e.HasMorePages = False
             End If
 
+            boldTitle.Dispose()
+            bold11.Dispose()
+            n8.Dispose()
+            myBrush.Dispose()
+            myPen.Dispose()
+            myPenB.Dispose()
+            sf1.Dispose()
+            sf2.Dispose()
+
         Catch ex As Exception
             ' HasMorePages is not set on this path, so it keeps its default of False and the
             ' print job stops after an error.
@@ -375,6 +384,7 @@ Partial Public Class frmTrend
     End Sub
 
     Private Sub pdcGraph_Print(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintPageEventArgs)
+        Dim marginT As Integer = m_Graph.MarginTop
         Try
             ' The graph draws straight onto the printer page.
             m_Graph.Graphics = e.Graphics
@@ -384,9 +394,8 @@ Partial Public Class frmTrend
             m_Graph.Height = (sender.DefaultPageSettings.PaperSize.Height - (sender.DefaultPageSettings.Margins.Top + sender.DefaultPageSettings.Margins.Bottom))
             m_Graph.Width = (sender.DefaultPageSettings.PaperSize.Width - (sender.DefaultPageSettings.Margins.Left + sender.DefaultPageSettings.Margins.Right))
 
-            Dim marginT As Integer = m_Graph.MarginTop
-            ' Raised to 500 for the printed page and restored at the end, so the on-screen
-            ' graph keeps its own top margin.
+            ' Raised to 500 for the printed page and restored at the end, or in the Catch, so
+            ' the on-screen graph keeps its own top margin.
             m_Graph.MarginTop = 500
 
             Dim sep As String = ControlChars.Tab
@@ -429,9 +438,17 @@ Partial Public Class frmTrend
             'Info Header
             DrawReportHeader(i, e, sep)
 
+            boldTitle.Dispose()
+            bold11.Dispose()
+            n11.Dispose()
+            myBrush.Dispose()
+            sf1.Dispose()
+            sf2.Dispose()
+
             m_Graph.MarginTop = marginT
 
         Catch ex As Exception
+            m_Graph.MarginTop = marginT
             g_AppLog.WriteLine(General.AppLog.EnumLogMode.RELEASE, ex.Message + ControlChars.NewLine + ex.StackTrace)
 
             Dim strMSG As String
