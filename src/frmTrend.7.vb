@@ -151,6 +151,13 @@ Partial Public Class frmTrend
         e.Graphics.DrawLine(DrawPen, e.MarginBounds.Left, YPos, e.MarginBounds.Right, YPos)
         cnt_r += 2
 
+        PrintFont.Dispose()
+        PrintBrush.Dispose()
+        PrintPen.Dispose()
+        DrawPen.Dispose()
+        Format.Dispose()
+        Format2.Dispose()
+
 
     End Sub
 
