@@ -68,9 +68,10 @@ Partial Public Class frmTrend
                     If l_intCount > 1 Then l_strSQL = l_strSQL & ")"
                 Next
 
-                ' Only the UNION result is sorted. A single SELECT keeps the row order the
-                ' provider returns.
+                ' The result is sorted whether it is a UNION or a single SELECT. A single SELECT
+                ' sorts by SEQNO alone, as Jet takes no column alias such as TYPE there.
                 If m_Graph.PointDatas.Count > 1 Then l_strSQL = l_strSQL & " ORDER BY SEQNO, TYPE"
+                If m_Graph.PointDatas.Count = 1 Then l_strSQL = l_strSQL & " ORDER BY SEQNO"
             End If
 
             l_NoLog = 0
