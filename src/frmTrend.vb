@@ -176,7 +176,7 @@ Partial Public Class frmTrend
     ''' MoveToEx only sets the current position. LineTo draws from that position, stops one pixel
     ''' short of its end point, then makes that end point the new current position.
     ''' </summary>
-    <DllImport("gdi32.dll")> Private Shared Function MoveToEx(ByVal hdc As IntPtr, ByVal X As Integer, ByVal Y As Integer, ByVal lpPoint As POINTAPI) As Integer
+    <DllImport("gdi32.dll")> Private Shared Function MoveToEx(ByVal hdc As IntPtr, ByVal X As Integer, ByVal Y As Integer, ByRef lpPoint As POINTAPI) As Integer
     End Function
     <DllImport("gdi32.dll")> Private Shared Function LineTo(ByVal hdc As IntPtr, ByVal X As Integer, ByVal Y As Integer) As Integer
     End Function
