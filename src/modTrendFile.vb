@@ -54,7 +54,7 @@ Friend Module modTrendFile
         Dim rtn As String = ""
         Dim i As Integer
         Dim ivar As Integer
-        For i = 0 To 19
+        For i = 0 To 31
             rtn = rtn & Chr(i)
         Next
         Dim c As Char
