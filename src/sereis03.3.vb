@@ -658,7 +658,7 @@ Partial Public Class sereis03 : Inherits BaseDevice
             strAddress = Right("0000" & Hex(strAdr), 4)   'コマンドパラメータセット（Address）
             '   コマンド発行
             bytRES = SendStrReceiveBin(strCmd, sAction, strAddress, ChrW(4), bytData, IRDA_GETN)
-            If bytRES <> 0 Then Return bytRES <> 0
+            If bytRES <> 0 Then Return False
 
             'ファイルを開き、ファイルポインタを移動
             Dim bw As New System.IO.BinaryWriter(New System.IO.FileStream(FilePath, System.IO.FileMode.Open), System.Text.Encoding.ASCII) 'ASCIIで書き込む（１バイト１バイト）
