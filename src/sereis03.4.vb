@@ -413,7 +413,7 @@ Partial Public Class sereis03
                 If j > g_Setting.MaxRetry Then Return -5
                 j += 1
             Loop
-            m_DemandZeroSpanFCDisp.Data1 = Hex(ReturnData.Substring(10, 1))
+            m_DemandZeroSpanFCDisp.Data1 = "&H" & ReturnData.Substring(10, 1)
             Return 0
         Catch Ex As Exception
             Return -9
