@@ -490,6 +490,7 @@ Partial Public Class sereis03
 			Dim iRet As Integer
 
 			iRet = MakeCmdStrAndSendCmdStr(strCmdID, strCmd, strWriteData, Chr(4), strRecvData, 10, "02")
+			If iRet <> 0 AndAlso iRet <> -3 Then Return iRet
 			' Only the first payload character is used. The valid settings are 0 (off), 1 (1
 			' min), 2 (1 h) and 3 (all day).
 			If strRecvData.Substring(10, 1) <> NAK Then
@@ -1532,7 +1533,7 @@ Partial Public Class sereis03
 			Return m_Complete.Complete
 
 		Catch ex As Exception
-			Return True
+			Return False
 		End Try
 
 	End Function
