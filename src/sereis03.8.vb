@@ -298,8 +298,8 @@ Partial Public Class sereis03
             GasBase.Interval = CInt(vData(st + 58)) * 256L + CInt(vData(st + 59))
             st += 60
 
-            ' Only codes &H2, &H22 and &H42 to &H47 are read here. Every other leading byte ends
-            ' the loop. Slots with no block keep their earlier values.
+            ' Only codes &H2 to &H7, &H22 to &H27 and &H42 to &H47 are read here. Every other
+            ' leading byte ends the loop. Slots with no block keep their earlier values.
             Do
                 '********************************************************************
                 '(1) 읽기
@@ -310,7 +310,7 @@ Partial Public Class sereis03
                 '   Raw : [STX S1 S2 LEN DAT xx xx xx R_ETX CHK ETX]
                 '   DAT : Equip(1) + Page(1) + Items(1) + Upper ( 2 ~ 69 byte ) ' 
                 Select Case vData(st)
-                    Case &H2 'new Not Stop & Manual Setting
+                    Case &H2 To &H7 'new Not Stop & Manual Setting
                         '   USER 수동 단위 421xx ---> 자동 단위 4219x
                         '   2    3    4    5    6   7  
                         '   21   22   23   24   25  26 
@@ -319,7 +319,7 @@ Partial Public Class sereis03
                         '   44    45     46     47    
                         '   64    65     66     67   
                         i = vData(st) - 66
-                    Case &H22
+                    Case &H22 To &H27
                         i = vData(st) - 34
                     Case &H8, &HA To &H1F, &H28, &H2A To &H3F
                         Exit Do
