@@ -87,7 +87,9 @@ Partial Public Class sereis03
                         ' An &HFF byte marks unwritten flash, ending the records on this page.
                         If CalBuff(Cnt) = &HFF& Then Exit Do
                         If Not SetCalData(CalBuff, Cnt, logOleDB) Then Exit Do
-                        If (Cnt = LG_CALIBRATION_SZ) Then
+                        ' The last byte holds no record, and a record of an unstored sensor may
+                        ' step past the page end.
+                        If (Cnt >= LG_CALIBRATION_SZ - 1) Then
                             Exit Do
                         End If
                     Loop
@@ -118,7 +120,11 @@ Partial Public Class sereis03
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbNewLine & ex.StackTrace)
             ' Any failure rolls back and returns -9; 0 means every group was written and
             ' committed.
-            logOleDB.RollbackSubTrans()
+            If subtrans = True Then
+                logOleDB.RollbackSubTrans()
+            Else
+                logOleDB.RollbackTrans()
+            End If
             Return -9
         Finally
             ' Runs on both paths so the dump file is always closed.

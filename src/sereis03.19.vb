@@ -235,6 +235,9 @@ Partial Public Class sereis03
             aryField = newstr.Split(sep)
             StationID.Read.List(lines) = aryField(1)
             lines += 1
+            If (lines = StationID.Read.List.Length) Then
+                Exit While
+            End If
             ' Cutting at pos + 1 keeps the line feed of the CRLF, so each later line starts with
             ' it. Only the unused number field picks it up.
             Sstr = Mid(Sstr, pos + 1)

@@ -202,7 +202,7 @@ Partial Public Class sereis03
             ' multiples of IRDA_GETN.
             flashStartAdd = (CalibrationSectorSp / IRDA_GETN)
             flashEndAdd = flashStartAdd + CalibrationSectorSz / IRDA_GETN - 1
-            GetBinDump2(FilePath, flashStartAdd, flashEndAdd, 0)
+            If Not GetBinDump2(FilePath, flashStartAdd, flashEndAdd, 0) Then Return -9
 
 
             dbCon = New OleDbCon(g_Setting.DataLocation, "<database-password>", 1000, 10)
@@ -433,6 +433,7 @@ Partial Public Class sereis03
                                 sFileSaveAs = (g_ClsStringHandler.GetMainFileName(g_Setting.DataLocation) & "_Trend\" & ValideName(Trim(GasBase.SerialNo)) & "\") & g_ClsOther.SwitchRL(GasBase.FolderID) & "\" & GasBase.Names & ".Dat"
                                 Dim iFileNo As Integer = FreeFile()
                                 FileOpen(iFileNo, sFileSaveAs, OpenMode.Binary, OpenAccess.Write)
+                                Try
 
                                 ' Skips the EE EE marker. Data is then read 4 bytes at a time, and
                                 ' SetData advances i.
@@ -469,7 +470,9 @@ Partial Public Class sereis03
                                     System.Windows.Forms.Application.DoEvents()
                                 Loop
 
-                                FileClose(iFileNo)
+                                Finally
+                                    FileClose(iFileNo)
+                                End Try
 
 
                             Else

@@ -193,6 +193,7 @@ exit_label:
                 End If
             Next
         End If
+        SetTrailer = True
     End Function
 
     ''' <summary>
@@ -228,7 +229,7 @@ exit_label:
         Dim i As Integer
 
         mDataCount = 0
-        For i = 0 To UBound(GasDatas) - 1
+        For i = 0 To UBound(GasDatas)
             GasDatas(i).SeqNo = 0
             GasDatas(i).Events = 0
             GasDatas(i).GasNo = 0
