@@ -296,9 +296,8 @@ g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbNewLine & ex.Stack
 
         Catch ex As Exception
 
-            ' An exception counts as complete, so a caller waiting on this stops rather than
-            ' waiting forever.
-            Return True
+            ' An exception counts as not complete, the same as a failed exchange.
+            Return False
         End Try
 
     End Function

@@ -213,9 +213,9 @@ Partial Public Class EAGLE2
                         If bData(pos) = 255 Then Exit Do
 
                         If Not SetCalData(bData, pos, logOleDB) Then Exit Do
-                        ' A page ends when its records fill it exactly or a 255 byte follows the
-                        ' last record.
-                        If pos = LG_CALIBRATION_SZ Then Exit Do
+                        ' A page ends when its records reach its last byte, which holds no
+                        ' record, or step past it, or a 255 byte follows the last record.
+                        If pos >= LG_CALIBRATION_SZ - 1 Then Exit Do
 
                     Loop
                 End If
@@ -237,7 +237,11 @@ Partial Public Class EAGLE2
             ret = 0
         Catch ex As Exception
             g_AppLog.WriteLine(General.AppLog.EnumLogMode.RELEASE, ex.Message & vbNewLine & ex.StackTrace)
-            logOleDB.RollbackSubTrans()
+            If subtrans Then
+                logOleDB.RollbackSubTrans()
+            Else
+                logOleDB.RollbackTrans()
+            End If
             ret = -9
 
         Finally

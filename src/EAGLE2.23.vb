@@ -403,6 +403,7 @@ Partial Public Class EAGLE2
 			' the index. A name that contains the separator is cut off at it.
 			StationID.Read.List(i) = nam(1)
 			i = i + 1
+			If i = StationID.Read.List.Length Then Exit Do
 			' This skips only the CR of vbNewLine. The LF is left at the start of the next line's
 			' number field, which is never read.
 			Sstr = Mid(Sstr, j + 1)

@@ -485,7 +485,7 @@ Partial Public Class GX2009
             ret = SendStrReceiveBin(CMD, SW, sp_hex, ChrW(4), read_buf, IRDA_GETN)
             ' A nonzero send result ends this range early. The callers ignore the result, so the
             ' remaining ranges still run.
-            If ret Then Return ret
+            If ret Then Return False
 
             ' The writer is opened and closed per block because inRecord opens the same file for
             ' reading right after the write.

@@ -409,7 +409,7 @@ Partial Public Class GX2009
             CheckComplete = m_Complete.Complete
 
         Catch ex As Exception
-            CheckComplete = True
+            CheckComplete = False
         End Try
 
     End Function

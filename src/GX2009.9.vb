@@ -279,9 +279,9 @@ Partial Public Class GX2009
 
                         If Not SetCalData(buffer, sCount, logOleDB) Then Exit Do
 
-                        ' Stop exactly at the page size; SetCalData moves sCount forward by 5 or 6
-                        ' each call.
-                        If sCount = LG_CALIBRATION_SZ Then Exit Do
+                        ' Stop at the page's last byte, which holds no record; SetCalData moves
+                        ' sCount forward by 5 or 6 each call, past the end for an unstored sensor.
+                        If sCount >= LG_CALIBRATION_SZ - 1 Then Exit Do
 
                     Loop
 
@@ -318,7 +318,11 @@ Partial Public Class GX2009
         Catch ex As Exception
 
             g_AppLog.WriteLine(General.AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            logOleDB.RollbackSubTrans()
+            If subtrans Then
+                logOleDB.RollbackSubTrans()
+            Else
+                logOleDB.RollbackTrans()
+            End If
             Return -9
 
         Finally

@@ -132,7 +132,7 @@ Partial Public Class GX2012
 
     ''' <summary>
     ''' Reads every calibration block from the dump at fpath into history rows. Returns 0 on
-    ''' success, or -9 after logging and rolling back the sub-transaction.
+    ''' success, or -9 after logging and rolling back what it began.
     ''' </summary>
     Friend Function CalibrationHistoryFileRead(ByVal cradle As String, ByVal calDatePc As DateTime, ByVal logOleDB As General.OleDbCon, ByVal fpath As String, ByVal subtrans As Boolean) As Integer
         Dim lg_FNo As Integer                  'Log File Number
@@ -203,9 +203,9 @@ Partial Public Class GX2012
                         If lg_buf(logdp) = &HEE And lg_buf(logdp + 1) = &HEE Then logdp = logdp + 2
                         If lg_buf(logdp) = &HFFUL Then Exit While   '未使用の場合は先頭がChr(255)
                         If Not SetCalData(lg_buf, logdp, logOleDB) Then Exit While
-                        ' Ends the block when the records fill it exactly. A block with no &HFF
-                        ' terminator relies on this check.
-                        If logdp = LG_CALIBRATION_SZ Then Exit While
+                        ' Ends the block at its last byte, which holds no record, or past its end.
+                        ' A block with no &HFF terminator relies on this check.
+                        If logdp >= LG_CALIBRATION_SZ - 1 Then Exit While
                     End While
                 End If
             Next
@@ -227,7 +227,11 @@ Partial Public Class GX2012
 
         Catch ex As Exception
             g_AppLog.WriteLine(General.AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            logOleDB.RollbackSubTrans()
+            If subtrans = True Then
+                logOleDB.RollbackSubTrans()
+            Else
+                logOleDB.RollbackTrans()
+            End If
             Return -9
 
         Finally

@@ -222,6 +222,7 @@ Partial Public Class GX2012
             Items = Mid(Sstr, 1, CRLF_pointer - 1).Split(sep)
             StationID.Read.List(List_seq) = Items(1)
             List_seq = List_seq + 1
+            If (List_seq = StationID.Read.List.Length) Then Exit Do
             ' Only the CR is skipped, so each following line starts with the LF. That LF ends up
             ' in Items(0), which is ignored.
             Sstr = Mid(Sstr, CRLF_pointer + 1)

@@ -342,6 +342,7 @@ Partial Public Class GX2012
             sSndData = ""
 
             intRet = MakeCmdStrAndSendCmdStr(sCMN, sCTL, sDAT, ChrW(4), sSndData, 10)
+            If intRet <> 0 AndAlso intRet <> -3 Then Return intRet
             If sSndData.Substring(10, 1) <> ChrW(21) Then
                 m_PumpOffDisplay = CShort(sSndData.Substring(10, 1))
             Else
@@ -758,7 +759,7 @@ Partial Public Class GX2012
             End If
             Return m_Complete.Complete
         Catch ex As System.Exception
-            Return True
+            Return False
         End Try
     End Function
 

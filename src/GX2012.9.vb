@@ -579,7 +579,7 @@ ErrF:
         mDataCount = 0
 
         'Clear
-        For i = 0 To UBound(GasDatas) - 1
+        For i = 0 To UBound(GasDatas)
             GasDatas(i).SeqNo = 0
             GasDatas(i).Events = 0
             GasDatas(i).GasNo = 0
