@@ -458,6 +458,35 @@ Public Class CalibrationTests
         m_Guard.AssertNone()
     End Sub
 
+    <Fact>
+    Public Sub CalibrationGas_WithADetectorBumpingOnAir_EndsAtTheAirDeadline()
+        Dim dev As BaseDevice = Dock(GasOptions)
+        dev.Cradle.EnablePolling = False
+        Thread.Sleep(2000)
+        Dim oldStatus As BaseDevice.EnumStatus = dev.Status
+        ' A bumping detector that takes no gas from this cylinder and has its pump on for air.
+        dev.CylinderGasMapRedim(0)
+        dev(0) = "0"
+        Assert.Equal(0, dev.BalvePompWrite(1))
+        dev.Status = BaseDevice.EnumStatus.Bump
+        Dim cylinders As New DataTable
+        cylinders.Columns.Add("SolenoidNo", GetType(Integer))
+        Dim row As DataRow = cylinders.Rows.Add(2)
+        Dim mi As MethodInfo = GetType(frmMain).GetMethod("doCal", BindingFlags.Instance Or BindingFlags.NonPublic)
+        Dim t As New Thread(Sub() mi.Invoke(m_Main, New Object() {CShort(1), row, Nothing, CShort(0)}))
+        t.IsBackground = True
+        t.Start()
+        Try
+            WaitFor(Function() Not t.IsAlive, 60, "the cylinder's run")
+        Finally
+            If t.IsAlive Then t.Abort()
+            dev.Status = oldStatus
+            dev.Cradle.EnablePolling = True
+        End Try
+        Assert.Equal(0, dev.BalvePomp.Read)
+        m_Guard.AssertNone()
+    End Sub
+
 #End Region
 
 #Region "Automatic runs and their schedule"

@@ -522,6 +522,106 @@ Public Class DeviceTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' sereis03.CalibrationHistoryFileRead: a page of bump records whose last record, of a sensor
+    ''' the header does not hold, steps past the page end still has its bump test stored.
+    ''' </summary>
+    <Fact>
+    Public Sub Series03_BumpPageWhoseLastRecordStepsPastItsEndIsStored()
+        Dim dev As New sereis03
+        Dim serial As String = "GP03BMP0000000000001"
+        PrepareForHistory(dev, serial, "GP-03")
+        ' The 03 flash: calibration pages of 128 bytes from 0x6500, unused bytes 0xFF.
+        Dim dump(&H8000 - 1) As Byte
+        For i As Integer = 0 To dump.Length - 1
+            dump(i) = &HFF
+        Next
+        Dim page(127) As Byte
+        page(0) = &HEE : page(1) = &HEE
+        Text.Encoding.ASCII.GetBytes(serial).CopyTo(page, 38)
+        ' One sensor block (slot 0, %LEL, full scale 100, no limits), its end, the date
+        ' 2024-05-03 11:00:00, lunch break and TWA type: the records start at 97.
+        page(60) = &H2
+        Text.Encoding.ASCII.GetBytes("LEL").CopyTo(page, 61)
+        page(72) = 100 : page(74) = 1 : page(75) = &H10
+        For i As Integer = 76 To 85
+            page(i) = &HDD
+        Next
+        Array.Copy(New Byte() {24, 5, 3, 11, 0, 0}, 0, page, 87, 6)
+        ' Three 8-byte bump records of sensor 0, then one of sensor 1 at 121, which ends at 129.
+        For r As Integer = 0 To 2
+            Array.Copy(New Byte() {0, 0, &H70, 0, 20, 0, 19, 0}, 0, page, 97 + r * 8, 8)
+        Next
+        Array.Copy(New Byte() {0, 0, &H71, 0, 20, 0, 19}, 0, page, 121, 7)
+        Array.Copy(page, 0, dump, &H6500, page.Length)
+        Dim path As String = IO.Path.Combine(IO.Path.GetDirectoryName(m_LogDb), serial & ".DAT")
+        IO.File.WriteAllBytes(path, dump)
+
+        Dim con As New OleDbCon(m_LogDb, "", 1000, 10)
+        Try
+            ' As DownloadLogs: the reader runs in a sub-transaction of the download's.
+            con.BeginTrans()
+            Dim ret As Integer = dev.CalibrationHistoryFileRead("", #1/1/1900#, con, path, True)
+            con.CommitTrans()
+            Assert.True(ret = 0, "CalibrationHistoryFileRead returned " & ret & vbNewLine & AppLogText())
+            Assert.Equal(1, CInt(con.SelectSqlScalar("SELECT COUNT(*) FROM BUMP WHERE SERIALNO = ?", serial)))
+        Finally
+            con.Disconnect()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' sereis03.IntervalTrendFileRead: a session whose data block holds no sample (erased flash
+    ''' right after its EE EE) is stored under its header (Types 1): its trend file is closed
+    ''' before the insert opens it to count the samples.
+    ''' </summary>
+    <Fact>
+    Public Sub Series03_IntervalSessionWithAnEmptyDataBlockIsStored()
+        Dim dev As New sereis03
+        Dim serial As String = "GP03IVL0000000000001"
+        PrepareForHistory(dev, serial, "GP-03")
+        ' The 03 flash: interval area from 0x1800 in sectors of 0x40, unused bytes 0xFF.
+        Dim dump(&H8000 - 1) As Byte
+        For i As Integer = 0 To dump.Length - 1
+            dump(i) = &HFF
+        Next
+        ' Header (95 bytes): EE EE, log 1, type 0, user, station, serial, interval 10 s, sensor 0
+        ' (%LEL, full scale 100), end tag, start 2024-05-04 08:30:00, lunch break, TWA type.
+        Dim hdr(94) As Byte
+        hdr(0) = &HEE : hdr(1) = &HEE : hdr(3) = 1
+        Text.Encoding.ASCII.GetBytes("USER".PadRight(16), 0, 16, hdr, 5)
+        Text.Encoding.ASCII.GetBytes("STATION".PadRight(16), 0, 16, hdr, 21)
+        Text.Encoding.ASCII.GetBytes(serial, 0, 20, hdr, 38)
+        hdr(59) = 10
+        hdr(60) = &H2
+        Text.Encoding.ASCII.GetBytes("LEL".PadRight(10), 0, 10, hdr, 61)
+        hdr(72) = 100 : hdr(74) = 1 : hdr(75) = &H10
+        hdr(84) = &HDD : hdr(85) = &HDD
+        hdr(86) = &H9
+        Array.Copy(New Byte() {24, 5, 4, 8, 30, 0}, 0, hdr, 87, 6)
+        Array.Copy(hdr, 0, dump, &H1800, hdr.Length)
+        ' Its data block (EE EE) holds no sample; the rest of the sector is unused, and the next
+        ' session's header starts the next sector, an hour later.
+        dump(&H185F) = &HEE : dump(&H1860) = &HEE
+        Array.Copy(hdr, 0, dump, &H1880, hdr.Length)
+        dump(&H1880 + 3) = 2 : dump(&H1880 + 90) = 9
+        Dim path As String = IO.Path.Combine(IO.Path.GetDirectoryName(m_LogDb), serial & ".DAT")
+        IO.File.WriteAllBytes(path, dump)
+
+        Dim con As New OleDbCon(m_LogDb, "", 1000, 10)
+        Try
+            ' As DownloadLogs: the reader runs in a sub-transaction of the download's.
+            con.BeginTrans()
+            Dim ret As Integer = CallPrivate(Of Integer)(dev, "IntervalTrendFileRead", dev.ID, con, path)
+            Assert.True(ret = 0, "IntervalTrendFileRead returned " & ret & vbNewLine & AppLogText())
+            con.CommitTrans()
+
+            Assert.Equal(1, CInt(con.SelectSqlScalar("SELECT COUNT(*) FROM LOG_HEAD WHERE TYPES = 1 AND SERIALNO = ? AND DATES = ?", serial, New Date(2024, 5, 4, 8, 30, 0))))
+        Finally
+            con.Disconnect()
+        End Try
+    End Sub
+
 #End Region
 
 #Region " Rules the writes rest on "

@@ -241,6 +241,27 @@ Public Class LogTests
     End Sub
 
     <Fact>
+    Public Sub Trend_SingleSensorEventsMergeInTimeOrder()
+        ' A GP-03 log has one sensor, so its events come from a single SELECT. They are stored
+        ' out of SEQNO order: SEQNO 2 (at 65 s) before SEQNO 1 (at 35 s).
+        Dim trend As frmTrend = OpenTrend(
+            Sub()
+                LogTestEnv.Exec("UPDATE LOG_HEAD SET MODEL = 'GP-03'")
+                For Each seq As Integer In New Integer() {2, 1}
+                    Dim d As Date = LOG_DATE.AddSeconds(30 * seq + 5)
+                    LogTestEnv.Exec("INSERT INTO INTERVAL_EVENT (SEQNO, RELNO, DATETIMES, BASEDATE, GAS1EVENT, GAS2EVENT, GAS3EVENT, GAS4EVENT, GAS5EVENT, GAS6EVENT, COMMONDATA) VALUES (?,1,?,?,?,-101,-101,-101,-101,-101,'')", seq, d, d, enumGasEventALRM)
+                Next
+            End Sub)
+
+        ' Both events are merged among the file's samples, each entry no earlier than the last.
+        Dim g As General.Graph = CType(GetPrivate(trend, "m_Graph"), General.Graph)
+        Assert.Equal(SAMPLES + 1, g.DataUBound)
+        For n As Integer = 1 To g.DataUBound
+            Assert.True(g.DataDate(n) >= g.DataDate(n - 1), "entry " & n & " at " & Format(g.DataDate(n), "HH:mm:ss") & " follows " & Format(g.DataDate(n - 1), "HH:mm:ss"))
+        Next
+    End Sub
+
+    <Fact>
     Public Sub Snapshot_OpensFrmSnapWithItsRows()
         LogTestEnv.InsertLogHead(1, "SS0001", 11, LOG_DATE, 0)
         LogTestEnv.InsertSnapshot(1, 1, LOG_DATE, 12.5)
@@ -511,8 +532,9 @@ Public Class LogTests
 
 #Region "Helpers"
 
-    Private Function OpenTrend() As frmTrend
+    Private Function OpenTrend(Optional ByVal setup As Action = Nothing) As frmTrend
         LogTestEnv.InsertLogHead(1, "IV0001", 1, LOG_DATE, SAMPLES)
+        If setup IsNot Nothing Then setup()
         LogTestEnv.WriteTrendFile(SERIAL, FOLDER, "IV0001", LOG_DATE, SAMPLES)
         Dim frm As frmLog = OpenLog()
         SelectLeaf(frm, "String061", LOG_DATE)
