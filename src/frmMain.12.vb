@@ -141,16 +141,7 @@ Partial Public Class frmMain
             End If
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message + vbCrLf + ex.StackTrace)
-            For Each item In lvwDevice.SelectedItems
-                dev = g_Cradles.DeviceBySerialNo(item.SubItems(chdSerialNo.Index).Text)
-                If dev IsNot Nothing Then
-                    ' Only devices still in BumpStandby are restored, so a status that changed
-                    ' meanwhile is left alone.
-                    If dev.Status = BaseDevice.EnumStatus.BumpStandby Then dev.Status = dev.intTmp
-                End If
-            Next
-            RefreshDeviceListStatus()
-            m_EnableAutoProcess = True
+            RestoreSelectedStandby(BaseDevice.EnumStatus.BumpStandby)
 
             Return
         End Try
@@ -168,14 +159,7 @@ Partial Public Class frmMain
         If showMessage Then
             dr = frmGas2Purge.ShowDialog()
             If dr = System.Windows.Forms.DialogResult.Abort Then
-                For Each item In lvwDevice.SelectedItems
-                    dev = g_Cradles.DeviceBySerialNo(item.SubItems(chdSerialNo.Index).Text)
-                    If dev IsNot Nothing Then
-                        If dev.Status = BaseDevice.EnumStatus.BumpStandby Then dev.Status = dev.intTmp
-                    End If
-                Next
-                RefreshDeviceListStatus()
-                m_EnableAutoProcess = True
+                RestoreSelectedStandby(BaseDevice.EnumStatus.BumpStandby)
                 Me.PollingEnable(True)
                 Return
             End If
@@ -344,4 +328,19 @@ Partial Public Class frmMain
         End If
     End Function
 #End Region
+
+    ''' <summary>
+    ''' Gives the selected devices still in the standby status given their intTmp status back, so
+    ''' a device whose status moved on in the meantime keeps its new status; then refreshes the
+    ''' list and lets the automatic runs go on.
+    ''' </summary>
+    Private Sub RestoreSelectedStandby(ByVal standby As BaseDevice.EnumStatus)
+        For Each item As ListViewItem In lvwDevice.SelectedItems
+            Dim dev As BaseDevice = g_Cradles.DeviceBySerialNo(item.SubItems(chdSerialNo.Index).Text)
+            If dev IsNot Nothing AndAlso dev.Status = standby Then dev.Status = dev.intTmp
+        Next
+        RefreshDeviceListStatus()
+        m_EnableAutoProcess = True
+    End Sub
+
 End Class

@@ -537,17 +537,7 @@ Partial Public Class frmMain
 
             Catch ex As Exception
 
-                ' Only devices still in CalibrationStandby get their intTmp status back, so a
-                ' device whose status moved on in the meantime keeps its new status.
-                For Each aItem In lvwDevice.SelectedItems
-                    CDevice = g_Cradles.DeviceBySerialNo(aItem.SubItems(chdSerialNo.Index).Text)
-                    If CDevice IsNot Nothing Then
-                        If CDevice.Status = BaseDevice.EnumStatus.CalibrationStandby Then CDevice.Status = CDevice.intTmp
-                    End If
-                Next
-
-                Call RefreshDeviceListStatus()
-                m_EnableAutoProcess = True
+                Call RestoreSelectedStandby(BaseDevice.EnumStatus.CalibrationStandby)
 
                 Exit Sub
 
@@ -562,14 +552,7 @@ Partial Public Class frmMain
             If g_SHisDryGasZero <> -1 AndAlso InStr(g_Setting.LastGas, "CH4") > 0 AndAlso InStr(g_Setting.LastGas, "vol%") > 0 Then
                 result = frmGas2Purge.ShowDialog()
                 If result = Windows.Forms.DialogResult.Abort Then
-                    For Each aItem In lvwDevice.SelectedItems
-                        CDevice = g_Cradles.DeviceBySerialNo(aItem.SubItems(chdSerialNo.Index).Text)
-                        If CDevice IsNot Nothing Then
-                            If CDevice.Status = BaseDevice.EnumStatus.CalibrationStandby Then CDevice.Status = CDevice.intTmp
-                        End If
-                    Next
-                    Call RefreshDeviceListStatus()
-                    m_EnableAutoProcess = True
+                    Call RestoreSelectedStandby(BaseDevice.EnumStatus.CalibrationStandby)
                     Call PollingEnable(True)
                     Exit Sub
                 End If
