@@ -725,7 +725,7 @@ Public Class Cradle03
                     If Not EnablePolling Then
                         Exit Try
                     End If
-                    dev3 = New sereis03
+                    dev3 = New Series03
                     dev3.Cradle = Me
                     ' ID -1 marks this temporary device. If the pass fails, the Catch blocks
                     ' remove ID -1 from g_Cradles.

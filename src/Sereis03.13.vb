@@ -5,7 +5,7 @@ Imports DockingE2.General.ClsOther
 Imports DockingE2.General.OleDbCon
 Imports BaseCommunication
 
-Partial Public Class sereis03
+Partial Public Class Series03
     Inherits BaseDevice
 
     ''' <summary>
@@ -249,4 +249,4 @@ Partial Public Class sereis03
         Me.mCount = 1
     End Sub
 
-End Class 'end of sereis03 class  
+End Class 'end of Series03 class  

@@ -15,7 +15,7 @@ Partial Public Class frmDevice03
     ''' dev.SerialNo, and -1 for any other failure or exception. The database log is written only
     ''' after EEPROMWrite succeeds.
     ''' </summary>
-    Private Function SettingDeviceAndInsertDeviceLog(ByRef dev As Sereis03) As Integer
+    Private Function SettingDeviceAndInsertDeviceLog(ByRef dev As Series03) As Integer
         Const NU_PASSWD As Integer = 0
 
         Dim intRtn As Integer

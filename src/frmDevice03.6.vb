@@ -473,7 +473,7 @@ Partial Public Class frmDevice03
     End Sub
 
     Private Sub dgvSensor_CurrentCellChanged(ByVal sender As Object, ByVal e As EventArgs) Handles dgvSensor.CurrentCellChanged
-        Dim ClsBase As sereis03
+        Dim ClsBase As Series03
         Dim rct As Rectangle
 
         ClsBase = g_Cradles.DeviceBySerialNo(Me.txtHeaderSerialNo.Text)

@@ -307,7 +307,7 @@ Public Module mdlCalibrationStation
         enumHeadIntTwa = 5
         enumHeadEvent = 7
         enumHeadUnknown = 28
-        ' sereis03 (sereis03.10)
+        ' Series03 (sereis03.10)
         enumHeadFresh = 3
         enumHeadFreshMix = 30
         enumHeadBurn = 13

@@ -1,6 +1,6 @@
 Imports System.IO
 
-Partial Public Class sereis03
+Partial Public Class Series03
     Inherits BaseDevice
 
 #Region "GasIntervalVariant"

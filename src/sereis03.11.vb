@@ -1,4 +1,4 @@
-Partial Public Class sereis03
+Partial Public Class Series03
     Inherits BaseDevice
 
 #Region "+++++ Parsing Alarm Sectors"

@@ -5,7 +5,7 @@ Imports System.Data.OleDb
 Imports System.Diagnostics
 Imports DockingE2.General
 
-Partial Public Class sereis03
+Partial Public Class Series03
     Inherits BaseDevice
 
     Private Sub InsertTroubleEvent(ByVal logOleDB As OleDbCon)

@@ -5,7 +5,7 @@ Imports System.Data.OleDb
 Imports DockingE2.General
 Imports DockingE2.SQL
 
-Partial Public Class sereis03
+Partial Public Class Series03
     Inherits BaseDevice
     '---------------------------------------------------------------------
 #Region "Class Variable"

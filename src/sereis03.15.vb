@@ -3,7 +3,7 @@ Imports DockingE2.General
 Imports DockingE2.Constants
 
 
-Partial Public Class sereis03
+Partial Public Class Series03
     Inherits BaseDevice
 
 

@@ -2,7 +2,7 @@ Imports DockingE2.General
 Imports DockingE2.BaseDevice
 Imports DockingE2.Instruments.Commands
 
-Partial Public Class sereis03
+Partial Public Class Series03
     Inherits BaseDevice
 
 #Region "Function"

@@ -1,7 +1,7 @@
 Imports System.Data.SqlClient
 Imports System.IO.Ports
 
-Partial Public Class sereis03
+Partial Public Class Series03
     Inherits BaseDevice
 
     ''' <summary>

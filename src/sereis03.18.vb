@@ -2,7 +2,7 @@ Imports DockingE2.General
 Imports System.Data.OleDb
 Imports System.Threading
 
-Partial Public Class sereis03
+Partial Public Class Series03
     Inherits BaseDevice
 
     Friend Overrides Sub Prepare_read()

@@ -1,6 +1,6 @@
 Imports System.Data.OleDb
 Imports JRO
-Partial Public Class sereis03
+Partial Public Class Series03
     Inherits BaseDevice
 
 #Region "データベース操作"

@@ -3,7 +3,7 @@ Option Explicit On
 
 Imports System.Math
 
-Partial Public Class sereis03
+Partial Public Class Series03
     Inherits BaseDevice
 #Region " REALTIME DATA "
 #Region "  Realtime Train "

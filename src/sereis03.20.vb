@@ -1,4 +1,4 @@
-Partial Public Class sereis03
+Partial Public Class Series03
 
     ' Control character codes for Chr(), the same characters as BaseCommunication's.
     Private Const CHAR_ETX As Integer = AscW(ETX)

@@ -1,4 +1,4 @@
-Partial Public Class sereis03 : Inherits BaseDevice
+Partial Public Class Series03 : Inherits BaseDevice
 
 #Region "Variables"
 

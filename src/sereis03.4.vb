@@ -4,7 +4,7 @@ Imports System.IO.Ports 'Add Serial Port'
 
 #End Region
 
-Partial Public Class sereis03
+Partial Public Class Series03
     Inherits BaseDevice
 
 #Region " Variable Declarations "

@@ -1,6 +1,6 @@
 Imports System.Runtime.InteropServices
 Imports DockingE2.General
-Partial Public Class sereis03
+Partial Public Class Series03
     Inherits BaseDevice
 
 #Region " - Variables - "

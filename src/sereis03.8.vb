@@ -1,7 +1,7 @@
 Imports System.Math
 Imports System.Data.OleDb
 
-Partial Public Class sereis03
+Partial Public Class Series03
     Inherits BaseDevice
 
     ''' <summary>

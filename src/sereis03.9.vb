@@ -1,4 +1,4 @@
-Partial Public Class sereis03
+Partial Public Class Series03
     Inherits BaseDevice
 
     Public Function SetData(ByVal vData() As Byte, ByRef st As Integer, ByVal logOleDB As General.OleDbCon, ByVal Tfno As Integer) As Boolean

@@ -1,5 +1,5 @@
 Option Explicit On
-Partial Public Class sereis03
+Partial Public Class Series03
     Inherits BaseDevice
 
 #Region " Save Structure and Wizard member  "

@@ -174,7 +174,7 @@ Public Class DeviceTests
 
     <Fact>
     Public Sub Series03Window_OpensReadOnlyFromItsOwnLogRow()
-        Dim dev As New sereis03
+        Dim dev As New Series03
         dev.Station = "ST-03"
         dev.User = "US-03"
         ' The automatic wake-up time as the detector gives it: yyMMddHHmm.
@@ -523,12 +523,12 @@ Public Class DeviceTests
     End Sub
 
     ''' <summary>
-    ''' sereis03.CalibrationHistoryFileRead: a page of bump records whose last record, of a sensor
+    ''' Series03.CalibrationHistoryFileRead: a page of bump records whose last record, of a sensor
     ''' the header does not hold, steps past the page end still has its bump test stored.
     ''' </summary>
     <Fact>
     Public Sub Series03_BumpPageWhoseLastRecordStepsPastItsEndIsStored()
-        Dim dev As New sereis03
+        Dim dev As New Series03
         Dim serial As String = "GP03BMP0000000000001"
         PrepareForHistory(dev, serial, "GP-03")
         ' The 03 flash: calibration pages of 128 bytes from 0x6500, unused bytes 0xFF.
@@ -571,13 +571,13 @@ Public Class DeviceTests
     End Sub
 
     ''' <summary>
-    ''' sereis03.IntervalTrendFileRead: a session whose data block holds no sample (erased flash
+    ''' Series03.IntervalTrendFileRead: a session whose data block holds no sample (erased flash
     ''' right after its EE EE) is stored under its header (Types 1): its trend file is closed
     ''' before the insert opens it to count the samples.
     ''' </summary>
     <Fact>
     Public Sub Series03_IntervalSessionWithAnEmptyDataBlockIsStored()
-        Dim dev As New sereis03
+        Dim dev As New Series03
         Dim serial As String = "GP03IVL0000000000001"
         PrepareForHistory(dev, serial, "GP-03")
         ' The 03 flash: interval area from 0x1800 in sectors of 0x40, unused bytes 0xFF.

@@ -105,7 +105,7 @@ Partial Public Class DeviceTests
         Dim idCx2 As Integer = InsertLogRowAndCalibration(cx2, "CX2VIEW00001", "CX-2")
         list.Add(New KeyValuePair(Of String, Func(Of Form))("CX2VIEW00001", Function() New frmDeviceCX2(idCx2)))
 
-        Dim s03 As New sereis03
+        Dim s03 As New Series03
         s03.Station = "ST-03"
         s03.User = "US-03"
         SetStructField(s03, "m_AutoWakeUpTime", "Read", "2405010900")
