@@ -178,8 +178,9 @@ Public MustInherit Class BaseDevice
         BatteryFail = 16    '16. 亜鉛剤寿命
         GoOff = 17    '17. 電源停止中
         Busy = 18    '18. BUSY
-        ' The members below are only compared (frmMain.4/.12/.14); each has its own value so that
-        ' no Case of those Select blocks hides another. Available is the idle state and
+        ' The members below are only compared (frmMain.DeviceForms, .BumpStart and
+        ' .BackgroundChecks); each has its own value so that no Case of those Select blocks hides
+        ' another. Available is the idle state and
         ' COMM_ERROR the communication error, so both reuse those values.
         Available = Standby
         COMM_ERROR = CommunicationError

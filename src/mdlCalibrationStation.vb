@@ -283,7 +283,7 @@ Public Module mdlCalibrationStation
         ' sampling), 2 alarm, 3 calibration history, 5 alarm events, 6 trouble, 7 power,
         ' 10 bump test, 11 snapshot, 13 leak snapshot. Members whose Case adds no Types filter,
         ' or filters on a code nothing writes, get values of their own from 20 up.
-        ' CX2 (CX2.6)
+        ' CX2 (CX2.LogHeadInsert)
         enumHeadInitial = 11
         enumHeadMemoryReady = 7
         enumHeadMemoryPending = 6
@@ -296,7 +296,7 @@ Public Module mdlCalibrationStation
         enumHeadBumpCheck = 22
         enumHeadBatteryDischarge = 20
         enumHeadSensorResponse = 23
-        ' GX2009 (GX2009.8)
+        ' GX2009 (GX2009.AlarmLogs)
         enumHeadOnline = 11
         enumHeadNormal = 27
         enumHeadInstant = 26
@@ -307,7 +307,7 @@ Public Module mdlCalibrationStation
         enumHeadIntTwa = 5
         enumHeadEvent = 7
         enumHeadUnknown = 28
-        ' Series03 (sereis03.10)
+        ' Series03 (Series03.IntervalAlarmTrend)
         enumHeadFresh = 3
         enumHeadFreshMix = 30
         enumHeadBurn = 13
@@ -318,7 +318,7 @@ Public Module mdlCalibrationStation
         enumHeadPeak1 = 31
         enumHeadPeak2 = 32
         enumHeadManualBump = 29
-        ' EAGLE2 (EAGLE2.15), with the Types codes in EAGLE2.HeadTypeCodesEnum
+        ' EAGLE2 (EAGLE2.TrendLogInsert), with the Types codes in EAGLE2.HeadTypeCodesEnum
         enumHeadCommon = 3
         enumHeadDaily = 33
         enumHeadManual = 9
@@ -326,7 +326,7 @@ Public Module mdlCalibrationStation
         enumHead26Interval = 34
         enumHead83CommonFmt = 5
         enumHead86CommonFmtGB = 7
-        ' GX2012 (GX2012.11), where each Case writes its Types as a literal
+        ' GX2012 (GX2012.AlarmLogs), where each Case writes its Types as a literal
         enumInterval = 1
         enumAlarmTrend = 11
         enumEventTrend = 13
@@ -339,7 +339,7 @@ Public Module mdlCalibrationStation
         enumManDosage = 37
         enumOvDosage = 36
         enumMuteActivate = 10
-        ' frmConfig.4, called with the Types read from LOG_HEAD while merging databases. The
+        ' frmConfig.CsvExport, called with the Types read from LOG_HEAD while merging databases. The
         ' pair of SC_SINGLE members share one dated header: interval with and without sampling.
         OutPutCC = 11
         OutPutCD = 6

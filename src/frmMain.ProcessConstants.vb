@@ -11,8 +11,8 @@ Partial Public Class frmMain
 
     ''' <summary>
     ''' Values of BaseDevice.err during calibration and bump, the codes the log view
-    ''' (frmLog.7) and the cradle LEDs (frmMain.8/.13) read: -4 insufficient flow (blinks
-    ''' green), -5 communication error, -6 zero calibration failed, -9 any other error.
+    ''' (frmLog.HistoryDetail) and the cradle LEDs (frmMain.EepromCheck and .BumpResult) read:
+    ''' -4 insufficient flow (blinks green), -5 communication error, -6 zero calibration failed, -9 any other error.
     ''' ZeroCalibrationCheck answering -5 (SUB) means the zero calibration is still running.
     ''' </summary>
     Private Enum EnumError
@@ -85,7 +85,7 @@ Partial Public Class frmMain
     End Class
 
     ''' <summary>
-    ''' Type of the unused local calResults in frmMain.10; no member is read.
+    ''' Type of the unused local calResults in frmMain.CalibrationSteps; no member is read.
     ''' </summary>
     Private Class StructureCal
     End Class

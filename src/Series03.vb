@@ -40,7 +40,7 @@ Partial Public Class Series03
 
     Private m_PumpOffDisplay As Short
 
-#If False Then ' duplicate of sereis03.19.vb (the fuller copy), left out of the build
+#If False Then ' duplicate of Series03.DeviceLogTables.vb (the fuller copy), left out of the build
     Class GasIntervalBaseInfoType
         Public Rec_TryID As Long
         'Head area
@@ -85,7 +85,7 @@ Partial Public Class Series03
     Private mUnitEventCount As Long
     Private mEventCount As Long
     'Wizard Trend
-#If False Then ' duplicate of sereis03.19.vb (the fuller copy), left out of the build
+#If False Then ' duplicate of Series03.DeviceLogTables.vb (the fuller copy), left out of the build
     Structure GasAlarmValuesType
         Dim Val As Single
         Dim StatusAlarm As Integer

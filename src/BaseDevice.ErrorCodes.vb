@@ -4,7 +4,7 @@ Partial Public MustInherit Class BaseDevice
     ''' Values of err and of the process results in frmMain. SolenoidFault is the -5 a failed
     ''' valve or pump write leaves (COMMUNICATION ERROR in the log view), CradleFault the -9 of an
     ''' exception. The ERR_ members are the same two codes as returned by the device commands
-    ''' (EAGLE2.6): -5 when the echo never matched, -9 after an exception.
+    ''' (EAGLE2.StelTwaAlarms): -5 when the echo never matched, -9 after an exception.
     ''' </summary>
     Public Enum EnumErr
         NONE = 0

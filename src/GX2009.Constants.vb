@@ -53,7 +53,7 @@ Partial Public Class GX2009
 
     ''' <summary>
     ''' Sensor types stored in SensorType.Read.Type (mdlCalibrationStation.SensorTypeEnum), as
-    ''' GX2009.4 writes them: slot 0 catalytic, slot 1 oxygen, slots 2 and 3 toxic.
+    ''' GX2009.DetectorOptions writes them: slot 0 catalytic, slot 1 oxygen, slots 2 and 3 toxic.
     ''' </summary>
     Private Enum EnumSensorType
         CatalystCombustible = SensorTypeEnum.enumSensorCAT

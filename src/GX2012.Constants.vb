@@ -5,7 +5,7 @@ Partial Public Class GX2012
     Private Const CTRL_ACK As Char = ACK
 
     ''' <summary>
-    ''' Holder of the command results used in GX2012.4, the codes of the other device classes.
+    ''' Holder of the command results used in GX2012.GasDataCommands, the codes of the other device classes.
     ''' </summary>
     Private Class Cls_DockingE2
         Public Enum Ret
@@ -20,7 +20,7 @@ Partial Public Class GX2012
     ''' <summary>
     ''' Sensor types stored in SensorType.Read.Type and written to SENSOR_TYPE, as
     ''' mdlCalibrationStation.SensorTypeEnum codes (frmDevice2012 compares them): CO and H2S are
-    ''' toxic, Other is the CO2 sensor (type 7, frmMain.13), CMB_20 the thermal conductivity
+    ''' toxic, Other is the CO2 sensor (type 7, frmMain.BumpResult), CMB_20 the thermal conductivity
     ''' channel for vol% combustibles.
     ''' </summary>
     Private Enum EnumGXSensorType

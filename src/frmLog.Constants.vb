@@ -1,13 +1,13 @@
 Partial Public Class frmLog
 
     ' Units a CAT sensor with a ratio is shown in, by LUNCHBREAK of the history (0, 1, 2 as in
-    ' frmLog.10): the event codes %LEL, ppm and vol% that Other.catData and UnitStr take.
+    ' frmLog.CalibrationReport): the event codes %LEL, ppm and vol% that Other.catData and UnitStr take.
     Private Const CAT_MEASURE As Integer = enumGasEventOpeLEL
     Private Const CAT_MEASURE_LUNCH_BREAK As Integer = enumGasEventOpePPM
     Private Const CAT_MEASURE_EVENING As Integer = enumGasEventOpeVOL
 
     ''' <summary>
-    ''' Indexes of the tree images (ilsHistory, filled in frmLog.2) that btnReport_Click prints
+    ''' Indexes of the tree images (ilsHistory, filled in frmLog.FormLoad) that btnReport_Click prints
     ''' from: the detector nodes (EAGLE2, GX-2009, GX-2012, Gas Tracer) print both logs, a month
     ''' node (DAY) one log chosen by its parent, the calibration (7) or test (8) type node.
     ''' </summary>
@@ -24,7 +24,7 @@ Partial Public Class frmLog
     End Class
 
     ''' <summary>
-    ''' TYPE codes of the history tree (frmLog.3), one per message: 1 String062, 2 String063,
+    ''' TYPE codes of the history tree (frmLog.HistoryTree), one per message: 1 String062, 2 String063,
     ''' 3 String065, 4 String061, 5 String066, 6 String064, 8 String070, 9 String080.
     ''' </summary>
     Private Enum DATATYPE

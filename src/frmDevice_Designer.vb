@@ -1,4 +1,0 @@
-Partial Class frmDevice
-    Inherits System.Windows.Forms.Form
-
-End Class
