@@ -118,7 +118,7 @@ Partial Public Class CX2
 
             ' An ACK in the first payload character means the reply carries no values. The method
             ' then returns 0 and leaves SensorValue as it was.
-            If Receive.Substring(9 + 1, 1) <> ChrW(6) Then
+            If Receive.Substring(9 + 1, 1) <> vbAck Then
                 Dim i As Integer
                 Dim daValue As String
                 For i = 1 To SensorCmdCount
@@ -270,7 +270,7 @@ re:
             ' 0 only once.
             If Data <> Receive.Substring(9 + 1, Data.Length) Then
                 If count > g_Setting.MaxRetry Then
-                    Return -5
+                    Return cERR_INVALID_DATA
                 End If
                 count += 1
                 GoTo re
@@ -320,7 +320,7 @@ re:
 
             ' ChrW(6) is ASCII ACK. Without it the method still returns 0, so callers must check
             ' m_DefaultSet.Write, not only the return code.
-            If Receive.Substring(9 + 1, 1) = ChrW(6) Then
+            If Receive.Substring(9 + 1, 1) = vbAck Then
                 m_DefaultSet.Write = True
             Else
                 m_DefaultSet.Write = False
@@ -569,7 +569,7 @@ re:
             Dim Ctrl As String = "UJ"
             Dim OPT As String = "W"
             ' For 0 to 9 this gives a two-character code; for example, 3 becomes "03".
-            Dim Data As String = CStr("0" & language)
+            Dim Data As String = "0" & language
             Dim Receive As String = ""
             Dim count As Integer = 1
 re:
@@ -581,7 +581,7 @@ re:
             ' -5.
             If Data <> Receive.Substring(9 + 1, Data.Length) Then
                 If count > g_Setting.MaxRetry Then
-                    Return -5
+                    Return cERR_INVALID_DATA
                 End If
                 count += 1
                 GoTo re
@@ -704,7 +704,7 @@ re:
             ' back unchanged.
             If Data <> Receive.Substring(9 + 1, Data.Length) Then
                 If count > g_Setting.MaxRetry Then
-                    Return -5
+                    Return cERR_INVALID_DATA
                 End If
                 count += 1
                 GoTo re

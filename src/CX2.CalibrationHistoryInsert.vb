@@ -59,9 +59,9 @@ Partial Public Class CX2
             bufSql = bufSql & "'" & g_ClsOther.ChkNullsQuotes(GasBase.StationID, 16) & "',"
             bufSql = bufSql & "'" & VB.Replace(g_ClsOther.ChkNulls(GasBase.SerialNo, 20), "'", "''") & "',"
             If GasBase.Sampling = 0 Then
-                bufSql = bufSql & CStr(3) & ","
+                bufSql = bufSql & CStr(mdlCalibrationStation.HeaderTypeEnums.enumHeadHistory) & ","
             Else
-                bufSql = bufSql & CStr(10) & ","
+                bufSql = bufSql & CStr(mdlCalibrationStation.HeaderTypeEnums.enumHeadBumpTest) & ","
             End If
             bufSql = bufSql & "'" & VB.Replace(Model, "'", "''") & "',"
             bufSql = bufSql & RomNumber.Read & ","

@@ -21,7 +21,7 @@ Partial Public Class CX2
             Dim SendData As String = ""
             Dim strRcv As String = ""
             Dim ret As Integer = 0
-            ret = Me.MakeCmdStrAndSendCmdStr(cmd, CMode, SendData, Chr(4), strRcv, 10, "02")
+            ret = Me.MakeCmdStrAndSendCmdStr(cmd, CMode, SendData, vbEot, strRcv, 10, "02")
             If ret <> 0 Then
                 Return ret
             End If
@@ -56,7 +56,7 @@ Partial Public Class CX2
             ' Only a mismatched echo is retried. A nonzero code from the send is returned at once,
             ' without another attempt.
             Do
-                ret = Me.MakeCmdStrAndSendCmdStr(cmd, CMode, SendData, Chr(4), strRcv, 10, "02")
+                ret = Me.MakeCmdStrAndSendCmdStr(cmd, CMode, SendData, vbEot, strRcv, 10, "02")
                 If ret <> 0 Then
                     Return ret
                 End If
@@ -71,7 +71,7 @@ Partial Public Class CX2
                     ' sent at most MaxRetry + 1 times. With MaxRetry = 3 that is four sends before
                     ' -5 is returned.
                     If cnt > g_Setting.MaxRetry Then
-                        Return -5
+                        Return cERR_INVALID_DATA
                     End If
                     cnt = cnt + 1
                 End If
@@ -106,7 +106,7 @@ Partial Public Class CX2
             Dim SendData As String = ""
             Dim strRcv As String = ""
             Dim ret As Integer = 0
-            ret = Me.MakeCmdStrAndSendCmdStr(cmd, CMode, SendData, Chr(4), strRcv, 10, "02")
+            ret = Me.MakeCmdStrAndSendCmdStr(cmd, CMode, SendData, vbEot, strRcv, 10, "02")
             If ret <> 0 Then
                 Return ret
             End If
@@ -132,12 +132,12 @@ Partial Public Class CX2
             Dim CMode As String = "W"
             ' This gives a two-character field only for 0 to 9. An argument of 10 gives "010", and
             ' the echo check then compares three characters.
-            Dim SendData As String = CType("0" & isOn, String)
+            Dim SendData As String = "0" & isOn
             Dim strRcv As String = ""
             Dim cnt As Integer = 1
             Dim ret As Integer
             Do
-                ret = Me.MakeCmdStrAndSendCmdStr(cmd, CMode, SendData, Chr(4), strRcv, 10, "02")
+                ret = Me.MakeCmdStrAndSendCmdStr(cmd, CMode, SendData, vbEot, strRcv, 10, "02")
                 If ret <> 0 Then
                     Return ret
                 End If
@@ -146,7 +146,7 @@ Partial Public Class CX2
                     Exit Do
                 Else
                     If cnt > g_Setting.MaxRetry Then
-                        Return -5
+                        Return cERR_INVALID_DATA
                     End If
                     cnt = cnt + 1
                 End If
@@ -177,7 +177,7 @@ Partial Public Class CX2
             Dim SendData As String = ""
             Dim strRcv As String = ""
             Dim ret As Integer = 0
-            ret = Me.MakeCmdStrAndSendCmdStr(cmd, CMode, SendData, Chr(4), strRcv, 10, "02")
+            ret = Me.MakeCmdStrAndSendCmdStr(cmd, CMode, SendData, vbEot, strRcv, 10, "02")
             If ret <> 0 Then
                 Return ret
             End If
@@ -202,12 +202,12 @@ Partial Public Class CX2
         Me.m_CommTimeOut = g_Setting.TimeOutA
         Dim cmd As String = "AP"
         Dim CMode As String = "W"
-        Dim SendData As String = CType("0" & OxyAlarmType, String)
+        Dim SendData As String = "0" & OxyAlarmType
         Dim strRcv As String = ""
         Dim cnt As Integer = 1
         Dim ret As Integer
         Do
-            ret = Me.MakeCmdStrAndSendCmdStr(cmd, CMode, SendData, Chr(4), strRcv, 10, "02")
+            ret = Me.MakeCmdStrAndSendCmdStr(cmd, CMode, SendData, vbEot, strRcv, 10, "02")
             If ret <> 0 Then
                 Return ret
             End If
@@ -216,7 +216,7 @@ Partial Public Class CX2
                 Exit Do
             Else
                 If cnt > g_Setting.MaxRetry Then
-                    Return -5
+                    Return cERR_INVALID_DATA
                 End If
                 cnt = cnt + 1
             End If
@@ -241,7 +241,7 @@ Partial Public Class CX2
             Dim SendData As String = ""
             Dim strRcv As String = ""
             Dim ret As Integer = 0
-            ret = Me.MakeCmdStrAndSendCmdStr(cmd, CMode, SendData, Chr(4), strRcv, 10, "02")
+            ret = Me.MakeCmdStrAndSendCmdStr(cmd, CMode, SendData, vbEot, strRcv, 10, "02")
             If ret <> 0 Then
                 Return ret
             End If
@@ -267,7 +267,7 @@ Partial Public Class CX2
             Dim cnt As Integer = 1
             Dim ret As Integer
             Do
-                ret = Me.MakeCmdStrAndSendCmdStr(cmd, CMode, SendData, Chr(4), strRcv, 10, "02")
+                ret = Me.MakeCmdStrAndSendCmdStr(cmd, CMode, SendData, vbEot, strRcv, 10, "02")
                 If ret <> 0 Then
                     Return ret
                 End If
@@ -276,7 +276,7 @@ Partial Public Class CX2
                     Exit Do
                 Else
                     If cnt > g_Setting.MaxRetry Then
-                        Return -5
+                        Return cERR_INVALID_DATA
                     End If
                     cnt = cnt + 1
                 End If
@@ -312,7 +312,7 @@ Partial Public Class CX2
             Dim SendData As String = ""
             Dim strRcv As String = ""
             Dim ret As Integer = 0
-            ret = Me.MakeCmdStrAndSendCmdStr(cmd, CMode, SendData, Chr(4), strRcv, 10, "02")
+            ret = Me.MakeCmdStrAndSendCmdStr(cmd, CMode, SendData, vbEot, strRcv, 10, "02")
             If ret <> 0 Then
                 Return ret
             End If
@@ -335,12 +335,12 @@ Partial Public Class CX2
             Me.m_CommTimeOut = g_Setting.TimeOutA
             Dim cmd As String = "AU"
             Dim CMode As String = "W"
-            Dim SendData As String = CType("0" & isOn, String)
+            Dim SendData As String = "0" & isOn
             Dim strRcv As String = ""
             Dim cnt As Integer = 1
             Dim ret As Integer
             Do
-                ret = Me.MakeCmdStrAndSendCmdStr(cmd, CMode, SendData, Chr(4), strRcv, 10, "02")
+                ret = Me.MakeCmdStrAndSendCmdStr(cmd, CMode, SendData, vbEot, strRcv, 10, "02")
                 If ret <> 0 Then
                     Return ret
                 End If
@@ -349,7 +349,7 @@ Partial Public Class CX2
                     Exit Do
                 Else
                     If cnt > g_Setting.MaxRetry Then
-                        Return -5
+                        Return cERR_INVALID_DATA
                     End If
                     cnt = cnt + 1
                 End If
@@ -386,7 +386,7 @@ Partial Public Class CX2
             Dim SendData As String = ""
             Dim strRcv As String = ""
             Dim ret As Integer = 0
-            ret = Me.MakeCmdStrAndSendCmdStr(cmd, CMode, SendData, Chr(4), strRcv, 10, "02")
+            ret = Me.MakeCmdStrAndSendCmdStr(cmd, CMode, SendData, vbEot, strRcv, 10, "02")
             If ret <> 0 Then
                 Return ret
             End If
@@ -409,12 +409,12 @@ Partial Public Class CX2
             Me.m_CommTimeOut = g_Setting.TimeOutA
             Dim cmd As String = "AV"
             Dim CMode As String = "W"
-            Dim SendData As String = CType("0" & isOn, String)
+            Dim SendData As String = "0" & isOn
             Dim strRcv As String = ""
             Dim cnt As Integer = 1
             Dim ret As Integer
             Do
-                ret = Me.MakeCmdStrAndSendCmdStr(cmd, CMode, SendData, Chr(4), strRcv, 10, "02")
+                ret = Me.MakeCmdStrAndSendCmdStr(cmd, CMode, SendData, vbEot, strRcv, 10, "02")
                 If ret <> 0 Then
                     Return ret
                 End If
@@ -423,7 +423,7 @@ Partial Public Class CX2
                     Exit Do
                 Else
                     If cnt > g_Setting.MaxRetry Then
-                        Return -5
+                        Return cERR_INVALID_DATA
                     End If
                     cnt = cnt + 1
                 End If
@@ -449,7 +449,7 @@ Partial Public Class CX2
             Dim SendData As String = ""
             Dim strRcv As String = ""
             Dim ret As Integer = 0
-            ret = Me.MakeCmdStrAndSendCmdStr(cmd, CMode, SendData, Chr(4), strRcv, 10, "02")
+            ret = Me.MakeCmdStrAndSendCmdStr(cmd, CMode, SendData, vbEot, strRcv, 10, "02")
             If ret <> 0 Then
                 Return ret
             End If
@@ -479,7 +479,7 @@ Partial Public Class CX2
             Dim cnt As Integer = 1
             Dim ret As Integer
             Do
-                ret = Me.MakeCmdStrAndSendCmdStr(cmd, CMode, SendData, Chr(4), strRcv, 10, "02")
+                ret = Me.MakeCmdStrAndSendCmdStr(cmd, CMode, SendData, vbEot, strRcv, 10, "02")
                 If ret <> 0 Then
                     Return ret
                 End If
@@ -488,7 +488,7 @@ Partial Public Class CX2
                     Exit Do
                 Else
                     If cnt > g_Setting.MaxRetry Then
-                        Return -5
+                        Return cERR_INVALID_DATA
                     End If
                     cnt = cnt + 1
                 End If
@@ -516,7 +516,7 @@ Partial Public Class CX2
             Dim SendData As String = ""
             Dim strRcv As String = ""
             Dim ret As Integer = 0
-            ret = Me.MakeCmdStrAndSendCmdStr(cmd, CMode, SendData, Chr(4), strRcv, 10, "02")
+            ret = Me.MakeCmdStrAndSendCmdStr(cmd, CMode, SendData, vbEot, strRcv, 10, "02")
             If ret <> 0 Then
                 Return ret
             End If
@@ -537,12 +537,12 @@ Partial Public Class CX2
             Me.m_CommTimeOut = g_Setting.TimeOutA
             Dim cmd As String = "AL"
             Dim CMode As String = "W"
-            Dim SendData As String = CType("0" & OnOff, String)
+            Dim SendData As String = "0" & OnOff
             Dim strRcv As String = ""
             Dim cnt As Integer = 1
             Dim ret As Integer
             Do
-                ret = Me.MakeCmdStrAndSendCmdStr(cmd, CMode, SendData, Chr(4), strRcv, 10, "02")
+                ret = Me.MakeCmdStrAndSendCmdStr(cmd, CMode, SendData, vbEot, strRcv, 10, "02")
                 If ret <> 0 Then
                     Return ret
                 End If
@@ -551,7 +551,7 @@ Partial Public Class CX2
                     Exit Do
                 Else
                     If cnt > g_Setting.MaxRetry Then
-                        Return -5
+                        Return cERR_INVALID_DATA
                     End If
                     cnt = cnt + 1
                 End If
@@ -578,14 +578,14 @@ Partial Public Class CX2
             Dim strRcv As String = ""
 
             Dim ret As Integer = 0
-            ret = Me.MakeCmdStrAndSendCmdStr(cmd, CMode, SendData, Chr(4), strRcv, 10, "02")
+            ret = Me.MakeCmdStrAndSendCmdStr(cmd, CMode, SendData, vbEot, strRcv, 10, "02")
             If ret <> 0 Then
                 Return ret
             End If
             ' Chr(&H6) is the ASCII ACK character. Any other first payload character leaves Write
             ' as Nothing, yet the method still returns 0, so callers must check Write, not the
             ' return code.
-            If strRcv.Substring(10, 1) = Chr(&H6) Then
+            If strRcv.Substring(10, 1) = vbAck Then
                 Me.m_PowerOff.Write = True
             Else
                 Me.m_PowerOff.Write = Nothing
@@ -609,7 +609,7 @@ Partial Public Class CX2
             Dim SendData As String = dat.PadRight(6, " "c)
             Dim strRcv As String = ""
             Dim ret As Integer = 0
-            ret = Me.MakeCmdStrAndSendCmdStr(cmd, CMode, SendData, Chr(4), strRcv, 10, "02")
+            ret = Me.MakeCmdStrAndSendCmdStr(cmd, CMode, SendData, vbEot, strRcv, 10, "02")
             If ret <> 0 Then
                 Return ret
             End If
@@ -634,7 +634,7 @@ Partial Public Class CX2
             Dim ret As Integer = 0
             ' Success here means only that the exchange returned 0. The reply content is not
             ' inspected.
-            ret = Me.MakeCmdStrAndSendCmdStr(cmd, CMode, SendData, Chr(4), strRcv, 10, "02")
+            ret = Me.MakeCmdStrAndSendCmdStr(cmd, CMode, SendData, vbEot, strRcv, 10, "02")
             If ret <> 0 Then
                 Return ret
             End If
@@ -657,13 +657,13 @@ Partial Public Class CX2
             Dim strRcv As String = ""
 
             Dim ret As Integer = 0
-            ret = Me.MakeCmdStrAndSendCmdStr(cmd, CMode, SendData, Chr(4), strRcv, 10, "02")
+            ret = Me.MakeCmdStrAndSendCmdStr(cmd, CMode, SendData, vbEot, strRcv, 10, "02")
             If ret <> 0 Then
                 Return ret
             End If
             ' Complete stays Nothing unless the first payload character is ACK. A return value of
             ' 0 alone does not mean the log was cleared.
-            If strRcv.Substring(10, 1) = Chr(&H6) Then
+            If strRcv.Substring(10, 1) = vbAck Then
                 Me.m_DataLogClear.Complete = True
             End If
             Return 0

@@ -80,7 +80,7 @@ Partial Public Class CX2
             sSql = sSql & "'" & g_ClsOther.ChkNullsQuotes(GasBase.UserID, 16) & "',"
             sSql = sSql & "'" & g_ClsOther.ChkNullsQuotes(GasBase.StationID, 16) & "',"
             sSql = sSql & "'" & g_ClsOther.ChkNulls(GasBase.SerialNo, 20) & "',"
-            sSql = sSql & CStr(7) & ","
+            sSql = sSql & CStr(HeaderTypeEnums.enumHeadPower) & ","
             sSql = sSql & "'" & Model & "',"
             sSql = sSql & Me.RomNumber.Read & ","
             sSql = sSql & "0,"           'Interval
@@ -198,7 +198,7 @@ Partial Public Class CX2
             sSql = sSql & "'" & g_ClsOther.ChkNullsQuotes(GasBase.StationID, 16) & "',"
             sSql = sSql & "'" & g_ClsOther.ChkNulls(GasBase.SerialNo, 20) & "',"
 
-            sSql = sSql & CStr(10) & ","
+            sSql = sSql & CStr(HeaderTypeEnums.enumHeadBumpTest) & ","
             sSql = sSql & "'" & Model & "',"
             sSql = sSql & Me.RomNumber.Read & ","
             sSql = sSql & GasBase.Interval & ","           'Interval

@@ -67,7 +67,7 @@ Partial Public Class CX2
             m_CommTimeOut = g_Setting.TimeOutA
 
             Dim retStr As String = ""
-            Dim ret As Integer = MakeCmdStrAndSendCmdStr(cmd, subcmd, parameter, Chr(4), retStr, 10, "02")
+            Dim ret As Integer = MakeCmdStrAndSendCmdStr(cmd, subcmd, parameter, vbEot, retStr, 10, "02")
             If ret <> 0 Then
                 Return ret
             End If
@@ -124,7 +124,7 @@ Partial Public Class CX2
     Private Function WriteVerified(ByVal cmd As String, ByVal parameter As String, ByRef retStr As String) As Integer
         Dim reSendCounter As Integer = 1
         Do
-            Dim ret As Integer = MakeCmdStrAndSendCmdStr(cmd, "W", parameter, Chr(4), retStr, 10, "02")
+            Dim ret As Integer = MakeCmdStrAndSendCmdStr(cmd, "W", parameter, vbEot, retStr, 10, "02")
             If ret <> 0 Then
                 Return ret
             End If
@@ -132,7 +132,7 @@ Partial Public Class CX2
                 Return 0
             End If
             If reSendCounter > g_Setting.MaxRetry Then
-                Return -5
+                Return cERR_INVALID_DATA
             End If
             reSendCounter += 1
         Loop
@@ -150,7 +150,7 @@ Partial Public Class CX2
             m_CommTimeOut = g_Setting.TimeOutA
 
             Dim retStr As String = ""
-            Dim ret As Integer = MakeCmdStrAndSendCmdStr("HC", "R", "", Chr(4), retStr, 10, "02")
+            Dim ret As Integer = MakeCmdStrAndSendCmdStr("HC", "R", "", vbEot, retStr, 10, "02")
             If ret <> 0 Then
                 Return ret
             End If
@@ -173,7 +173,7 @@ Partial Public Class CX2
             m_CommTimeOut = g_Setting.TimeOutA
 
             Dim retStr As String = ""
-            Dim ret As Integer = MakeCmdStrAndSendCmdStr("HC", "W", Format(dateTimeData, "yyMMddHHmmss"), Chr(4), retStr, 10, "02")
+            Dim ret As Integer = MakeCmdStrAndSendCmdStr("HC", "W", Format(dateTimeData, "yyMMddHHmmss"), vbEot, retStr, 10, "02")
             If ret <> 0 Then
                 Return ret
             End If
@@ -198,7 +198,7 @@ Partial Public Class CX2
             m_CommTimeOut = g_Setting.TimeOutA
 
             Dim retStr As String = ""
-            Dim ret As Integer = MakeCmdStrAndSendCmdStr("SO", "R", "", Chr(4), retStr, 10, "02")
+            Dim ret As Integer = MakeCmdStrAndSendCmdStr("SO", "R", "", vbEot, retStr, 10, "02")
             If ret <> 0 Then
                 Return ret
             End If
@@ -248,7 +248,7 @@ Partial Public Class CX2
             m_CommTimeOut = g_Setting.TimeOutA
 
             Dim retStr As String = ""
-            Dim ret As Integer = MakeCmdStrAndSendCmdStr("WD", "R", "", Chr(4), retStr, 10, "02")
+            Dim ret As Integer = MakeCmdStrAndSendCmdStr("WD", "R", "", vbEot, retStr, 10, "02")
             If ret <> 0 Then
                 Return ret
             End If
@@ -446,7 +446,7 @@ Partial Public Class CX2
     ''' </summary>
     Private Function DataBlockRead(ByVal commandName As String, ByVal records As List(Of String)) As Integer
         Dim v As String = ""
-        Dim endStr As String = ChrW(4)
+        Dim endStr As String = vbEot
         Dim receiveData As String = ""
         Dim ret As Integer
 
@@ -456,16 +456,16 @@ Partial Public Class CX2
                 Return ret
             End If
 
-            If receiveData.Substring(10, 1) <> ChrW(6) Then
+            If receiveData.Substring(10, 1) <> vbAck Then
                 For Each df As String In receiveData.Substring(25, receiveData.Length - 25 - 4).Split(","c)
                     If df.Length >= 4 Then records.Add(df)
                 Next
             End If
 
-            If Right(receiveData, 1) = ChrW(4) Then
+            If Right(receiveData, 1) = vbEot Then
                 Exit Do
             End If
-            v = ChrW(6)
+            v = vbAck
             endStr = ChrW(23)
         Loop
 

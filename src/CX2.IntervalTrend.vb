@@ -18,7 +18,7 @@ Partial Public Class CX2
         m_CommTimeOut = g_Setting.TimeOutA
         Dim CommandName As String = "DR"
 
-        Dim i As Integer
+        Dim ret As Integer
         Dim i1 As Integer
         Dim df As String 'for information category
         Dim d As Date
@@ -28,7 +28,7 @@ Partial Public Class CX2
         Dim v As String = ""
         Dim receiveData As String = ""
         Dim dataValue As String
-        Dim LastUserID As Integer = 0
+        Dim lastIntervalNo As Integer = 0
         Dim SerialNo As String = ""
         Dim UserID As String = "" 'mlog
         Dim StationID As String = "" 'mlog
@@ -51,22 +51,22 @@ Partial Public Class CX2
         Dim findex As Integer = 0 'file index
         Dim startT As DateTime = Now
         Dim calibrationStartT As DateTime = Now  'calibration start
-        Dim uReadLength As Char = ChrW(4)
+        Dim endStr As Char = vbEot
 
         Try
             'first get interval data total
             logOleDB.Begin()
             Do While True
-                i = MakeCmdStrAndSendCmdStr(CommandName, l, v, uReadLength, receiveData, 10, "02")
-                If i <> 0 Then
+                ret = MakeCmdStrAndSendCmdStr(CommandName, l, v, endStr, receiveData, 10, "02")
+                If ret <> 0 Then
                     logOleDB.RollbackSubTrans()
-                    Return i
+                    Return ret
                 End If
 
                 ' A response whose character at index 10 is ChrW(6) carries no records, so parsing
                 ' is skipped. The end-of-transfer check still runs, and di keeps its value from
                 ' the previous block.
-                If receiveData.Substring(10, 1) = ChrW(6) Then
+                If receiveData.Substring(10, 1) = vbAck Then
                     dataValue = ""
                 Else
                     ' The payload starts at index 25, and the last four characters are dropped. A
@@ -326,9 +326,7 @@ Partial Public Class CX2
                                 GasBase.Last = s
 
                                 'Save Events
-                                'Insert 2014/09/10---------------------------------------------------------------------
                                 GasBase.Dcount = n - 1 + mEventCount
-                                'Insert 2014/09/10---------------------------------------------------------------------
 
                             Else                   'events
                                 Select Case commandHead
@@ -343,8 +341,8 @@ Partial Public Class CX2
                                 ' placed inside the current interval. Example: interval 60, n = 3,
                                 ' offset 75 gives 75 Mod 60 = 15, so the event lands at d + 120 +
                                 ' 15 = 135 s.
-                                Dim minute As Integer = CInt(df.Substring(17, 4).Trim) Mod GasBase.Interval
-                                Dim et As Date = d.AddSeconds(intervalSec * (n - 1) + minute)
+                                Dim offsetSeconds As Integer = CInt(df.Substring(17, 4).Trim) Mod GasBase.Interval
+                                Dim et As Date = d.AddSeconds(intervalSec * (n - 1) + offsetSeconds)
                                 ' The event code in characters 4-5 is translated by
                                 ' CheckToEventValue before it is stored.
                                 Dim ee As Integer = g_ClsOther.CheckToEventValue(CInt(df.Substring(4, 2).Trim))
@@ -366,26 +364,22 @@ Partial Public Class CX2
                 Loop
 
                 'save file
-                If LastUserID <> di Then
-                    'Insert 2014/09/10---------------------------------------------------------------------
+                If lastIntervalNo <> di Then
                     InsertInterval(logOleDB)
                     mEventCount = 0
-                    'Insert 2014/09/10---------------------------------------------------------------------
-                    LastUserID = di
+                    lastIntervalNo = di
                 End If
 
                 'check whether the last character ends the transfer
-                If Right(receiveData, 1) = ChrW(4) Then
-                    'Insert 2014/09/10---------------------------------------------------------------------
+                If Right(receiveData, 1) = vbEot Then
                     InsertInterval(logOleDB)
                     logOleDB.CommitSubTrans()
-                    'Insert 2014/09/10---------------------------------------------------------------------
                     Exit Do
                 End If
                 ' After the first request, every later request sends ChrW(6) with read length
                 ' ChrW(23) instead of the empty value and ChrW(4).
-                v = ChrW(6)
-                uReadLength = ChrW(23)
+                v = vbAck
+                endStr = ChrW(23)
             Loop
             Return 0
         Catch ex As Exception

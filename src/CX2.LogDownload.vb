@@ -25,7 +25,7 @@ Partial Public Class CX2
             Dim strData As String = ""
             Cmd = "WT"
             Rx = ""
-            lngRet = Me.MakeCmdStrAndSendCmdStr(Cmd, strCmd, strData, Chr(4), Rx, 10, "02")
+            lngRet = Me.MakeCmdStrAndSendCmdStr(Cmd, strCmd, strData, vbEot, Rx, 10, "02")
             If lngRet <> 0 Then Return lngRet
 
 
@@ -61,13 +61,13 @@ Partial Public Class CX2
             ' are at most MaxRetry + 1 attempts, after which -5 is returned. A send error returns
             ' at once with its own code.
             Do
-                lngRet = Me.MakeCmdStrAndSendCmdStr(Cmd, strCmd, strData, Chr(4), Rx, 10, "02")
+                lngRet = Me.MakeCmdStrAndSendCmdStr(Cmd, strCmd, strData, vbEot, Rx, 10, "02")
                 If lngRet <> 0 Then Return lngRet
 
                 If strData = Rx.Substring(10, strData.Length) Then
                     Exit Do
                 Else
-                    If intCnt > g_Setting.MaxRetry Then Return -5
+                    If intCnt > g_Setting.MaxRetry Then Return cERR_INVALID_DATA
                     intCnt += 1
                 End If
             Loop
@@ -103,7 +103,7 @@ Partial Public Class CX2
 
 
             Rx = ""
-            lngRet = Me.MakeCmdStrAndSendCmdStr(Cmd, strCmd, strData, Chr(4), Rx, 10, "01")
+            lngRet = Me.MakeCmdStrAndSendCmdStr(Cmd, strCmd, strData, vbEot, Rx, 10, "01")
             If lngRet <> 0 Then Return lngRet
 
 
@@ -137,7 +137,7 @@ Partial Public Class CX2
 
 
             Rx = ""
-            lngRet = Me.MakeCmdStrAndSendCmdStr(Cmd, strCmd, strData, Chr(4), Rx, 10, "01")
+            lngRet = Me.MakeCmdStrAndSendCmdStr(Cmd, strCmd, strData, vbEot, Rx, 10, "01")
             If lngRet <> 0 Then Return lngRet
 
 
@@ -171,7 +171,7 @@ Partial Public Class CX2
 
 
             Rx = ""
-            lngRet = Me.MakeCmdStrAndSendCmdStr(Cmd, strCmd, strData, Chr(4), Rx, 10, "01")
+            lngRet = Me.MakeCmdStrAndSendCmdStr(Cmd, strCmd, strData, vbEot, Rx, 10, "01")
             If lngRet <> 0 Then Return lngRet
 
             ' The field is four characters at offset 10. Blanks are trimmed, and an all-blank
@@ -209,7 +209,7 @@ Partial Public Class CX2
 
 
             Rx = ""
-            lngRet = Me.MakeCmdStrAndSendCmdStr(Cmd, strCmd, strData, Chr(4), Rx, 10, "01")
+            lngRet = Me.MakeCmdStrAndSendCmdStr(Cmd, strCmd, strData, vbEot, Rx, 10, "01")
             If lngRet <> 0 Then Return lngRet
 
             ' Same layout as the flow threshold: four characters at offset 10, and a blank field
@@ -248,13 +248,13 @@ g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbNewLine & ex.Stack
             ' Retried until the reply carries ACK at offset 10, with the same retry limit and -5
             ' result as the warm-up write.
             Do
-                lngRet = Me.MakeCmdStrAndSendCmdStr(Cmd, strCmd, strData, Chr(4), Rx, 10, "02")
+                lngRet = Me.MakeCmdStrAndSendCmdStr(Cmd, strCmd, strData, vbEot, Rx, 10, "02")
                 If lngRet <> 0 Then Return lngRet
 
                 If asciiACK = Rx.Substring(10, 1) Then
                     Exit Do
                 Else
-                    If intCnt > g_Setting.MaxRetry Then Return -5
+                    If intCnt > g_Setting.MaxRetry Then Return cERR_INVALID_DATA
                     intCnt += 1
                 End If
             Loop
@@ -281,7 +281,7 @@ g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbNewLine & ex.Stack
             cmdData = ""
 
             Rx = ""
-            lngRet = Me.MakeCmdStrAndSendCmdStr(cmd, strData, cmdData, Chr(4), Rx, 10, "02")
+            lngRet = Me.MakeCmdStrAndSendCmdStr(cmd, strData, cmdData, vbEot, Rx, 10, "02")
 
             ' Ret keeps the raw send result so callers can tell which error ended the command.
             Me.m_Complete.Ret = lngRet

@@ -52,7 +52,7 @@ Partial Public Class CX2
             mySql = mySql & "'" & g_ClsOther.ChkNullsQuotes(GasBase.StationID, 16) & "',"
             mySql = mySql & "'" & g_ClsOther.ChkNulls(GasBase.SerialNo, 20) & "',"
             If GasBase.Sampling = 0 Then
-                mySql = mySql & 1 & ","
+                mySql = mySql & CStr(HeaderTypeEnums.enumHeadInterval) & ","
             Else
                 mySql = mySql & 9 & ","
             End If
@@ -173,7 +173,7 @@ Partial Public Class CX2
                 m_File = FreeFile()
                 FileOpen(m_File, dataFileLocation, OpenMode.Binary, OpenAccess.Write, OpenShare.Default, -1)
                 Dim AlarmValue As Single, nTime As Integer
-                AlarmValue = -101
+                AlarmValue = SENSOR_IDLE
                 Dim ST As Integer, tempDate As Date, nI As Integer
                 Try
                     ST = CInt(-1 * (LG_ALARM_RECORD / 2))

@@ -69,7 +69,7 @@ Partial Public Class CX2
     ''' </summary>
     Friend Overrides Function getAllParameter() As Integer
         Dim bolThereWasError As Boolean = False
-        Dim intTmp As Integer
+        Dim intRet As Integer
         Dim intCnt As Integer
         Dim strMsg As String
         Dim strSql As String
@@ -83,11 +83,11 @@ Partial Public Class CX2
             ' Otherwise it goes on to the next read with the error flag set. The number in
             ' "getAllParameter(n)" tells which step stopped it.
             Call ClearHeaderBuffer()
-            intTmp = BatteryRead()
-            If intTmp <> 0 Then
+            intRet = BatteryRead()
+            If intRet <> 0 Then
                 bolThereWasError = True
-                intTmp = Cradle.DeviceConnectionConfirmRead
-                If intTmp = 0 Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet = 0 Then
                     If IsNumeric(Cradle.DeviceConnectionConfirm.Read) = False Then
                         If Cradle.DeviceConnectionConfirm.Read <> "NOTUSED" Then
                             'No Communication Port
@@ -104,11 +104,11 @@ Partial Public Class CX2
                 End If
             End If
 
-            intTmp = StationIDRead()
-            If intTmp <> 0 Then
+            intRet = StationIDRead()
+            If intRet <> 0 Then
                 bolThereWasError = True
-                intTmp = Cradle.DeviceConnectionConfirmRead
-                If intTmp = 0 Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet = 0 Then
                     If IsNumeric(Cradle.DeviceConnectionConfirm.Read) = False Then
                         If Cradle.DeviceConnectionConfirm.Read <> "NOTUSED" Then
                             'No Communication Port
@@ -124,11 +124,11 @@ Partial Public Class CX2
                     End If
                 End If
             End If
-            intTmp = UserIDRead()
-            If intTmp <> 0 Then
+            intRet = UserIDRead()
+            If intRet <> 0 Then
                 bolThereWasError = True
-                intTmp = Cradle.DeviceConnectionConfirmRead
-                If intTmp = 0 Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet = 0 Then
                     If IsNumeric(Cradle.DeviceConnectionConfirm.Read) = False Then
                         If Cradle.DeviceConnectionConfirm.Read <> "NOTUSED" Then
                             'No Communication Port
@@ -146,11 +146,11 @@ Partial Public Class CX2
             End If
 
             'All Gas Data
-            intTmp = AllGasDataRead()
-            If intTmp <> 0 Then
+            intRet = AllGasDataRead()
+            If intRet <> 0 Then
                 bolThereWasError = True
-                intTmp = Cradle.DeviceConnectionConfirmRead
-                If intTmp = 0 Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet = 0 Then
                     If IsNumeric(Cradle.DeviceConnectionConfirm.Read) = False Then
                         If Cradle.DeviceConnectionConfirm.Read <> "NOTUSED" Then
                             'No Communication Port
@@ -177,11 +177,11 @@ Partial Public Class CX2
             Next
 
             'RomNumber
-            intTmp = RomNumberRead()
-            If intTmp <> 0 Then
+            intRet = RomNumberRead()
+            If intRet <> 0 Then
                 bolThereWasError = True
-                intTmp = Cradle.DeviceConnectionConfirmRead
-                If intTmp = 0 Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet = 0 Then
                     If IsNumeric(Cradle.DeviceConnectionConfirm.Read) = False Then
                         If Cradle.DeviceConnectionConfirm.Read <> "NOTUSED" Then
                             'No Communication Port
@@ -198,11 +198,11 @@ Partial Public Class CX2
                 End If
             End If
 
-            intTmp = ADValueRead()
-            If intTmp <> 0 Then
+            intRet = ADValueRead()
+            If intRet <> 0 Then
                 bolThereWasError = True
-                intTmp = Cradle.DeviceConnectionConfirmRead
-                If intTmp = 0 Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet = 0 Then
                     If IsNumeric(Cradle.DeviceConnectionConfirm.Read) = False Then
                         If Cradle.DeviceConnectionConfirm.Read <> "NOTUSED" Then
                             'No Communication Port
@@ -223,11 +223,11 @@ Partial Public Class CX2
                 BaseFlow = ADValue.Read.Ch(0)
             End If
 
-            intTmp = AlarmPatternRead()
-            If intTmp <> 0 Then
+            intRet = AlarmPatternRead()
+            If intRet <> 0 Then
                 bolThereWasError = True
-                intTmp = Cradle.DeviceConnectionConfirmRead
-                If intTmp = 0 Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet = 0 Then
                     If IsNumeric(Cradle.DeviceConnectionConfirm.Read) = False Then
                         If Cradle.DeviceConnectionConfirm.Read <> "NOTUSED" Then
                             'No Communication Port
@@ -244,11 +244,11 @@ Partial Public Class CX2
                 End If
             End If
 
-            intTmp = AlarmPattern2ndRead()
-            If intTmp <> 0 Then
+            intRet = AlarmPattern2ndRead()
+            If intRet <> 0 Then
                 bolThereWasError = True
-                intTmp = Cradle.DeviceConnectionConfirmRead
-                If intTmp = 0 Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet = 0 Then
                     If IsNumeric(Cradle.DeviceConnectionConfirm.Read) = False Then
                         If Cradle.DeviceConnectionConfirm.Read <> "NOTUSED" Then
                             'No Communication Port
@@ -265,11 +265,11 @@ Partial Public Class CX2
                 End If
             End If
 
-            intTmp = VibrationRead()
-            If intTmp <> 0 Then
+            intRet = VibrationRead()
+            If intRet <> 0 Then
                 bolThereWasError = True
-                intTmp = Cradle.DeviceConnectionConfirmRead
-                If intTmp = 0 Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet = 0 Then
                     If IsNumeric(Cradle.DeviceConnectionConfirm.Read) = False Then
                         If Cradle.DeviceConnectionConfirm.Read <> "NOTUSED" Then
                             'No Communication Port
@@ -286,11 +286,11 @@ Partial Public Class CX2
                 End If
             End If
 
-            intTmp = LCDBacklightTimeRead()
-            If intTmp <> 0 Then
+            intRet = LCDBacklightTimeRead()
+            If intRet <> 0 Then
                 bolThereWasError = True
-                intTmp = Cradle.DeviceConnectionConfirmRead
-                If intTmp = 0 Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet = 0 Then
                     If IsNumeric(Cradle.DeviceConnectionConfirm.Read) = False Then
                         If Cradle.DeviceConnectionConfirm.Read <> "NOTUSED" Then
                             'No Communication Port
@@ -307,11 +307,11 @@ Partial Public Class CX2
                 End If
             End If
 
-            intTmp = ColdTypeRead()
-            If intTmp <> 0 Then
+            intRet = ColdTypeRead()
+            If intRet <> 0 Then
                 bolThereWasError = True
-                intTmp = Cradle.DeviceConnectionConfirmRead
-                If intTmp = 0 Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet = 0 Then
                     If IsNumeric(Cradle.DeviceConnectionConfirm.Read) = False Then
                         If Cradle.DeviceConnectionConfirm.Read <> "NOTUSED" Then
                             'No Communication Port
@@ -328,11 +328,11 @@ Partial Public Class CX2
                 End If
             End If
 
-            intTmp = OxyAlarmTypeRead()
-            If intTmp <> 0 Then
+            intRet = OxyAlarmTypeRead()
+            If intRet <> 0 Then
                 bolThereWasError = True
-                intTmp = Cradle.DeviceConnectionConfirmRead
-                If intTmp = 0 Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet = 0 Then
                     If IsNumeric(Cradle.DeviceConnectionConfirm.Read) = False Then
                         If Cradle.DeviceConnectionConfirm.Read <> "NOTUSED" Then
                             'No Communication Port
@@ -349,11 +349,11 @@ Partial Public Class CX2
                 End If
             End If
 
-            intTmp = PasswordOnOffRead()
-            If intTmp <> 0 Then
+            intRet = PasswordOnOffRead()
+            If intRet <> 0 Then
                 bolThereWasError = True
-                intTmp = Cradle.DeviceConnectionConfirmRead
-                If intTmp = 0 Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet = 0 Then
                     If IsNumeric(Cradle.DeviceConnectionConfirm.Read) = False Then
                         If Cradle.DeviceConnectionConfirm.Read <> "NOTUSED" Then
                             'No Communication Port
@@ -370,11 +370,11 @@ Partial Public Class CX2
                 End If
             End If
 
-            intTmp = LanguageRead()
-            If intTmp <> 0 Then
+            intRet = LanguageRead()
+            If intRet <> 0 Then
                 bolThereWasError = True
-                intTmp = Cradle.DeviceConnectionConfirmRead
-                If intTmp = 0 Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet = 0 Then
                     If IsNumeric(Cradle.DeviceConnectionConfirm.Read) = False Then
                         If Cradle.DeviceConnectionConfirm.Read <> "NOTUSED" Then
                             'No Communication Port
@@ -393,11 +393,11 @@ Partial Public Class CX2
 
             ' The device clock is read here, before DateTimeWrite below sets it, so the stored
             ' value is the device's own time before correction.
-            intTmp = DateTimeRead()
-            If intTmp <> 0 Then
+            intRet = DateTimeRead()
+            If intRet <> 0 Then
                 bolThereWasError = True
-                intTmp = Cradle.DeviceConnectionConfirmRead
-                If intTmp = 0 Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet = 0 Then
                     If IsNumeric(Cradle.DeviceConnectionConfirm.Read) = False Then
                         If Cradle.DeviceConnectionConfirm.Read <> "NOTUSED" Then
                             'No Communication Port
@@ -418,11 +418,11 @@ Partial Public Class CX2
             ' from this pass carries the same timestamp.
             dtNow = Now
 
-            intTmp = FirstAlarmRead()
-            If intTmp <> 0 Then
+            intRet = FirstAlarmRead()
+            If intRet <> 0 Then
                 bolThereWasError = True
-                intTmp = Cradle.DeviceConnectionConfirmRead
-                If intTmp = 0 Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet = 0 Then
                     If IsNumeric(Cradle.DeviceConnectionConfirm.Read) = False Then
                         If Cradle.DeviceConnectionConfirm.Read <> "NOTUSED" Then
                             'No Communication Port
@@ -439,11 +439,11 @@ Partial Public Class CX2
                 End If
             End If
 
-            intTmp = SecondAlarmRead()
-            If intTmp <> 0 Then
+            intRet = SecondAlarmRead()
+            If intRet <> 0 Then
                 bolThereWasError = True
-                intTmp = Cradle.DeviceConnectionConfirmRead
-                If intTmp = 0 Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet = 0 Then
                     If IsNumeric(Cradle.DeviceConnectionConfirm.Read) = False Then
                         If Cradle.DeviceConnectionConfirm.Read <> "NOTUSED" Then
                             'No Communication Port
@@ -460,11 +460,11 @@ Partial Public Class CX2
                 End If
             End If
 
-            intTmp = STELAlarmRead()
-            If intTmp <> 0 Then
+            intRet = STELAlarmRead()
+            If intRet <> 0 Then
                 bolThereWasError = True
-                intTmp = Cradle.DeviceConnectionConfirmRead
-                If intTmp = 0 Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet = 0 Then
                     If IsNumeric(Cradle.DeviceConnectionConfirm.Read) = False Then
                         If Cradle.DeviceConnectionConfirm.Read <> "NOTUSED" Then
                             'No Communication Port
@@ -481,11 +481,11 @@ Partial Public Class CX2
                 End If
             End If
 
-            intTmp = TWAAlarmRead()
-            If intTmp <> 0 Then
+            intRet = TWAAlarmRead()
+            If intRet <> 0 Then
                 bolThereWasError = True
-                intTmp = Cradle.DeviceConnectionConfirmRead
-                If intTmp = 0 Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet = 0 Then
                     If IsNumeric(Cradle.DeviceConnectionConfirm.Read) = False Then
                         If Cradle.DeviceConnectionConfirm.Read <> "NOTUSED" Then
                             'No Communication Port
@@ -502,11 +502,11 @@ Partial Public Class CX2
                 End If
             End If
 
-            intTmp = AutoCALDensityRead()
-            If intTmp <> 0 Then
+            intRet = AutoCALDensityRead()
+            If intRet <> 0 Then
                 bolThereWasError = True
-                intTmp = Cradle.DeviceConnectionConfirmRead
-                If intTmp = 0 Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet = 0 Then
                     If IsNumeric(Cradle.DeviceConnectionConfirm.Read) = False Then
                         If Cradle.DeviceConnectionConfirm.Read <> "NOTUSED" Then
                             'No Communication Port
@@ -523,11 +523,11 @@ Partial Public Class CX2
                 End If
             End If
 
-            intTmp = DispWarmUpTimeRead()
-            If intTmp <> 0 Then
+            intRet = DispWarmUpTimeRead()
+            If intRet <> 0 Then
                 bolThereWasError = True
-                intTmp = Cradle.DeviceConnectionConfirmRead
-                If intTmp = 0 Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet = 0 Then
                     If IsNumeric(Cradle.DeviceConnectionConfirm.Read) = False Then
                         If Cradle.DeviceConnectionConfirm.Read <> "NOTUSED" Then
                             'No Communication Port
@@ -544,11 +544,11 @@ Partial Public Class CX2
                 End If
             End If
 
-            intTmp = WarmUpTimeRead()
-            If intTmp <> 0 Then
+            intRet = WarmUpTimeRead()
+            If intRet <> 0 Then
                 bolThereWasError = True
-                intTmp = Cradle.DeviceConnectionConfirmRead
-                If intTmp = 0 Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet = 0 Then
                     If IsNumeric(Cradle.DeviceConnectionConfirm.Read) = False Then
                         If Cradle.DeviceConnectionConfirm.Read <> "NOTUSED" Then
                             'No Communication Port
@@ -565,11 +565,11 @@ Partial Public Class CX2
                 End If
             End If
 
-            intTmp = LastCalibrationRead()
-            If intTmp <> 0 Then
+            intRet = LastCalibrationRead()
+            If intRet <> 0 Then
                 bolThereWasError = True
-                intTmp = Cradle.DeviceConnectionConfirmRead
-                If intTmp = 0 Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet = 0 Then
                     If IsNumeric(Cradle.DeviceConnectionConfirm.Read) = False Then
                         If Cradle.DeviceConnectionConfirm.Read <> "NOTUSED" Then
                             'No Communication Port
@@ -588,11 +588,11 @@ Partial Public Class CX2
 
             ' Read last so that it can be checked against SerialNo, which was known before this
             ' pass began.
-            intTmp = SerialNumberRead()
-            If intTmp <> 0 Then
+            intRet = SerialNumberRead()
+            If intRet <> 0 Then
                 bolThereWasError = True
-                intTmp = Cradle.DeviceConnectionConfirmRead
-                If intTmp = 0 Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet = 0 Then
                     If IsNumeric(Cradle.DeviceConnectionConfirm.Read) = False Then
                         If Cradle.DeviceConnectionConfirm.Read <> "NOTUSED" Then
                             'No Communication Port
@@ -613,13 +613,13 @@ Partial Public Class CX2
             If SerialNo <> SerialNumber.Read Then bolThereWasError = True
 
             'Datetime Write
-            intTmp = DateTimeWrite(Now)
+            intRet = DateTimeWrite(Now)
             ' Sets the device clock to the PC time. This happens after all reads and before the
             ' database is updated, and a failure here follows the same stop rule as the reads.
-            If intTmp <> 0 Then
+            If intRet <> 0 Then
                 bolThereWasError = True
-                intTmp = Cradle.DeviceConnectionConfirmRead
-                If intTmp = 0 Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet = 0 Then
                     If IsNumeric(Cradle.DeviceConnectionConfirm.Read) = False Then
                         If Cradle.DeviceConnectionConfirm.Read <> "NOTUSED" Then
                             'No Communication Port
@@ -692,12 +692,11 @@ Partial Public Class CX2
                     objLogOleDb = Nothing
                 End If
             End Try
-            ' Me.intTmp is the field set by Prepare_read, not the local intTmp, which hides it
-            ' everywhere else in this method. A value of 1 means a log download is due.
+            ' Me.intTmp is the field set by Prepare_read. A value of 1 means a log download is due.
             If Me.intTmp = 1 Then
                 datetimeTmp = Now
                 g_AppLog.WriteLine(AppLog.EnumLogMode.DEBUG, "S " & Now)
-                intTmp = DownloadLogs()
+                intRet = DownloadLogs()
                 ' Whole minutes, hours included, and seconds are logged. A download of 1 h 2 min 5 s
                 ' appears as "62:05".
                 dtTmp = Now.Subtract(datetimeTmp)
@@ -725,9 +724,9 @@ Partial Public Class CX2
     ''' only log a message and do not stop the sequence.
     ''' </summary>
     Friend Overrides Sub Prepare_read()
-        Dim intTmp As Integer
+        Dim intRet As Integer
         Dim strMsg As String
-        Dim InsertedCD As Short
+        Dim logsDue As Short
         Dim LastLoadDate As Date
 
         Status = EnumStatus.Download
@@ -736,29 +735,29 @@ Partial Public Class CX2
         g_MainForm.RefreshDeviceList()
 
         ' Both the CAL and BUMP LEDs are set to blinking orange before any device read.
-        intTmp = Cradle.CradleLEDWrite(BaseCradle.EnumLED.BLINK_ORANGE, BaseCradle.EnumLEDPosition.CAL)
-        If intTmp <> 0 Then
+        intRet = Cradle.CradleLEDWrite(BaseCradle.EnumLED.BLINK_ORANGE, BaseCradle.EnumLEDPosition.CAL)
+        If intRet <> 0 Then
             strMsg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), Cradle.Address)
             g_MainForm.WriteLogList(EnumLogType.ERR, strMsg)
         End If
-        intTmp = Cradle.CradleLEDWrite(BaseCradle.EnumLED.BLINK_ORANGE, BaseCradle.EnumLEDPosition.BUMP)
-        If intTmp <> 0 Then
+        intRet = Cradle.CradleLEDWrite(BaseCradle.EnumLED.BLINK_ORANGE, BaseCradle.EnumLEDPosition.BUMP)
+        If intRet <> 0 Then
             strMsg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), Cradle.Address)
             g_MainForm.WriteLogList(EnumLogType.ERR, strMsg)
         End If
 
-        intTmp = StationIDRead()
-        If intTmp <> 0 Then
+        intRet = StationIDRead()
+        If intRet <> 0 Then
             strMsg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), Cradle.Address)
             g_MainForm.WriteLogList(EnumLogType.ERR, strMsg)
         End If
-        intTmp = UserIDRead()
-        If intTmp <> 0 Then
+        intRet = UserIDRead()
+        If intRet <> 0 Then
             strMsg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), Cradle.Address)
             g_MainForm.WriteLogList(EnumLogType.ERR, strMsg)
         End If
-        intTmp = ManufactureNumberRead()
-        If intTmp <> 0 Then
+        intRet = ManufactureNumberRead()
+        If intRet <> 0 Then
             strMsg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), Cradle.Address)
             g_MainForm.WriteLogList(EnumLogType.ERR, strMsg)
         Else
@@ -773,25 +772,25 @@ Partial Public Class CX2
         If g_Setting.MustReadLogs = True Then
             LastLoadDate = getLastLoadDate(SerialNo, Station, User)
             If LastLoadDate.AddDays(g_Setting.DownLoadInterval) < Now Then
-                InsertedCD = 1
+                logsDue = 1
             Else
-                InsertedCD = 2
+                logsDue = 2
             End If
         Else
-            InsertedCD = 2
+            logsDue = 2
         End If
         ' Stored in the field so that getAllParameter can decide later whether to call
         ' DownloadLogs. It must be set before that method runs.
-        Me.intTmp = InsertedCD
+        Me.intTmp = logsDue
         ' The device log row is created here, before getAllParameter deletes and rewrites this
         ' device's database rows.
-        intTmp = PreInserDeviceLog(Me)
-        If intTmp <> 0 Then
+        intRet = PreInserDeviceLog(Me)
+        If intRet <> 0 Then
             Debug.WriteLine("???")
         End If
 
-        intTmp = FlowValueThresholdRead()
-        If intTmp <> 0 Then
+        intRet = FlowValueThresholdRead()
+        If intRet <> 0 Then
             strMsg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), Cradle.Address)
             g_MainForm.WriteLogList(EnumLogType.ERR, strMsg)
         End If

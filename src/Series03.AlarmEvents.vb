@@ -43,7 +43,7 @@ Partial Public Class Series03
             Sql = Sql & "'" & g_ClsOther.ChkNullsQuotes(GasBase.StationID, 16) & "',"
             Sql = Sql & "'" & g_ClsOther.ChkNulls(GasBase.SerialNo, 20) & "',"
             ' Types 2 separates this header from the alarm event header, which is written with 5.
-            Sql = Sql & 2 & ","
+            Sql = Sql & CStr(HeaderTypeEnums.enumHeadAlarm) & ","
             Sql = Sql & "'" & Model & "',"
             Sql = Sql & RomNumber.Read & ","
             Sql = Sql & GasBase.Interval & ","
@@ -239,7 +239,7 @@ Partial Public Class Series03
             Sql = Sql & "'" & g_ClsOther.ChkNullsQuotes(GasBase.StationID, 16) & "',"
             Sql = Sql & "'" & g_ClsOther.ChkNulls(GasBase.SerialNo, 20) & "',"
             ' Types 5 separates this header from the alarm trend header, which is written with 2.
-            Sql = Sql & 5 & ","
+            Sql = Sql & CStr(HeaderTypeEnums.enumHeadAlarmEvent) & ","
             Sql = Sql & "'" & Model & "',"
             Sql = Sql & RomNumber.Read & ","
             Sql = Sql & GasBase.Interval & ","

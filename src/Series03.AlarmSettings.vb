@@ -31,7 +31,7 @@ Partial Public Class Series03
             Dim mode As String = "W"
 
             '***************************
-            Dim retStrInvalid As String = ""
+            Dim retStr As String = ""
 
             For i As Integer = 0 To lst.Length - 1
                 ' The parameter is the index as 4 hex digits, a comma, then the ID padded to 16
@@ -45,20 +45,20 @@ Partial Public Class Series03
                 Dim reSendCounter As Integer = 1
                 Dim ret As Integer
                 Do
-                    ret = MakeCmdStrAndSendCmdStr(cmd2Send, mode, parameter, Chr(4), retStrInvalid, 10, "02")
+                    ret = MakeCmdStrAndSendCmdStr(cmd2Send, mode, parameter, Chr(CHAR_EOT), retStr, 10, "02")
                     If ret <> 0 Then
                         ' A send error returns at once. Only an echo mismatch is retried.
                         Return ret
                     Else
                         ' Reply data starts at offset 10. A write counts as applied only when the
                         ' device echoes the exact parameter that was sent.
-                        If parameter = retStrInvalid.Substring(10, parameter.Length) Then
+                        If parameter = retStr.Substring(10, parameter.Length) Then
                             Exit Do
                         End If
                     End If
 
                     If reSendCounter > g_Setting.MaxRetry Then
-                        Return -5 'cannot comminucation with Device
+                        Return CommErr.ERR_RETRYOVER 'cannot comminucation with Device
                     End If
 
                     reSendCounter += 1
@@ -67,12 +67,12 @@ Partial Public Class Series03
                 ' Skips the 5-character index prefix ("000A,") and keeps the 16-character ID (16 -
                 ' 1 + 1 = 16). Entries before a failing one are already written and stored, and
                 ' they are not rolled back.
-                m_StationID.Read.List(i) = retStrInvalid.Substring(10 + 5, 16 - 1 + 1)
+                m_StationID.Read.List(i) = retStr.Substring(10 + 5, 16 - 1 + 1)
             Next
 
             Return 0
         Catch ex As Exception
-            Return -9 'UnknownError
+            Return CommErr.ERR_EXECPTION 'UnknownError
         End Try
     End Function
     ''' -----------------------------------------------------------------------------
@@ -93,20 +93,20 @@ Partial Public Class Series03
             Dim mode As String = "W"
 
             '***************************
-            Dim retStrInvalid As String = ""
+            Dim retStr As String = ""
 
             parameter = Station.PadRight(16, " ")
             Dim ret As Integer
-            ret = MakeCmdStrAndSendCmdStr(cmd2Send, mode, parameter, Chr(4), retStrInvalid, 10, "02")
+            ret = MakeCmdStrAndSendCmdStr(cmd2Send, mode, parameter, Chr(CHAR_EOT), retStr, 10, "02")
             If ret <> 0 Then
                 Return ret
             End If
 
-            m_Station = retStrInvalid.Substring(10, 16)
+            m_Station = retStr.Substring(10, 16)
 
             Return 0
         Catch ex As Exception
-            Return -9 'UnknownError
+            Return CommErr.ERR_EXECPTION 'UnknownError
         End Try
     End Function
 #End Region
@@ -127,20 +127,20 @@ Partial Public Class Series03
             Dim mode As String = "R"
 
             '***************************
-            Dim retStrInvalid As String = ""
+            Dim retStr As String = ""
             Dim ret As Integer
-            ret = MakeCmdStrAndSendCmdStr(cmd2Send, mode, parameter, Chr(4), retStrInvalid, 10, "02")
+            ret = MakeCmdStrAndSendCmdStr(cmd2Send, mode, parameter, Chr(CHAR_EOT), retStr, 10, "02")
             If ret <> 0 Then
                 Return ret
             End If
 
             ' Keeps the 16 characters after the 10-character reply header. A shorter reply throws
             ' and returns -9, leaving m_User unchanged.
-            m_User = retStrInvalid.Substring(10, 16)
+            m_User = retStr.Substring(10, 16)
 
             Return 0
         Catch ex As Exception
-            Return -9 'UnknownError
+            Return CommErr.ERR_EXECPTION 'UnknownError
         End Try
     End Function
     ''' -----------------------------------------------------------------------------
@@ -161,35 +161,35 @@ Partial Public Class Series03
             Dim mode As String = "W"
 
             '***************************
-            Dim retStrInvalid As String = ""
+            Dim retStr As String = ""
 
             For i As Integer = 0 To lst.Length - 1
                 parameter = Hex(i).PadLeft(4, "0") & "," & lst(i).PadRight(16)
                 Dim reSendCounter As Integer = 1
                 Dim ret As Integer
                 Do
-                    ret = MakeCmdStrAndSendCmdStr(cmd2Send, mode, parameter, Chr(4), retStrInvalid, 10, "02")
+                    ret = MakeCmdStrAndSendCmdStr(cmd2Send, mode, parameter, Chr(CHAR_EOT), retStr, 10, "02")
                     If ret <> 0 Then
                         Return ret
                     Else
-                        If parameter = retStrInvalid.Substring(10, parameter.Length) Then
+                        If parameter = retStr.Substring(10, parameter.Length) Then
                             Exit Do
                         End If
                     End If
 
                     If reSendCounter > g_Setting.MaxRetry Then
-                        Return -5 'cannot comminucation with Device
+                        Return CommErr.ERR_RETRYOVER 'cannot comminucation with Device
                     End If
 
                     reSendCounter += 1
                 Loop
 
-                m_UserID.Read.List(i) = retStrInvalid.Substring(10 + 5, 16 - 1 + 1)
+                m_UserID.Read.List(i) = retStr.Substring(10 + 5, 16 - 1 + 1)
             Next
 
             Return 0
         Catch ex As Exception
-            Return -9 'UnknownError
+            Return CommErr.ERR_EXECPTION 'UnknownError
         End Try
     End Function
 
@@ -207,20 +207,20 @@ Partial Public Class Series03
             Dim mode As String = "W"
 
             '***************************
-            Dim retStrInvalid As String = ""
+            Dim retStr As String = ""
 
             parameter = user.PadRight(16, " ")
             Dim ret As Integer
-            ret = MakeCmdStrAndSendCmdStr(cmd2Send, mode, parameter, Chr(4), retStrInvalid, 10, "02")
+            ret = MakeCmdStrAndSendCmdStr(cmd2Send, mode, parameter, Chr(CHAR_EOT), retStr, 10, "02")
             If ret <> 0 Then
                 Return ret
             End If
 
-            m_User = retStrInvalid.Substring(10, 16)
+            m_User = retStr.Substring(10, 16)
 
             Return 0
         Catch ex As Exception
-            Return -9 'UnknownError
+            Return CommErr.ERR_EXECPTION 'UnknownError
         End Try
     End Function
 #End Region
@@ -238,22 +238,21 @@ Partial Public Class Series03
             Dim parameter As String = ""
             Dim mode As String = "R"
             '--- Read Data 
-            Dim retStrInvalid As String = ""
+            Dim retStr As String = ""
             Dim ret As Integer
-            ret = MakeCmdStrAndSendCmdStr(cmd2Send, mode, parameter, Chr(4), retStrInvalid, 10, "02")
+            ret = MakeCmdStrAndSendCmdStr(cmd2Send, mode, parameter, Chr(CHAR_EOT), retStr, 10, "02")
             If ret <> 0 Then
                 Return ret
             End If
 
             '--- Sotre Data
-            Dim tsTimeStr As String = retStrInvalid.Substring(10, 12)
             ' The reply carries 12 characters from offset 10 in yyMMddHHmmss order, two digits per
             ' field.
-            m_DateTime.Read = yyMMddHHmmss2DateTime(tsTimeStr)
+            m_DateTime.Read = yyMMddHHmmss2DateTime(retStr.Substring(10, 12))
 
             Return 0
         Catch ex As Exception
-            Return -9 'UnknownError
+            Return CommErr.ERR_EXECPTION 'UnknownError
         End Try
     End Function
 
@@ -274,22 +273,21 @@ Partial Public Class Series03
             '--- Set Send Data ---
             parameter = Format(dateTimeData, "yyMMddHHmmss")
             '--- Read Data 
-            Dim retStrInvalid As String = ""
+            Dim retStr As String = ""
             Dim ret As Integer
             ' The year goes out as two digits, so the century is not part of what the device
             ' receives.
-            ret = MakeCmdStrAndSendCmdStr(cmd2Send, mode, parameter, Chr(4), retStrInvalid, 10, "02")
+            ret = MakeCmdStrAndSendCmdStr(cmd2Send, mode, parameter, Chr(CHAR_EOT), retStr, 10, "02")
             If ret <> 0 Then
                 Return ret
             End If
 
             '--- Sotre Data
-            Dim tsTimeStr As String = retStrInvalid.Substring(10, 12)
-            m_DateTime.Read = yyMMddHHmmss2DateTime(tsTimeStr)
+            m_DateTime.Read = yyMMddHHmmss2DateTime(retStr.Substring(10, 12))
 
             Return 0
         Catch ex As Exception
-            Return -9 'UnknownError
+            Return CommErr.ERR_EXECPTION 'UnknownError
         End Try
     End Function
 #End Region
@@ -309,9 +307,9 @@ Partial Public Class Series03
             Dim mode As String = "R"
 
             '***************************
-            Dim retStrInvalid As String = ""
+            Dim retStr As String = ""
             Dim ret As Integer
-            ret = MakeCmdStrAndSendCmdStr(cmd2Send, mode, parameter, Chr(4), retStrInvalid, 10, "02")
+            ret = MakeCmdStrAndSendCmdStr(cmd2Send, mode, parameter, Chr(CHAR_EOT), retStr, 10, "02")
             If ret <> 0 Then
                 Return ret
             End If
@@ -322,7 +320,7 @@ Partial Public Class Series03
                 ' Fields are 5 characters wide and separated by commas, so sensor i starts at 10 +
                 ' (i - 1) * 6. Sensor 1 starts at 10 and sensor 3 at 22. Trim drops the padding
                 ' spaces.
-                tempValueStr = retStrInvalid.Substring(10 + (i - 1) * 6, 5).Trim
+                tempValueStr = retStr.Substring(10 + (i - 1) * 6, 5).Trim
                 ' The conversion uses each sensor's decimal point position from m_Point.Read, so
                 ' the point settings must be read for this detector before alarm values are read
                 ' or written.
@@ -330,7 +328,7 @@ Partial Public Class Series03
             Next
             Return 0
         Catch ex As Exception
-            Return -9 'UnknownError
+            Return CommErr.ERR_EXECPTION 'UnknownError
         End Try
     End Function
 
@@ -348,7 +346,7 @@ Partial Public Class Series03
             Dim mode As String = "W"
 
             '***************************
-            Dim retStrInvalid As String = ""
+            Dim retStr As String = ""
             Dim i As Integer
             Dim parameterTmp As String = ""
             Dim sensorValueTmp As String = ""
@@ -364,21 +362,21 @@ Partial Public Class Series03
 
             '--- First Alarm
             Dim tempValueStr As String
-            retStrInvalid = ""
+            retStr = ""
             Dim reSendCounter As Integer = 1
             Dim ret As Integer
             Do
-                ret = MakeCmdStrAndSendCmdStr(cmd2Send, mode, parameter, Chr(4), retStrInvalid, 10, "02")
+                ret = MakeCmdStrAndSendCmdStr(cmd2Send, mode, parameter, Chr(CHAR_EOT), retStr, 10, "02")
                 If ret <> 0 Then
                     Return ret
                 Else
                     ' Stored values are parsed from the echoed reply, not taken from sensorValue,
                     ' so Read holds what the device returned.
-                    If parameter = retStrInvalid.Substring(10, parameter.Length) Then
+                    If parameter = retStr.Substring(10, parameter.Length) Then
                         '*****************************************
                         '--- Sotre Data
                         For i = 1 To SensorCmdCount
-                            tempValueStr = retStrInvalid.Substring(10 + (i - 1) * 6, 5).Trim
+                            tempValueStr = retStr.Substring(10 + (i - 1) * 6, 5).Trim
                             m_FirstAlarm.Read.SensorValue(i - 1) = g_ClsOther.CheckToGasValuePoint(True, tempValueStr, m_Point.Read.Point(i - 1))
                         Next
                         Exit Do
@@ -386,7 +384,7 @@ Partial Public Class Series03
                 End If
 
                 If reSendCounter > g_Setting.MaxRetry Then
-                    Return -5 'cannot comminucation with Device
+                    Return CommErr.ERR_RETRYOVER 'cannot comminucation with Device
                 End If
 
                 reSendCounter += 1
@@ -394,7 +392,7 @@ Partial Public Class Series03
 
             Return 0
         Catch ex As Exception
-            Return -9 'UnknownError
+            Return CommErr.ERR_EXECPTION 'UnknownError
         End Try
     End Function
 #End Region
@@ -412,9 +410,9 @@ Partial Public Class Series03
             Dim mode As String = "R"
 
             '***************************
-            Dim retStrInvalid As String = ""
+            Dim retStr As String = ""
             Dim ret As Integer
-            ret = MakeCmdStrAndSendCmdStr(cmd2Send, mode, parameter, Chr(4), retStrInvalid, 10, "02")
+            ret = MakeCmdStrAndSendCmdStr(cmd2Send, mode, parameter, Chr(CHAR_EOT), retStr, 10, "02")
             If ret <> 0 Then
                 Return ret
             End If
@@ -422,12 +420,12 @@ Partial Public Class Series03
             '*********************************
             Dim tempValueStr As String
             For i As Integer = 1 To SensorCmdCount
-                tempValueStr = retStrInvalid.Substring(10 + (i - 1) * 6, 5).Trim
+                tempValueStr = retStr.Substring(10 + (i - 1) * 6, 5).Trim
                 m_SecondAlarm.Read.SensorValue(i - 1) = g_ClsOther.CheckToGasValuePoint(True, tempValueStr, m_Point.Read.Point(i - 1))
             Next
             Return 0
         Catch ex As Exception
-            Return -9 'UnknownError
+            Return CommErr.ERR_EXECPTION 'UnknownError
         End Try
     End Function
 
@@ -444,7 +442,7 @@ Partial Public Class Series03
             Dim mode As String = "W"
 
             '***************************
-            Dim retStrInvalid As String = ""
+            Dim retStr As String = ""
             Dim i As Integer
             Dim parameterTmp As String = ""
             Dim sensorValueTmp As String = ""
@@ -456,19 +454,19 @@ Partial Public Class Series03
 
             '--- Second Alarm
             Dim tempValueStr As String
-            retStrInvalid = ""
+            retStr = ""
             Dim reSendCounter As Integer = 1
             Dim ret As Integer
             Do
-                ret = MakeCmdStrAndSendCmdStr(cmd2Send, mode, parameter, Chr(4), retStrInvalid, 10, "02")
+                ret = MakeCmdStrAndSendCmdStr(cmd2Send, mode, parameter, Chr(CHAR_EOT), retStr, 10, "02")
                 If ret <> 0 Then
                     Return ret
                 Else
-                    If parameter = retStrInvalid.Substring(10, parameter.Length) Then
+                    If parameter = retStr.Substring(10, parameter.Length) Then
                         '*****************************************
                         '--- Sotre Data
                         For i = 1 To SensorCmdCount
-                            tempValueStr = retStrInvalid.Substring(10 + (i - 1) * 6, 5).Trim
+                            tempValueStr = retStr.Substring(10 + (i - 1) * 6, 5).Trim
                             m_SecondAlarm.Read.SensorValue(i - 1) = g_ClsOther.CheckToGasValuePoint(True, tempValueStr, m_Point.Read.Point(i - 1))
                         Next
                         Exit Do
@@ -476,7 +474,7 @@ Partial Public Class Series03
                 End If
 
                 If reSendCounter > g_Setting.MaxRetry Then
-                    Return -5 'cannot comminucation with Device
+                    Return CommErr.ERR_RETRYOVER 'cannot comminucation with Device
                 End If
 
                 reSendCounter += 1
@@ -484,7 +482,7 @@ Partial Public Class Series03
 
             Return 0
         Catch ex As Exception
-            Return -9 'UnknownError
+            Return CommErr.ERR_EXECPTION 'UnknownError
         End Try
     End Function
 #End Region
@@ -502,9 +500,9 @@ Partial Public Class Series03
             Dim mode As String = "R"
 
             '***************************
-            Dim retStrInvalid As String = ""
+            Dim retStr As String = ""
             Dim ret As Integer
-            ret = MakeCmdStrAndSendCmdStr(cmd2Send, mode, parameter, Chr(4), retStrInvalid, 10, "02")
+            ret = MakeCmdStrAndSendCmdStr(cmd2Send, mode, parameter, Chr(CHAR_EOT), retStr, 10, "02")
             If ret <> 0 Then
                 Return ret
             End If
@@ -512,12 +510,12 @@ Partial Public Class Series03
             '*********************************
             Dim tempValueStr As String
             For i As Integer = 1 To SensorCmdCount
-                tempValueStr = retStrInvalid.Substring(10 + (i - 1) * 6, 5).Trim
+                tempValueStr = retStr.Substring(10 + (i - 1) * 6, 5).Trim
                 m_STELAlarm.Read.SensorValue(i - 1) = g_ClsOther.CheckToGasValuePoint(True, tempValueStr, m_Point.Read.Point(i - 1))
             Next
             Return 0
         Catch ex As Exception
-            Return -9 'UnknownError
+            Return CommErr.ERR_EXECPTION 'UnknownError
         End Try
     End Function
 
@@ -534,7 +532,7 @@ Partial Public Class Series03
             Dim mode As String = "W"
 
             '***************************
-            Dim retStrInvalid As String = ""
+            Dim retStr As String = ""
             Dim i As Integer
             Dim parameterTmp As String = ""
             Dim sensorValueTmp As String = ""
@@ -546,19 +544,19 @@ Partial Public Class Series03
 
             '--- STEL Alarm
             Dim tempValueStr As String
-            retStrInvalid = ""
+            retStr = ""
             Dim reSendCounter As Integer = 1
             Dim ret As Integer
             Do
-                ret = MakeCmdStrAndSendCmdStr(cmd2Send, mode, parameter, Chr(4), retStrInvalid, 10, "02")
+                ret = MakeCmdStrAndSendCmdStr(cmd2Send, mode, parameter, Chr(CHAR_EOT), retStr, 10, "02")
                 If ret <> 0 Then
                     Return ret
                 Else
-                    If parameter = retStrInvalid.Substring(10, parameter.Length) Then
+                    If parameter = retStr.Substring(10, parameter.Length) Then
                         '*****************************************
                         '--- Sotre Data
                         For i = 1 To SensorCmdCount
-                            tempValueStr = retStrInvalid.Substring(10 + (i - 1) * 6, 5).Trim
+                            tempValueStr = retStr.Substring(10 + (i - 1) * 6, 5).Trim
                             m_STELAlarm.Read.SensorValue(i - 1) = g_ClsOther.CheckToGasValuePoint(True, tempValueStr, m_Point.Read.Point(i - 1))
                         Next
                         Exit Do
@@ -566,7 +564,7 @@ Partial Public Class Series03
                 End If
 
                 If reSendCounter > g_Setting.MaxRetry Then
-                    Return -5 'cannot comminucation with Device
+                    Return CommErr.ERR_RETRYOVER 'cannot comminucation with Device
                 End If
 
                 reSendCounter += 1
@@ -574,7 +572,7 @@ Partial Public Class Series03
 
             Return 0
         Catch ex As Exception
-            Return -9 'UnknownError
+            Return CommErr.ERR_EXECPTION 'UnknownError
         End Try
     End Function
 #End Region
@@ -592,9 +590,9 @@ Partial Public Class Series03
             Dim mode As String = "R"
 
             '***************************
-            Dim retStrInvalid As String = ""
+            Dim retStr As String = ""
             Dim ret As Integer
-            ret = MakeCmdStrAndSendCmdStr(cmd2Send, mode, parameter, Chr(4), retStrInvalid, 10, "02")
+            ret = MakeCmdStrAndSendCmdStr(cmd2Send, mode, parameter, Chr(CHAR_EOT), retStr, 10, "02")
             If ret <> 0 Then
                 Return ret
             End If
@@ -602,12 +600,12 @@ Partial Public Class Series03
             '*********************************
             Dim tempValueStr As String
             For i As Integer = 1 To SensorCmdCount
-                tempValueStr = retStrInvalid.Substring(10 + (i - 1) * 6, 5).Trim
+                tempValueStr = retStr.Substring(10 + (i - 1) * 6, 5).Trim
                 m_TWAAlarm.Read.SensorValue(i - 1) = g_ClsOther.CheckToGasValuePoint(True, tempValueStr, m_Point.Read.Point(i - 1))
             Next
             Return 0
         Catch ex As Exception
-            Return -9 'UnknownError
+            Return CommErr.ERR_EXECPTION 'UnknownError
         End Try
     End Function
 
@@ -624,7 +622,7 @@ Partial Public Class Series03
             Dim mode As String = "W"
 
             '***************************
-            Dim retStrInvalid As String = ""
+            Dim retStr As String = ""
             Dim i As Integer
             Dim parameterTmp As String = ""
             Dim sensorValueTmp As String = ""
@@ -636,19 +634,19 @@ Partial Public Class Series03
 
             '--- TWA Alarm
             Dim tempValueStr As String
-            retStrInvalid = ""
+            retStr = ""
             Dim reSendCounter As Integer = 1
             Dim ret As Integer
             Do
-                ret = MakeCmdStrAndSendCmdStr(cmd2Send, mode, parameter, Chr(4), retStrInvalid, 10, "02")
+                ret = MakeCmdStrAndSendCmdStr(cmd2Send, mode, parameter, Chr(CHAR_EOT), retStr, 10, "02")
                 If ret <> 0 Then
                     Return ret
                 Else
-                    If parameter = retStrInvalid.Substring(10, parameter.Length) Then
+                    If parameter = retStr.Substring(10, parameter.Length) Then
                         '*****************************************
                         '--- Sotre Data
                         For i = 1 To SensorCmdCount
-                            tempValueStr = retStrInvalid.Substring(10 + (i - 1) * 6, 5).Trim
+                            tempValueStr = retStr.Substring(10 + (i - 1) * 6, 5).Trim
                             m_TWAAlarm.Read.SensorValue(i - 1) = g_ClsOther.CheckToGasValuePoint(True, tempValueStr, m_Point.Read.Point(i - 1))
                         Next
                         Exit Do
@@ -656,7 +654,7 @@ Partial Public Class Series03
                 End If
 
                 If reSendCounter > g_Setting.MaxRetry Then
-                    Return -5 'cannot comminucation with Device
+                    Return CommErr.ERR_RETRYOVER 'cannot comminucation with Device
                 End If
 
                 reSendCounter += 1
@@ -664,7 +662,7 @@ Partial Public Class Series03
 
             Return 0
         Catch ex As Exception
-            Return -9 'UnknownError
+            Return CommErr.ERR_EXECPTION 'UnknownError
         End Try
     End Function
 #End Region
@@ -684,9 +682,9 @@ Partial Public Class Series03
             Dim mode As String = "R"
 
             '***************************
-            Dim retStrInvalid As String = ""
+            Dim retStr As String = ""
             Dim ret As Integer
-            ret = MakeCmdStrAndSendCmdStr(cmd2Send, mode, parameter, Chr(4), retStrInvalid, 10, "02")
+            ret = MakeCmdStrAndSendCmdStr(cmd2Send, mode, parameter, Chr(CHAR_EOT), retStr, 10, "02")
             If ret <> 0 Then
                 Return ret
             End If
@@ -694,12 +692,12 @@ Partial Public Class Series03
             '*********************************
             Dim tempValueStr As String
             For i As Integer = 1 To SensorCmdCount
-                tempValueStr = retStrInvalid.Substring(10 + (i - 1) * 6, 5).Trim
+                tempValueStr = retStr.Substring(10 + (i - 1) * 6, 5).Trim
                 m_AutoCALDensity.Read.SensorValue(i - 1) = g_ClsOther.CheckToGasValuePoint(True, tempValueStr, m_Point.Read.Point(i - 1))
             Next
             Return 0
         Catch ex As Exception
-            Return -9 'UnknownError
+            Return CommErr.ERR_EXECPTION 'UnknownError
         End Try
     End Function
     ''' <summary>
@@ -716,7 +714,7 @@ Partial Public Class Series03
             Dim mode As String = "W"
 
             '***************************
-            Dim retStrInvalid As String = ""
+            Dim retStr As String = ""
             Dim i As Integer
             Dim parameterTmp As String = ""
             For i = 0 To SensorCmdCount - 1
@@ -728,19 +726,19 @@ Partial Public Class Series03
 
             '--- Auto Calibration Density 
             Dim tempValueStr As String
-            retStrInvalid = ""
+            retStr = ""
             Dim reSendCounter As Integer = 1
             Dim ret As Integer
             Do
-                ret = MakeCmdStrAndSendCmdStr(cmd2Send, mode, parameter, Chr(4), retStrInvalid, 10, "02")
+                ret = MakeCmdStrAndSendCmdStr(cmd2Send, mode, parameter, Chr(CHAR_EOT), retStr, 10, "02")
                 If ret <> 0 Then
                     Return ret
                 Else
-                    If parameter = retStrInvalid.Substring(10, parameter.Length) Then
+                    If parameter = retStr.Substring(10, parameter.Length) Then
                         '*****************************************
                         '--- Sotre Data
                         For i = 1 To SensorCmdCount
-                            tempValueStr = retStrInvalid.Substring(10 + (i - 1) * 6, 5).Trim
+                            tempValueStr = retStr.Substring(10 + (i - 1) * 6, 5).Trim
                             ' Values come from the echoed reply, parsed at the same 6-character
                             ' stride as AutoCALDensityRead.
                             m_AutoCALDensity.Read.SensorValue(i - 1) = g_ClsOther.CheckToGasValuePoint(True, tempValueStr, m_Point.Read.Point(i - 1))
@@ -750,7 +748,7 @@ Partial Public Class Series03
                 End If
 
                 If reSendCounter > g_Setting.MaxRetry Then
-                    Return -5 'cannot comminucation with Device
+                    Return CommErr.ERR_RETRYOVER 'cannot comminucation with Device
                 End If
 
                 reSendCounter += 1
@@ -758,7 +756,7 @@ Partial Public Class Series03
 
             Return 0
         Catch ex As Exception
-            Return -9 'UnknownError
+            Return CommErr.ERR_EXECPTION 'UnknownError
         End Try
     End Function
 #End Region
@@ -775,24 +773,24 @@ Partial Public Class Series03
             Dim parameter As String = ""
             Dim mode As String = "R"
             '--- Read Data 
-            Dim retStrInvalid As String = ""
+            Dim retStr As String = ""
             Dim ret As Integer
-            ret = MakeCmdStrAndSendCmdStr(cmd2Send, mode, parameter, Chr(4), retStrInvalid, 10, "02")
+            ret = MakeCmdStrAndSendCmdStr(cmd2Send, mode, parameter, Chr(CHAR_EOT), retStr, 10, "02")
             If ret <> 0 Then
                 Return ret
             End If
 
             '--- Sotre Data
-            If retStrInvalid.Substring(10, 1) <> Chr(6) Then
+            If retStr.Substring(10, 1) <> CommCommand.ACK Then
                 ' A Chr(6) (ASCII ACK) in the first data position means the reply carries no
                 ' pattern value, and Read keeps 0. Otherwise only that first data character is
                 ' stored.
-                m_AlarmPattern.Read = retStrInvalid.Substring(10, 1)
+                m_AlarmPattern.Read = retStr.Substring(10, 1)
             End If
 
             Return 0
         Catch ex As Exception
-            Return -9 'UnknownError
+            Return CommErr.ERR_EXECPTION 'UnknownError
         End Try
     End Function
 
@@ -807,21 +805,21 @@ Partial Public Class Series03
             Dim parameter As String = isOn
             Dim mode As String = "W"
             '--- Read Data 
-            Dim retStrInvalid As String = ""
+            Dim retStr As String = ""
             Dim ret As Integer
             Dim reSendCounter As Integer = 1
             Do
-                ret = MakeCmdStrAndSendCmdStr(cmd2Send, mode, parameter, Chr(4), retStrInvalid, 10, "02")
+                ret = MakeCmdStrAndSendCmdStr(cmd2Send, mode, parameter, Chr(CHAR_EOT), retStr, 10, "02")
                 If ret <> 0 Then
                     Return ret
                 Else
-                    If parameter = retStrInvalid.Substring(10, parameter.Length) Then
+                    If parameter = retStr.Substring(10, parameter.Length) Then
                         Exit Do
                     End If
                 End If
 
                 If reSendCounter > g_Setting.MaxRetry Then
-                    Return -5 'cannot comminucation with Device
+                    Return CommErr.ERR_RETRYOVER 'cannot comminucation with Device
                 End If
 
                 reSendCounter += 1
@@ -829,10 +827,10 @@ Partial Public Class Series03
 
             ' Only the first echoed character is kept, so a multi-digit value is written whole but
             ' stored as its first digit ("12" is kept as "1").
-            m_AlarmPattern.Read = retStrInvalid.Substring(10, 1)
+            m_AlarmPattern.Read = retStr.Substring(10, 1)
             Return 0
         Catch ex As Exception
-            Return -9 'UnknownError
+            Return CommErr.ERR_EXECPTION 'UnknownError
         End Try
     End Function
 #End Region
@@ -860,21 +858,21 @@ Partial Public Class Series03
             Dim mode As String = "R"
 
             '--- Read Data 
-            Dim retStrInvalid As String = ""
+            Dim retStr As String = ""
             Dim ret As Integer
-            ret = MakeCmdStrAndSendCmdStr(cmd2Send, mode, parameter, Chr(4), retStrInvalid, 10, "02")
+            ret = MakeCmdStrAndSendCmdStr(cmd2Send, mode, parameter, Chr(CHAR_EOT), retStr, 10, "02")
             If ret <> 0 Then
                 Return ret
             End If
 
             '--- Sotre Data
-            If retStrInvalid.Substring(10, 1) <> Chr(6) Then
-                m_AlarmPattern2.Read = retStrInvalid.Substring(10, 1)
+            If retStr.Substring(10, 1) <> CommCommand.ACK Then
+                m_AlarmPattern2.Read = retStr.Substring(10, 1)
             End If
 
             Return 0
         Catch ex As Exception
-            Return -9 'UnknownError
+            Return CommErr.ERR_EXECPTION 'UnknownError
         End Try
     End Function
     ''' <summary>
@@ -890,31 +888,31 @@ Partial Public Class Series03
             Dim parameter As String = isOn
             Dim mode As String = "W"
             '--- Read Data 
-            Dim retStrInvalid As String = ""
+            Dim retStr As String = ""
             Dim ret As Integer
             Dim reSendCounter As Integer = 1
             Do
-                ret = MakeCmdStrAndSendCmdStr(cmd2Send, mode, parameter, Chr(4), retStrInvalid, 10, "02")
+                ret = MakeCmdStrAndSendCmdStr(cmd2Send, mode, parameter, Chr(CHAR_EOT), retStr, 10, "02")
                 If ret <> 0 Then
                     Return ret
                 Else
-                    If parameter = retStrInvalid.Substring(10, parameter.Length) Then
+                    If parameter = retStr.Substring(10, parameter.Length) Then
                         Exit Do
                     End If
                 End If
 
                 If reSendCounter > g_Setting.MaxRetry Then
-                    Return -5 'cannot comminucation with Device
+                    Return CommErr.ERR_RETRYOVER 'cannot comminucation with Device
                 End If
 
                 reSendCounter += 1
             Loop
 
             ' Stores only the first echoed character, as AlarmPatternWrite does.
-            m_AlarmPattern2.Read = retStrInvalid.Substring(10, 1)
+            m_AlarmPattern2.Read = retStr.Substring(10, 1)
             Return 0
         Catch ex As Exception
-            Return -9 'UnknownError
+            Return CommErr.ERR_EXECPTION 'UnknownError
         End Try
     End Function
 #Region " Auto Stop time "
@@ -930,9 +928,9 @@ Partial Public Class Series03
             Dim parameter As String = ""
             Dim mode As String = "R"
             '--- Read Data 
-            Dim retStrInvalid As String = ""
+            Dim retStr As String = ""
             Dim ret As Integer
-            ret = MakeCmdStrAndSendCmdStr(cmd2Send, mode, parameter, Chr(4), retStrInvalid, 10, "02")
+            ret = MakeCmdStrAndSendCmdStr(cmd2Send, mode, parameter, Chr(CHAR_EOT), retStr, 10, "02")
             If ret <> 0 Then
                 Return ret
             End If
@@ -940,10 +938,10 @@ Partial Public Class Series03
             ' The reply gives the time as two hex characters from offset 10. The "&H" prefix lets
             ' the implicit conversion allowed by Option Strict Off read them as hexadecimal when
             ' Read is numeric: "1E" becomes 30. Non-hex characters throw, and the call returns -9.
-            m_AutoStopTime.Read = "&H" & retStrInvalid.Substring(10, 2)
+            m_AutoStopTime.Read = "&H" & retStr.Substring(10, 2)
             Return 0
         Catch ex As Exception
-            Return -9 'UnknownError
+            Return CommErr.ERR_EXECPTION 'UnknownError
         End Try
     End Function
 #End Region

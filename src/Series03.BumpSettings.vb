@@ -19,18 +19,18 @@ Partial Public Class Series03
             Dim strSendData As String = ""
             Dim strRecvData As String = ""
             Dim intRet As Integer
-            intRet = MakeCmdStrAndSendCmdStr(strCmd, strOption, strSendData, ChrW(4), strRecvData, 10, "02")
+            intRet = MakeCmdStrAndSendCmdStr(strCmd, strOption, strSendData, Chr(CHAR_EOT), strRecvData, 10, "02")
             If intRet <> 0 Then
                 Return intRet
             End If
             ' An ACK character where the value should start means the device sent no value for
             ' this setting. Read then stays at the 0 set above.
-            If strRecvData.Substring(10, 1) <> ChrW(6) Then
+            If strRecvData.Substring(10, 1) <> CommCommand.ACK Then
                 m_BumpInterval.Read = CInt("&H" + strRecvData.Substring(10, 4))
             End If
             Return 0
         Catch ex As Exception
-            Return -9
+            Return CommErr.ERR_EXECPTION
         End Try
     End Function
     Public Function BumpIntervalWrite(ByVal calibrationPeriod As Integer) As Integer
@@ -46,7 +46,7 @@ Partial Public Class Series03
             Dim intRet As Integer
             i = 1
             Do
-                intRet = MakeCmdStrAndSendCmdStr(strCmd, strOption, strSendData, ChrW(4), strRecvData, 10, "02")
+                intRet = MakeCmdStrAndSendCmdStr(strCmd, strOption, strSendData, Chr(CHAR_EOT), strRecvData, 10, "02")
                 If intRet <> 0 Then
                     Return intRet
                 End If
@@ -59,7 +59,7 @@ Partial Public Class Series03
                 ' 1 sends. With MaxRetry = 3 the command goes out four times. An error from the
                 ' send itself returns at once, with no retry.
                 If i > g_Setting.MaxRetry Then
-                    Return -5
+                    Return CommErr.ERR_RETRYOVER
                 End If
                 i = i + 1
             Loop
@@ -68,7 +68,7 @@ Partial Public Class Series03
             m_BumpInterval.Read = CInt("&H" + strRecvData.Substring(10, 4))
             Return 0
         Catch Exp As Exception
-            Return -9
+            Return CommErr.ERR_EXECPTION
         End Try
     End Function
 
@@ -86,17 +86,17 @@ Partial Public Class Series03
             Dim strSendData As String = ""
             Dim strRecvData As String = ""
             Dim intRet As Integer
-            intRet = MakeCmdStrAndSendCmdStr(strCmd, strOption, strSendData, ChrW(4), strRecvData, 10, "02")
+            intRet = MakeCmdStrAndSendCmdStr(strCmd, strOption, strSendData, Chr(CHAR_EOT), strRecvData, 10, "02")
             If intRet <> 0 Then
                 Return intRet
             End If
-            If strRecvData.Substring(10, 1) <> ChrW(6) Then
+            If strRecvData.Substring(10, 1) <> CommCommand.ACK Then
                 ' Trim lets a space-padded digit parse, but only one character is ever taken.
                 m_BumpPeriodCheckMethod.Read = CInt(strRecvData.Substring(10, 1).Trim)
             End If
             Return 0
         Catch ex As Exception
-            Return -9
+            Return CommErr.ERR_EXECPTION
         End Try
     End Function
     Public Function BumpPeriodCheckMethodWrite(ByVal checkMethod As Integer) As Integer
@@ -112,7 +112,7 @@ Partial Public Class Series03
             Dim intRet As Integer
             i = 1
             Do
-                intRet = MakeCmdStrAndSendCmdStr(strCmd, strOption, strSendData, ChrW(4), strRecvData, 10, "02")
+                intRet = MakeCmdStrAndSendCmdStr(strCmd, strOption, strSendData, Chr(CHAR_EOT), strRecvData, 10, "02")
                 If intRet <> 0 Then
                     Return intRet
                 End If
@@ -120,14 +120,14 @@ Partial Public Class Series03
                     Exit Do
                 End If
                 If i > g_Setting.MaxRetry Then
-                    Return -5
+                    Return CommErr.ERR_RETRYOVER
                 End If
                 i = i + 1
             Loop
             m_BumpPeriodCheckMethod.Read = CInt(strRecvData.Substring(10, 1).Trim)
             Return 0
         Catch Exp As Exception
-            Return -9
+            Return CommErr.ERR_EXECPTION
         End Try
     End Function
 
@@ -141,7 +141,7 @@ Partial Public Class Series03
             Dim strRecvData As String = ""
             Dim intRet As Integer
             Dim sbuf As String
-            intRet = MakeCmdStrAndSendCmdStr(strCmd, strOption, strSendData, ChrW(4), strRecvData, 10, "02")
+            intRet = MakeCmdStrAndSendCmdStr(strCmd, strOption, strSendData, Chr(CHAR_EOT), strRecvData, 10, "02")
             If intRet <> 0 Then
                 Return intRet
             End If
@@ -166,7 +166,7 @@ Partial Public Class Series03
             Next
             Return 0
         Catch ex As Exception
-            Return -9
+            Return CommErr.ERR_EXECPTION
         End Try
     End Function
 
@@ -182,7 +182,7 @@ Partial Public Class Series03
             Dim strSendData As String = ""
             Dim strRecvData As String = ""
             Dim intRet As Integer
-            intRet = MakeCmdStrAndSendCmdStr(strCmd, strOption, strSendData, ChrW(4), strRecvData, 10, "02")
+            intRet = MakeCmdStrAndSendCmdStr(strCmd, strOption, strSendData, Chr(CHAR_EOT), strRecvData, 10, "02")
             If intRet <> 0 Then
                 Return intRet
             End If
@@ -194,7 +194,7 @@ Partial Public Class Series03
             m_BumpCond.BumpFailCal = CInt(strRecvData.Substring(19, 1).Trim)
             Return 0
         Catch ex As Exception
-            Return -9
+            Return CommErr.ERR_EXECPTION
         End Try
     End Function
 
@@ -219,7 +219,7 @@ Partial Public Class Series03
         strSendData = strSendData + "," + CStr(BumpFailCal)
         i = 1
         Do
-            intRet = MakeCmdStrAndSendCmdStr(strCmd, strOption, strSendData, ChrW(4), strRecvData, 10, "02")
+            intRet = MakeCmdStrAndSendCmdStr(strCmd, strOption, strSendData, Chr(CHAR_EOT), strRecvData, 10, "02")
             If intRet <> 0 Then
                 Return intRet
             End If
@@ -227,7 +227,7 @@ Partial Public Class Series03
                 Exit Do
             End If
             If i > g_Setting.MaxRetry Then
-                Return -5
+                Return CommErr.ERR_RETRYOVER
             End If
             i = i + 1
         Loop
@@ -239,7 +239,7 @@ Partial Public Class Series03
         m_BumpCond.BumpFailCal = CInt(strRecvData.Substring(19, 1).Trim)
         Return 0
         Catch ex As Exception
-            Return -9
+            Return CommErr.ERR_EXECPTION
         End Try
     End Function
 
@@ -252,7 +252,7 @@ Partial Public Class Series03
             Dim strSendData As String = ""
             Dim strRecvData As String = ""
             Dim intRet As Integer
-            intRet = MakeCmdStrAndSendCmdStr(strCmd, strOption, strSendData, ChrW(4), strRecvData, 10, "02")
+            intRet = MakeCmdStrAndSendCmdStr(strCmd, strOption, strSendData, Chr(CHAR_EOT), strRecvData, 10, "02")
             If intRet <> 0 Then
                 Return intRet
             End If
@@ -260,7 +260,7 @@ Partial Public Class Series03
             m_BumpFunc.Read = CInt("&H" + strRecvData.Substring(10, 1))
             Return 0
         Catch ex As Exception
-            Return -9
+            Return CommErr.ERR_EXECPTION
         End Try
     End Function
     ''' <summary>
@@ -275,14 +275,14 @@ Partial Public Class Series03
             Dim strSendData As String = Hex(dat)
             Dim strRecvData As String = ""
             Dim intRet As Integer
-            intRet = MakeCmdStrAndSendCmdStr(strCmd, strOption, strSendData, ChrW(4), strRecvData, 10, "02")
+            intRet = MakeCmdStrAndSendCmdStr(strCmd, strOption, strSendData, Chr(CHAR_EOT), strRecvData, 10, "02")
             If intRet <> 0 Then
                 Return intRet
             End If
             m_BumpFunc.Read = CInt("&H" + strRecvData.Substring(10, 1))
             Return 0
         Catch ex As Exception
-            Return -9
+            Return CommErr.ERR_EXECPTION
         End Try
     End Function
 
@@ -295,7 +295,7 @@ Partial Public Class Series03
             Dim strSendData As String = ""
             Dim strRecvData As String = ""
             Dim intRet As Integer
-            intRet = MakeCmdStrAndSendCmdStr(strCmd, strOption, strSendData, ChrW(4), strRecvData, 10, "02")
+            intRet = MakeCmdStrAndSendCmdStr(strCmd, strOption, strSendData, Chr(CHAR_EOT), strRecvData, 10, "02")
             If intRet <> 0 Then
                 Return intRet
             End If
@@ -309,7 +309,7 @@ Partial Public Class Series03
         Catch Exp As Exception
             ' This is the only method here that logs the exception before returning -9.
             g_AppLog.WriteLine(General.AppLog.EnumLogMode.RELEASE, Exp.Message + ControlChars.CrLf + Exp.StackTrace)
-            Return -9
+            Return CommErr.ERR_EXECPTION
         End Try
     End Function
 
@@ -329,18 +329,18 @@ Partial Public Class Series03
             Dim strSendData As String = ""
             Dim strRecvData As String = ""
             Dim intRet As Integer
-            intRet = MakeCmdStrAndSendCmdStr(strCmd, strOption, strSendData, ChrW(4), strRecvData, 10, "02")
+            intRet = MakeCmdStrAndSendCmdStr(strCmd, strOption, strSendData, Chr(CHAR_EOT), strRecvData, 10, "02")
             If intRet <> 0 Then
                 Return intRet
             End If
-            If strRecvData.Substring(10, 1) <> ChrW(6) Then
+            If strRecvData.Substring(10, 1) <> CommCommand.ACK Then
                 ' The value is parsed as a decimal digit. Any other character except ACK raises an
                 ' exception, and the method returns -9.
                 m_BuzzerSelection.Read = CInt(strRecvData.Substring(10, 1))
             End If
             Return 0
         Catch ex As Exception
-            Return -9
+            Return CommErr.ERR_EXECPTION
         End Try
     End Function
     Public Function BuzzerSelectionWrite(ByVal typ As Integer) As Integer
@@ -354,7 +354,7 @@ Partial Public Class Series03
             Dim intRet As Integer
             i = 1
             Do
-                intRet = MakeCmdStrAndSendCmdStr(strCmd, strOption, strSendData, ChrW(4), strRecvData, 10, "02")
+                intRet = MakeCmdStrAndSendCmdStr(strCmd, strOption, strSendData, Chr(CHAR_EOT), strRecvData, 10, "02")
                 If intRet <> 0 Then
                     Return intRet
                 End If
@@ -362,14 +362,14 @@ Partial Public Class Series03
                     Exit Do
                 End If
                 If i > g_Setting.MaxRetry Then
-                    Return -5
+                    Return CommErr.ERR_RETRYOVER
                 End If
                 i = i + 1
             Loop
             m_BuzzerSelection.Read = CInt(strRecvData.Substring(10, 1))
             Return 0
         Catch Exp As Exception
-            Return -9
+            Return CommErr.ERR_EXECPTION
         End Try
     End Function
 
@@ -383,16 +383,16 @@ Partial Public Class Series03
             Dim strSendData As String = ""
             Dim strRecvData As String = ""
             Dim intRet As Integer
-            intRet = MakeCmdStrAndSendCmdStr(strCmd, strOption, strSendData, ChrW(4), strRecvData, 10, "02")
+            intRet = MakeCmdStrAndSendCmdStr(strCmd, strOption, strSendData, Chr(CHAR_EOT), strRecvData, 10, "02")
             If intRet <> 0 Then
                 Return intRet
             End If
-            If strRecvData.Substring(10, 1) <> ChrW(6) Then
+            If strRecvData.Substring(10, 1) <> CommCommand.ACK Then
                 m_ConfirmationBeep.Read = CInt(strRecvData.Substring(10, 1))
             End If
             Return 0
         Catch ex As Exception
-            Return -9
+            Return CommErr.ERR_EXECPTION
         End Try
     End Function
     Public Overrides Function ConfirmationBeepWrite(ByVal typ As Integer) As Integer
@@ -406,7 +406,7 @@ Partial Public Class Series03
             Dim intRet As Integer
             i = 1
             Do
-                intRet = MakeCmdStrAndSendCmdStr(strCmd, strOption, strSendData, ChrW(4), strRecvData, 10, "02")
+                intRet = MakeCmdStrAndSendCmdStr(strCmd, strOption, strSendData, Chr(CHAR_EOT), strRecvData, 10, "02")
                 If intRet <> 0 Then
                     Return intRet
                 End If
@@ -414,14 +414,14 @@ Partial Public Class Series03
                     Exit Do
                 End If
                 If i > g_Setting.MaxRetry Then
-                    Return -5
+                    Return CommErr.ERR_RETRYOVER
                 End If
                 i = i + 1
             Loop
             m_ConfirmationBeep.Read = CInt(strRecvData.Substring(10, 1))
             Return 0
         Catch Exp As Exception
-            Return -9
+            Return CommErr.ERR_EXECPTION
         End Try
     End Function
 
@@ -439,7 +439,7 @@ Partial Public Class Series03
             Dim strSendData As String = ""
             Dim strRecvData As String = ""
             Dim intRet As Integer
-            intRet = MakeCmdStrAndSendCmdStr(strCmd, strOption, strSendData, ChrW(4), strRecvData, 10, "02")
+            intRet = MakeCmdStrAndSendCmdStr(strCmd, strOption, strSendData, Chr(CHAR_EOT), strRecvData, 10, "02")
             If intRet <> 0 Then
                 Return intRet
             End If
@@ -448,7 +448,7 @@ Partial Public Class Series03
             m_SPENo.Read = strRecvData.Substring(10, 10).Trim
             Return 0
         Catch ex As Exception
-            Return -9
+            Return CommErr.ERR_EXECPTION
         End Try
     End Function
 
@@ -467,16 +467,16 @@ Partial Public Class Series03
             Dim strSendData As String = ""
             Dim strRecvData As String = ""
             Dim intRet As Integer
-            intRet = MakeCmdStrAndSendCmdStr(strCmd, strOption, strSendData, ChrW(4), strRecvData, 10, "02")
+            intRet = MakeCmdStrAndSendCmdStr(strCmd, strOption, strSendData, Chr(CHAR_EOT), strRecvData, 10, "02")
             If intRet <> 0 Then
                 Return intRet
             End If
-            If strRecvData.Substring(10, 1) <> ChrW(6) Then
+            If strRecvData.Substring(10, 1) <> CommCommand.ACK Then
                 m_spanAllowDisp.Read = CInt(strRecvData.Substring(10, 1))
             End If
             Return 0
         Catch ex As Exception
-            Return -9
+            Return CommErr.ERR_EXECPTION
         End Try
     End Function
     Public Function SpanAllowDispWrite(ByVal typ As Integer) As Integer
@@ -490,7 +490,7 @@ Partial Public Class Series03
             Dim intRet As Integer
             i = 1
             Do
-                intRet = MakeCmdStrAndSendCmdStr(strCmd, strOption, strSendData, ChrW(4), strRecvData, 10, "02")
+                intRet = MakeCmdStrAndSendCmdStr(strCmd, strOption, strSendData, Chr(CHAR_EOT), strRecvData, 10, "02")
                 If intRet <> 0 Then
                     Return intRet
                 End If
@@ -498,14 +498,14 @@ Partial Public Class Series03
                     Exit Do
                 End If
                 If i > g_Setting.MaxRetry Then
-                    Return -5
+                    Return CommErr.ERR_RETRYOVER
                 End If
                 i = i + 1
             Loop
             m_spanAllowDisp.Read = CInt(strRecvData.Substring(10, 1))
             Return 0
         Catch Exp As Exception
-            Return -9
+            Return CommErr.ERR_EXECPTION
         End Try
     End Function
 
@@ -524,16 +524,16 @@ Partial Public Class Series03
             Dim strSendData As String = ""
             Dim strRecvData As String = ""
             Dim intRet As Integer
-            intRet = MakeCmdStrAndSendCmdStr(strCmd, strOption, strSendData, ChrW(4), strRecvData, 10, "02")
+            intRet = MakeCmdStrAndSendCmdStr(strCmd, strOption, strSendData, Chr(CHAR_EOT), strRecvData, 10, "02")
             If intRet <> 0 Then
                 Return intRet
             End If
-            If strRecvData.Substring(10, 1) <> ChrW(6) Then
+            If strRecvData.Substring(10, 1) <> CommCommand.ACK Then
                 m_AfterFail.Read = CInt(strRecvData.Substring(10, 1))
             End If
             Return 0
         Catch ex As Exception
-            Return -9
+            Return CommErr.ERR_EXECPTION
         End Try
     End Function
     Public Function AfterFailWrite(ByVal typ As Integer) As Integer
@@ -547,7 +547,7 @@ Partial Public Class Series03
             Dim intRet As Integer
             i = 1
             Do
-                intRet = MakeCmdStrAndSendCmdStr(strCmd, strOption, strSendData, ChrW(4), strRecvData, 10, "02")
+                intRet = MakeCmdStrAndSendCmdStr(strCmd, strOption, strSendData, Chr(CHAR_EOT), strRecvData, 10, "02")
                 If intRet <> 0 Then
                     Return intRet
                 End If
@@ -555,14 +555,14 @@ Partial Public Class Series03
                     Exit Do
                 End If
                 If i > g_Setting.MaxRetry Then
-                    Return -5
+                    Return CommErr.ERR_RETRYOVER
                 End If
                 i = i + 1
             Loop
             m_AfterFail.Read = CInt(strRecvData.Substring(10, 1))
             Return 0
         Catch Exp As Exception
-            Return -9
+            Return CommErr.ERR_EXECPTION
         End Try
     End Function
 
@@ -580,7 +580,7 @@ Partial Public Class Series03
             Dim strSendData As String = ""
             Dim strRecvData As String = ""
             Dim intRet As Integer
-            intRet = MakeCmdStrAndSendCmdStr(strCmd, strOption, strSendData, ChrW(4), strRecvData, 10, "02")
+            intRet = MakeCmdStrAndSendCmdStr(strCmd, strOption, strSendData, Chr(CHAR_EOT), strRecvData, 10, "02")
             If intRet <> 0 Then
                 Return intRet
             End If
@@ -589,7 +589,7 @@ Partial Public Class Series03
             m_StartDate.Read = strRecvData.Substring(10, 6).Trim
             Return 0
         Catch ex As Exception
-            Return -9
+            Return CommErr.ERR_EXECPTION
         End Try
     End Function
     Public Function StartDateWrite(ByVal dat As String) As Integer
@@ -602,14 +602,14 @@ Partial Public Class Series03
             Dim strSendData As String = dat
             Dim strRecvData As String = ""
             Dim intRet As Integer
-            intRet = MakeCmdStrAndSendCmdStr(strCmd, strOption, strSendData, ChrW(4), strRecvData, 10, "02")
+            intRet = MakeCmdStrAndSendCmdStr(strCmd, strOption, strSendData, Chr(CHAR_EOT), strRecvData, 10, "02")
             If intRet <> 0 Then
                 Return intRet
             End If
             m_StartDate.Read = strRecvData.Substring(10, 6).Trim
             Return 0
         Catch ex As Exception
-            Return -9
+            Return CommErr.ERR_EXECPTION
         End Try
     End Function
 
@@ -627,16 +627,16 @@ Partial Public Class Series03
             Dim strSendData As String = ""
             Dim strRecvData As String = ""
             Dim intRet As Integer
-            intRet = MakeCmdStrAndSendCmdStr(strCmd, strOption, strSendData, ChrW(4), strRecvData, 10, "02")
+            intRet = MakeCmdStrAndSendCmdStr(strCmd, strOption, strSendData, Chr(CHAR_EOT), strRecvData, 10, "02")
             If intRet <> 0 Then
                 Return intRet
             End If
-            If strRecvData.Substring(10, 1) <> ChrW(6) Then
+            If strRecvData.Substring(10, 1) <> CommCommand.ACK Then
                 m_TWAisAmount.Read = CInt(strRecvData.Substring(10, 1))
             End If
             Return 0
         Catch ex As Exception
-            Return -9
+            Return CommErr.ERR_EXECPTION
         End Try
     End Function
     Public Function TWAisAmountWrite(ByVal typ As Integer) As Integer
@@ -650,7 +650,7 @@ Partial Public Class Series03
             Dim intRet As Integer
             i = 1
             Do
-                intRet = MakeCmdStrAndSendCmdStr(strCmd, strOption, strSendData, ChrW(4), strRecvData, 10, "02")
+                intRet = MakeCmdStrAndSendCmdStr(strCmd, strOption, strSendData, Chr(CHAR_EOT), strRecvData, 10, "02")
                 If intRet <> 0 Then
                     Return intRet
                 End If
@@ -658,14 +658,14 @@ Partial Public Class Series03
                     Exit Do
                 End If
                 If i > g_Setting.MaxRetry Then
-                    Return -5
+                    Return CommErr.ERR_RETRYOVER
                 End If
                 i = i + 1
             Loop
             m_TWAisAmount.Read = CInt(strRecvData.Substring(10, 1))
             Return 0
         Catch Exp As Exception
-            Return -9
+            Return CommErr.ERR_EXECPTION
         End Try
     End Function
 
@@ -683,16 +683,16 @@ Partial Public Class Series03
             Dim strSendData As String = ""
             Dim strRecvData As String = ""
             Dim intRet As Integer
-            intRet = MakeCmdStrAndSendCmdStr(strCmd, strOption, strSendData, ChrW(4), strRecvData, 10, "02")
+            intRet = MakeCmdStrAndSendCmdStr(strCmd, strOption, strSendData, Chr(CHAR_EOT), strRecvData, 10, "02")
             If intRet <> 0 Then
                 Return intRet
             End If
-            If strRecvData.Substring(10, 1) <> ChrW(6) Then
+            If strRecvData.Substring(10, 1) <> CommCommand.ACK Then
                 m_AutoWakeUP.Read = CInt(strRecvData.Substring(10, 1))
             End If
             Return 0
         Catch ex As Exception
-            Return -9
+            Return CommErr.ERR_EXECPTION
         End Try
     End Function
 

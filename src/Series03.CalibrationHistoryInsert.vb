@@ -25,7 +25,7 @@ Partial Public Class Series03
         Dim parSeq As Long
         Dim sql As String
         Dim obj As Object
-        Dim I_RelNo As Integer
+        Dim idx As Integer
         Dim k As Integer
         Dim obj1 As Object
 
@@ -68,9 +68,9 @@ Partial Public Class Series03
             sql &= "'" & g_ClsOther.ChkNullsQuotes(GasBase.StationID, 16) & "',"
             sql &= "'" & g_ClsOther.ChkNullsQuotes(GasBase.SerialNo, 20) & "',"
             If GasBase.Sampling = MeasModeEnums.calibration Then
-                sql &= 3 & ","
+                sql &= CStr(HeaderTypeEnums.enumHeadHistory) & ","
             Else
-                sql &= 10 & ","
+                sql &= CStr(HeaderTypeEnums.enumHeadBumpTest) & ","
             End If
             sql &= "'" & SqlText(Model) & "',"
             sql &= RomNumber.Read & ","
@@ -119,12 +119,12 @@ Partial Public Class Series03
         'Dcount()がデータ数(MAX=90)
         '記録履歴の書き込み(mCountには取り込んだデータ数格納されてる)
         If GasBase.Sampling = MeasModeEnums.calibration Then
-            For I_RelNo = 0 To mCount - 1
+            For idx = 0 To mCount - 1
                 '重複チェック用シーケンス番号取得
                 sql = "SELECT count(*)"
                 sql &= " FROM cHistory"
                 sql &= " Where RelNo=" & parSeq
-                sql &= " And Dates=#" & Format(mDates(I_RelNo), LocaleDateFormat) & "#"
+                sql &= " And Dates=#" & Format(mDates(idx), LocaleDateFormat) & "#"
                 obj = logOleDB.SelectSqlScalar(sql)
                 If obj = 0 Then
                     'シーケンス番号取得
@@ -146,14 +146,14 @@ Partial Public Class Series03
                     sql &= g_ClsOther.ChkNullsQuotes(GasBase.StationID, 16) & "','"
                     sql &= g_ClsOther.ChkNullsQuotes(GasBase.SerialNo, 20) & "',"
                     '2010.01.22 cal_date_pcの追加
-                    If Not (calDatePc = New Date(1899, 12, 31)) Then  ' 2012.12.14
-                        If Not (mDates(I_RelNo) < calDatePc) Then    ' 2012.12.14
-                            sql &= "#" & Format(Now, LocaleDateFormat) & "#,#" & Format(mDates(I_RelNo), LocaleDateFormat) & "#," & GasBase.LunchBreak & ",'" & SqlText(cradle) & "',#" & Format(calDatePc, LocaleDateFormat) & "#," & err & ","
+                    If Not (calDatePc = New Date(1899, 12, 31)) Then
+                        If Not (mDates(idx) < calDatePc) Then
+                            sql &= "#" & Format(Now, LocaleDateFormat) & "#,#" & Format(mDates(idx), LocaleDateFormat) & "#," & GasBase.LunchBreak & ",'" & SqlText(cradle) & "',#" & Format(calDatePc, LocaleDateFormat) & "#," & err & ","
                         Else
-                            sql &= "#" & Format(Now, LocaleDateFormat) & "#,#" & Format(mDates(I_RelNo), LocaleDateFormat) & "#," & GasBase.LunchBreak & ",'',#12/31/1899#, 0,"
+                            sql &= "#" & Format(Now, LocaleDateFormat) & "#,#" & Format(mDates(idx), LocaleDateFormat) & "#," & GasBase.LunchBreak & ",'',#12/31/1899#, 0,"
                         End If
                     Else
-                        sql &= "#" & Format(Now, LocaleDateFormat) & "#,#" & Format(mDates(I_RelNo), LocaleDateFormat) & "#," & GasBase.LunchBreak & ",'',#12/31/1899#, 0,"
+                        sql &= "#" & Format(Now, LocaleDateFormat) & "#,#" & Format(mDates(idx), LocaleDateFormat) & "#," & GasBase.LunchBreak & ",'',#12/31/1899#, 0,"
                     End If
                     For i = 0 To SensorCount - 1
                         sql &= "'" & SqlText(GasLists(i).Names) & "','"
@@ -163,8 +163,8 @@ Partial Public Class Series03
                         sql &= SqlText(GasLists(i).Units) & "',"
                         sql &= GasLists(i).Ratio & ","
                         sql &= GasLists(i).Enabled & ",'"
-                        sql &= SqlText(GasDataHist(i, I_RelNo).Before) & "','"
-                        sql &= SqlText(GasDataHist(i, I_RelNo).After) & "',"
+                        sql &= SqlText(GasDataHist(i, idx).Before) & "','"
+                        sql &= SqlText(GasDataHist(i, idx).After) & "',"
 
                         sql &= GasLists(i).IR_Hi_FullScale & ","
                         sql &= GasLists(i).IR_Hi_Chg & ","
@@ -175,7 +175,7 @@ Partial Public Class Series03
                     Next i
                     logOleDB.ExecuteSql(sql)
                 End If
-            Next I_RelNo
+            Next idx
         Else
             For k = 0 To mCount - 1
                 '重複チェック用シーケンス番号取得
@@ -204,8 +204,8 @@ Partial Public Class Series03
                     sql &= g_ClsOther.ChkNullsQuotes(GasBase.StationID, 16) & "','"
                     sql &= g_ClsOther.ChkNullsQuotes(GasBase.SerialNo, 20) & "',"
                     '2010.01.22 cal_date_pcの追加
-                    If Not (calDatePc = New Date(1899, 12, 31)) Then  ' 2012.12.14
-                        If Not (mDates(k) < calDatePc) Then  ' 2012.12.14
+                    If Not (calDatePc = New Date(1899, 12, 31)) Then
+                        If Not (mDates(k) < calDatePc) Then
                             sql &= "#" & Format(Now, LocaleDateFormat) & "#,#" & Format(mDates(k), LocaleDateFormat) & "#," & GasBase.LunchBreak & ",'" & SqlText(cradle) & "',#" & Format(calDatePc, LocaleDateFormat) & "#," & err & ","
                         Else
                             sql &= "#" & Format(Now, LocaleDateFormat) & "#,#" & Format(mDates(k), LocaleDateFormat) & "#," & GasBase.LunchBreak & ",'',#12/31/1899#, 0,"

@@ -137,7 +137,7 @@ Partial Public Class Series03
         Try
             Dim seqNo As Integer
             Dim gasNo As Integer
-            Dim tmpPoint As Long
+            Dim reading As Long
             Dim tmpPoints As Integer
 
             seqNo = (vData(st + 2) * 256) + vData(st + 3)
@@ -171,18 +171,18 @@ Partial Public Class Series03
                 ' FE FE in place of a reading stores -118 instead of a value.
                 If vData(st + 1) = &HFE And vData(st + 2) = &HFE Then
                     If GasBase.Sampling = 1 Then        'After Test
-                        GasDataHist(gasNo, mCount).After = -118            'EOR
+                        GasDataHist(gasNo, mCount).After = enumGasEventIMPOSSIBLE            'EOR
                     Else
-                        GasDataHist(gasNo, mCount).Before = -118           'EOR
+                        GasDataHist(gasNo, mCount).Before = enumGasEventIMPOSSIBLE           'EOR
                     End If
                 Else
                     ' Each reading is a big-endian 16-bit code passed through code2ppm and scaled
                     ' by 10^Points; with Points = 1 a converted 250 is stored as 25.
-                    tmpPoint = g_ClsOther.code2ppm((vData(st + 1) * 256) + vData(st + 2))
+                    reading = g_ClsOther.code2ppm((vData(st + 1) * 256) + vData(st + 2))
                     If GasBase.Sampling = 1 Then        'After Test
-                        GasDataHist(gasNo, mCount).After = CSng(tmpPoint / (10 ^ tmpPoints))
+                        GasDataHist(gasNo, mCount).After = CSng(reading / (10 ^ tmpPoints))
                     Else
-                        GasDataHist(gasNo, mCount).Before = CSng(tmpPoint / (10 ^ tmpPoints))
+                        GasDataHist(gasNo, mCount).Before = CSng(reading / (10 ^ tmpPoints))
                     End If
                 End If
 
@@ -190,16 +190,16 @@ Partial Public Class Series03
                 ' is Before, in a before record it is After.
                 If vData(st + 3) = &HFE And vData(st + 4) = &HFE Then
                     If GasBase.Sampling = 1 Then        'After Test
-                        GasDataHist(gasNo, mCount).Before = -118           'EOR
+                        GasDataHist(gasNo, mCount).Before = enumGasEventIMPOSSIBLE           'EOR
                     Else
-                        GasDataHist(gasNo, mCount).After = -118            'EOR
+                        GasDataHist(gasNo, mCount).After = enumGasEventIMPOSSIBLE            'EOR
                     End If
                 Else
-                    tmpPoint = g_ClsOther.code2ppm((vData(st + 3) * 256) + vData(st + 4))
+                    reading = g_ClsOther.code2ppm((vData(st + 3) * 256) + vData(st + 4))
                     If GasBase.Sampling = 1 Then        'After Test
-                        GasDataHist(gasNo, mCount).Before = CSng(tmpPoint / (10 ^ tmpPoints))
+                        GasDataHist(gasNo, mCount).Before = CSng(reading / (10 ^ tmpPoints))
                     Else
-                        GasDataHist(gasNo, mCount).After = CSng(tmpPoint / (10 ^ tmpPoints))
+                        GasDataHist(gasNo, mCount).After = CSng(reading / (10 ^ tmpPoints))
                     End If
                 End If
 
@@ -263,7 +263,7 @@ Partial Public Class Series03
             strSql = strSql & "'" & g_ClsOther.ChkNullsQuotes(GasBase.UserID, 16) & "',"
             strSql = strSql & "'" & g_ClsOther.ChkNullsQuotes(GasBase.StationID, 16) & "',"
             strSql = strSql & "'" & g_ClsOther.ChkNulls(GasBase.SerialNo, 20) & "',"
-            strSql = strSql & 10 & ","
+            strSql = strSql & CStr(HeaderTypeEnums.enumHeadBumpTest) & ","
             ' Single quotes are doubled so the text stays inside the SQL string literal.
             strSql = strSql & "'" & Replace(Model, "'", "''") & "',"
             strSql = strSql & RomNumber.Read & ","

@@ -34,7 +34,7 @@ Partial Public Class Series03
             Errormessage = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), Cradle.Address, "", "")
             g_MainForm.WriteLogList(1, Errormessage)
         Else
-            datetimeTmp = Now '20130703-1
+            datetimeTmp = Now
         End If
         Dim lastLoad As Date
         Dim needDown As Short
@@ -123,8 +123,8 @@ Partial Public Class Series03
                     strSql += " ," & olcDLog.Val2SqlStr(-1)
                     strSql += " ," & olcDLog.Val2SqlStr(dev.Station)
                     strSql += " ," & olcDLog.Val2SqlStr(dev.User)
-                    strSql += " ," & olcDLog.Val2SqlStr(Now) '20130703-1
-                    strSql += " ," & olcDLog.Val2SqlStr(Now) '20130703-1
+                    strSql += " ," & olcDLog.Val2SqlStr(Now)
+                    strSql += " ," & olcDLog.Val2SqlStr(Now)
                     strSql += ")"
                     olcDLog.ExecuteSql(strSql)
 
@@ -193,7 +193,7 @@ Partial Public Class Series03
 
         Catch ex As Exception
             InsertDeviceLog = -1
-            g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace) ' 20140214
+            g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
         End Try
     End Function
 

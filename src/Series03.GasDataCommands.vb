@@ -31,17 +31,17 @@ Partial Public Class Series03
             Dim Ret As Integer
             ' Chr(4) is ASCII EOT. Every reply in this class is parsed from offset 10, where the
             ' payload starts.
-            Ret = MakeCmdStrAndSendCmdStr(CommandHeader, CommandFlag, Data, Chr(4), ReturnData, 10, "02")
+            Ret = MakeCmdStrAndSendCmdStr(CommandHeader, CommandFlag, Data, Chr(CHAR_EOT), ReturnData, 10, "02")
             If Ret <> 0 Then Return Ret
             ' Chr(6) is ASCII ACK. Any other character leaves the flag False.
-            If ReturnData.Substring(10, 1) = Chr(6) Then
+            If ReturnData.Substring(10, 1) = CommCommand.ACK Then
                 m_DefaultSet.Write = True
             Else
                 m_DefaultSet.Write = False
             End If
             Return 0
         Catch Ex As Exception
-            Return -9
+            Return CommErr.ERR_EXECPTION
         End Try
     End Function
 
@@ -57,7 +57,7 @@ Partial Public Class Series03
             Const Data As String = ""
             Dim ReturnData As String = ""
             Dim Ret As Integer
-            Ret = MakeCmdStrAndSendCmdStr(CommandHeader, CommandFlag, Data, Chr(4), ReturnData, 10, "02")
+            Ret = MakeCmdStrAndSendCmdStr(CommandHeader, CommandFlag, Data, Chr(CHAR_EOT), ReturnData, 10, "02")
             If Ret <> 0 Then Return Ret
             Dim Temp As String
             For i As Integer = 1 To SensorCmdCount
@@ -75,7 +75,7 @@ Partial Public Class Series03
             Next
             Return 0
         Catch Ex As Exception
-            Return -9
+            Return CommErr.ERR_EXECPTION
         End Try
     End Function
 
@@ -93,7 +93,7 @@ Partial Public Class Series03
             Const Data As String = ""
             Dim ReturnData As String = ""
             Dim Ret As Integer
-            Ret = MakeCmdStrAndSendCmdStr(CommandHeader, CommandFlag, Data, Chr(4), ReturnData, 10, "02")
+            Ret = MakeCmdStrAndSendCmdStr(CommandHeader, CommandFlag, Data, Chr(CHAR_EOT), ReturnData, 10, "02")
             If Ret <> 0 Then Return Ret
             Dim Temp As String
             For i As Integer = 1 To SensorCmdCount
@@ -154,7 +154,7 @@ Partial Public Class Series03
             Return 0
         Catch Ex As Exception
             g_AppLog.WriteLine(General.AppLog.EnumLogMode.RELEASE, Ex.Message + vbCrLf + Ex.StackTrace)
-            Return -9
+            Return CommErr.ERR_EXECPTION
         End Try
     End Function
 
@@ -187,7 +187,7 @@ Partial Public Class Series03
             Next
             Dim ReturnData As String = ""
             Dim Ret As Integer
-            Ret = MakeCmdStrAndSendCmdStr(CommandHeader, CommandFlag, Data, Chr(4), ReturnData, 10, "02")
+            Ret = MakeCmdStrAndSendCmdStr(CommandHeader, CommandFlag, Data, Chr(CHAR_EOT), ReturnData, 10, "02")
             If Ret <> 0 Then Return Ret
             ' After a successful send, the cache is filled from the reply header plus the data
             ' that was sent, not from what the device returns.
@@ -240,7 +240,7 @@ Partial Public Class Series03
             Return 0
         Catch Ex As Exception
             g_AppLog.WriteLine(General.AppLog.EnumLogMode.RELEASE, Ex.Message + vbCrLf + Ex.StackTrace)
-            Return -9
+            Return CommErr.ERR_EXECPTION
         End Try
     End Function
 
@@ -257,11 +257,11 @@ Partial Public Class Series03
             Dim ReturnData As String = ""
             Dim Ret As Integer
             ' The reply is not inspected, so only the send result decides success.
-            Ret = MakeCmdStrAndSendCmdStr(CommandHeader, CommandFlag, Data, Chr(4), ReturnData, 10, "02")
+            Ret = MakeCmdStrAndSendCmdStr(CommandHeader, CommandFlag, Data, Chr(CHAR_EOT), ReturnData, 10, "02")
             If Ret <> 0 Then Return Ret
             Return 0
         Catch Ex As Exception
-            Return -9
+            Return CommErr.ERR_EXECPTION
         End Try
     End Function
 
@@ -276,16 +276,16 @@ Partial Public Class Series03
             Const Data As String = ""
             Dim ReturnData As String = ""
             Dim Ret As Integer
-            Ret = MakeCmdStrAndSendCmdStr(CommandHeader, CommandFlag, Data, Chr(4), ReturnData, 10, "02")
+            Ret = MakeCmdStrAndSendCmdStr(CommandHeader, CommandFlag, Data, Chr(CHAR_EOT), ReturnData, 10, "02")
             If Ret <> 0 Then Return Ret
             'OX Alarm Type Read
-            If ReturnData.Substring(10, 1) = Chr(6) Then
+            If ReturnData.Substring(10, 1) = CommCommand.ACK Then
             Else
                 m_OxyAlarmType.Read = ReturnData.Substring(10, 1)
             End If
             Return 0
         Catch Ex As Exception
-            Return -9
+            Return CommErr.ERR_EXECPTION
         End Try
     End Function
 
@@ -308,16 +308,16 @@ Partial Public Class Series03
         ' 1, so there are MaxRetry + 1 attempts; with MaxRetry = 3, the fourth mismatch returns
         ' -5. A transport error returns at once without a retry.
         Do
-            Ret = MakeCmdStrAndSendCmdStr(CommandHeader, CommandFlag, Data, Chr(4), ReturnData, 10, "02")
+            Ret = MakeCmdStrAndSendCmdStr(CommandHeader, CommandFlag, Data, Chr(CHAR_EOT), ReturnData, 10, "02")
             If Ret <> 0 Then Return Ret
             If Data = ReturnData.Substring(10, Data.Length) Then Exit Do
-            If j > g_Setting.MaxRetry Then Return -5
+            If j > g_Setting.MaxRetry Then Return CommErr.ERR_RETRYOVER
             j += 1
         Loop
         m_OxyAlarmType.Read = ReturnData.Substring(10, 1)
         Return 0
         Catch Ex As Exception
-            Return -9
+            Return CommErr.ERR_EXECPTION
         End Try
     End Function
 
@@ -332,7 +332,7 @@ Partial Public Class Series03
             Const Data As String = ""
             Dim ReturnData As String = ""
             Dim Ret As Integer
-            Ret = MakeCmdStrAndSendCmdStr(CommandHeader, CommandFlag, Data, Chr(4), ReturnData, 10, "02")
+            Ret = MakeCmdStrAndSendCmdStr(CommandHeader, CommandFlag, Data, Chr(CHAR_EOT), ReturnData, 10, "02")
             If Ret <> 0 Then Return Ret
             ' Only a single digit is accepted. Anything else leaves auto-zero at 0.
             If IsNumeric(ReturnData.Substring(10, 1)) = True Then
@@ -340,7 +340,7 @@ Partial Public Class Series03
             End If
             Return 0
         Catch Ex As Exception
-            Return -9
+            Return CommErr.ERR_EXECPTION
         End Try
     End Function
 
@@ -358,16 +358,16 @@ Partial Public Class Series03
             Dim j, Ret As Integer
             j = 1
             Do
-                Ret = MakeCmdStrAndSendCmdStr(CommandHeader, CommandFlag, Data, Chr(4), ReturnData, 10, "02")
+                Ret = MakeCmdStrAndSendCmdStr(CommandHeader, CommandFlag, Data, Chr(CHAR_EOT), ReturnData, 10, "02")
                 If Ret <> 0 Then Return Ret
                 If Data = ReturnData.Substring(10, Data.Length) Then Exit Do
-                If j > g_Setting.MaxRetry Then Return -5
+                If j > g_Setting.MaxRetry Then Return CommErr.ERR_RETRYOVER
                 j += 1
             Loop
             m_AutoZero.Read = ReturnData.Substring(10, 1)
             Return 0
         Catch Ex As Exception
-            Return -9
+            Return CommErr.ERR_EXECPTION
         End Try
     End Function
 
@@ -382,14 +382,14 @@ Partial Public Class Series03
             Const Data As String = ""
             Dim ReturnData As String = ""
             Dim Ret As Integer
-            Ret = MakeCmdStrAndSendCmdStr(CommandHeader, CommandFlag, Data, Chr(4), ReturnData, 10, "02")
+            Ret = MakeCmdStrAndSendCmdStr(CommandHeader, CommandFlag, Data, Chr(CHAR_EOT), ReturnData, 10, "02")
             If Ret <> 0 Then Return Ret
             ' The payload is one hex digit, the same encoding the write produces with Hex, so "A"
             ' is read as &HA, that is 10.
             m_DemandZeroSpanFCDisp.Data1 = "&H" & ReturnData.Substring(10, 1)
             Return 0
         Catch Ex As Exception
-            Return -9
+            Return CommErr.ERR_EXECPTION
         End Try
     End Function
 
@@ -407,16 +407,16 @@ Partial Public Class Series03
             Dim j, Ret As Integer
             j = 1
             Do
-                Ret = MakeCmdStrAndSendCmdStr(CommandHeader, CommandFlag, Data, Chr(4), ReturnData, 10, "02")
+                Ret = MakeCmdStrAndSendCmdStr(CommandHeader, CommandFlag, Data, Chr(CHAR_EOT), ReturnData, 10, "02")
                 If Ret <> 0 Then Return Ret
                 If Data = ReturnData.Substring(10, Data.Length) Then Exit Do
-                If j > g_Setting.MaxRetry Then Return -5
+                If j > g_Setting.MaxRetry Then Return CommErr.ERR_RETRYOVER
                 j += 1
             Loop
             m_DemandZeroSpanFCDisp.Data1 = "&H" & ReturnData.Substring(10, 1)
             Return 0
         Catch Ex As Exception
-            Return -9
+            Return CommErr.ERR_EXECPTION
         End Try
     End Function
 
@@ -430,7 +430,7 @@ Partial Public Class Series03
             Const Data As String = ""
             Dim ReturnData As String = ""
             Dim Ret As Integer
-            Ret = MakeCmdStrAndSendCmdStr(CommandHeader, CommandFlag, Data, Chr(4), ReturnData, 10, "02")
+            Ret = MakeCmdStrAndSendCmdStr(CommandHeader, CommandFlag, Data, Chr(CHAR_EOT), ReturnData, 10, "02")
             If Ret <> 0 Then Return Ret
             ' Reply layout: the on/off flag at offset 10, a separator at 11 and a four-character
             ' password at 12-15, matching the "flag,password" form that the write sends.
@@ -438,7 +438,7 @@ Partial Public Class Series03
             m_Password.Read = ReturnData.Substring(12, 4)
             Return 0
         Catch Ex As Exception
-            Return -9
+            Return CommErr.ERR_EXECPTION
         End Try
     End Function
 
@@ -454,13 +454,13 @@ Partial Public Class Series03
             Dim Data As String = isOn & "," & dat
             Dim ReturnData As String = ""
             Dim Ret As Integer
-            Ret = MakeCmdStrAndSendCmdStr(CommandHeader, CommandFlag, Data, Chr(4), ReturnData, 10, "02")
+            Ret = MakeCmdStrAndSendCmdStr(CommandHeader, CommandFlag, Data, Chr(CHAR_EOT), ReturnData, 10, "02")
             If Ret <> 0 Then Return Ret
             m_PasswordOnOff.Read = ReturnData.Substring(10, 1)
             m_Password.Read = ReturnData.Substring(12, 4)
             Return 0
         Catch Ex As Exception
-            Return -9
+            Return CommErr.ERR_EXECPTION
         End Try
     End Function
 
@@ -480,12 +480,12 @@ Partial Public Class Series03
             Const Data As String = ""
             Dim ReturnData As String = ""
             Dim Ret As Integer
-            Ret = MakeCmdStrAndSendCmdStr(CommandHeader, CommandFlag, Data, Chr(4), ReturnData, 10, "02")
+            Ret = MakeCmdStrAndSendCmdStr(CommandHeader, CommandFlag, Data, Chr(CHAR_EOT), ReturnData, 10, "02")
             If Ret <> 0 Then Return Ret
             m_PasswordProtection.Read.Used = ReturnData.Substring(10, 1)
             Return 0
         Catch Ex As Exception
-            Return -9
+            Return CommErr.ERR_EXECPTION
         End Try
     End Function
 
@@ -499,14 +499,14 @@ Partial Public Class Series03
             Dim Data As String = isOn & "," & dat
             Dim ReturnData As String = ""
             Dim Ret As Integer
-            Ret = MakeCmdStrAndSendCmdStr(CommandHeader, CommandFlag, Data, Chr(4), ReturnData, 10, "02")
+            Ret = MakeCmdStrAndSendCmdStr(CommandHeader, CommandFlag, Data, Chr(CHAR_EOT), ReturnData, 10, "02")
             If Ret <> 0 Then Return Ret
             ' Only the on/off flag is cached from the reply. The password part of the request is
             ' not stored.
             m_PasswordProtection.Read.Used = ReturnData.Substring(10, 1)
             Return 0
         Catch Ex As Exception
-            Return -9
+            Return CommErr.ERR_EXECPTION
         End Try
     End Function
 
@@ -521,7 +521,7 @@ Partial Public Class Series03
             Const Data As String = ""
             Dim ReturnData As String = ""
             Dim Ret As Integer
-            Ret = MakeCmdStrAndSendCmdStr(CommandHeader, CommandFlag, Data, Chr(4), ReturnData, 10, "02")
+            Ret = MakeCmdStrAndSendCmdStr(CommandHeader, CommandFlag, Data, Chr(CHAR_EOT), ReturnData, 10, "02")
             If Ret <> 0 Then Return Ret
             'Language Read 
             If IsNumeric(ReturnData.Substring(10, 1)) Then
@@ -529,7 +529,7 @@ Partial Public Class Series03
             End If
             Return 0
         Catch Ex As Exception
-            Return -9
+            Return CommErr.ERR_EXECPTION
         End Try
     End Function
 
@@ -545,16 +545,16 @@ Partial Public Class Series03
             Dim j, Ret As Integer
             j = 1
             Do
-                Ret = MakeCmdStrAndSendCmdStr(CommandHeader, CommandFlag, Data, Chr(4), ReturnData, 10, "02")
+                Ret = MakeCmdStrAndSendCmdStr(CommandHeader, CommandFlag, Data, Chr(CHAR_EOT), ReturnData, 10, "02")
                 If Ret <> 0 Then Return Ret
                 If Data = ReturnData.Substring(10, Data.Length) Then Exit Do
-                If j > g_Setting.MaxRetry Then Return -5
+                If j > g_Setting.MaxRetry Then Return CommErr.ERR_RETRYOVER
                 j += 1
             Loop
             m_language.Read = ReturnData.Substring(10, 1)
             Return 0
         Catch Ex As Exception
-            Return -9
+            Return CommErr.ERR_EXECPTION
         End Try
     End Function
 
@@ -575,15 +575,15 @@ Partial Public Class Series03
             Const Data As String = ""
             Dim ReturnData As String = ""
             Dim Ret As Integer
-            Ret = MakeCmdStrAndSendCmdStr(CommandHeader, CommandFlag, Data, Chr(4), ReturnData, 10, "02")
+            Ret = MakeCmdStrAndSendCmdStr(CommandHeader, CommandFlag, Data, Chr(CHAR_EOT), ReturnData, 10, "02")
             If Ret <> 0 Then Return Ret
             'Bump Reminder Read
-            If Not ReturnData.Substring(10, 1) = Chr(6) Then
+            If Not ReturnData.Substring(10, 1) = CommCommand.ACK Then
                 m_BumpReminder.Read = ReturnData.Substring(10, 1)
             End If
             Return 0
         Catch Ex As Exception
-            Return -9
+            Return CommErr.ERR_EXECPTION
         End Try
     End Function
 
@@ -599,16 +599,16 @@ Partial Public Class Series03
             Dim j, Ret As Integer
             j = 1
             Do
-                Ret = MakeCmdStrAndSendCmdStr(CommandHeader, CommandFlag, Data, Chr(4), ReturnData, 10, "02")
+                Ret = MakeCmdStrAndSendCmdStr(CommandHeader, CommandFlag, Data, Chr(CHAR_EOT), ReturnData, 10, "02")
                 If Ret <> 0 Then Return Ret
                 If Data = ReturnData.Substring(10, Data.Length) Then Exit Do
-                If j > g_Setting.MaxRetry Then Return -5
+                If j > g_Setting.MaxRetry Then Return CommErr.ERR_RETRYOVER
                 j += 1
             Loop
             m_BumpReminder.Read = ReturnData.Substring(10, 1)
             Return 0
         Catch Ex As Exception
-            Return -9
+            Return CommErr.ERR_EXECPTION
         End Try
     End Function
 

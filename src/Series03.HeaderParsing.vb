@@ -17,7 +17,6 @@ Partial Public Class Series03
         Dim Folder1 As String
         Dim Folder2 As String
         Dim SettingList() As String
-        Dim DataList() As String
         With tmpGasBase
             ' The log number is a big-endian word at offsets 2 and 3. Offsets 0, 1, 4 and 37 are
             ' not read.
@@ -116,45 +115,45 @@ Partial Public Class Series03
 
                 '<00> Warning       시작
                 If vData(st + 16) = &HDD And vData(st + 17) = &HDD Then
-                    tmpGasLists(vID).Warning = -121
+                    tmpGasLists(vID).Warning = enumGasEventNODATA
                 ElseIf vData(st + 16) = &HFE And vData(st + 17) = &HFE Then
-                    tmpGasLists(vID).Warning = -118
+                    tmpGasLists(vID).Warning = enumGasEventIMPOSSIBLE
                 ElseIf vData(st + 16) = &HFF And vData(st + 17) = &HFF Then
-                    tmpGasLists(vID).Warning = -101
+                    tmpGasLists(vID).Warning = enumGasEventNONE
                 Else
                     tmpGasLists(vID).Warning = CInt(CLng(vData(st + 16)) * 256 + vData(st + 17)) / 10 ^ tmpGasLists(vID).Points
                 End If
                 If vData(st + 18) = &HDD And vData(st + 19) = &HDD Then
-                    tmpGasLists(vID).Alarm = -121
+                    tmpGasLists(vID).Alarm = enumGasEventNODATA
                 ElseIf vData(st + 18) = &HFE And vData(st + 19) = &HFE Then
-                    tmpGasLists(vID).Alarm = -118
+                    tmpGasLists(vID).Alarm = enumGasEventIMPOSSIBLE
                 ElseIf vData(st + 18) = &HFF And vData(st + 19) = &HFF Then
-                    tmpGasLists(vID).Alarm = -101
+                    tmpGasLists(vID).Alarm = enumGasEventNONE
                 Else
                     tmpGasLists(vID).Alarm = CInt(CLng(vData(st + 18)) * 256 + vData(st + 19)) / 10 ^ tmpGasLists(vID).Points
                 End If
                 If vData(st + 20) = &HDD And vData(st + 21) = &HDD Then
-                    tmpGasLists(vID).Stel = -121
+                    tmpGasLists(vID).Stel = enumGasEventNODATA
                 ElseIf vData(st + 20) = &HFE And vData(st + 21) = &HFE Then
-                    tmpGasLists(vID).Stel = -118
+                    tmpGasLists(vID).Stel = enumGasEventIMPOSSIBLE
                 ElseIf vData(st + 20) = &HFF And vData(st + 21) = &HFF Then
-                    tmpGasLists(vID).Stel = -101
+                    tmpGasLists(vID).Stel = enumGasEventNONE
                 Else
                     tmpGasLists(vID).Stel = CInt(CLng(vData(st + 20)) * 256 + vData(st + 21)) / 10 ^ tmpGasLists(vID).Points
                 End If
                 If vData(st + 22) = &HDD And vData(st + 23) = &HDD Then
-                    tmpGasLists(vID).Twa = -121
+                    tmpGasLists(vID).Twa = enumGasEventNODATA
                 ElseIf vData(st + 22) = &HFE And vData(st + 23) = &HFE Then
-                    tmpGasLists(vID).Twa = -118
+                    tmpGasLists(vID).Twa = enumGasEventIMPOSSIBLE
                 ElseIf vData(st + 22) = &HFF And vData(st + 23) = &HFF Then
-                    tmpGasLists(vID).Twa = -101
+                    tmpGasLists(vID).Twa = enumGasEventNONE
                 Else
                     tmpGasLists(vID).Twa = CInt(CLng(vData(st + 22)) * 256 + vData(st + 23)) / 10 ^ tmpGasLists(vID).Points
                 End If
                 ' Relies on Units being decoded first. Any unit other than %LEL forces -121,
                 ' whatever the bytes hold.
                 If vData(st + 24) = &HDD And vData(st + 25) = &HDD OrElse tmpGasLists(vID).Units <> "%LEL" Then
-                    tmpGasLists(vID).Ratio = -121
+                    tmpGasLists(vID).Ratio = enumGasEventNODATA
                 Else
                     ' The raw code is converted by code2ppm before it is scaled by Points.
                     d = g_ClsOther.code2ppm(CInt(CLng(vData(st + 24)) * 256 + vData(st + 25)))
@@ -175,37 +174,37 @@ Partial Public Class Series03
                 If Not (vData(st) = &HDD And vData(st + 1) = &HDD) Then
                     .LEL_lo = CInt(CLng(vData(st)) * 256 + vData(st + 1))
                 Else
-                    .LEL_lo = -121
+                    .LEL_lo = enumGasEventNODATA
                 End If
                 st += 2
                 If Not (vData(st) = &HDD And vData(st + 1) = &HDD) Then
                     .LEL_hi = CInt(CLng(vData(st)) * 256 + vData(st + 1))
                 Else
-                    .LEL_hi = -121
+                    .LEL_hi = enumGasEventNODATA
                 End If
                 st += 2
                 If Not (vData(st) = &HDD And vData(st + 1) = &HDD) Then
                     .ppm_lo = CInt(CLng(vData(st)) * 256 + vData(st + 1))
                 Else
-                    .ppm_lo = -121
+                    .ppm_lo = enumGasEventNODATA
                 End If
                 st += 2
                 If Not (vData(st) = &HDD And vData(st + 1) = &HDD) Then
                     .ppm_hi = CInt(CLng(vData(st)) * 256 + vData(st + 1))
                 Else
-                    .ppm_hi = -121
+                    .ppm_hi = enumGasEventNODATA
                 End If
                 st += 2
                 If Not (vData(st) = &HDD And vData(st + 1) = &HDD) Then
                     .vol_lo = CInt(CLng(vData(st)) * 256 + vData(st + 1))
                 Else
-                    .vol_lo = -121
+                    .vol_lo = enumGasEventNODATA
                 End If
                 st += 2
                 If Not (vData(st) = &HDD And vData(st + 1) = &HDD) Then
                     .vol_hi = CInt(CLng(vData(st)) * 256 + vData(st + 1))
                 Else
-                    .vol_hi = -121
+                    .vol_hi = enumGasEventNODATA
                 End If
                 st += 2
             End If
@@ -216,8 +215,8 @@ Partial Public Class Series03
 
             ' The first two date bytes also name the trend folder, padded to two digits: byte 7
             ' gives "07". They must be read before st moves past the date.
-            Folder2 = Right("0" & CStr(CInt(vData(st))), 2)
-            Folder1 = Right("0" & CStr(CInt(vData(st + 1))), 2)
+            Folder2 = Right("0" & CStr(vData(st)), 2)
+            Folder1 = Right("0" & CStr(vData(st + 1)), 2)
             ' Skips the date bytes plus one more byte, so LunchBreak is the seventh byte after the
             ' date start.
             st += 5 + 1
@@ -267,8 +266,7 @@ Partial Public Class Series03
                 ' FolderID with its separators swapped by SwitchRL. CreateDirectory also makes any
                 ' missing parent folders.
                 If System.IO.Directory.Exists(String.Concat(SettingList)) = False Then
-                    DataList = {g_ClsStringHandler.GetMainFileName(g_Setting.DataLocation), "_Trend\", ValideName(Trim(.SerialNo)), "\", g_ClsOther.SwitchRL(.FolderID)}
-                    IO.Directory.CreateDirectory(String.Concat(DataList))
+                    IO.Directory.CreateDirectory(String.Concat(SettingList))
                 End If
             End If
         End With
@@ -288,7 +286,6 @@ Partial Public Class Series03
         Dim Folder2 As String
 
         Dim SettingList() As String
-        Dim DataList() As String
 
         Try
             GasBase.LogNo = CInt(vData(st + 2)) * 256L + CInt(vData(st + 3))
@@ -373,43 +370,43 @@ Partial Public Class Series03
 
                 '<00> Warning       시작
                 If vData(st + 16) = &HDD And vData(st + 17) = &HDD Then
-                    GasLists(i).Warning = -121
+                    GasLists(i).Warning = enumGasEventNODATA
                 ElseIf vData(st + 16) = &HFE And vData(st + 17) = &HFE Then
-                    GasLists(i).Warning = -118
+                    GasLists(i).Warning = enumGasEventIMPOSSIBLE
                 ElseIf vData(st + 16) = &HFF And vData(st + 17) = &HFF Then
-                    GasLists(i).Warning = -101
+                    GasLists(i).Warning = enumGasEventNONE
                 Else
                     GasLists(i).Warning = CInt(CLng(vData(st + 16)) * 256 + vData(st + 17)) / 10 ^ GasLists(i).Points
                 End If
                 If vData(st + 18) = &HDD And vData(st + 19) = &HDD Then
-                    GasLists(i).Alarm = -121
+                    GasLists(i).Alarm = enumGasEventNODATA
                 ElseIf vData(st + 18) = &HFE And vData(st + 19) = &HFE Then
-                    GasLists(i).Alarm = -118
+                    GasLists(i).Alarm = enumGasEventIMPOSSIBLE
                 ElseIf vData(st + 18) = &HFF And vData(st + 19) = &HFF Then
-                    GasLists(i).Alarm = -101
+                    GasLists(i).Alarm = enumGasEventNONE
                 Else
                     GasLists(i).Alarm = CInt(CLng(vData(st + 18)) * 256 + vData(st + 19)) / 10 ^ GasLists(i).Points
                 End If
                 If vData(st + 20) = &HDD And vData(st + 21) = &HDD Then
-                    GasLists(i).Stel = -121
+                    GasLists(i).Stel = enumGasEventNODATA
                 ElseIf vData(st + 20) = &HFE And vData(st + 21) = &HFE Then
-                    GasLists(i).Stel = -118
+                    GasLists(i).Stel = enumGasEventIMPOSSIBLE
                 ElseIf vData(st + 20) = &HFF And vData(st + 21) = &HFF Then
-                    GasLists(i).Stel = -101
+                    GasLists(i).Stel = enumGasEventNONE
                 Else
                     GasLists(i).Stel = CInt(CLng(vData(st + 20)) * 256 + vData(st + 21)) / 10 ^ GasLists(i).Points
                 End If
                 If vData(st + 22) = &HDD And vData(st + 23) = &HDD Then
-                    GasLists(i).Twa = -121
+                    GasLists(i).Twa = enumGasEventNODATA
                 ElseIf vData(st + 22) = &HFE And vData(st + 23) = &HFE Then
-                    GasLists(i).Twa = -118
+                    GasLists(i).Twa = enumGasEventIMPOSSIBLE
                 ElseIf vData(st + 22) = &HFF And vData(st + 23) = &HFF Then
-                    GasLists(i).Twa = -101
+                    GasLists(i).Twa = enumGasEventNONE
                 Else
                     GasLists(i).Twa = CInt(CLng(vData(st + 22)) * 256 + vData(st + 23)) / 10 ^ GasLists(i).Points
                 End If
                 If vData(st + 24) = &HDD And vData(st + 25) = &HDD OrElse GasLists(i).Units <> "%LEL" Then
-                    GasLists(i).Ratio = -121
+                    GasLists(i).Ratio = enumGasEventNODATA
                 Else
                     d = g_ClsOther.code2ppm(CInt(CLng(vData(st + 24)) * 256 + vData(st + 25)))
                     GasLists(i).Ratio = d / 10 ^ GasLists(i).Points
@@ -424,37 +421,37 @@ Partial Public Class Series03
                 If Not (vData(st) = &HDD And vData(st + 1) = &HDD) Then
                     GasBase.LEL_lo = CInt(CLng(vData(st)) * 256 + vData(st + 1))
                 Else
-                    GasBase.LEL_lo = -121
+                    GasBase.LEL_lo = enumGasEventNODATA
                 End If
                 st += 2
                 If Not (vData(st) = &HDD And vData(st + 1) = &HDD) Then
                     GasBase.LEL_hi = CInt(CLng(vData(st)) * 256 + vData(st + 1))
                 Else
-                    GasBase.LEL_hi = -121
+                    GasBase.LEL_hi = enumGasEventNODATA
                 End If
                 st += 2
                 If Not (vData(st) = &HDD And vData(st + 1) = &HDD) Then
                     GasBase.ppm_lo = CInt(CLng(vData(st)) * 256 + vData(st + 1))
                 Else
-                    GasBase.ppm_lo = -121
+                    GasBase.ppm_lo = enumGasEventNODATA
                 End If
                 st += 2
                 If Not (vData(st) = &HDD And vData(st + 1) = &HDD) Then
                     GasBase.ppm_hi = CInt(CLng(vData(st)) * 256 + vData(st + 1))
                 Else
-                    GasBase.ppm_hi = -121
+                    GasBase.ppm_hi = enumGasEventNODATA
                 End If
                 st += 2
                 If Not (vData(st) = &HDD And vData(st + 1) = &HDD) Then
                     GasBase.vol_lo = CInt(CLng(vData(st)) * 256 + vData(st + 1))
                 Else
-                    GasBase.vol_lo = -121
+                    GasBase.vol_lo = enumGasEventNODATA
                 End If
                 st += 2
                 If Not (vData(st) = &HDD And vData(st + 1) = &HDD) Then
                     GasBase.vol_hi = CInt(CLng(vData(st)) * 256 + vData(st + 1))
                 Else
-                    GasBase.vol_hi = -121
+                    GasBase.vol_hi = enumGasEventNODATA
                 End If
                 st += 2
             End If
@@ -462,8 +459,8 @@ Partial Public Class Series03
             st += 1
             GasBase.Dates = logDate(vData, st)
 
-            Folder2 = Right("0" & CStr(CInt(vData(st))), 2)
-            Folder1 = Right("0" & CStr(CInt(vData(st + 1))), 2)
+            Folder2 = Right("0" & CStr(vData(st)), 2)
+            Folder1 = Right("0" & CStr(vData(st + 1)), 2)
             st += 5 + 1
             GasBase.LunchBreak = vData(st) '0 PM 1 AM
             st += 1
@@ -499,8 +496,7 @@ Partial Public Class Series03
                 '---------------------------------------------------
                 SettingList = {g_ClsStringHandler.GetMainFileName(g_Setting.DataLocation), "_Trend\", ValideName(Trim(GasBase.SerialNo)), "\", g_ClsOther.SwitchRL(GasBase.FolderID)}
                 If System.IO.Directory.Exists(String.Concat(SettingList)) = False Then
-                    DataList = {g_ClsStringHandler.GetMainFileName(g_Setting.DataLocation), "_Trend\", ValideName(Trim(GasBase.SerialNo)), "\", g_ClsOther.SwitchRL(GasBase.FolderID)}
-                    IO.Directory.CreateDirectory(String.Concat(DataList))
+                    IO.Directory.CreateDirectory(String.Concat(SettingList))
                 End If
             End If
 

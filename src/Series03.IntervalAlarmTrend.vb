@@ -126,9 +126,9 @@ Partial Public Class Series03
         ' Types is 9 for sampling sessions and 1 otherwise. CheckDuplicate must use the same
         ' rule or duplicates go undetected.
         If GasBase.Sampling = 0 Then
-            sqlstr = sqlstr & CInt(1) & ","
+            sqlstr = sqlstr & CStr(HeaderTypeEnums.enumHeadInterval) & ","
         Else
-            sqlstr = sqlstr & CInt(9) & ","
+            sqlstr = sqlstr & 9 & ","
         End If
         sqlstr = sqlstr & "'" & Replace(Model, "'", "''") & "',"
         sqlstr = sqlstr & RomNumber.Read & ","
@@ -206,7 +206,7 @@ Partial Public Class Series03
             Case HeaderTypeEnums.enumHeadInterval
                 sqlstr = sqlstr & " And Dates=#" & Format(GasBase.Dates, LocaleDateFormat) & "#"
                 If GasBase.Sampling = 0 Then
-                    sqlstr = sqlstr & " And Types=" & CStr(1) & ";"
+                    sqlstr = sqlstr & " And Types=" & CStr(HeaderTypeEnums.enumHeadInterval) & ";"
                 Else
                     sqlstr = sqlstr & " And Types=" & CStr(9) & ";"
                 End If
@@ -215,8 +215,8 @@ Partial Public Class Series03
                 sqlstr = sqlstr & " And Types=" & CStr(HeaderTypeEnums.enumHeadPumpRun) & ";"
             Case HeaderTypeEnums.enumHeadFresh
                 sqlstr = sqlstr & " And Types=" & CStr(HeaderTypeEnums.enumHeadFresh) & ";"
-            Case 10
-                sqlstr = sqlstr & " And Types=" & CStr(10) & ";"
+            Case HeaderTypeEnums.enumHeadBumpTest
+                sqlstr = sqlstr & " And Types=" & CStr(HeaderTypeEnums.enumHeadBumpTest) & ";"
             Case HeaderTypeEnums.enumHeadFreshMix
             Case HeaderTypeEnums.enumHeadExpire
                 sqlstr = sqlstr & " And Types=" & CStr(HeaderTypeEnums.enumHeadExpire) & ";"
@@ -308,7 +308,7 @@ Partial Public Class Series03
                     ' Fills every record of all six gases with -101 first, so slots the alarm
                     ' data never reaches stay marked as having no data. With Interval 10 and 4
                     ' records, the times are Dates -20, -10, 0 and +10 s.
-                    d2 = -101 'Initial
+                    d2 = enumGasEventNONE 'Initial
                     Try
                         i = CInt(-(LG_ALARM_RECORD / 2))
                         For k = 1 To LG_ALARM_RECORD
@@ -322,7 +322,7 @@ Partial Public Class Series03
                     End Try
 
                     Try
-                        Ary = getFlashDump(fno, CLng(AlarmTrendSectorSp + sector_ptr * AlarmTrendSectorSz), AlarmTrendSectorSz)
+                        Ary = getFlashDump(fno, AlarmTrendSectorSp + sector_ptr * AlarmTrendSectorSz, AlarmTrendSectorSz)
 
                         '資料由舊中查有資料
                         '無資料補無資料
@@ -436,7 +436,7 @@ Partial Public Class Series03
         Dim c As Integer
         ' Bit 0 of the slot's second byte marks the reading as valid; otherwise the record is
         ' written as -101.
-        If (IIf((day And CLng(1)) = CLng(1), True, False) = True) Then ' is valid
+        If (day And 1) = 1 Then ' is valid
             c = isConcentration(vData(st), vData(st + 1))
             If c = 0 Then
                 'Normal case
@@ -445,7 +445,7 @@ Partial Public Class Series03
                 d = c
             End If
         Else
-            d = -101
+            d = enumGasEventNONE
         End If
         ' Only gas column 1 is written from alarm memory; columns 2-6 keep the pre-filled
         ' -101.

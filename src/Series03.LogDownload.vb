@@ -6,7 +6,6 @@ Partial Public Class Series03
 #Region " - Variables - "
 #Region " - Private - "
    
-    ' New 20100107
 
 #End Region ' Private
 
@@ -190,7 +189,6 @@ Partial Public Class Series03
         Dim dbCon As OleDbCon = Nothing,
             flashStartAdd As Integer, flashEndAdd As Integer
 
-        ' New 20100107
         mBinDumpPath = FilePath
         InitializeBinary(FilePath, FLASH_SIZE)
 
@@ -297,7 +295,7 @@ Partial Public Class Series03
         ' offset 4 gives the record type. All inserts go into one sub-transaction.
         Dim fno As Integer
         Dim buf() As Byte
-        Dim num_read As Integer, flag_first, flag_no_alarm As Boolean
+        Dim num_read As Integer, flag_first, flag_no_pending As Boolean
         Dim i, rec_type As Integer
         Dim tmg_s, tmg_e As Long
 
@@ -334,7 +332,7 @@ Partial Public Class Series03
             i = 0
             flag_first = False
             buf = getFlashDump(fno, tmg_head, num_read)
-            flag_no_alarm = True
+            flag_no_pending = True
 
 
             Do
@@ -349,11 +347,11 @@ Partial Public Class Series03
                     Select Case buf(i + 4)
                         Case 0, 64
                             ' A session is inserted only when the next header or the end of the
-                            ' loop is reached. flag_no_alarm False means one is still pending.
-                            If Not flag_no_alarm Then
+                            ' loop is reached. flag_no_pending False means one is still pending.
+                            If Not flag_no_pending Then
                                 ' Insert into database
                                 InsertInterval(logOleDB)
-                                flag_no_alarm = True
+                                flag_no_pending = True
                             End If
                             If Not NextOne(rec_type, fno, tmg_e, tmg_head, tmg_next, i, 95, buf) Then
                                 ' End Of File
@@ -362,7 +360,7 @@ Partial Public Class Series03
                             tmg_head = tmg_next
                             ClearIntervalBuffer() 'Initialize Interval event class
                             SetHeader(buf, i, logOleDB, 0)
-                            flag_no_alarm = False
+                            flag_no_pending = False
                             flag_first = True
                             If Not NextOne(rec_type, fno, tmg_e, tmg_head, tmg_next, i, num_read, buf) Then
                             End If
@@ -521,10 +519,10 @@ Partial Public Class Series03
 
 
             ' Flushes the last session, which no later header will insert.
-            If Not flag_no_alarm Then
+            If Not flag_no_pending Then
                 ' Insert into database
                 InsertInterval(logOleDB)
-                flag_no_alarm = True
+                flag_no_pending = True
             End If
 
             logOleDB.CommitSubTrans()

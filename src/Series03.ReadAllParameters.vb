@@ -15,76 +15,76 @@ Partial Public Class Series03
         Dim blnRetryErr As Boolean = False
         Dim strMessageTmp As String
         Dim datetimeConnect As DateTime
-        Dim intRet As Integer
+        Dim intCnt As Integer
         Dim datetimeWrite As DateTime
-        Dim IDTmp As Integer
+        Dim intRet As Integer
         Dim strSql As String
         Dim spantmp As TimeSpan
         Dim datetime2 As DateTime
 
         Try
-            IDTmp = StationIDRead()
-            If IDTmp <> 0 Then
+            intRet = StationIDRead()
+            If intRet <> 0 Then
                 ' Every read below follows this pattern. A nonzero result only marks the run as
                 ' failed, and reading goes on with the next item. The run stops only when the
                 ' follow-up connection check itself fails or reports "NOTUSED". Leaving there
                 ' returns 0, writes nothing to the database and leaves the cradle status
                 ' unchanged.
                 blnRetryErr = True
-                IDTmp = Cradle.DeviceConnectionConfirmRead
-                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
                     Exit Function
                 End If
             End If
-            IDTmp = UserIDRead()
-            If IDTmp <> 0 Then
+            intRet = UserIDRead()
+            If intRet <> 0 Then
                 blnRetryErr = True
-                IDTmp = Cradle.DeviceConnectionConfirmRead
-                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
                     Exit Function
                 End If
             End If
-            IDTmp = AllGasDataRead()
-            If IDTmp <> 0 Then
+            intRet = AllGasDataRead()
+            If intRet <> 0 Then
                 blnRetryErr = True
-                IDTmp = Cradle.DeviceConnectionConfirmRead
-                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
                     Exit Function
                 End If
             End If
             ' This runs even when AllGasDataRead returned nonzero, so it uses whatever
             ' AllGasData.Read holds at that point.
-            For intRet = 0 To Me.SensorCount - 1
-                If AllGasData.Read.GasName(intRet) <> "" Then
+            For intCnt = 0 To Me.SensorCount - 1
+                If AllGasData.Read.GasName(intCnt) <> "" Then
                     ' Each label is the gas name followed by its unit in brackets, e.g. "CO" and
                     ' "ppm" give "CO(ppm)". A slot with no gas name gets an empty label so older
                     ' text is not kept.
-                    Me.Sensor(intRet) = AllGasData.Read.GasName(intRet) & "(" & AllGasData.Read.Unit(intRet) & ")"
+                    Me.Sensor(intCnt) = AllGasData.Read.GasName(intCnt) & "(" & AllGasData.Read.Unit(intCnt) & ")"
                 Else
-                    Me.Sensor(intRet) = ""
+                    Me.Sensor(intCnt) = ""
                 End If
             Next
-            IDTmp = RomNumberRead()
-            If IDTmp <> 0 Then
+            intRet = RomNumberRead()
+            If intRet <> 0 Then
                 blnRetryErr = True
-                IDTmp = Cradle.DeviceConnectionConfirmRead
-                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
                     Exit Function
                 End If
             End If
-            IDTmp = SUMValueRead()
-            If IDTmp <> 0 Then
+            intRet = SUMValueRead()
+            If intRet <> 0 Then
                 blnRetryErr = True
-                IDTmp = Cradle.DeviceConnectionConfirmRead
-                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
                     Exit Function
                 End If
             End If
-            IDTmp = ADValueRead()
-            If IDTmp <> 0 Then
+            intRet = ADValueRead()
+            If intRet <> 0 Then
                 blnRetryErr = True
-                IDTmp = Cradle.DeviceConnectionConfirmRead
-                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
                     Exit Function
                 End If
             Else
@@ -92,351 +92,351 @@ Partial Public Class Series03
                 ' succeeded.
                 BaseFlow = ADValue.Read.Ch(0)
             End If
-            IDTmp = AlarmPatternRead()
-            If IDTmp <> 0 Then
+            intRet = AlarmPatternRead()
+            If intRet <> 0 Then
                 blnRetryErr = True
-                IDTmp = Cradle.DeviceConnectionConfirmRead
-                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
                     Exit Function
                 End If
             End If
-            IDTmp = AlarmPattern2ndRead()
-            If IDTmp <> 0 Then
+            intRet = AlarmPattern2ndRead()
+            If intRet <> 0 Then
                 blnRetryErr = True
-                IDTmp = Cradle.DeviceConnectionConfirmRead
-                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
                     Exit Function
                 End If
             End If
 
-            IDTmp = AutoStopTimeRead()
-            If IDTmp <> 0 Then
+            intRet = AutoStopTimeRead()
+            If intRet <> 0 Then
                 blnRetryErr = True
-                IDTmp = Cradle.DeviceConnectionConfirmRead
-                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
                     Exit Function
                 End If
             End If
-            IDTmp = AutoResetRead()
-            If IDTmp <> 0 Then
+            intRet = AutoResetRead()
+            If intRet <> 0 Then
                 blnRetryErr = True
-                IDTmp = Cradle.DeviceConnectionConfirmRead
-                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
                     Exit Function
                 End If
             End If
-            IDTmp = CalibrationIntervalRead()
-            If IDTmp <> 0 Then
+            intRet = CalibrationIntervalRead()
+            If intRet <> 0 Then
                 blnRetryErr = True
-                IDTmp = Cradle.DeviceConnectionConfirmRead
-                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
                     Exit Function
                 End If
             End If
-            IDTmp = CalibrationReminderRead()
-            If IDTmp <> 0 Then
+            intRet = CalibrationReminderRead()
+            If intRet <> 0 Then
                 blnRetryErr = True
-                IDTmp = Cradle.DeviceConnectionConfirmRead
-                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
                     Exit Function
                 End If
             End If
-            IDTmp = CalibrationPeriodCheckMethodRead()
-            If IDTmp <> 0 Then
+            intRet = CalibrationPeriodCheckMethodRead()
+            If intRet <> 0 Then
                 blnRetryErr = True
-                IDTmp = Cradle.DeviceConnectionConfirmRead
-                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
                     Exit Function
                 End If
             End If
-            IDTmp = IntervalTrendCycleRead()
-            If IDTmp <> 0 Then
+            intRet = IntervalTrendCycleRead()
+            If intRet <> 0 Then
                 blnRetryErr = True
-                IDTmp = Cradle.DeviceConnectionConfirmRead
-                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
                     Exit Function
                 End If
             End If
-            IDTmp = ConfirmationBeepRead()
-            If IDTmp <> 0 Then
+            intRet = ConfirmationBeepRead()
+            If intRet <> 0 Then
                 blnRetryErr = True
-                IDTmp = Cradle.DeviceConnectionConfirmRead
-                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
                     Exit Function
                 End If
             End If
-            IDTmp = DataLogOverwriteOnOffRead()
-            If IDTmp <> 0 Then
+            intRet = DataLogOverwriteOnOffRead()
+            If intRet <> 0 Then
                 blnRetryErr = True
-                IDTmp = Cradle.DeviceConnectionConfirmRead
-                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
                     Exit Function
                 End If
             End If
-            IDTmp = LCDBacklightTimeRead()
-            If IDTmp <> 0 Then
+            intRet = LCDBacklightTimeRead()
+            If intRet <> 0 Then
                 blnRetryErr = True
-                IDTmp = Cradle.DeviceConnectionConfirmRead
-                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
                     Exit Function
                 End If
             End If
             ' Only the OX-03 model does this read. Other models skip it without touching
             ' blnRetryErr.
             If Model = "OX-03" Then
-                IDTmp = OxyAlarmTypeRead()
-                If IDTmp <> 0 Then
+                intRet = OxyAlarmTypeRead()
+                If intRet <> 0 Then
                     blnRetryErr = True
-                    IDTmp = Cradle.DeviceConnectionConfirmRead
-                    If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                    intRet = Cradle.DeviceConnectionConfirmRead
+                    If intRet <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
                         Exit Function
                     End If
                 End If
             End If
-            IDTmp = DemandZeroSpanFCDispRead()
-            If IDTmp <> 0 Then
+            intRet = DemandZeroSpanFCDispRead()
+            If intRet <> 0 Then
                 blnRetryErr = True
-                IDTmp = Cradle.DeviceConnectionConfirmRead
-                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
                     Exit Function
                 End If
             End If
 
-            IDTmp = AutoZeroRead()
-            If IDTmp <> 0 Then
+            intRet = AutoZeroRead()
+            If intRet <> 0 Then
                 blnRetryErr = True
-                IDTmp = Cradle.DeviceConnectionConfirmRead
-                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
                     Exit Function
                 End If
             End If
 
-            IDTmp = PasswordSetRead()
-            If IDTmp <> 0 Then
+            intRet = PasswordSetRead()
+            If intRet <> 0 Then
                 blnRetryErr = True
-                IDTmp = Cradle.DeviceConnectionConfirmRead
-                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
                     Exit Function
                 End If
             End If
 
-            IDTmp = PasswordProtectionRead()
-            If IDTmp <> 0 Then
+            intRet = PasswordProtectionRead()
+            If intRet <> 0 Then
                 blnRetryErr = True
-                IDTmp = Cradle.DeviceConnectionConfirmRead
-                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
                     Exit Function
                 End If
             End If
-            IDTmp = LanguageRead()
-            If IDTmp <> 0 Then
+            intRet = LanguageRead()
+            If intRet <> 0 Then
                 blnRetryErr = True
-                IDTmp = Cradle.DeviceConnectionConfirmRead
-                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
-                    Exit Function
-                End If
-            End If
-
-            IDTmp = SPENoRead()
-            If IDTmp <> 0 Then
-                blnRetryErr = True
-                IDTmp = Cradle.DeviceConnectionConfirmRead
-                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
                     Exit Function
                 End If
             End If
 
-            IDTmp = BumpCondRead()
-            If IDTmp <> 0 Then
+            intRet = SPENoRead()
+            If intRet <> 0 Then
                 blnRetryErr = True
-                IDTmp = Cradle.DeviceConnectionConfirmRead
-                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
                     Exit Function
                 End If
             End If
 
-            IDTmp = BumpReminderRead()
-            If IDTmp <> 0 Then
+            intRet = BumpCondRead()
+            If intRet <> 0 Then
                 blnRetryErr = True
-                IDTmp = Cradle.DeviceConnectionConfirmRead
-                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
                     Exit Function
                 End If
             End If
 
-            IDTmp = BumpIntervalRead()
-            If IDTmp <> 0 Then
+            intRet = BumpReminderRead()
+            If intRet <> 0 Then
                 blnRetryErr = True
-                IDTmp = Cradle.DeviceConnectionConfirmRead
-                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
                     Exit Function
                 End If
             End If
 
-            IDTmp = BumpPeriodCheckMethodRead()
-            If IDTmp <> 0 Then
+            intRet = BumpIntervalRead()
+            If intRet <> 0 Then
                 blnRetryErr = True
-                IDTmp = Cradle.DeviceConnectionConfirmRead
-                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
                     Exit Function
                 End If
             End If
 
-            IDTmp = BumpFuncRead()
-            If IDTmp <> 0 Then
+            intRet = BumpPeriodCheckMethodRead()
+            If intRet <> 0 Then
                 blnRetryErr = True
-                IDTmp = Cradle.DeviceConnectionConfirmRead
-                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
                     Exit Function
                 End If
             End If
 
-            IDTmp = BuzzerSelectionRead()
-            If IDTmp <> 0 Then
+            intRet = BumpFuncRead()
+            If intRet <> 0 Then
                 blnRetryErr = True
-                IDTmp = Cradle.DeviceConnectionConfirmRead
-                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
                     Exit Function
                 End If
             End If
 
-            IDTmp = SpanAllowDispRead()
-            If IDTmp <> 0 Then
+            intRet = BuzzerSelectionRead()
+            If intRet <> 0 Then
                 blnRetryErr = True
-                IDTmp = Cradle.DeviceConnectionConfirmRead
-                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
                     Exit Function
                 End If
             End If
 
-            IDTmp = AfterFailRead()
-            If IDTmp <> 0 Then
+            intRet = SpanAllowDispRead()
+            If intRet <> 0 Then
                 blnRetryErr = True
-                IDTmp = Cradle.DeviceConnectionConfirmRead
-                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
                     Exit Function
                 End If
             End If
 
-            IDTmp = StartDateRead()
-            If IDTmp <> 0 Then
+            intRet = AfterFailRead()
+            If intRet <> 0 Then
                 blnRetryErr = True
-                IDTmp = Cradle.DeviceConnectionConfirmRead
-                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                    Exit Function
+                End If
+            End If
+
+            intRet = StartDateRead()
+            If intRet <> 0 Then
+                blnRetryErr = True
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
                     Exit Function
                 End If
             End If
             ' Only HS-03 and CO-03 read the TWA amount.
             If Model = "HS-03" Or Model = "CO-03" Then
-                IDTmp = TWAisAmountRead()
-                If IDTmp <> 0 Then
+                intRet = TWAisAmountRead()
+                If intRet <> 0 Then
                     blnRetryErr = True
-                    IDTmp = Cradle.DeviceConnectionConfirmRead
-                    If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                    intRet = Cradle.DeviceConnectionConfirmRead
+                    If intRet <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
                         Exit Function
                     End If
                 End If
             End If
-            IDTmp = AutoWakeUPRead() 'Add for logger
-            If IDTmp <> 0 Then
+            intRet = AutoWakeUPRead() 'Add for logger
+            If intRet <> 0 Then
                 blnRetryErr = True
-                IDTmp = Cradle.DeviceConnectionConfirmRead
-                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
                     Exit Function
                 End If
             End If
-            IDTmp = Me.AutoWakeUpTimeRead() 'Add for logger
-            If IDTmp <> 0 Then
+            intRet = Me.AutoWakeUpTimeRead() 'Add for logger
+            If intRet <> 0 Then
                 blnRetryErr = True
-                IDTmp = Cradle.DeviceConnectionConfirmRead
-                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
                     Exit Function
                 End If
             End If
-            IDTmp = AutoCalTimeRead() 'Add for logger
-            If IDTmp <> 0 Then
+            intRet = AutoCalTimeRead() 'Add for logger
+            If intRet <> 0 Then
                 blnRetryErr = True
-                IDTmp = Cradle.DeviceConnectionConfirmRead
-                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
                     Exit Function
                 End If
             End If
             ' The device clock is read here, before DateTimeWrite further down overwrites it with
             ' the PC time. The value read is therefore the device's own clock, not the time just
             ' written.
-            IDTmp = DateTimeRead()
-            If IDTmp <> 0 Then
+            intRet = DateTimeRead()
+            If intRet <> 0 Then
                 blnRetryErr = True
-                IDTmp = Cradle.DeviceConnectionConfirmRead
-                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
                     Exit Function
                 End If
             End If
             ' Taken right after the device clock is read. It later stamps the device log entry
             ' instead of the time of the database write.
             datetimeConnect = Now
-            IDTmp = FirstAlarmRead()
-            If IDTmp <> 0 Then
+            intRet = FirstAlarmRead()
+            If intRet <> 0 Then
                 blnRetryErr = True
-                IDTmp = Cradle.DeviceConnectionConfirmRead
-                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
                     Exit Function
                 End If
             End If
-            IDTmp = SecondAlarmRead()
-            If IDTmp <> 0 Then
+            intRet = SecondAlarmRead()
+            If intRet <> 0 Then
                 blnRetryErr = True
-                IDTmp = Cradle.DeviceConnectionConfirmRead
-                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
                     Exit Function
                 End If
             End If
-            IDTmp = STELAlarmRead()
-            If IDTmp <> 0 Then
+            intRet = STELAlarmRead()
+            If intRet <> 0 Then
                 blnRetryErr = True
-                IDTmp = Cradle.DeviceConnectionConfirmRead
-                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
                     Exit Function
                 End If
             End If
-            IDTmp = TWAAlarmRead()
-            If IDTmp <> 0 Then
+            intRet = TWAAlarmRead()
+            If intRet <> 0 Then
                 blnRetryErr = True
-                IDTmp = Cradle.DeviceConnectionConfirmRead
-                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
                     Exit Function
                 End If
             End If
 
-            IDTmp = AutoCALDensityRead()
-            If IDTmp <> 0 Then
+            intRet = AutoCALDensityRead()
+            If intRet <> 0 Then
                 blnRetryErr = True
-                IDTmp = Cradle.DeviceConnectionConfirmRead
-                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
                     Exit Function
                 End If
             End If
-            IDTmp = LastCalibrationRead()
-            If IDTmp <> 0 Then
+            intRet = LastCalibrationRead()
+            If intRet <> 0 Then
                 blnRetryErr = True
-                IDTmp = Cradle.DeviceConnectionConfirmRead
-                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
                     Exit Function
                 End If
             End If
-            IDTmp = LastBumpRead()
-            If IDTmp <> 0 Then
+            intRet = LastBumpRead()
+            If intRet <> 0 Then
                 blnRetryErr = True
-                IDTmp = Cradle.DeviceConnectionConfirmRead
-                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
                     Exit Function
                 End If
             End If
-            IDTmp = SerialNumberRead()
-            If IDTmp <> 0 Then
+            intRet = SerialNumberRead()
+            If intRet <> 0 Then
                 blnRetryErr = True
-                IDTmp = Cradle.DeviceConnectionConfirmRead
-                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
                     Exit Function
                 End If
             End If
@@ -445,11 +445,11 @@ Partial Public Class Series03
             If SerialNo <> SerialNumber.Read Then blnRetryErr = True
             ' The clock is written only after every read, including DateTimeRead, has finished.
             datetimeWrite = Now
-            IDTmp = Me.DateTimeWrite(datetimeWrite)
-            If IDTmp <> 0 Then
+            intRet = Me.DateTimeWrite(datetimeWrite)
+            If intRet <> 0 Then
                 blnRetryErr = True
-                IDTmp = Cradle.DeviceConnectionConfirmRead
-                If IDTmp <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                intRet = Cradle.DeviceConnectionConfirmRead
+                If intRet <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then
                     Exit Function
                 End If
             End If
@@ -508,11 +508,11 @@ Partial Public Class Series03
             End Try
 
             ' The log download runs only when intTmp is 1, and only after the database changes are
-            ' committed. Its return value in IDTmp does not change this function's result.
+            ' committed. Its return value in intRet does not change this function's result.
             If intTmp = 1 Then
                 datetimeTmp = Now
                 g_AppLog.WriteLine(General.AppLog.EnumLogMode.DEBUG, "S " & CStr(Now))
-                IDTmp = DownloadLogs()
+                intRet = DownloadLogs()
                 datetime2 = Now
                 spantmp = datetime2.Subtract(datetimeTmp)
                 g_AppLog.WriteLine(General.AppLog.EnumLogMode.DEBUG, "E " & CStr(Now))

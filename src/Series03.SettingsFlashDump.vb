@@ -28,7 +28,7 @@ Partial Public Class Series03 : Inherits BaseDevice
             Dim RetryCount As Integer = 1 'カウンタリセット
             Dim rc As Integer
             Do
-                rc = MakeCmdStrAndSendCmdStr(Command, Action, DataStr, ChrW(4), RecvStr, 10, "02")
+                rc = MakeCmdStrAndSendCmdStr(Command, Action, DataStr, Chr(CHAR_EOT), RecvStr, 10, "02")
                 If rc <> CommErr.NORMAL Then Return rc '通信エラーならリターン
                 ' The reply's data field starts at offset 10. A write counts as done only when the
                 ' device echoes exactly what was sent; a mismatch resends. A reply shorter than 10
@@ -57,7 +57,7 @@ Partial Public Class Series03 : Inherits BaseDevice
             Dim RecvStr As String = ""
 
             ' Not retried. A single comm error is returned as is.
-            Dim rc As Integer = MakeCmdStrAndSendCmdStr(Command, Action, DataStr, ChrW(4), RecvStr, 10, "02")
+            Dim rc As Integer = MakeCmdStrAndSendCmdStr(Command, Action, DataStr, Chr(CHAR_EOT), RecvStr, 10, "02")
             If rc <> CommErr.NORMAL Then Return rc '通信エラーならリターン
             '応答データの値をセット
             m_AutoResetTime.Read = CInt("&H" & RecvStr.Substring(10, 2))
@@ -81,7 +81,7 @@ Partial Public Class Series03 : Inherits BaseDevice
             Dim RetryCount As Integer = 1 'カウンタリセット
             Dim rc As Integer
             Do
-                rc = MakeCmdStrAndSendCmdStr(Command, Action, DataStr, ChrW(4), RecvStr, 10, "02")
+                rc = MakeCmdStrAndSendCmdStr(Command, Action, DataStr, Chr(CHAR_EOT), RecvStr, 10, "02")
                 If rc <> CommErr.NORMAL Then Return rc '通信エラーならリターン
                 If DataStr = RecvStr.Substring(10, DataStr.Length) Then Exit Do '通信OK抜け
                 If RetryCount > g_Setting.MaxRetry Then Return CommErr.ERR_RETRYOVER  'リトライオーバー
@@ -106,7 +106,7 @@ Partial Public Class Series03 : Inherits BaseDevice
             Dim DataStr As String = ""
             Dim RecvStr As String = ""
             '送信コマンドの作成および送信
-            Dim rc As Integer = MakeCmdStrAndSendCmdStr(Command, Action, DataStr, ChrW(4), RecvStr, 10, "02")
+            Dim rc As Integer = MakeCmdStrAndSendCmdStr(Command, Action, DataStr, Chr(CHAR_EOT), RecvStr, 10, "02")
             If rc <> CommErr.NORMAL Then Return rc
             '応答データの値をセット 
             If RecvStr.Substring(10, 1) <> CommCommand.ACK Then m_CalibrationInterval.Read = CInt("&H" & RecvStr.Substring(10, 4))
@@ -132,7 +132,7 @@ Partial Public Class Series03 : Inherits BaseDevice
             Dim RetryCount As Integer = 1 'カウンタリセット
             Dim rc As Integer
             Do
-                rc = MakeCmdStrAndSendCmdStr(Command, Action, DataStr, ChrW(4), RecvStr, 10, "02")
+                rc = MakeCmdStrAndSendCmdStr(Command, Action, DataStr, Chr(CHAR_EOT), RecvStr, 10, "02")
                 If rc <> CommErr.NORMAL Then Return rc '通信エラーならリターン
                 If DataStr = RecvStr.Substring(10, DataStr.Length) Then Exit Do '通信OK抜け
                 If RetryCount > g_Setting.MaxRetry Then Return CommErr.ERR_RETRYOVER  'リトライオーバー
@@ -156,7 +156,7 @@ Partial Public Class Series03 : Inherits BaseDevice
             Dim DataStr As String = ""
             Dim RecvStr As String = ""
             '送信コマンドの作成および送信
-            Dim rc As Integer = MakeCmdStrAndSendCmdStr(Command, Action, DataStr, ChrW(4), RecvStr, 10, "02")
+            Dim rc As Integer = MakeCmdStrAndSendCmdStr(Command, Action, DataStr, Chr(CHAR_EOT), RecvStr, 10, "02")
             If rc <> CommErr.NORMAL Then Return rc
             '応答データの値をセット
             m_IntervalTrendCycle.Read = CInt("&H" & RecvStr.Substring(10, 4))
@@ -180,7 +180,7 @@ Partial Public Class Series03 : Inherits BaseDevice
             Dim RetryCount As Integer = 1 'カウンタリセット
             Dim rc As Integer
             Do
-                rc = MakeCmdStrAndSendCmdStr(Command, Action, DataStr, ChrW(4), RecvStr, 10, "02")
+                rc = MakeCmdStrAndSendCmdStr(Command, Action, DataStr, Chr(CHAR_EOT), RecvStr, 10, "02")
                 If rc <> CommErr.NORMAL Then Return rc '通信エラーならリターン
                 If DataStr = RecvStr.Substring(10, DataStr.Length) Then Exit Do '通信OK抜け
                 If RetryCount > g_Setting.MaxRetry Then Return CommErr.ERR_RETRYOVER  'リトライオーバー
@@ -211,7 +211,7 @@ Partial Public Class Series03 : Inherits BaseDevice
             Dim RecvStr As String = ""
 
             '送信コマンドの作成および送信
-            Dim rc As Integer = MakeCmdStrAndSendCmdStr(Command, Action, DataStr, ChrW(4), RecvStr, 10, "02")
+            Dim rc As Integer = MakeCmdStrAndSendCmdStr(Command, Action, DataStr, Chr(CHAR_EOT), RecvStr, 10, "02")
             If rc <> CommErr.NORMAL Then Return rc
             '応答データの値をセット
             If RecvStr.Substring(10, 1) <> CommCommand.ACK Then m_CalibrationReminder.Read = CInt(RecvStr.Substring(10, 1))
@@ -237,7 +237,7 @@ Partial Public Class Series03 : Inherits BaseDevice
             Dim RetryCount As Integer = 1 'カウンタリセット
             Dim rc As Integer
             Do
-                rc = MakeCmdStrAndSendCmdStr(Command, Action, DataStr, ChrW(4), RecvStr, 10, "02")
+                rc = MakeCmdStrAndSendCmdStr(Command, Action, DataStr, Chr(CHAR_EOT), RecvStr, 10, "02")
                 If rc <> CommErr.NORMAL Then Return rc '通信エラーならリターン
                 If DataStr = RecvStr.Substring(10, DataStr.Length) Then Exit Do '通信OK抜け
                 If RetryCount > g_Setting.MaxRetry Then Return CommErr.ERR_RETRYOVER  'リトライオーバー
@@ -262,7 +262,7 @@ Partial Public Class Series03 : Inherits BaseDevice
             Dim DataStr As String = ""
             Dim RecvStr As String = ""
             '送信コマンドの作成および送信
-            Dim rc As Integer = MakeCmdStrAndSendCmdStr(Command, Action, DataStr, ChrW(4), RecvStr, 10, "02")
+            Dim rc As Integer = MakeCmdStrAndSendCmdStr(Command, Action, DataStr, Chr(CHAR_EOT), RecvStr, 10, "02")
             If rc <> CommErr.NORMAL Then Return rc
             '応答データの値をセット
             If RecvStr.Substring(10, 1) <> CommCommand.ACK Then m_CalibrationPeriodCheckMethod.Read = CInt(RecvStr.Substring(10, 1).Trim)
@@ -285,7 +285,7 @@ Partial Public Class Series03 : Inherits BaseDevice
             Dim RetryCount As Integer = 1 'カウンタリセット
             Dim rc As Integer
             Do
-                rc = MakeCmdStrAndSendCmdStr(Command, Action, DataStr, ChrW(4), RecvStr, 10, "02")
+                rc = MakeCmdStrAndSendCmdStr(Command, Action, DataStr, Chr(CHAR_EOT), RecvStr, 10, "02")
                 If rc <> CommErr.NORMAL Then Return rc '通信エラーならリターン
                 If DataStr = RecvStr.Substring(10, DataStr.Length) Then Exit Do '通信OK抜け
                 If RetryCount > g_Setting.MaxRetry Then Return CommErr.ERR_RETRYOVER  'リトライオーバー
@@ -310,7 +310,7 @@ Partial Public Class Series03 : Inherits BaseDevice
             Dim DataStr As String = ""
             Dim RecvStr As String = ""
             '送信コマンドの作成および送信
-            Dim rc As Integer = MakeCmdStrAndSendCmdStr(Command, Action, DataStr, ChrW(4), RecvStr, 10, "02")
+            Dim rc As Integer = MakeCmdStrAndSendCmdStr(Command, Action, DataStr, Chr(CHAR_EOT), RecvStr, 10, "02")
             If rc <> CommErr.NORMAL Then Return rc
             '応答データの値をセット
             If RecvStr.Substring(10, 1) <> CommCommand.ACK Then
@@ -335,7 +335,7 @@ Partial Public Class Series03 : Inherits BaseDevice
             Dim RetryCount As Integer = 1 'カウンタリセット
             Dim rc As Integer
             Do
-                rc = MakeCmdStrAndSendCmdStr(Command, Action, DataStr, ChrW(4), RecvStr, 10, "02")
+                rc = MakeCmdStrAndSendCmdStr(Command, Action, DataStr, Chr(CHAR_EOT), RecvStr, 10, "02")
                 If rc <> CommErr.NORMAL Then Return rc '通信エラーならリターン
                 If DataStr = RecvStr.Substring(10, DataStr.Length) Then Exit Do '通信OK抜け
                 If RetryCount > g_Setting.MaxRetry Then Return CommErr.ERR_RETRYOVER  'リトライオーバー
@@ -360,7 +360,7 @@ Partial Public Class Series03 : Inherits BaseDevice
             Dim DataStr As String = ""
             Dim RecvStr As String = ""
             '送信コマンドの作成および送信
-            Dim rc As Integer = MakeCmdStrAndSendCmdStr(Command, Action, DataStr, ChrW(4), RecvStr, 10, "02")
+            Dim rc As Integer = MakeCmdStrAndSendCmdStr(Command, Action, DataStr, Chr(CHAR_EOT), RecvStr, 10, "02")
             If rc <> CommErr.NORMAL Then Return rc
             '応答データの値をセット
             m_LCDBacklightTime.Read = CInt("&H" & RecvStr.Substring(10, 4))
@@ -385,7 +385,7 @@ Partial Public Class Series03 : Inherits BaseDevice
             Dim RetryCount As Integer = 1 'カウンタリセット
             Dim rc As Integer
             Do
-                rc = MakeCmdStrAndSendCmdStr(Command, Action, DataStr, ChrW(4), RecvStr, 10, "02")
+                rc = MakeCmdStrAndSendCmdStr(Command, Action, DataStr, Chr(CHAR_EOT), RecvStr, 10, "02")
                 If rc <> CommErr.NORMAL Then Return rc '通信エラーならリターン
                 If DataStr = RecvStr.Substring(10, DataStr.Length) Then Exit Do '通信OK抜け
                 If RetryCount > g_Setting.MaxRetry Then Return CommErr.ERR_RETRYOVER  'リトライオーバー
@@ -411,7 +411,7 @@ Partial Public Class Series03 : Inherits BaseDevice
             Dim RecvStr As String = ""
 
             '送信コマンドの作成および送信
-            Dim rc As Integer = MakeCmdStrAndSendCmdStr(Command, Action, DataStr, ChrW(4), RecvStr, 10, "02")
+            Dim rc As Integer = MakeCmdStrAndSendCmdStr(Command, Action, DataStr, Chr(CHAR_EOT), RecvStr, 10, "02")
             If rc <> CommErr.NORMAL Then Return rc '通信エラーならリターン
             'コマンドの送信に失敗した場合中止
             If RecvStr.Substring(10, 1) = CommCommand.ACK Then Return CommErr.ERR_RETRYOVER  'リトライオーバー
@@ -454,7 +454,7 @@ Partial Public Class Series03 : Inherits BaseDevice
             Dim DataStr As String = ""
             Dim RecvStr As String = ""
             '送信コマンドの作成および送信
-            Dim rc As Integer = MakeCmdStrAndSendCmdStr(Command, Action, DataStr, ChrW(4), RecvStr, 10, "02")
+            Dim rc As Integer = MakeCmdStrAndSendCmdStr(Command, Action, DataStr, Chr(CHAR_EOT), RecvStr, 10, "02")
             If rc <> CommErr.NORMAL Then Return rc
             '応答データの値をセット
             m_RomNumber.Read = RecvStr.Substring(10, 5).Trim
@@ -475,7 +475,7 @@ Partial Public Class Series03 : Inherits BaseDevice
             Dim DataStr As String = ""
             Dim RecvStr As String = ""
             '送信コマンドの作成および送信
-            Dim rc As Integer = MakeCmdStrAndSendCmdStr(Command, Action, DataStr, ChrW(4), RecvStr, 10, "02")
+            Dim rc As Integer = MakeCmdStrAndSendCmdStr(Command, Action, DataStr, Chr(CHAR_EOT), RecvStr, 10, "02")
             If rc <> CommErr.NORMAL Then Return rc
             'チェックに失敗した場合「----」が送られるのに対応 
             If RecvStr.Substring(10, 1) <> CommCommand.ACK Then
@@ -502,7 +502,7 @@ Partial Public Class Series03 : Inherits BaseDevice
             Dim RecvStr As String = ""
 
             '送信コマンドの作成および送信
-            Dim rc As Integer = MakeCmdStrAndSendCmdStr(Command, Action, DataStr, ChrW(4), RecvStr, 10, "02")
+            Dim rc As Integer = MakeCmdStrAndSendCmdStr(Command, Action, DataStr, Chr(CHAR_EOT), RecvStr, 10, "02")
             If rc <> CommErr.NORMAL Then Return rc '通信エラーならリターン
             '応答データの値をセット
             For i As Integer = 0 To 3
@@ -526,7 +526,7 @@ Partial Public Class Series03 : Inherits BaseDevice
             Dim DataStr As String = ""
             Dim RecvStr As String = ""
             '送信コマンドの作成および送信
-            Dim rc As Integer = MakeCmdStrAndSendCmdStr(Command, Action, DataStr, ChrW(4), RecvStr, 10, "02")
+            Dim rc As Integer = MakeCmdStrAndSendCmdStr(Command, Action, DataStr, Chr(CHAR_EOT), RecvStr, 10, "02")
             If rc <> CommErr.NORMAL Then Return rc
             '応答データの値をセット
             If RecvStr.Substring(10, 1) = CommCommand.ACK Then
@@ -548,7 +548,7 @@ Partial Public Class Series03 : Inherits BaseDevice
             Dim DataStr As String = ""
             Dim RecvStr As String = ""
             '送信コマンドの作成および送信
-            Dim rc As Integer = MakeCmdStrAndSendCmdStr(Command, Action, DataStr, ChrW(4), RecvStr, 10, "02")
+            Dim rc As Integer = MakeCmdStrAndSendCmdStr(Command, Action, DataStr, Chr(CHAR_EOT), RecvStr, 10, "02")
             If rc <> CommErr.NORMAL Then Return rc '通信エラーならリターン
             '応答データの値をセット
             If RecvStr.Substring(10, 1) = CommCommand.ACK Then
@@ -596,7 +596,7 @@ Partial Public Class Series03 : Inherits BaseDevice
             ' keep only their low 16 bits.
             strAddress = Right("0000" & Hex(strAdr), 4)   'コマンドパラメータセット（Address）
             '   コマンド発行
-            bytRES = SendStrReceiveBin(strCmd, sAction, strAddress, ChrW(4), bytData, IRDA_GETN)
+            bytRES = SendStrReceiveBin(strCmd, sAction, strAddress, Chr(CHAR_EOT), bytData, IRDA_GETN)
             ' A nonzero result ends the dump and is returned. Blocks already written stay in the
             ' file.
             If bytRES <> 0 Then Return bytRES
@@ -657,7 +657,7 @@ Partial Public Class Series03 : Inherits BaseDevice
             lngAdr = (IRDA_GETN * strAdr)
             strAddress = Right("0000" & Hex(strAdr), 4)   'コマンドパラメータセット（Address）
             '   コマンド発行
-            bytRES = SendStrReceiveBin(strCmd, sAction, strAddress, ChrW(4), bytData, IRDA_GETN)
+            bytRES = SendStrReceiveBin(strCmd, sAction, strAddress, Chr(CHAR_EOT), bytData, IRDA_GETN)
             If bytRES <> 0 Then Return False
 
             'ファイルを開き、ファイルポインタを移動
@@ -691,17 +691,17 @@ Partial Public Class Series03 : Inherits BaseDevice
     ''' </summary>
     Private Function inRecord(ByVal address As Long, ByVal recsize As Integer, Optional ByVal break As Boolean = False) As Integer
 
-        Dim errnum As Integer = FreeFile()
+        Dim fileNo As Integer = FreeFile()
         Dim bytDat() As Byte
         Dim bRecord As Boolean
 
-        errnum = FreeFile()
-        FileOpen(errnum, mBinDumpPath, OpenMode.Binary, OpenAccess.Read)
+        fileNo = FreeFile()
+        FileOpen(fileNo, mBinDumpPath, OpenMode.Binary, OpenAccess.Read)
 
 
-        bytDat = getFlashDump(errnum, address, IRDA_GETN)
+        bytDat = getFlashDump(fileNo, address, IRDA_GETN)
 
-        FileClose(errnum)
+        FileClose(fileNo)
 
         Dim result As Integer = 0
 

@@ -34,7 +34,7 @@ Partial Public Class Series03
                 ' A nonzero result from isConcentration is stored as the value itself in place of
                 ' a concentration.
                 If EventNo = 0 Then
-                    vI = mdlCalibrationStation.g_ClsOther.code2ppm(CInt(vData(st) * 256 + vData(st + 1)))
+                    vI = mdlCalibrationStation.g_ClsOther.code2ppm(vData(st) * 256 + vData(st + 1))
                     ' Points is the number of decimals, so a converted value of 1234 with Points 2
                     ' becomes 12.34.
                     vD = CSng(vI / 10.0 ^ CDbl(GasLists(ch).Points))
@@ -118,20 +118,20 @@ exit_label:
             ' &HDDDD is stored as -121 and &HFEFE as -118 instead of a scaled value. The same
             ' codes apply to maximum and minimum.
             If vData(st + 1) = &HDD And vData(st + 2) = &HDD Then
-                GasLists(ch).Avr = -121
+                GasLists(ch).Avr = enumGasEventNODATA
             ElseIf vData(st + 1) = &HFE And vData(st + 2) = &HFE Then
-                GasLists(ch).Avr = -118
+                GasLists(ch).Avr = enumGasEventIMPOSSIBLE
             ElseIf vData(st + 1) = &HFE And vData(st + 2) = &HFE Then
-                GasLists(ch).Avr = -101
+                GasLists(ch).Avr = enumGasEventNONE
             Else
                 GasLists(ch).Avr = CLng(vData(st + 1) * 256 + vData(st + 2)) / 10 ^ GasLists(ch).Points
             End If
             If vData(st + 3) = &HDD And vData(st + 4) = &HDD Then
-                GasLists(ch).Max = -121
+                GasLists(ch).Max = enumGasEventNODATA
             ElseIf vData(st + 3) = &HFE And vData(st + 4) = &HFE Then
-                GasLists(ch).Max = -118
+                GasLists(ch).Max = enumGasEventIMPOSSIBLE
             ElseIf vData(st + 3) = &HFE And vData(st + 4) = &HFE Then
-                GasLists(ch).Max = -101
+                GasLists(ch).Max = enumGasEventNONE
             Else
                 GasLists(ch).Max = CLng(vData(st + 3) * 256 + vData(st + 4)) / 10 ^ GasLists(ch).Points
             End If
@@ -142,11 +142,11 @@ exit_label:
                 GasLists(ch).MaxDate = #1/1/1900#
             End If
             If vData(st + 11) = &HDD And vData(st + 12) = &HDD Then
-                GasLists(ch).Min = -121
+                GasLists(ch).Min = enumGasEventNODATA
             ElseIf vData(st + 11) = &HFE And vData(st + 12) = &HFE Then
-                GasLists(ch).Min = -118
+                GasLists(ch).Min = enumGasEventIMPOSSIBLE
             ElseIf vData(st + 11) = &HFE And vData(st + 12) = &HFE Then
-                GasLists(ch).Min = -101
+                GasLists(ch).Min = enumGasEventNONE
             Else
                 GasLists(ch).Min = CLng(vData(st + 11) * 256 + vData(st + 12)) / 10 ^ GasLists(ch).Points
             End If

@@ -47,7 +47,7 @@ Partial Public Class Series03
             sqlStr = sqlStr & "'" & g_ClsOther.ChkNullsQuotes(GasBase.StationID, 16) & "',"
             sqlStr = sqlStr & "'" & EscapeSqlText(g_ClsOther.ChkNulls(GasBase.SerialNo, 20)) & "',"
             ' Trouble headers are written with Types 6; power headers use 7.
-            sqlStr = sqlStr & "6,"
+            sqlStr = sqlStr & CStr(mdlCalibrationStation.HeaderTypeEnums.enumHeadTrouble) & ","
             sqlStr = sqlStr & "'" & EscapeSqlText(Model) & "',"
             sqlStr = sqlStr & RomNumber.Read & ","
             sqlStr = sqlStr & GasBase.Interval & ","
@@ -248,7 +248,7 @@ Partial Public Class Series03
             sqlStr = sqlStr & "'" & g_ClsOther.ChkNullsQuotes(GasBase.UserID, 16) & "',"
             sqlStr = sqlStr & "'" & g_ClsOther.ChkNullsQuotes(GasBase.StationID, 16) & "',"
             sqlStr = sqlStr & "'" & EscapeSqlText(g_ClsOther.ChkNulls(GasBase.SerialNo, 20)) & "',"
-            sqlStr = sqlStr & "7,"
+            sqlStr = sqlStr & CStr(mdlCalibrationStation.HeaderTypeEnums.enumHeadPower) & ","
             sqlStr = sqlStr & "'" & EscapeSqlText(Model) & "',"
             sqlStr = sqlStr & RomNumber.Read & ","
             sqlStr = sqlStr & "0,"

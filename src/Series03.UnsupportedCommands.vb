@@ -28,7 +28,7 @@ Partial Public Class Series03
 				' In every reply handled here the payload starts at character 10. A reply
 				' shorter than the field being read makes Substring throw, and the Catch
 				' returns -9.
-				iRet = MakeCmdStrAndSendCmdStr(strCmdID, strCmd, WriteData, Chr(4), RecvData, 10, "02")
+				iRet = MakeCmdStrAndSendCmdStr(strCmdID, strCmd, WriteData, Chr(CHAR_EOT), RecvData, 10, "02")
 				If iRet <> 0 Then Return iRet
 				' The device echoes the written value. Success means the echoed payload equals
 				' WriteData character for character.
@@ -36,7 +36,7 @@ Partial Public Class Series03
 				' Allows MaxRetry + 1 attempts in all. With MaxRetry = 3, cnt runs 1 to 4, and
 				' the fourth mismatch gives 4 > 3 and returns -5. A failing send returns at
 				' once without a retry.
-				If cnt > g_Setting.MaxRetry Then Return -5
+				If cnt > g_Setting.MaxRetry Then Return CommErr.ERR_RETRYOVER
 				cnt += 1
 			Loop
 			' Stores the echo rather than typ. They are equal here because the loop only exits
@@ -46,7 +46,7 @@ Partial Public Class Series03
 			Return 0
 
 		Catch ex As Exception
-			Return -9
+			Return CommErr.ERR_EXECPTION
 		End Try
 	End Function
 
@@ -72,7 +72,7 @@ Partial Public Class Series03
 			Dim ReadData As String = ""
 			Dim iRet As Integer
 
-			iRet = MakeCmdStrAndSendCmdStr(strCmdID, strCmd, WriteData, Chr(4), ReadData, 10, "02")
+			iRet = MakeCmdStrAndSendCmdStr(strCmdID, strCmd, WriteData, Chr(CHAR_EOT), ReadData, 10, "02")
 			If iRet <> 0 Then Return iRet
 			' 10 characters fits the mm/dd/yyyy form, for example "03/15/2024". Trim removes
 			' padding when the device sends fewer characters.
@@ -81,7 +81,7 @@ Partial Public Class Series03
 			Return 0
 
 		Catch ex As Exception
-			Return -9
+			Return CommErr.ERR_EXECPTION
 		End Try
 	End Function
 
@@ -103,7 +103,7 @@ Partial Public Class Series03
 			Dim ReadData As String = ""
 			Dim iRet As Integer
 
-			iRet = MakeCmdStrAndSendCmdStr(strCmdID, strCmd, WriteData, Chr(4), ReadData, 10, "02")
+			iRet = MakeCmdStrAndSendCmdStr(strCmdID, strCmd, WriteData, Chr(CHAR_EOT), ReadData, 10, "02")
 			If iRet <> 0 Then Return iRet
 			' The property takes whatever 10-character field the device returns, not dat. It
 			' reflects the device's view after the write.
@@ -112,7 +112,7 @@ Partial Public Class Series03
 			Return 0
 
 		Catch ex As Exception
-			Return -9
+			Return CommErr.ERR_EXECPTION
 		End Try
 	End Function
 
@@ -140,7 +140,7 @@ Partial Public Class Series03
 			Dim ReadData As String = ""
 			Dim iRet As Integer
 
-			iRet = MakeCmdStrAndSendCmdStr(strCmdID, strCmd, WriteData, Chr(4), ReadData, 10, "02")
+			iRet = MakeCmdStrAndSendCmdStr(strCmdID, strCmd, WriteData, Chr(CHAR_EOT), ReadData, 10, "02")
 			If iRet <> 0 Then Return iRet
 			' A payload starting with ACK carries no value, and the value stays 0. Otherwise
 			' the first two characters are read as hex, so "1E" gives 30 and "0A" gives 10.
@@ -150,7 +150,7 @@ Partial Public Class Series03
 			Return 0
 
 		Catch ex As Exception
-			Return -9
+			Return CommErr.ERR_EXECPTION
 		End Try
 	End Function
 
@@ -174,12 +174,12 @@ Partial Public Class Series03
 			Dim iRet As Integer
 
 			Do
-				iRet = MakeCmdStrAndSendCmdStr(strCmdID, strCmd, WriteData, Chr(4), RecvData, 10, "02")
+				iRet = MakeCmdStrAndSendCmdStr(strCmdID, strCmd, WriteData, Chr(CHAR_EOT), RecvData, 10, "02")
 				If iRet <> 0 Then Return iRet
 				' The loop compares only the two hex characters sent against the first two
 				' payload characters of the echo.
 				If WriteData = RecvData.Substring(10, WriteData.Length) Then Exit Do
-				If cnt > g_Setting.MaxRetry Then Return -5
+				If cnt > g_Setting.MaxRetry Then Return CommErr.ERR_RETRYOVER
 				cnt += 1
 			Loop
 			' Decodes the matched echo back from hex, so a write of 30 leaves Read = 30.
@@ -188,7 +188,7 @@ Partial Public Class Series03
 			Return 0
 
 		Catch ex As Exception
-			Return -9
+			Return CommErr.ERR_EXECPTION
 		End Try
 	End Function
 
@@ -214,19 +214,19 @@ Partial Public Class Series03
 			Dim iRet As Integer
 
 			Do
-				iRet = MakeCmdStrAndSendCmdStr(strCmdID, strCmd, WriteData, Chr(4), RecvData, 10, "02")
+				iRet = MakeCmdStrAndSendCmdStr(strCmdID, strCmd, WriteData, Chr(CHAR_EOT), RecvData, 10, "02")
 				If iRet <> 0 Then Return iRet
 				' Echo check and retry limit are the same as in AutoWakeUPWrite: MaxRetry + 1
 				' attempts, then -5.
 				If WriteData = RecvData.Substring(10, WriteData.Length) Then Exit Do
-				If cnt > g_Setting.MaxRetry Then Return -5
+				If cnt > g_Setting.MaxRetry Then Return CommErr.ERR_RETRYOVER
 				cnt += 1
 			Loop
 
 			Return 0
 
 		Catch ex As Exception
-			Return -9
+			Return CommErr.ERR_EXECPTION
 		End Try
 	End Function
 
@@ -489,7 +489,7 @@ Partial Public Class Series03
 			Dim strRecvData As String = ""
 			Dim iRet As Integer
 
-			iRet = MakeCmdStrAndSendCmdStr(strCmdID, strCmd, strWriteData, Chr(4), strRecvData, 10, "02")
+			iRet = MakeCmdStrAndSendCmdStr(strCmdID, strCmd, strWriteData, Chr(CHAR_EOT), strRecvData, 10, "02")
 			If iRet <> 0 AndAlso iRet <> -3 Then Return iRet
 			' Only the first payload character is used. The valid settings are 0 (off), 1 (1
 			' min), 2 (1 h) and 3 (all day).
@@ -506,7 +506,7 @@ Partial Public Class Series03
 			Return 0
 
 		Catch ex As Exception
-			Return -9
+			Return CommErr.ERR_EXECPTION
 		End Try
 	End Function
 
@@ -530,12 +530,12 @@ Partial Public Class Series03
 			Dim iRet As Integer
 
 			Do
-				iRet = MakeCmdStrAndSendCmdStr(strCmdID, strCmd, strWriteData, Chr(4), strRecvData, 10, "02")
+				iRet = MakeCmdStrAndSendCmdStr(strCmdID, strCmd, strWriteData, Chr(CHAR_EOT), strRecvData, 10, "02")
 				If iRet <> 0 Then Return iRet
 				' The write is accepted only when the device echoes the same text. Otherwise
 				' it is resent up to MaxRetry more times, then -5.
 				If strWriteData = strRecvData.Substring(10, strWriteData.Length) Then Exit Do
-				If cnt > g_Setting.MaxRetry Then Return -5
+				If cnt > g_Setting.MaxRetry Then Return CommErr.ERR_RETRYOVER
 				cnt += 1
 			Loop
 
@@ -546,7 +546,7 @@ Partial Public Class Series03
 			Return 0
 
 		Catch ex As Exception
-			Return -9
+			Return CommErr.ERR_EXECPTION
 		End Try
 	End Function
 
@@ -1301,7 +1301,7 @@ Partial Public Class Series03
 
 			' Unlike the Common Parts commands, the valve/pump, flow threshold and flow volume
 			' commands pass "01" as the last argument.
-			iRet = MakeCmdStrAndSendCmdStr(strCmdID, strCmd, WriteData, Chr(4), RecvData, 10, "01")
+			iRet = MakeCmdStrAndSendCmdStr(strCmdID, strCmd, WriteData, Chr(CHAR_EOT), RecvData, 10, "01")
 			If iRet <> 0 Then Return iRet
 			' One character, trimmed. A blank or non-digit character makes CInt throw, and the
 			' method returns -9.
@@ -1310,7 +1310,7 @@ Partial Public Class Series03
 			Return 0
 
 		Catch ex As Exception
-			Return -9
+			Return CommErr.ERR_EXECPTION
 		End Try
 	End Function
 
@@ -1331,7 +1331,7 @@ Partial Public Class Series03
 
 			' There is no echo comparison and no retry. A zero return only means the exchange
 			' itself succeeded.
-			iRet = MakeCmdStrAndSendCmdStr(strCmdID, strCmd, WriteData, Chr(4), ReadData, 10, "01")
+			iRet = MakeCmdStrAndSendCmdStr(strCmdID, strCmd, WriteData, Chr(CHAR_EOT), ReadData, 10, "01")
 			If iRet <> 0 Then Return iRet
 			' Read takes the state the device reports after the write, which may differ from
 			' value.
@@ -1340,7 +1340,7 @@ Partial Public Class Series03
 			Return 0
 
 		Catch ex As Exception
-			Return -9
+			Return CommErr.ERR_EXECPTION
 		End Try
 	End Function
 
@@ -1363,7 +1363,7 @@ Partial Public Class Series03
 			Dim tmp As String
 			Dim iRet As Integer
 
-			iRet = MakeCmdStrAndSendCmdStr(strCmdID, strCmd, WriteData, Chr(4), ReadData, 10, "01")
+			iRet = MakeCmdStrAndSendCmdStr(strCmdID, strCmd, WriteData, Chr(CHAR_EOT), ReadData, 10, "01")
 			If iRet <> 0 Then Return iRet
 			' A 4-character field, trimmed: " 120" gives 120.
 			tmp = ReadData.Substring(10, 4).Trim()
@@ -1373,7 +1373,7 @@ Partial Public Class Series03
 			Return 0
 
 		Catch ex As Exception
-			Return -9
+			Return CommErr.ERR_EXECPTION
 		End Try
 	End Function
 
@@ -1395,7 +1395,7 @@ Partial Public Class Series03
 			Dim tmp As String
 			Dim iRet As Integer
 
-			iRet = MakeCmdStrAndSendCmdStr(strCmdID, strCmd, WriteData, Chr(4), ReadData, 10, "01")
+			iRet = MakeCmdStrAndSendCmdStr(strCmdID, strCmd, WriteData, Chr(CHAR_EOT), ReadData, 10, "01")
 			If iRet <> 0 Then Return iRet
 			' Same 4-character layout as the flow threshold: "  85" gives 85. Non-numeric text
 			' throws and is logged below.
@@ -1408,7 +1408,7 @@ Partial Public Class Series03
 			' This is the only command in this file that logs its exception before returning
 			' -9.
 			g_AppLog.WriteLine(General.AppLog.EnumLogMode.RELEASE, ex.Message & vbNewLine & ex.StackTrace)
-			Return -9
+			Return CommErr.ERR_EXECPTION
 		End Try
 	End Function
 
@@ -1429,7 +1429,7 @@ Partial Public Class Series03
 			Dim SerialNo As String
 			Dim iRet As Integer
 
-			iRet = MakeCmdStrAndSendCmdStr(strCmdID, strCmd, WriteData, Chr(4), ReadData, 10, "02")
+			iRet = MakeCmdStrAndSendCmdStr(strCmdID, strCmd, WriteData, Chr(CHAR_EOT), ReadData, 10, "02")
 			If iRet <> 0 Then Return iRet
 			' The serial number occupies 12 payload characters.
 			SerialNo = ReadData.Substring(10, 12).Trim()
@@ -1447,7 +1447,7 @@ Partial Public Class Series03
 			Return 0
 
 		Catch ex As Exception
-			Return -9
+			Return CommErr.ERR_EXECPTION
 		End Try
 	End Function
 
@@ -1469,19 +1469,19 @@ Partial Public Class Series03
 			Dim iRet As Integer
 
 			Do
-				iRet = MakeCmdStrAndSendCmdStr(strCmdID, strCmd, WriteData, Chr(4), ReadData, 10, "02")
+				iRet = MakeCmdStrAndSendCmdStr(strCmdID, strCmd, WriteData, Chr(CHAR_EOT), ReadData, 10, "02")
 				If iRet <> 0 Then Return iRet
 				' This command has no echo. Success is an ACK as the first payload character,
 				' with the same MaxRetry + 1 attempts before -5.
 				If ACK = ReadData.Substring(10, 1) Then Exit Do
-				If cnt > g_Setting.MaxRetry Then Return -5
+				If cnt > g_Setting.MaxRetry Then Return CommErr.ERR_RETRYOVER
 				cnt += 1
 			Loop
 
 			Return 0
 
 		Catch ex As Exception
-			Return -9
+			Return CommErr.ERR_EXECPTION
 		End Try
 	End Function
 
@@ -1520,7 +1520,7 @@ Partial Public Class Series03
 			Dim WriteData As String = ""
 			Dim ReadData As String = ""
 
-			iRet = MakeCmdStrAndSendCmdStr(cmd, "C", WriteData, Chr(4), ReadData, 10, "02")
+			iRet = MakeCmdStrAndSendCmdStr(cmd, "C", WriteData, Chr(CHAR_EOT), ReadData, 10, "02")
 			' The raw send result is kept in Ret so callers can tell a timeout or error code
 			' apart from plain completion. Complete is True only when that code is 0.
 			m_Complete.Ret = iRet

@@ -317,7 +317,7 @@ Partial Public Class Series03
                 ' chkPos defaults to 10, which is the first data character when the subcommand is
                 ' one character (STX,00,ch,cmd,",",sub,","). A NAK (Chr(21)) there is a refusal,
                 ' code -3.
-                If retStr.Substring(chkPos, 1) = Chr(21) Then
+                If retStr.Substring(chkPos, 1) = NAK Then
                     tmp = -3
                 End If
                 If retStr.Substring(chkPos, 1) = Chr(26) Then
@@ -343,7 +343,7 @@ Partial Public Class Series03
                 (tmp <> -3) And (tmp <> -4) Then
                 ' retry again
                 cmdStr = Chr(2) & SerialNO & chnl & cmd & "," + subcmd + _
-                "," & Chr(21) & Chr(3)
+                "," & NAK & Chr(3)
                 cmdStr = cmdStr & CalculateSum(cmdStr) & endStr
             Else
                 ' The frame is rebuilt with the original data because an earlier attempt may have
@@ -496,7 +496,7 @@ Partial Public Class Series03
         Catch ex As Exception
             ' A reply too short for a Substring lands here as -9, and values already parsed stay
             ' changed.
-            Return -9
+            Return CommErr.ERR_EXECPTION
         End Try
     End Function
     Public Overrides Function ZeroCalibrationWrite() As Integer
@@ -521,7 +521,7 @@ Partial Public Class Series03
             End If
             Return 0
         Catch ex As Exception
-            Return -9
+            Return CommErr.ERR_EXECPTION
         End Try
     End Function
     Public Overrides Function ZeroCalibrationCheck() As Integer
@@ -560,7 +560,7 @@ Partial Public Class Series03
             Next index
             Return 0
         Catch ex As Exception
-            Return -9
+            Return CommErr.ERR_EXECPTION
         End Try
     End Function
 
@@ -601,7 +601,7 @@ Partial Public Class Series03
             Next index
             Return 0
         Catch ex As Exception
-            Return -9
+            Return CommErr.ERR_EXECPTION
         End Try
     End Function
     Public Overrides Function GasCalibrationWrite(ByVal isExec() As Boolean) As Integer
@@ -636,7 +636,7 @@ Partial Public Class Series03
 
             Return 0
         Catch ex As Exception
-            Return -9
+            Return CommErr.ERR_EXECPTION
         End Try
     End Function
 
@@ -678,7 +678,7 @@ Partial Public Class Series03
 
             Return 0
         Catch ex As Exception
-            Return -9
+            Return CommErr.ERR_EXECPTION
         End Try
 
     End Function
@@ -713,7 +713,7 @@ Partial Public Class Series03
                 End If
 
                 If Retry > g_Setting.MaxRetry Then
-                    Return -5
+                    Return CommErr.ERR_RETRYOVER
                 End If
                 Retry += 1
             Loop
@@ -723,7 +723,7 @@ Partial Public Class Series03
 
             Return 0
         Catch ex As Exception
-            Return -9
+            Return CommErr.ERR_EXECPTION
         End Try
     End Function
 #End Region
@@ -751,7 +751,7 @@ Partial Public Class Series03
 
             Return 0
         Catch ex As Exception
-            Return -9
+            Return CommErr.ERR_EXECPTION
         End Try
 
     End Function
@@ -782,7 +782,7 @@ Partial Public Class Series03
                 End If
 
                 If Retry > g_Setting.MaxRetry Then
-                    Return -5
+                    Return CommErr.ERR_RETRYOVER
                 End If
                 Retry += 1
             Loop
@@ -790,7 +790,7 @@ Partial Public Class Series03
 
             Return 0
         Catch ex As Exception
-            Return -9
+            Return CommErr.ERR_EXECPTION
         End Try
     End Function
 #End Region
@@ -822,7 +822,7 @@ Partial Public Class Series03
         Catch ex As Exception
             ' Unlike the other methods, this one logs the exception before returning -9.
             g_AppLog.WriteLine(General.AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return CommErr.ERR_EXECPTION
         End Try
 
     End Function
