@@ -30,30 +30,30 @@ Partial Public Class GX2012
                 ' Interval headers are stored as Types 1 without sampling and as Types 9 with
                 ' sampling.
                 If GasBase.Sampling = 0 Then
-                    strSQL = strSQL & " And Types=" & CStr(1) & ";"
+                    strSQL = strSQL & " And Types=" & CStr(HeaderTypeEnums.enumHeadInterval) & ";"
                 Else
-                    strSQL = strSQL & " And Types=" & CStr(9) & ";"
+                    strSQL = strSQL & " And Types=" & CStr(HeaderTypeEnums.enumHeadBarhole) & ";"
                 End If
             Case HeaderTypeEnums.enumHeadAlarm, HeaderTypeEnums.enumZeroSetting
                 strSQL = strSQL & " And Dates=#" & Format(GasBase.Dates, LocaleDateFormat) & "#"
-                strSQL = strSQL & " And Types=" & CStr(2) & ";"
+                strSQL = strSQL & " And Types=" & CStr(HeaderTypeEnums.enumHeadAlarm) & ";"
             Case HeaderTypeEnums.enumCalibration
-                strSQL = strSQL & " And Types=" & CStr(3) & ";"
+                strSQL = strSQL & " And Types=" & CStr(HeaderTypeEnums.enumHeadHistory) & ";"
             Case HeaderTypeEnums.enumMuteActivate
-                strSQL = strSQL & " And Types=" & CStr(10) & ";"
+                strSQL = strSQL & " And Types=" & CStr(HeaderTypeEnums.enumHeadBumpTest) & ";"
             Case HeaderTypeEnums.enumEventList
             Case HeaderTypeEnums.enumBumpFailEvent
-                strSQL = strSQL & " And Types=" & CStr(5) & ";"
+                strSQL = strSQL & " And Types=" & CStr(HeaderTypeEnums.enumHeadAlarmEvent) & ";"
             Case HeaderTypeEnums.enumBumpPassEvent
-                strSQL = strSQL & " And Types=" & CStr(6) & ";"
+                strSQL = strSQL & " And Types=" & CStr(HeaderTypeEnums.enumHeadTrouble) & ";"
             Case HeaderTypeEnums.enumSensCalFailEvent
-                strSQL = strSQL & " And Types=" & CStr(7) & ";"
+                strSQL = strSQL & " And Types=" & CStr(HeaderTypeEnums.enumHeadPower) & ";"
             Case HeaderTypeEnums.enumAlarmTrend
                 strSQL = strSQL & " And Dates=#" & Format(GasBase.Dates, LocaleDateFormat) & "#"
-                strSQL = strSQL & " And Types=" & CStr(11) & ";"
+                strSQL = strSQL & " And Types=" & CStr(HeaderTypeEnums.enumHeadSnapShot) & ";"
             Case HeaderTypeEnums.enumEventTrend
                 strSQL = strSQL & " And Dates=#" & Format(GasBase.Dates, LocaleDateFormat) & "#"
-                strSQL = strSQL & " And Types=" & CStr(13) & ";"
+                strSQL = strSQL & " And Types=" & CStr(HeaderTypeEnums.enumHeadLeakSnapShot) & ";"
             Case HeaderTypeEnums.enumOvDosage
             Case HeaderTypeEnums.enumManDosage
         End Select
@@ -80,7 +80,7 @@ Partial Public Class GX2012
         Dim aData() As Byte
         Dim noFF As Integer
         Dim baseP, i As Integer
-        Dim kanoji As Long
+        Dim trendIndex As Long
         Dim first As Boolean
 
         Try
@@ -103,7 +103,7 @@ Partial Public Class GX2012
                 ' A header slot starts with 0xEE 0xEE. Bytes 2 and 3 are a big-endian trend index;
                 ' 0x01, 0x2C gives 300.
                 If aData(baseP) = &HEEUS And aData(baseP + 1) = &HEEUS Then
-                    kanoji = CLng(aData(baseP + 2)) * &H100& + CLng(aData(baseP + 3))
+                    trendIndex = CLng(aData(baseP + 2)) * &H100& + CLng(aData(baseP + 3))
                     ' The previous header is inserted only when the next header is found. This
                     ' must happen before ClearHeaderBuffer and SetHeader overwrite GasBase and
                     ' GasLists. The last header is inserted after the loop.
@@ -123,7 +123,7 @@ Partial Public Class GX2012
                     Try
                         ' Each trend block is found by its index. Index 2 reads at
                         ' AlarmTrendSectorSp + 2 * AlarmTrendSectorSz + AlarmTrendSectorGap.
-                        aData = getFlashDump(fno, AlarmTrendSectorSp + kanoji * AlarmTrendSectorSz + AlarmTrendSectorGap, LG_ALARM_TREND_SZ)
+                        aData = getFlashDump(fno, AlarmTrendSectorSp + trendIndex * AlarmTrendSectorSz + AlarmTrendSectorGap, LG_ALARM_TREND_SZ)
 
                         baseP = 0
                         ' Record k (from 1) has the time offset (k - 361) * Interval seconds from
@@ -191,13 +191,13 @@ Partial Public Class GX2012
             ' A non-zero result from isConcentration is stored as the value itself. A Points of
             ' -101 stores -101 without conversion.
             If isNumResult2 = 0 Then
-                If GasLists(i).Points <> -101 Then
+                If GasLists(i).Points <> enumGasEventNONE Then
                     ned = g_ClsOther.code2ppm(CInt(CLng(vData(st2)) * &H100 + CLng(vData(st2 + 1))))
                     ' The value is scaled down by Points decimal places. A converted 250 with
                     ' Points 1 gives 25.
                     ned = ned / 10 ^ GasLists(i).Points
                 Else
-                    ned = -101
+                    ned = enumGasEventNONE
                 End If
             Else
                 ned = isNumResult2
@@ -209,11 +209,11 @@ Partial Public Class GX2012
                 If i = 3 Then
                     isNumResult2 = isConcentration(vData(st2), vData(st2 + 1))
                     If isNumResult2 = 0 Then
-                        If GasLists(4).Points <> -101 Then
+                        If GasLists(4).Points <> enumGasEventNONE Then
                             ned = g_ClsOther.code2ppm(CInt(CLng(vData(st2)) * &H100 + CLng(vData(st2 + 1))))
                             ned = ned / 10 ^ GasLists(4).Points
                         Else
-                            ned = -101
+                            ned = enumGasEventNONE
                         End If
                     Else
                         ned = isNumResult2
@@ -238,7 +238,7 @@ Partial Public Class GX2012
         ' An earlier alarm trend header with the same date therefore stops this insert.
         If CheckDuplicate(logOleDB, HeaderTypeEnums.enumHeadAlarm) >= 0 Then Return
 
-        Dim strSQL, strWhere As String
+        Dim strSQL, strInsert As String
 
         Dim nRecNo As Long
         Dim sFile As String
@@ -270,68 +270,68 @@ Partial Public Class GX2012
             nRecNo = CLng(rtv)
         End If
 
-        strWhere = "Insert Into Log_Head(SeqNo,[Names],Dates,[Last],UserID,StationID,SerialNo,Types,Model,RomNum,[Interval],Sampling,FolderID,Dcount,LunchBreak,LEL_lo,LEL_hi,ppm_lo,ppm_hi,vol_lo,vol_hi,"
-        strWhere = strWhere & "Gas1Name,Gas1Full,Gas1DESIT,Gas1Enable,Gas1Point,Gas1Unit,"
-        strWhere = strWhere & "Gas1Max,Gas1Avr,Gas1Min,Gas1MaxDate,Gas1MinDate,Gas1Warning,Gas1Alarm,Gas1Stel,Gas1Twa,Gas1Ratio,"
-        strWhere = strWhere & "Gas1_IRHiFs, Gas1_IRHiChg, Gas1_IRHiPnt, Gas1_IRHiUnit,"
-        strWhere = strWhere & "Gas2Name,Gas2Full,Gas2Desit,Gas2Enable,Gas2Point,Gas2Unit,"
-        strWhere = strWhere & "Gas2Max,Gas2Avr,Gas2Min,Gas2MaxDate,Gas2MinDate,Gas2Warning,Gas2Alarm,Gas2Stel,Gas2Twa,Gas2Ratio,"
-        strWhere = strWhere & "Gas2_IRHiFs, Gas2_IRHiChg, Gas2_IRHiPnt, Gas2_IRHiUnit,"
-        strWhere = strWhere & "Gas3Name,Gas3Full,Gas3Desit,Gas3Enable,Gas3Point,Gas3Unit,"
-        strWhere = strWhere & "Gas3Max,Gas3Avr,Gas3Min,Gas3MaxDate,Gas3MinDate,Gas3Warning,Gas3Alarm,Gas3Stel,Gas3Twa,Gas3Ratio,"
-        strWhere = strWhere & "Gas3_IRHiFs, Gas3_IRHiChg, Gas3_IRHiPnt, Gas3_IRHiUnit,"
-        strWhere = strWhere & "Gas4Name,Gas4Full,Gas4Desit,Gas4Enable,Gas4Point,Gas4Unit,"
-        strWhere = strWhere & "Gas4Max,Gas4Avr,Gas4Min,Gas4MaxDate,Gas4MinDate,Gas4Warning,Gas4Alarm,Gas4Stel,Gas4Twa,Gas4Ratio,"
-        strWhere = strWhere & "Gas4_IRHiFs, Gas4_IRHiChg, Gas4_IRHiPnt, Gas4_IRHiUnit,"
-        strWhere = strWhere & "Gas5Name,Gas5Full,Gas5Desit,Gas5Enable,Gas5Point,Gas5Unit,"
-        strWhere = strWhere & "Gas5Max,Gas5Avr,Gas5Min,Gas5MaxDate,Gas5MinDate,Gas5Warning,Gas5Alarm,Gas5Stel,Gas5Twa,Gas5Ratio,"
-        strWhere = strWhere & "Gas5_IRHiFs, Gas5_IRHiChg, Gas5_IRHiPnt, Gas5_IRHiUnit"
-        strWhere = strWhere & ") Values (" & CStr(nRecNo) & ","
+        strInsert = "Insert Into Log_Head(SeqNo,[Names],Dates,[Last],UserID,StationID,SerialNo,Types,Model,RomNum,[Interval],Sampling,FolderID,Dcount,LunchBreak,LEL_lo,LEL_hi,ppm_lo,ppm_hi,vol_lo,vol_hi,"
+        strInsert = strInsert & "Gas1Name,Gas1Full,Gas1DESIT,Gas1Enable,Gas1Point,Gas1Unit,"
+        strInsert = strInsert & "Gas1Max,Gas1Avr,Gas1Min,Gas1MaxDate,Gas1MinDate,Gas1Warning,Gas1Alarm,Gas1Stel,Gas1Twa,Gas1Ratio,"
+        strInsert = strInsert & "Gas1_IRHiFs, Gas1_IRHiChg, Gas1_IRHiPnt, Gas1_IRHiUnit,"
+        strInsert = strInsert & "Gas2Name,Gas2Full,Gas2Desit,Gas2Enable,Gas2Point,Gas2Unit,"
+        strInsert = strInsert & "Gas2Max,Gas2Avr,Gas2Min,Gas2MaxDate,Gas2MinDate,Gas2Warning,Gas2Alarm,Gas2Stel,Gas2Twa,Gas2Ratio,"
+        strInsert = strInsert & "Gas2_IRHiFs, Gas2_IRHiChg, Gas2_IRHiPnt, Gas2_IRHiUnit,"
+        strInsert = strInsert & "Gas3Name,Gas3Full,Gas3Desit,Gas3Enable,Gas3Point,Gas3Unit,"
+        strInsert = strInsert & "Gas3Max,Gas3Avr,Gas3Min,Gas3MaxDate,Gas3MinDate,Gas3Warning,Gas3Alarm,Gas3Stel,Gas3Twa,Gas3Ratio,"
+        strInsert = strInsert & "Gas3_IRHiFs, Gas3_IRHiChg, Gas3_IRHiPnt, Gas3_IRHiUnit,"
+        strInsert = strInsert & "Gas4Name,Gas4Full,Gas4Desit,Gas4Enable,Gas4Point,Gas4Unit,"
+        strInsert = strInsert & "Gas4Max,Gas4Avr,Gas4Min,Gas4MaxDate,Gas4MinDate,Gas4Warning,Gas4Alarm,Gas4Stel,Gas4Twa,Gas4Ratio,"
+        strInsert = strInsert & "Gas4_IRHiFs, Gas4_IRHiChg, Gas4_IRHiPnt, Gas4_IRHiUnit,"
+        strInsert = strInsert & "Gas5Name,Gas5Full,Gas5Desit,Gas5Enable,Gas5Point,Gas5Unit,"
+        strInsert = strInsert & "Gas5Max,Gas5Avr,Gas5Min,Gas5MaxDate,Gas5MinDate,Gas5Warning,Gas5Alarm,Gas5Stel,Gas5Twa,Gas5Ratio,"
+        strInsert = strInsert & "Gas5_IRHiFs, Gas5_IRHiChg, Gas5_IRHiPnt, Gas5_IRHiUnit"
+        strInsert = strInsert & ") Values (" & CStr(nRecNo) & ","
         ' Empty text fields are stored as a single space, and single quotes are doubled.
-        strWhere = strWhere & "'" & IIf(Len(GasBase.Names) > 0, Replace(GasBase.Names, "'", "''"), " ") & "'" & ","
-        strWhere = strWhere & "#" & Format(GasBase.Dates, LocaleDateFormat) & "#" & ","
-        strWhere = strWhere & "#" & Format(GasBase.Last, LocaleDateFormat) & "#" & ","
-        strWhere = strWhere & "'" & g_ClsOther.ChkNullsQuotes(GasBase.UserID, 16) & "',"
-        strWhere = strWhere & "'" & g_ClsOther.ChkNullsQuotes(GasBase.StationID, 16) & "',"
-        strWhere = strWhere & "'" & Replace(g_ClsOther.ChkNulls(GasBase.SerialNo, 20), "'", "''") & "',"
+        strInsert = strInsert & "'" & IIf(Len(GasBase.Names) > 0, Replace(GasBase.Names, "'", "''"), " ") & "'" & ","
+        strInsert = strInsert & "#" & Format(GasBase.Dates, LocaleDateFormat) & "#" & ","
+        strInsert = strInsert & "#" & Format(GasBase.Last, LocaleDateFormat) & "#" & ","
+        strInsert = strInsert & "'" & g_ClsOther.ChkNullsQuotes(GasBase.UserID, 16) & "',"
+        strInsert = strInsert & "'" & g_ClsOther.ChkNullsQuotes(GasBase.StationID, 16) & "',"
+        strInsert = strInsert & "'" & Replace(g_ClsOther.ChkNulls(GasBase.SerialNo, 20), "'", "''") & "',"
         ' Alarm trend headers are stored as Types 2.
-        strWhere = strWhere & CStr(2) & ","
+        strInsert = strInsert & CStr(HeaderTypeEnums.enumHeadAlarm) & ","
         If m_Customize.Read = 1 Then
-            strWhere = strWhere & "'Gas Tracer',"
+            strInsert = strInsert & "'Gas Tracer',"
         Else
-            strWhere = strWhere & "'GX-2012',"
+            strInsert = strInsert & "'GX-2012',"
         End If
-        strWhere = strWhere & RomNumber.Read & ","
-        strWhere = strWhere & CStr(GasBase.Interval) & ","
-        strWhere = strWhere & CStr(GasBase.Sampling) & ","
-        strWhere = strWhere & "'" & IIf(Len(GasBase.FolderID) > 0, Replace(GasBase.FolderID, "'", "''"), " ") & "'" & ","
-        strWhere = strWhere & CStr(GasBase.Dcount) & ","
-        strWhere = strWhere & CStr(GasBase.LunchBreak) & ","
-        strWhere = strWhere & CStr(GasBase.LEL_lo) & ","
-        strWhere = strWhere & CStr(GasBase.LEL_hi) & ","
-        strWhere = strWhere & CStr(GasBase.ppm_lo) & ","
-        strWhere = strWhere & CStr(GasBase.ppm_hi) & ","
-        strWhere = strWhere & CStr(GasBase.vol_lo) & ","
-        strWhere = strWhere & CStr(GasBase.vol_hi) & ","
+        strInsert = strInsert & RomNumber.Read & ","
+        strInsert = strInsert & CStr(GasBase.Interval) & ","
+        strInsert = strInsert & CStr(GasBase.Sampling) & ","
+        strInsert = strInsert & "'" & IIf(Len(GasBase.FolderID) > 0, Replace(GasBase.FolderID, "'", "''"), " ") & "'" & ","
+        strInsert = strInsert & CStr(GasBase.Dcount) & ","
+        strInsert = strInsert & CStr(GasBase.LunchBreak) & ","
+        strInsert = strInsert & CStr(GasBase.LEL_lo) & ","
+        strInsert = strInsert & CStr(GasBase.LEL_hi) & ","
+        strInsert = strInsert & CStr(GasBase.ppm_lo) & ","
+        strInsert = strInsert & CStr(GasBase.ppm_hi) & ","
+        strInsert = strInsert & CStr(GasBase.vol_lo) & ","
+        strInsert = strInsert & CStr(GasBase.vol_hi) & ","
         Dim i As Integer
         ' The column list names five gas groups, and the statement closes after the last sensor.
         ' SensorCount must be 5 for the value count to match.
         For i = 0 To SensorCount - 1
-            strWhere = strWhere & "'" & IIf(Len(GasLists(i).Names) > 0, Replace(GasLists(i).Names, "'", "''"), " ") & "','" & _
+            strInsert = strInsert & "'" & IIf(Len(GasLists(i).Names) > 0, Replace(GasLists(i).Names, "'", "''"), " ") & "','" & _
                     CStr(GasLists(i).FullScale) & "','" & _
                     CStr(GasLists(i).Digit) & "'," & _
                     IIf(GasLists(i).Enabled, "True", "False") & ","
-            strWhere = strWhere & CStr(GasLists(i).Points) & ",'" & IIf(Len(GasLists(i).Units) > 0, Replace(GasLists(i).Units, "'", "''"), " ") & "',"
-            strWhere = strWhere & "'" & CStr(GasLists(i).Max) & "','" & CStr(GasLists(i).Avr) & "','" & CStr(GasLists(i).Min) & "',"
-            strWhere = strWhere & "#" & Format(GasLists(i).MaxDate, LocaleDateFormat) & "#,#" & Format(GasLists(i).MinDate, LocaleDateFormat) & "#,'"
-            strWhere = strWhere & CStr(GasLists(i).Warning) & "','" & CStr(GasLists(i).Alarm) & "','"
-            strWhere = strWhere & CStr(GasLists(i).Stel) & "','" & CStr(GasLists(i).Twa) & "',"
-            strWhere = strWhere & CStr(GasLists(i).Ratio) & ","
-            strWhere = strWhere & CStr(GasLists(i).IR_Hi_FullScale) & "," & CStr(GasLists(i).IR_Hi_Chg) & "," & CStr(GasLists(i).IR_Hi_Point) & ",'" & Replace(GasLists(i).IR_Hi_Unit, "'", "''") & "'"
-            strWhere = strWhere & IIf(i = SensorCount - 1, ");", ",")
+            strInsert = strInsert & CStr(GasLists(i).Points) & ",'" & IIf(Len(GasLists(i).Units) > 0, Replace(GasLists(i).Units, "'", "''"), " ") & "',"
+            strInsert = strInsert & "'" & CStr(GasLists(i).Max) & "','" & CStr(GasLists(i).Avr) & "','" & CStr(GasLists(i).Min) & "',"
+            strInsert = strInsert & "#" & Format(GasLists(i).MaxDate, LocaleDateFormat) & "#,#" & Format(GasLists(i).MinDate, LocaleDateFormat) & "#,'"
+            strInsert = strInsert & CStr(GasLists(i).Warning) & "','" & CStr(GasLists(i).Alarm) & "','"
+            strInsert = strInsert & CStr(GasLists(i).Stel) & "','" & CStr(GasLists(i).Twa) & "',"
+            strInsert = strInsert & CStr(GasLists(i).Ratio) & ","
+            strInsert = strInsert & CStr(GasLists(i).IR_Hi_FullScale) & "," & CStr(GasLists(i).IR_Hi_Chg) & "," & CStr(GasLists(i).IR_Hi_Point) & ",'" & Replace(GasLists(i).IR_Hi_Unit, "'", "''") & "'"
+            strInsert = strInsert & IIf(i = SensorCount - 1, ");", ",")
 
         Next i
-        logOleDB.ExecuteSql(strWhere)
+        logOleDB.ExecuteSql(strInsert)
 
 
     End Sub

@@ -61,7 +61,7 @@ Partial Public Class GX2012
             strSQL = strSQL & "'" & g_ClsOther.ChkNullsQuotes(GasBase.StationID, 16) & "',"
             strSQL = strSQL & "'" & Replace(g_ClsOther.ChkNulls(GasBase.SerialNo, 20), "'", "''") & "',"
             ' Types 5 marks this header as alarm events. The trouble header uses 6.
-            strSQL = strSQL & 5 & ","
+            strSQL = strSQL & CStr(HeaderTypeEnums.enumHeadAlarmEvent) & ","
 
             ' When m_Customize.Read is 1, the model is stored as 'Gas Tracer' instead of
             ' 'GX-2012'.
@@ -256,7 +256,7 @@ Partial Public Class GX2012
             strSQL = strSQL & "'" & g_ClsOther.ChkNullsQuotes(GasBase.UserID, 16) & "',"
             strSQL = strSQL & "'" & g_ClsOther.ChkNullsQuotes(GasBase.StationID, 16) & "',"
             strSQL = strSQL & "'" & Replace(g_ClsOther.ChkNulls(GasBase.SerialNo, 20), "'", "''") & "',"
-            strSQL = strSQL & 6 & ","
+            strSQL = strSQL & CStr(HeaderTypeEnums.enumHeadTrouble) & ","
 
             If m_Customize.Read = 1 Then
                 strSQL = strSQL & "'Gas Tracer',"

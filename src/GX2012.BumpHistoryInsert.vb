@@ -62,7 +62,7 @@ Partial Public Class GX2012
             SQL &= "'" & g_ClsOther.ChkNullsQuotes(GasBase.UserID, 16) & "',"
             SQL &= "'" & g_ClsOther.ChkNullsQuotes(GasBase.StationID, 16) & "',"
             SQL &= "'" & g_ClsOther.ChkNullsQuotes(GasBase.SerialNo, 20) & "',"
-            SQL &= 10 & ","
+            SQL &= CStr(HeaderTypeEnums.enumHeadBumpTest) & ","
 
             If m_Customize.Read = 1 Then
                 SQL &= "'Gas Tracer',"

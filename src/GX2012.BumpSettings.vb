@@ -26,15 +26,15 @@ Partial Public Class GX2012
             strOpt = "R"
             strCmdData = ""
             strRes = ""
-            intRes = MakeCmdStrAndSendCmdStr(strCmd, strOpt, strCmdData, Chr(4), strRes, 10)
+            intRes = MakeCmdStrAndSendCmdStr(strCmd, strOpt, strCmdData, CTRL_EOT, strRes, 10)
             If intRes <> 0 Then Return intRes
             ' One digit at offset 10 becomes the pump state.
             m_BalvePomp.Read = CInt(strRes.Substring(10, 1).Trim())
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
             ' Parse failures such as a short or non-numeric reply return -9. Nonzero send results
             ' are passed through unchanged. An echo mismatch in the retrying writes gives -5.
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
 
@@ -49,14 +49,14 @@ Partial Public Class GX2012
             strOpt = "W"
             strCmdData = CStr(value)
             strRes = ""
-            intRes = MakeCmdStrAndSendCmdStr(strCmd, strOpt, strCmdData, Chr(4), strRes, 10)
+            intRes = MakeCmdStrAndSendCmdStr(strCmd, strOpt, strCmdData, CTRL_EOT, strRes, 10)
             If intRes <> 0 Then Return intRes
             ' The reply is stored as the new state without the echo comparison or retry used by
             ' the BU, BJ, BK and BL writes.
             m_BalvePomp.Read = CInt(strRes.Substring(10, 1).Trim())
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
 
@@ -76,7 +76,7 @@ Partial Public Class GX2012
             strOpt = "R"
             strCmdData = ""
             strRes = ""
-            intRes = MakeCmdStrAndSendCmdStr(strCmd, strOpt, strCmdData, Chr(4), strRes, 10)
+            intRes = MakeCmdStrAndSendCmdStr(strCmd, strOpt, strCmdData, CTRL_EOT, strRes, 10)
             If intRes <> 0 Then Return intRes
             ' Four hex digits at offset 10, so "00C8" gives 200. An all-blank field leaves Read at
             ' 0.
@@ -84,9 +84,9 @@ Partial Public Class GX2012
             If strTemp <> "" Then
                 m_FlowValueThreshold.Read = CInt("&H" & strTemp)
             End If
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
 
@@ -106,7 +106,7 @@ Partial Public Class GX2012
             strOpt = "R"
             strCmdData = ""
             strRes = ""
-            intRes = MakeCmdStrAndSendCmdStr(strCmd, strOpt, strCmdData, Chr(4), strRes, 10)
+            intRes = MakeCmdStrAndSendCmdStr(strCmd, strOpt, strCmdData, CTRL_EOT, strRes, 10)
             If intRes <> 0 Then Return intRes
             ' Codes sit at offsets 10, 12, 14 and 16 with separators between them. An unknown code
             ' falls back to the first entry of its list (30, 10 or 90) rather than raising an
@@ -133,9 +133,9 @@ Partial Public Class GX2012
             End Select
             ' The fail-calibration flag is stored as the raw digit, with no mapping.
             m_BumpCond.BumpFailCal = CInt(strRes.Substring(16, 1).Trim())
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
 
@@ -176,10 +176,10 @@ Partial Public Class GX2012
         ' the test is greater than MaxRetry, so a MaxRetry of 3 allows four sends before -5 is
         ' returned.
         Do
-            intRes = MakeCmdStrAndSendCmdStr(strCmd, strOpt, strCmdData, Chr(4), strRes, 10)
+            intRes = MakeCmdStrAndSendCmdStr(strCmd, strOpt, strCmdData, CTRL_EOT, strRes, 10)
             If intRes <> 0 Then Return intRes
             If strCmdData = strRes.Substring(10, strCmdData.Length) Then Exit Do
-            If intRetry > g_Setting.MaxRetry Then Return -5
+            If intRetry > g_Setting.MaxRetry Then Return Cls_DockingE2.Ret.SettingError
             intRetry = intRetry + 1
         Loop
         ' The stored conditions come from the echoed reply, not from the arguments.
@@ -204,9 +204,9 @@ Partial Public Class GX2012
             Case Else : m_BumpCond.BumpFailCalTime = 90
         End Select
         m_BumpCond.BumpFailCal = CInt(strRes.Substring(16, 1).Trim())
-        Return 0
+        Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
 
@@ -233,16 +233,16 @@ Partial Public Class GX2012
             strOpt = "R"
             strCmdData = ""
             strRes = ""
-            intRes = MakeCmdStrAndSendCmdStr(strCmd, strOpt, strCmdData, Chr(4), strRes, 10)
+            intRes = MakeCmdStrAndSendCmdStr(strCmd, strOpt, strCmdData, CTRL_EOT, strRes, 10)
             If intRes <> 0 Then Return intRes
             ' Chr(6) is ASCII ACK. When ACK stands where the value would be, no value is present
             ' and Read stays 0.
-            If strRes.Substring(10, 1) <> Chr(6) Then
+            If strRes.Substring(10, 1) <> CTRL_ACK Then
                 m_BumpReminder.Read = CInt(strRes.Substring(10, 1))
             End If
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
 
@@ -258,17 +258,17 @@ Partial Public Class GX2012
             strRes = ""
             i = 1
             Do
-                intRes = MakeCmdStrAndSendCmdStr(strCmd, strOpt, strCmdData, Chr(4), strRes, 10)
+                intRes = MakeCmdStrAndSendCmdStr(strCmd, strOpt, strCmdData, CTRL_EOT, strRes, 10)
                 If intRes <> 0 Then Return intRes
                 ' Same echo-and-retry rule as BumpCondWrite: up to MaxRetry + 1 sends, then -5.
                 If strCmdData = strRes.Substring(10, strCmdData.Length) Then Exit Do
-                If i > g_Setting.MaxRetry Then Return -5
+                If i > g_Setting.MaxRetry Then Return Cls_DockingE2.Ret.SettingError
                 i = i + 1
             Loop
             m_BumpReminder.Read = CInt(strRes.Substring(10, 1))
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
 
@@ -286,15 +286,15 @@ Partial Public Class GX2012
             strOpt = "R"
             strCmdData = ""
             strRes = ""
-            intRes = MakeCmdStrAndSendCmdStr(strCmd, strOpt, strCmdData, Chr(4), strRes, 10)
+            intRes = MakeCmdStrAndSendCmdStr(strCmd, strOpt, strCmdData, CTRL_EOT, strRes, 10)
             If intRes <> 0 Then Return intRes
             ' Same ACK check. Otherwise four hex digits are read, so "001E" gives 30.
-            If strRes.Substring(10, 1) <> Chr(6) Then
+            If strRes.Substring(10, 1) <> CTRL_ACK Then
                 m_BumpInterval.Read = CInt("&H" & strRes.Substring(10, 4))
             End If
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
 
@@ -315,16 +315,16 @@ Partial Public Class GX2012
             strRes = ""
             i = 1
             Do
-                intRes = MakeCmdStrAndSendCmdStr(strCmd, strOpt, strCmdData, Chr(4), strRes, 10)
+                intRes = MakeCmdStrAndSendCmdStr(strCmd, strOpt, strCmdData, CTRL_EOT, strRes, 10)
                 If intRes <> 0 Then Return intRes
                 If strCmdData = strRes.Substring(10, strCmdData.Length) Then Exit Do
-                If i > g_Setting.MaxRetry Then Return -5
+                If i > g_Setting.MaxRetry Then Return Cls_DockingE2.Ret.SettingError
                 i = i + 1
             Loop
             m_BumpInterval.Read = CInt("&H" & strRes.Substring(10, 4))
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
 
@@ -351,14 +351,14 @@ Partial Public Class GX2012
             strOpt = "R"
             strCmdData = ""
             strRes = ""
-            intRes = MakeCmdStrAndSendCmdStr(strCmd, strOpt, strCmdData, Chr(4), strRes, 10)
+            intRes = MakeCmdStrAndSendCmdStr(strCmd, strOpt, strCmdData, CTRL_EOT, strRes, 10)
             If intRes <> 0 Then Return intRes
-            If strRes.Substring(10, 1) <> Chr(6) Then
+            If strRes.Substring(10, 1) <> CTRL_ACK Then
                 m_BumpPeriodCheckMethod.Read = CInt(strRes.Substring(10, 1).Trim())
             End If
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
 
@@ -377,16 +377,16 @@ Partial Public Class GX2012
             strRes = ""
             i = 1
             Do
-                intRes = MakeCmdStrAndSendCmdStr(strCmd, strOpt, strCmdData, Chr(4), strRes, 10)
+                intRes = MakeCmdStrAndSendCmdStr(strCmd, strOpt, strCmdData, CTRL_EOT, strRes, 10)
                 If intRes <> 0 Then Return intRes
                 If strCmdData = strRes.Substring(10, strCmdData.Length) Then Exit Do
-                If i > g_Setting.MaxRetry Then Return -5
+                If i > g_Setting.MaxRetry Then Return Cls_DockingE2.Ret.SettingError
                 i = i + 1
             Loop
             m_BumpPeriodCheckMethod.Read = CInt(strRes.Substring(10, 1).Trim())
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
 
@@ -396,32 +396,32 @@ Partial Public Class GX2012
     Public Overrides Function LastBumpRead() As Integer
         Dim strCmd, strOpt As String
         Dim intRes, i As Integer
-        Dim strCmdData, strRes, strTempTimeZ As String
+        Dim strCmdData, strRes, strField As String
         Try
             m_CommTimeOut = g_Setting.TimeOutA
             strCmd = "BO"
             strOpt = "R"
             strCmdData = ""
             strRes = ""
-            intRes = MakeCmdStrAndSendCmdStr(strCmd, strOpt, strCmdData, Chr(4), strRes, 10)
+            intRes = MakeCmdStrAndSendCmdStr(strCmd, strOpt, strCmdData, CTRL_EOT, strRes, 10)
             If intRes <> 0 Then Return intRes
             For i = 1 To Me.SensorCmdCount
                 ' Each sensor's record is 23 characters from offset 10: a 12-character
                 ' yyMMddHHmmss time, a 5-character before value, a 5-character after value and a
                 ' separator. Sensor 2 starts at 33, with its before value at 45 and its after
                 ' value at 50.
-                strTempTimeZ = strRes.Substring(10 + (i - 1) * 23, 12)
-                m_LastBump.Read.CalDate(i - 1) = yyMMddHHmmss2DateTime(strTempTimeZ)
-                strTempTimeZ = strRes.Substring(10 + (i - 1) * 23 + 12, 5)
+                strField = strRes.Substring(10 + (i - 1) * 23, 12)
+                m_LastBump.Read.CalDate(i - 1) = yyMMddHHmmss2DateTime(strField)
+                strField = strRes.Substring(10 + (i - 1) * 23 + 12, 5)
                 ' The decimal position comes from m_Point as it already stands. It is not read
                 ' here, so point data must be current before this call.
-                m_LastBump.Read.Before(i - 1) = g_ClsOther.CheckToGasValuePoint(True, strTempTimeZ, m_Point.Read.Point(i - 1))
-                strTempTimeZ = strRes.Substring(10 + (i - 1) * 23 + 12 + 5, 5)
-                m_LastBump.Read.After(i - 1) = g_ClsOther.CheckToGasValuePoint(True, strTempTimeZ, m_Point.Read.Point(i - 1))
+                m_LastBump.Read.Before(i - 1) = g_ClsOther.CheckToGasValuePoint(True, strField, m_Point.Read.Point(i - 1))
+                strField = strRes.Substring(10 + (i - 1) * 23 + 12 + 5, 5)
+                m_LastBump.Read.After(i - 1) = g_ClsOther.CheckToGasValuePoint(True, strField, m_Point.Read.Point(i - 1))
             Next
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
 
@@ -440,13 +440,13 @@ Partial Public Class GX2012
             strOpt = "R"
             strCmdData = ""
             strRes = ""
-            intRes = MakeCmdStrAndSendCmdStr(strCmd, strOpt, strCmdData, Chr(4), strRes, 10)
+            intRes = MakeCmdStrAndSendCmdStr(strCmd, strOpt, strCmdData, CTRL_EOT, strRes, 10)
             If intRes <> 0 Then Return intRes
             ' Only the first hex digit of the reply is used, so Read is 0 to 15.
             m_BumpFunc.Read = CInt("&H" & strRes.Substring(10, 1))
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
 
@@ -466,12 +466,12 @@ Partial Public Class GX2012
             ' first is read back.
             strCmdData = Hex(dat)
             strRes = ""
-            intRes = MakeCmdStrAndSendCmdStr(strCmd, strOpt, strCmdData, Chr(4), strRes, 10)
+            intRes = MakeCmdStrAndSendCmdStr(strCmd, strOpt, strCmdData, CTRL_EOT, strRes, 10)
             If intRes <> 0 Then Return intRes
             m_BumpFunc.Read = CInt("&H" & strRes.Substring(10, 1))
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
 
@@ -495,7 +495,7 @@ Partial Public Class GX2012
             strRes = ""
             ' D1 is sent with no data and the reply carries the outcome. A nonzero return leaves
             ' m_BumpResult untouched.
-            intRes = MakeCmdStrAndSendCmdStr(strCmd, strOpt, strCmdData, Chr(4), strRes, 10)
+            intRes = MakeCmdStrAndSendCmdStr(strCmd, strOpt, strCmdData, CTRL_EOT, strRes, 10)
             If intRes <> 0 Then Return intRes
             For i = 1 To Me.SensorCmdCount
                 ' Judgements are one character per sensor, packed from offset 10, ahead of the
@@ -511,12 +511,12 @@ Partial Public Class GX2012
                 ' result blocks.
                 m_BumpResult.Read.execDate(i - 1) = yyMMddHHmmss2DateTime(strRes.Substring(76, 12))
             Next
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
             ' The failure is logged before -9 is returned, which most methods here do not do.
             ' Sensors parsed before the failing one keep their new values.
             g_AppLog.WriteLine(General.AppLog.EnumLogMode.RELEASE, ex.Message & vbNewLine & ex.StackTrace)
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
 
     End Function
@@ -543,13 +543,13 @@ Partial Public Class GX2012
             strOpt = "R"
             strCmdData = ""
             strRes = ""
-            intRes = MakeCmdStrAndSendCmdStr(strCmd, strOpt, strCmdData, Chr(4), strRes, 10)
+            intRes = MakeCmdStrAndSendCmdStr(strCmd, strOpt, strCmdData, CTRL_EOT, strRes, 10)
             If intRes <> 0 Then Return intRes
             ' One hex digit at offset 10, so Read is 0 to 15.
             m_STEL_TWAFunction.Read = CInt("&H" & strRes.Substring(10, 1))
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
 
@@ -566,12 +566,12 @@ Partial Public Class GX2012
             ' only the first is read back.
             strCmdData = Hex(dat)
             strRes = ""
-            intRes = MakeCmdStrAndSendCmdStr(strCmd, strOpt, strCmdData, Chr(4), strRes, 10)
+            intRes = MakeCmdStrAndSendCmdStr(strCmd, strOpt, strCmdData, CTRL_EOT, strRes, 10)
             If intRes <> 0 Then Return intRes
             m_STEL_TWAFunction.Read = CInt("&H" & strRes.Substring(10, 1))
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
 
@@ -593,13 +593,13 @@ Partial Public Class GX2012
             strOpt = "R"
             strCmdData = ""
             strRes = ""
-            intRes = MakeCmdStrAndSendCmdStr(strCmd, strOpt, strCmdData, Chr(4), strRes, 10)
+            intRes = MakeCmdStrAndSendCmdStr(strCmd, strOpt, strCmdData, CTRL_EOT, strRes, 10)
             If intRes <> 0 Then Return intRes
             ' One hex digit at offset 10, so Read is 0 to 15.
             m_AlarmFunction.Read = CInt("&H" & strRes.Substring(10, 1))
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
 
@@ -615,12 +615,12 @@ Partial Public Class GX2012
             ' Unpadded hex as in BumpFuncWrite. Only the first digit of the reply is read back.
             strCmdData = Hex(dat)
             strRes = ""
-            intRes = MakeCmdStrAndSendCmdStr(strCmd, strOpt, strCmdData, Chr(4), strRes, 10)
+            intRes = MakeCmdStrAndSendCmdStr(strCmd, strOpt, strCmdData, CTRL_EOT, strRes, 10)
             If intRes <> 0 Then Return intRes
             m_AlarmFunction.Read = CInt("&H" & strRes.Substring(10, 1))
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
 
@@ -666,7 +666,7 @@ Partial Public Class GX2012
             strOpt = "R"
             strCmdData = ""
             strRes = ""
-            intRes = MakeCmdStrAndSendCmdStr(strCmd, strOpt, strCmdData, Chr(4), strRes, 10)
+            intRes = MakeCmdStrAndSendCmdStr(strCmd, strOpt, strCmdData, CTRL_EOT, strRes, 10)
             If intRes <> 0 Then Return intRes
             intPos = g_ClsOther.CheckPointPos(strRes.Substring(30, 5))
             ' "00" in the table-number field means the number is taken from offset 50 instead.
@@ -678,9 +678,9 @@ Partial Public Class GX2012
             ' Reading the table number also refreshes the first ratio in m_Ratio from the 8 hex
             ' digits at offset 41.
             m_Ratio.Read.Data(0) = Hex2Single(strRes.Substring(41, 8))
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
     Public Function HcTableNoWrite(ByVal Dat As Integer) As Integer
@@ -694,7 +694,7 @@ Partial Public Class GX2012
             ' Two hex digits, so 10 becomes "0A".
             strCmdData = Hex(Dat).PadLeft(2, "0"c)
             strRes = ""
-            intRes = MakeCmdStrAndSendCmdStr(strCmd, strOpt, strCmdData, Chr(4), strRes, 10)
+            intRes = MakeCmdStrAndSendCmdStr(strCmd, strOpt, strCmdData, CTRL_EOT, strRes, 10)
             If intRes <> 0 Then Return intRes
             intPos = g_ClsOther.CheckPointPos(strRes.Substring(30, 5))
             ' The reply is parsed the same way as in HcTableNoRead, including the offset-50
@@ -705,9 +705,9 @@ Partial Public Class GX2012
                 m_HcTableNo.Read = CInt("&H" & strRes.Substring(50, 2))
             End If
             m_Ratio.Read.Data(0) = Hex2Single(strRes.Substring(41, 8))
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
 
@@ -731,7 +731,7 @@ Partial Public Class GX2012
             ' Sent as two hex digits, so 12 becomes "0C".
             strCmdData = Hex(No).PadLeft(2, "0"c)
             strRes = ""
-            intRes = MakeCmdStrAndSendCmdStr(strCmd, strOpt, strCmdData, Chr(4), strRes, 10)
+            intRes = MakeCmdStrAndSendCmdStr(strCmd, strOpt, strCmdData, CTRL_EOT, strRes, 10)
             If intRes <> 0 Then Return intRes
             intPos = g_ClsOther.CheckPointPos(strRes.Substring(30, 5))
             ' Each reply holds two entries of 37 characters each. An entry is a name of 10, full
@@ -748,12 +748,12 @@ Partial Public Class GX2012
             m_HcTable.Read(No - 1).Digit(1) = CSngComma(strRes.Substring(67, 5))
             m_HcTable.Read(No - 1).Unit(1) = strRes.Substring(73, 4)
             m_HcTable.Read(No - 1).Ratio(1) = Hex2Single(strRes.Substring(78, 8))
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
             ' The failure is logged before -9 is returned. Fields parsed before the failure keep
             ' their new values.
             g_AppLog.WriteLine(General.AppLog.EnumLogMode.RELEASE, ex.Message & vbNewLine & ex.StackTrace)
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
 

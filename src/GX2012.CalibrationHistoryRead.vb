@@ -5,8 +5,8 @@ Partial Public Class GX2012
 
     Private Sub InsertLeakSnap(ByVal logOleDB As General.OleDbCon)
 
-        Dim lastseq As Long = CheckDuplicate(logOleDB, mdlCalibrationStation.HeaderTypeEnums.enumHeadLeakSnapShot)
-        If lastseq < 0 Then
+        Dim headSeqNo As Long = CheckDuplicate(logOleDB, mdlCalibrationStation.HeaderTypeEnums.enumHeadLeakSnapShot)
+        If headSeqNo < 0 Then
             Dim maxseq As Object
             Dim sql As String
             Dim i As Integer
@@ -15,9 +15,9 @@ Partial Public Class GX2012
 
             maxseq = logOleDB.SelectSqlScalar(sql)
             If maxseq Is DBNull.Value Then
-                lastseq = 1
+                headSeqNo = 1
             Else
-                lastseq = CLng(maxseq)
+                headSeqNo = CLng(maxseq)
             End If
 
             sql = "Insert Into Log_Head(SeqNo,[Names],Dates,[Last],UserID,StationID,SerialNo,Types,Model,RomNum,[Interval],Sampling,FolderID,Dcount,LunchBreak,LEL_lo,LEL_hi,ppm_lo,ppm_hi,vol_lo,vol_hi,"
@@ -38,14 +38,14 @@ Partial Public Class GX2012
             sql &= "Gas5_IRHiFs, Gas5_IRHiChg, Gas5_IRHiPnt, Gas5_IRHiUnit"
             sql &= ") Values ("
 
-            sql &= lastseq & ","
+            sql &= headSeqNo & ","
             sql &= "'" & IIf(Len(GasBase.Names) > 0, Replace(GasBase.Names, "'", "''"), " ") & "',"
             sql &= "#" & Format(GasBase.Dates, LocaleDateFormat) & "#,"
             sql &= "#" & Format(GasBase.Last, LocaleDateFormat) & "#,"
             sql &= "'" & g_ClsOther.ChkNullsQuotes(GasBase.UserID, 16) & "',"
             sql &= "'" & g_ClsOther.ChkNullsQuotes(GasBase.StationID, 16) & "',"
             sql &= "'" & g_ClsOther.ChkNullsQuotes(GasBase.SerialNo, 20) & "',"
-            sql &= 13 & ","
+            sql &= CStr(HeaderTypeEnums.enumHeadLeakSnapShot) & ","
             If m_Customize.Read = 1 Then
                 sql &= "'Gas Tracer',"
             Else
@@ -80,17 +80,17 @@ Partial Public Class GX2012
             sql &= " FROM LEAK"
 
             maxseq = logOleDB.SelectSqlScalar(sql)
-            Dim lastSeqNo As Long
+            Dim leakSeqNo As Long
             If maxseq Is DBNull.Value Then
-                lastSeqNo = 1
+                leakSeqNo = 1
             Else
-                lastSeqNo = CLng(maxseq)
+                leakSeqNo = CLng(maxseq)
             End If
 
             sql = "Insert Into LEAK (SeqNo,"
             sql &= "RelNo ,UserID ,StationID, SerialNo ,WriteDates ,Dates, FolderID, Mode ,"
             sql &= "Gas4Name,Gas4Full,Gas4Desit,Gas4Point,Gas4Unit,Gas4Enable,Gas4val,Gas4sts) values ("
-            sql &= lastSeqNo & "," & lastseq & ","
+            sql &= leakSeqNo & "," & headSeqNo & ","
             sql &= "'" & g_ClsOther.ChkNullsQuotes(GasBase.UserID, 16) & "',"
             sql &= "'" & g_ClsOther.ChkNullsQuotes(GasBase.StationID, 16) & "',"
             sql &= "'" & g_ClsOther.ChkNullsQuotes(GasBase.SerialNo, 16) & "',"
@@ -263,7 +263,7 @@ Partial Public Class GX2012
 
             Point = GasLists(sensor).Points
 
-            If Point = -101 Then
+            If Point = enumGasEventNONE Then
             Else
 
                 ' Records that share the header date reuse the last row, so each sensor of one
@@ -277,9 +277,9 @@ Partial Public Class GX2012
                 ' is After and the second is Before; with Sampling 0 it is the reverse.
                 If vData(st + 1) = &HFE And vData(st + 2) = &HFE Then '未使用データ
                     If GasBase.Sampling = 1 Then
-                        GasDataHist(sensor, mCount).After = -118   '--- Alarm Set After FreshAir
+                        GasDataHist(sensor, mCount).After = enumGasEventIMPOSSIBLE   '--- Alarm Set After FreshAir
                     Else
-                        GasDataHist(sensor, mCount).Before = -118   '--- Alarm Set Before Test
+                        GasDataHist(sensor, mCount).Before = enumGasEventIMPOSSIBLE   '--- Alarm Set Before Test
                     End If
 
                 Else
@@ -298,9 +298,9 @@ Partial Public Class GX2012
 
                 If vData(st + 3) = &HFE And vData(st + 4) = &HFE Then '未使用データ
                     If GasBase.Sampling = 1 Then
-                        GasDataHist(sensor, mCount).Before = -118   '--- Alarm Set Before Test
+                        GasDataHist(sensor, mCount).Before = enumGasEventIMPOSSIBLE   '--- Alarm Set Before Test
                     Else
-                        GasDataHist(sensor, mCount).After = -118   '--- Alarm Set After FreshAir
+                        GasDataHist(sensor, mCount).After = enumGasEventIMPOSSIBLE   '--- Alarm Set After FreshAir
                     End If
 
                 Else

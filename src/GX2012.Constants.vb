@@ -5,7 +5,7 @@ Partial Public Class GX2012
     Private Const CTRL_ACK As Char = ACK
 
     ''' <summary>
-    ''' Holder of the command results used in GX2012.GasDataCommands, the codes of the other device classes.
+    ''' Holder of the command results, the codes of the other device classes.
     ''' </summary>
     Private Class Cls_DockingE2
         Public Enum Ret

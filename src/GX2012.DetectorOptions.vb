@@ -29,16 +29,16 @@ Partial Public Class GX2012
             Dim ret As Integer
             ' Reply data is read from prm starting at index 10, so every field offset below counts
             ' from the start of the whole reply string.
-            ret = MakeCmdStrAndSendCmdStr(cmd1, ope, dat, ChrW(4), prm, 10)
+            ret = MakeCmdStrAndSendCmdStr(cmd1, ope, dat, CTRL_EOT, prm, 10)
             If ret <> 0 Then Return ret
 
             '戻りデータ取得
             m_SPENo.Read = prm.Substring(10, 10).Trim
 
             ' m_SPENo.Read is not cleared first, so a failed read keeps the previous serial value.
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
 
@@ -51,7 +51,7 @@ Partial Public Class GX2012
             Dim dat As String = ""
             Dim prm As String = ""
             Dim ret As Integer
-            ret = MakeCmdStrAndSendCmdStr(cmd1, ope, dat, ChrW(4), prm, 10)
+            ret = MakeCmdStrAndSendCmdStr(cmd1, ope, dat, CTRL_EOT, prm, 10)
             If ret <> 0 Then Return ret
 
             ' 戻りデータ取得
@@ -63,9 +63,9 @@ Partial Public Class GX2012
                 m_PressureOffset.Read = CInt("&H" & tmp)
             End If
 
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
 
@@ -79,18 +79,18 @@ Partial Public Class GX2012
             Dim dat As String = ""
             Dim prm As String = ""
             Dim ret As Integer
-            ret = MakeCmdStrAndSendCmdStr(cmd1, ope, dat, ChrW(4), prm, 10)
+            ret = MakeCmdStrAndSendCmdStr(cmd1, ope, dat, CTRL_EOT, prm, 10)
             If ret <> 0 Then Return ret
             '戻りデータ取得
-            If prm.Substring(10, 1) <> ChrW(6) Then
+            If prm.Substring(10, 1) <> CTRL_ACK Then
                 ' When the character at index 10 is ChrW(6) instead of a digit, the value stays at
                 ' the 0 set above the send.
                 m_ConfirmationBeep.Read = CInt(prm.Substring(10, 1))
             End If
 
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
 
@@ -108,19 +108,19 @@ Partial Public Class GX2012
             ' after the fourth mismatch. A send error returns at once without a retry.
             Dim i As Integer = 1
             Do
-                ret = MakeCmdStrAndSendCmdStr(cmd1, ope, dat, ChrW(4), prm, 10)
+                ret = MakeCmdStrAndSendCmdStr(cmd1, ope, dat, CTRL_EOT, prm, 10)
                 If ret <> 0 Then Return ret
                 ' The device echoes the written value at index 10. A different echo means the
                 ' setting did not take, so the command is sent again.
                 If dat = prm.Substring(10, dat.Length) Then Exit Do
-                If i > g_Setting.MaxRetry Then Return -5
+                If i > g_Setting.MaxRetry Then Return Cls_DockingE2.Ret.SettingError
                 i += 1
             Loop
             '戻りデータ取得
             m_ConfirmationBeep.Read = CInt(prm.Substring(10, 1))
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
 
@@ -135,7 +135,7 @@ Partial Public Class GX2012
             Dim dat As String = ""
             Dim prm As String = ""
             Dim ret As Integer
-            ret = MakeCmdStrAndSendCmdStr(cmd1, ope, dat, ChrW(4), prm, 10)
+            ret = MakeCmdStrAndSendCmdStr(cmd1, ope, dat, CTRL_EOT, prm, 10)
             If ret <> 0 Then Return ret
             '戻りデータ取得
             m_LBMode.Data1 = CInt("&H" & prm.Substring(10, 1))
@@ -150,9 +150,9 @@ Partial Public Class GX2012
                 m_invalidWB = True  ' GX9014Aの場合cur_setting.LBMode.Data3は0xFFとなる。cur_setting.LBMode.Data3は使ってはいけない。
             End If
 
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
 
@@ -168,10 +168,10 @@ Partial Public Class GX2012
             Dim ret As Integer
             Dim i As Integer = 1
             Do
-                ret = MakeCmdStrAndSendCmdStr(cmd1, ope, dat, ChrW(4), prm, 10)
+                ret = MakeCmdStrAndSendCmdStr(cmd1, ope, dat, CTRL_EOT, prm, 10)
                 If ret <> 0 Then Return ret
                 If dat = prm.Substring(10, dat.Length) Then Exit Do
-                If i > g_Setting.MaxRetry Then Return -5
+                If i > g_Setting.MaxRetry Then Return Cls_DockingE2.Ret.SettingError
                 i += 1
             Loop
             '戻りデータ取得
@@ -180,9 +180,9 @@ Partial Public Class GX2012
             ' Data3 is parsed even for a two-field reply, and m_invalidWB is not updated here.
             m_LBMode.Data3 = CInt("&H" & prm.Substring(14, 1))
 
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
 
@@ -196,16 +196,16 @@ Partial Public Class GX2012
             Dim dat As String = ""
             Dim prm As String = ""
             Dim ret As Integer
-            ret = MakeCmdStrAndSendCmdStr(cmd1, ope, dat, ChrW(4), prm, 10)
+            ret = MakeCmdStrAndSendCmdStr(cmd1, ope, dat, CTRL_EOT, prm, 10)
             If ret <> 0 Then Return ret
             '戻りデータ取得
-            If prm.Substring(10, 1) <> ChrW(6) Then
+            If prm.Substring(10, 1) <> CTRL_ACK Then
                 m_LaunchBreakOnOff.Read = CInt(prm.Substring(10, 1))
             End If
 
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
 
@@ -219,18 +219,18 @@ Partial Public Class GX2012
             Dim ret As Integer
             Dim i As Integer = 1
             Do
-                ret = MakeCmdStrAndSendCmdStr(cmd1, ope, dat, ChrW(4), prm, 10)
+                ret = MakeCmdStrAndSendCmdStr(cmd1, ope, dat, CTRL_EOT, prm, 10)
                 If ret <> 0 Then Return ret
                 If dat = prm.Substring(10, dat.Length) Then Exit Do
-                If i > g_Setting.MaxRetry Then Return -5
+                If i > g_Setting.MaxRetry Then Return Cls_DockingE2.Ret.SettingError
                 i += 1
             Loop
             '戻りデータ取得
             m_LaunchBreakOnOff.Read = CInt(prm.Substring(10, 1))
 
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
 
@@ -243,16 +243,16 @@ Partial Public Class GX2012
             Dim dat As String = ""
             Dim prm As String = ""
             Dim ret As Integer
-            ret = MakeCmdStrAndSendCmdStr(cmd1, ope, dat, ChrW(4), prm, 10)
+            ret = MakeCmdStrAndSendCmdStr(cmd1, ope, dat, CTRL_EOT, prm, 10)
             If ret <> 0 Then Return ret
             '戻りデータ取得
-            If prm.Substring(10, 1) <> ChrW(6) Then
+            If prm.Substring(10, 1) <> CTRL_ACK Then
                 m_AlarmSilenceOnOff.Read = CInt(prm.Substring(10, 1))
             End If
 
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
 
@@ -269,18 +269,18 @@ Partial Public Class GX2012
             Dim ret As Integer
             Dim i As Integer = 1
             Do
-                ret = MakeCmdStrAndSendCmdStr(cmd1, ope, dat, ChrW(4), prm, 10)
+                ret = MakeCmdStrAndSendCmdStr(cmd1, ope, dat, CTRL_EOT, prm, 10)
                 If ret <> 0 Then Return ret
                 If dat = prm.Substring(10, dat.Length) Then Exit Do
-                If i > g_Setting.MaxRetry Then Return -5
+                If i > g_Setting.MaxRetry Then Return Cls_DockingE2.Ret.SettingError
                 i += 1
             Loop
             '戻りデータ取得
             m_AlarmSilenceOnOff.Read = CInt(prm.Substring(10, 1))
 
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
 
@@ -293,16 +293,16 @@ Partial Public Class GX2012
             Dim dat As String = ""
             Dim prm As String = ""
             Dim ret As Integer
-            ret = MakeCmdStrAndSendCmdStr(cmd1, ope, dat, ChrW(4), prm, 10)
+            ret = MakeCmdStrAndSendCmdStr(cmd1, ope, dat, CTRL_EOT, prm, 10)
             If ret <> 0 Then Return ret
             '戻りデータ取得
-            If prm.Substring(10, 1) <> ChrW(6) Then
+            If prm.Substring(10, 1) <> CTRL_ACK Then
                 m_IDVisibleOnOff.Read = CInt(prm.Substring(10, 1))
             End If
 
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
 
@@ -316,18 +316,18 @@ Partial Public Class GX2012
             Dim ret As Integer
             Dim i As Integer = 1
             Do
-                ret = MakeCmdStrAndSendCmdStr(cmd1, ope, dat, ChrW(4), prm, 10)
+                ret = MakeCmdStrAndSendCmdStr(cmd1, ope, dat, CTRL_EOT, prm, 10)
                 If ret <> 0 Then Return ret
                 If dat = prm.Substring(10, dat.Length) Then Exit Do
-                If i > g_Setting.MaxRetry Then Return -5
+                If i > g_Setting.MaxRetry Then Return Cls_DockingE2.Ret.SettingError
                 i += 1
             Loop
             '戻りデータ取得
             m_IDVisibleOnOff.Read = CInt(prm.Substring(10, 1))
 
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
 
@@ -347,10 +347,10 @@ Partial Public Class GX2012
             Dim dat As String = ""
             Dim prm As String = ""
             Dim ret As Integer
-            ret = MakeCmdStrAndSendCmdStr(cmd1, ope, dat, ChrW(4), prm, 10)
+            ret = MakeCmdStrAndSendCmdStr(cmd1, ope, dat, CTRL_EOT, prm, 10)
             If ret <> 0 Then Return ret
             '戻りデータ取得
-            If prm.Substring(10, 1) <> ChrW(6) Then
+            If prm.Substring(10, 1) <> CTRL_ACK Then
                 ' Five sensors, one decimal digit each, at index 10 to 14 map to Sensor(0) to
                 ' Sensor(4). The array is not cleared first, so a ChrW(6) reply keeps the earlier
                 ' values.
@@ -359,9 +359,9 @@ Partial Public Class GX2012
                 Next
             End If
 
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
 
@@ -390,16 +390,16 @@ Partial Public Class GX2012
             Dim ret As Integer
             ' This write is sent once, with no echo check or retry. The values read back from the
             ' reply are what the device now holds.
-            ret = MakeCmdStrAndSendCmdStr(cmd1, ope, dat, ChrW(4), prm, 10)
+            ret = MakeCmdStrAndSendCmdStr(cmd1, ope, dat, CTRL_EOT, prm, 10)
             If ret <> 0 Then Return ret
             '戻りデータ取得
             For i As Integer = 10 To 14
                 m_ZeroFollower.Read.Sensor(i - 10) = CInt(prm.Substring(i, 1))
             Next
 
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
 
@@ -420,15 +420,15 @@ Partial Public Class GX2012
             Dim dat As String = ""
             Dim prm As String = ""
             Dim ret As Integer
-            ret = MakeCmdStrAndSendCmdStr(cmd1, ope, dat, ChrW(4), prm, 10)
+            ret = MakeCmdStrAndSendCmdStr(cmd1, ope, dat, CTRL_EOT, prm, 10)
             If ret <> 0 Then Return ret
 
             '戻りデータ取得
             Me.m_DispPeakBar.Read = CInt("&H" & prm.Substring(10, 1))
 
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
 
@@ -445,16 +445,16 @@ Partial Public Class GX2012
 
             ' Sent once, with no echo check. m_DispPeakBar.Read reflects the reply, not
             ' necessarily the value requested.
-            ret = MakeCmdStrAndSendCmdStr(cmd1, ope, DevSetting, ChrW(4), prm, 10)
+            ret = MakeCmdStrAndSendCmdStr(cmd1, ope, DevSetting, CTRL_EOT, prm, 10)
             If ret <> 0 Then Return ret
 
             '戻りデータ取得
             m_DispPeakBar.Read = CInt("&H" & prm.Substring(10, 1))
 
-            Return 0
+            Return Cls_DockingE2.Ret.Success
 
         Catch ex As Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
 
@@ -475,15 +475,15 @@ Partial Public Class GX2012
             Dim dat As String = ""
             Dim prm As String = ""
             Dim ret As Integer
-            ret = MakeCmdStrAndSendCmdStr(cmd1, ope, dat, ChrW(4), prm, 10)
+            ret = MakeCmdStrAndSendCmdStr(cmd1, ope, dat, CTRL_EOT, prm, 10)
             If ret <> 0 Then Return ret
 
             '戻りデータ取得
             Me.m_ppmAuto.Read = CInt("&H" & prm.Substring(10, 1))
 
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
 
@@ -499,16 +499,16 @@ Partial Public Class GX2012
             Dim ret As Integer
 
             ' Sent once, with no echo check. m_ppmAuto.Read reflects the reply.
-            ret = MakeCmdStrAndSendCmdStr(cmd1, ope, DevSetting, ChrW(4), prm, 10)
+            ret = MakeCmdStrAndSendCmdStr(cmd1, ope, DevSetting, CTRL_EOT, prm, 10)
             If ret <> 0 Then Return ret
 
             '戻りデータ取得
             m_ppmAuto.Read = CInt("&H" & prm.Substring(10, 1))
 
-            Return 0
+            Return Cls_DockingE2.Ret.Success
 
         Catch ex As Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
     '*******************************************************************************
@@ -528,15 +528,15 @@ Partial Public Class GX2012
             Dim dat As String = ""
             Dim prm As String = ""
             Dim ret As Integer
-            ret = MakeCmdStrAndSendCmdStr(cmd1, ope, dat, ChrW(4), prm, 10)
+            ret = MakeCmdStrAndSendCmdStr(cmd1, ope, dat, CTRL_EOT, prm, 10)
             If ret <> 0 Then Return ret
 
             '戻りデータ取得
             Me.m_Customize.Read = CInt("&H" & prm.Substring(10, 1))
 
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
 
@@ -552,15 +552,15 @@ Partial Public Class GX2012
             Dim ret As Integer
 
             ' Sent once, with no echo check. m_Customize.Read reflects the reply.
-            ret = MakeCmdStrAndSendCmdStr(cmd1, ope, DevSetting, ChrW(4), prm, 10)
+            ret = MakeCmdStrAndSendCmdStr(cmd1, ope, DevSetting, CTRL_EOT, prm, 10)
             If ret <> 0 Then Return ret
 
             '戻りデータ取得
             m_Customize.Read = CInt("&H" & prm.Substring(10, 1))
 
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
 
@@ -577,15 +577,15 @@ Partial Public Class GX2012
             Dim dat As String = Hex(No).PadLeft(2, "0"c)
             Dim prm As String = ""
             Dim ret As Integer
-            ret = MakeCmdStrAndSendCmdStr(cmd1, ope, dat, ChrW(4), prm, 10)
+            ret = MakeCmdStrAndSendCmdStr(cmd1, ope, dat, CTRL_EOT, prm, 10)
             If ret <> 0 Then Return ret
             ' The long name is the 20 characters from index 13 and the short name the 3 characters
             ' from index 34, both kept untrimmed. No must be a valid index into m_PIDtable.Read.
             m_PIDtable.Read(No).LongName = prm.Substring(13, 20)
             m_PIDtable.Read(No).Name = prm.Substring(34, 3)
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
 
@@ -609,13 +609,13 @@ Partial Public Class GX2012
             Dim dat As String = ""
             Dim prm As String = ""
             Dim ret As Integer
-            ret = MakeCmdStrAndSendCmdStr(cmd1, ope, dat, ChrW(4), prm, 10)
+            ret = MakeCmdStrAndSendCmdStr(cmd1, ope, dat, CTRL_EOT, prm, 10)
             If ret <> 0 Then Return ret
             '戻りデータ取得
             m_ppmRange.Read = CInt(prm.Substring(10, 1))
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
     Public Overrides Function ppmRangeWrite(ByVal isppm As Integer) As Integer
@@ -630,17 +630,17 @@ Partial Public Class GX2012
             Dim ret As Integer
             Dim i As Integer = 1
             Do
-                ret = MakeCmdStrAndSendCmdStr(cmd1, ope, dat, ChrW(4), prm, 10)
+                ret = MakeCmdStrAndSendCmdStr(cmd1, ope, dat, CTRL_EOT, prm, 10)
                 If ret <> 0 Then Return ret
                 If dat = prm.Substring(10, dat.Length) Then Exit Do
-                If i > g_Setting.MaxRetry Then Return -5
+                If i > g_Setting.MaxRetry Then Return Cls_DockingE2.Ret.SettingError
                 i += 1
             Loop
             '戻りデータ取得
             m_ppmRange.Read = CInt(prm.Substring(10, 1))
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
 
@@ -653,17 +653,17 @@ Partial Public Class GX2012
             Dim dat As String = ""
             Dim prm As String = ""
             Dim ret As Integer
-            ret = MakeCmdStrAndSendCmdStr(cmd1, ope, dat, ChrW(4), prm, 10)
+            ret = MakeCmdStrAndSendCmdStr(cmd1, ope, dat, CTRL_EOT, prm, 10)
             If ret <> 0 Then Return ret
 
             '戻りデータ取得
-            If prm.Substring(10, 1) <> ChrW(6) Then
+            If prm.Substring(10, 1) <> CTRL_ACK Then
                 m_DataLogClear.Read = CInt(prm.Substring(10, 1))
             End If
 
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
 
@@ -678,18 +678,18 @@ Partial Public Class GX2012
             Dim ret As Integer
             Dim i As Integer = 1
             Do
-                ret = MakeCmdStrAndSendCmdStr(cmd1, ope, dat, ChrW(4), prm, 10)
+                ret = MakeCmdStrAndSendCmdStr(cmd1, ope, dat, CTRL_EOT, prm, 10)
                 If ret <> 0 Then Return ret
                 If dat = prm.Substring(10, dat.Length) Then Exit Do
-                If i > g_Setting.MaxRetry Then Return -5
+                If i > g_Setting.MaxRetry Then Return Cls_DockingE2.Ret.SettingError
                 i += 1
             Loop
             '戻りデータ取得
             m_DataLogClear.Read = CInt(prm.Substring(10, 1))
 
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
 
@@ -705,18 +705,18 @@ Partial Public Class GX2012
             ' dat is empty here, so the echo comparison is between two empty strings and matches
             ' on the first reply. Only one send is made unless it returns an error.
             Do
-                ret = MakeCmdStrAndSendCmdStr(cmd1, ope, dat, ChrW(4), prm, 10)
+                ret = MakeCmdStrAndSendCmdStr(cmd1, ope, dat, CTRL_EOT, prm, 10)
                 If ret <> 0 Then Return ret
                 If dat = prm.Substring(10, dat.Length) Then Exit Do
-                If i > g_Setting.MaxRetry Then Return -5
+                If i > g_Setting.MaxRetry Then Return Cls_DockingE2.Ret.SettingError
                 i += 1
             Loop
 
             ' m_ShDry.Read is not cleared first, so a failed read keeps the previous value.
             m_ShDry.Read = CInt(prm.Substring(10, 1))
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
 

@@ -92,7 +92,7 @@ Partial Public Class GX2012
 	End Sub
 	
 	Private Function getLastLoadDate(ByVal SerialNo As String, ByVal StationID As String, ByVal UserID As String) As Date
-		Dim strLastLoadDate As String
+		Dim strMessage As String
 		Dim strSQL As String
 		'-------------------------------------------------
 		Dim oleDB As OleDbCon = Nothing
@@ -117,8 +117,8 @@ Partial Public Class GX2012
 			End If
 		Catch ex As Exception
 			g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-			strLastLoadDate = g_ClsAppMessage.GetMessage("Message000")
-			g_MainForm.WriteLogList(1, strLastLoadDate)
+			strMessage = g_ClsAppMessage.GetMessage("Message000")
+			g_MainForm.WriteLogList(1, strMessage)
 		Finally
 			If Not oleDB Is Nothing Then
 				oleDB.Disconnect()
@@ -195,7 +195,7 @@ Partial Public Class GX2012
 	
 	Friend Overrides Function InsertDeviceLog(ByVal typ As Integer, ByVal newID As Long, ByVal logOleDB As OleDbCon, ByVal GetTime As Date) As Integer
 		
-		Dim logs As String
+		Dim sql As String
 		Dim intcount As Integer
 		Dim rs As OleDb.OleDbDataReader
 		
@@ -213,24 +213,24 @@ Partial Public Class GX2012
 			' row in descending ID order. This must run before Insert_port, which writes LastBump into
 			' the new row.
 			If BumpFunc.Read = 0 Then
-				logs = "SELECT "
+				sql = "SELECT "
 				For intcount = 1 To SensorCmdCount
-					logs = logs & "BUMP_DATE" & intcount & ","
-					logs = logs & "BUMP_RESULT" & intcount & ","
-					logs = logs & "BUMP_CONCENTRATION" & intcount & IIf(intcount = SensorCmdCount, "", ",")
+					sql = sql & "BUMP_DATE" & intcount & ","
+					sql = sql & "BUMP_RESULT" & intcount & ","
+					sql = sql & "BUMP_CONCENTRATION" & intcount & IIf(intcount = SensorCmdCount, "", ",")
 				Next intcount
-				logs = logs & " FROM PORT"
-				logs = logs & " WHERE ID IN (SELECT ID FROM IDS WHERE SERIALNO = ?)"
-				logs = logs & "  ORDER BY ID DESC"
-				rs = logOleDB.SelectSql(logs, SerialNo)
+				sql = sql & " FROM PORT"
+				sql = sql & " WHERE ID IN (SELECT ID FROM IDS WHERE SERIALNO = ?)"
+				sql = sql & "  ORDER BY ID DESC"
+				rs = logOleDB.SelectSql(sql, SerialNo)
 				If rs.Read Then
 					For intcount = 1 To SensorCmdCount
 						' Each sensor has three columns in the SELECT, so sensor n reads index
 						' (n-1)*3 for the date, +1 for the result and +2 for the concentration.
 						' For example, sensor 2 reads columns 3, 4 and 5.
-						LastBump.Read.CalDate(intcount - 1) = g_ClsStringHandler.DBNull2InitialDate(rs.GetValue(CInt(0 + (intcount - 1) * 3)))
-						LastBump.Read.Before(intcount - 1) = g_ClsStringHandler.DBNull2Zero(rs.GetValue(CInt(1 + (intcount - 1) * 3)))
-						LastBump.Read.After(intcount - 1) = g_ClsStringHandler.DBNull2Zero(rs.GetValue(CInt(2 + (intcount - 1) * 3)))
+						LastBump.Read.CalDate(intcount - 1) = g_ClsStringHandler.DBNull2InitialDate(rs.GetValue(0 + (intcount - 1) * 3))
+						LastBump.Read.Before(intcount - 1) = g_ClsStringHandler.DBNull2Zero(rs.GetValue(1 + (intcount - 1) * 3))
+						LastBump.Read.After(intcount - 1) = g_ClsStringHandler.DBNull2Zero(rs.GetValue(2 + (intcount - 1) * 3))
 					Next intcount
 					
 				End If

@@ -207,7 +207,6 @@ Partial Public Class GX2012
                     m_GasCombination.Read.Sensor(i - 1) = 0
                     m_name.Read.Data(i - 1) = "---"
                     m_FullScale.Read.Data(i - 1) = -101
-                    '2015.08.17
                     m_digit.Read.Data(i - 1) = -101
                     m_unit.Read.Data(i - 1) = 0
                     m_SensorType.Read.Type(i - 1) = EnumGXSensorType.None
@@ -306,7 +305,7 @@ Partial Public Class GX2012
 
             '20140210
             '센서 설정 순서를 조절.
-            Dim buf2 As String = ""
+            Dim separator As String = ""
 
             ' Each slot is 25 characters: name padded right to 10, one flag character, full scale
             ' padded left to 5, digit padded left to 5, unit padded right to 4. Slots are joined
@@ -317,11 +316,11 @@ Partial Public Class GX2012
                 ' The flag is "*" only when the padded name is ten stars. This keeps the run
                 ' unbroken, so a slot whose other fields are also stars reads back as the 25-star
                 ' empty marker.
-                dataFld1 = dataFld1 + buf2 + gas(i).PadRight(10) + IIf(gas(i).PadRight(10) = "**********", "*", " ")
+                dataFld1 = dataFld1 + separator + gas(i).PadRight(10) + IIf(gas(i).PadRight(10) = "**********", "*", " ")
                 dataFld1 = dataFld1 + fullscale(i).PadLeft(5)
                 dataFld1 = dataFld1 + digit(i).PadLeft(5)
                 dataFld1 = dataFld1 + unit(i).PadRight(4)
-                buf2 = ","
+                separator = ","
             Next
 
             Dim error_num As Integer
@@ -358,7 +357,6 @@ Partial Public Class GX2012
                     m_GasCombination.Read.Sensor(i2 - 1) = 0
                     m_name.Read.Data(i2 - 1) = "---"
                     m_FullScale.Read.Data(i2 - 1) = -101
-                    '2015.08.17
                     m_digit.Read.Data(i2 - 1) = -101
                     m_unit.Read.Data(i2 - 1) = 0
                     m_SensorType.Read.Type(i2 - 1) = EnumGXSensorType.None
@@ -1030,7 +1028,7 @@ Partial Public Class GX2012
             Dim cmdMode = "W"
             Dim data As String = ""
             Dim data2 As String = ""
-            Dim buf3 As String = ""
+            Dim separator As String = ""
             Dim ReceivedStr As String = ""
 
             For i = 0 To SensorCmdCount - 1
@@ -1038,18 +1036,18 @@ Partial Public Class GX2012
                 ' SensorCmdCount entries.
                 If sensorValue(i) = -1 Then
                     data = data & "0"
-                    data2 = data2 & buf3 & "    0"
+                    data2 = data2 & separator & "    0"
                 Else
                     data = data & "1"
                     ' Formatting uses m_Point.Read, so the GJ gas data must already be parsed.
                     realityCalibrationValue = g_ClsOther.GasValueAtFormatSendPoint(True, sensorValue(i), m_Point.Read.Point(i))
-                    data2 = data2 & buf3 & realityCalibrationValue
+                    data2 = data2 & separator & realityCalibrationValue
                 End If
-                buf3 = ","
+                separator = ","
             Next
 
             ' For example, three slots with sensorValue {-1, v, -1} give "010,    0,<v>,    0".
-            data = data & buf3 & data2
+            data = data & separator & data2
 
             error_num = MakeCmdStrAndSendCmdStr(cmd, cmdMode, data, CTRL_EOT, ReceivedStr, 10)
             If error_num <> 0 Then Return error_num
@@ -1076,7 +1074,7 @@ Partial Public Class GX2012
     End Function
 
     Public Overrides Function GasCalibrationCheck2() As Integer
-        Return 0
+        Return Cls_DockingE2.Ret.Success
     End Function
 
 #End Region

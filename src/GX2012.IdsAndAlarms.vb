@@ -18,17 +18,17 @@ Partial Public Class GX2012
             Dim itemData As String = "****"
             Dim readData As String = ""
 
-            Dim retVal As Integer = MakeCmdStrAndSendCmdStr(item, funMode, itemData, Chr(4), readData, 10)
+            Dim retVal As Integer = MakeCmdStrAndSendCmdStr(item, funMode, itemData, CTRL_EOT, readData, 10)
             If retVal <> 0 Then Return retVal
 
             ' The reply payload starts at index 10 and echoes the 4-character location and a
             ' comma, so the 16-character ID starts at 10 + 5 = 15. A shorter reply throws and ends
             ' as -9.
             m_Station = readData.Substring(15, 16)
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As System.Exception
             g_AppLog.WriteLine(General.AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
     ''' <summary>
@@ -54,18 +54,18 @@ Partial Public Class GX2012
                 ' retry starts at 1 and the test comes after the send, there are MaxRetry + 1
                 ' attempts in all, e.g. 4 when MaxRetry is 3.
                 Do
-                    iRet = MakeCmdStrAndSendCmdStr(item, funMode, itemData, Chr(4), readData, 10)
+                    iRet = MakeCmdStrAndSendCmdStr(item, funMode, itemData, CTRL_EOT, readData, 10)
                     If iRet <> 0 Then Return iRet
                     If itemData = readData.Substring(10, itemData.Length) Then Exit Do
-                    If retry > g_Setting.MaxRetry Then Return -5
+                    If retry > g_Setting.MaxRetry Then Return Cls_DockingE2.Ret.SettingError
                     retry += 1
                 Loop
                 ' The stored value is the ID the device echoed back, not the one passed in.
                 m_StationID.Read.List(location) = readData.Substring(15, 16)
             Next location
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As System.Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
     ''' <summary>
@@ -81,13 +81,13 @@ Partial Public Class GX2012
             Dim readData As String = ""
 
             itemData = "****," & Station.PadRight(16, " ")
-            Dim retVal As Integer = MakeCmdStrAndSendCmdStr(item, funMode, itemData, Chr(4), readData, 10)
+            Dim retVal As Integer = MakeCmdStrAndSendCmdStr(item, funMode, itemData, CTRL_EOT, readData, 10)
             If retVal <> 0 Then Return retVal
 
             m_Station = readData.Substring(15, 16)
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As System.Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
 
@@ -105,13 +105,13 @@ Partial Public Class GX2012
 
             For location As Integer = 0 To 127
                 itemData = Hex(location).PadLeft(4, "0")
-                Dim iRet As Integer = MakeCmdStrAndSendCmdStr(item, funMode, itemData, Chr(4), readData, 10)
+                Dim iRet As Integer = MakeCmdStrAndSendCmdStr(item, funMode, itemData, CTRL_EOT, readData, 10)
                 If iRet <> 0 Then Return iRet
                 m_UserID.Read.List(location) = readData.Substring(15, 16)
             Next
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As System.Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
     ''' <summary>
@@ -125,13 +125,13 @@ Partial Public Class GX2012
             Dim itemData As String = "****"
             Dim readData As String = ""
 
-            Dim retVal As Integer = MakeCmdStrAndSendCmdStr(item, funMode, itemData, Chr(4), readData, 10)
+            Dim retVal As Integer = MakeCmdStrAndSendCmdStr(item, funMode, itemData, CTRL_EOT, readData, 10)
             If retVal <> 0 Then Return retVal
 
             m_User = readData.Substring(15, 16)
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As System.Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
     ''' <summary>
@@ -151,18 +151,18 @@ Partial Public Class GX2012
                 itemData = Hex(location).PadLeft(4, "0") & "," & lst(location).PadRight(16)
                 Dim retry As Integer = 1
                 Do
-                    iRet = MakeCmdStrAndSendCmdStr(item, funMode, itemData, Chr(4), readData, 10)
+                    iRet = MakeCmdStrAndSendCmdStr(item, funMode, itemData, CTRL_EOT, readData, 10)
                     If iRet <> 0 Then Return iRet
                     If itemData = readData.Substring(10, itemData.Length) Then Exit Do
-                    If retry > g_Setting.MaxRetry Then Return -5
+                    If retry > g_Setting.MaxRetry Then Return Cls_DockingE2.Ret.SettingError
                     retry += 1
                 Loop
                 m_UserID.Read.List(location) = readData.Substring(15, 16)
 
             Next location
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As System.Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
     ''' <summary>
@@ -177,13 +177,13 @@ Partial Public Class GX2012
             Dim readData As String = ""
 
             itemData = "****," & user.PadRight(16, " ")
-            Dim retVal As Integer = MakeCmdStrAndSendCmdStr(item, funMode, itemData, Chr(4), readData, 10)
+            Dim retVal As Integer = MakeCmdStrAndSendCmdStr(item, funMode, itemData, CTRL_EOT, readData, 10)
             If retVal <> 0 Then Return retVal
 
             m_User = readData.Substring(15, 16)
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As System.Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
 
@@ -200,16 +200,16 @@ Partial Public Class GX2012
             Dim itemData As String = ""
             Dim readData As String = ""
 
-            Dim retVal As Integer = MakeCmdStrAndSendCmdStr(item, funMode, itemData, Chr(4), readData, 10)
+            Dim retVal As Integer = MakeCmdStrAndSendCmdStr(item, funMode, itemData, CTRL_EOT, readData, 10)
             If retVal <> 0 Then Return retVal
 
             '12 ký tự đầu
             Dim dateData As String = readData.Substring(10, 12)
             m_DateTime.Read = yyMMddHHmmss2DateTime(dateData)
 
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As System.Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
     ''' <summary>
@@ -227,15 +227,15 @@ Partial Public Class GX2012
 
             ' Two-digit year, so only the last two digits of the year reach the device.
             itemData = Format(dateTimeData, "yyMMddHHmmss")
-            Dim retVal As Integer = MakeCmdStrAndSendCmdStr(item, funMode, itemData, Chr(4), readData, 10)
+            Dim retVal As Integer = MakeCmdStrAndSendCmdStr(item, funMode, itemData, CTRL_EOT, readData, 10)
             If retVal <> 0 Then Return retVal
 
             '12 ký tự đầu
             Dim dateData As String = readData.Substring(10, 12)
             m_DateTime.Read = yyMMddHHmmss2DateTime(dateData)
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As System.Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
 
@@ -256,7 +256,7 @@ Partial Public Class GX2012
 
             m_CommTimeOut = g_Setting.TimeOutA
 
-            iRet = MakeCmdStrAndSendCmdStr(item, funMode, itemData, Chr(4), readData, 10)
+            iRet = MakeCmdStrAndSendCmdStr(item, funMode, itemData, CTRL_EOT, readData, 10)
             If iRet <> 0 Then Return iRet
 
             For sens = 1 To SensorCmdCount
@@ -267,9 +267,9 @@ Partial Public Class GX2012
                     .SensorValue(sens - 1) = g_ClsOther.CheckToGasValuePoint(True, sensValue, m_Point.Read.Point(sens - 1))
                 End With
             Next
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As System.Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
     ''' <summary>
@@ -282,28 +282,28 @@ Partial Public Class GX2012
             Dim item As String = "A1"
             Dim funMode As String = "W"
             Dim itemData As String = ""
-            Dim curItem As String = ""
-            Dim ds As Integer
+            Dim separator As String = ""
+            Dim retry As Integer
             Dim iRet As Integer
             Dim readData As String
             Dim sensValue As String
             m_CommTimeOut = g_Setting.TimeOutA
             For sens As Integer = 0 To SensorCmdCount - 1
                 sensValue = g_ClsOther.GasValueAtFormatSendPoint(True, sensorValue(sens), m_Point.Read.Point(sens))
-                itemData &= curItem & sensValue.PadLeft(5, " ")
-                curItem = ","
+                itemData &= separator & sensValue.PadLeft(5, " ")
+                separator = ","
             Next
             readData = ""
-            ds = 1
+            retry = 1
             Do
-                iRet = MakeCmdStrAndSendCmdStr(item, funMode, itemData, Chr(4), readData, 10)
+                iRet = MakeCmdStrAndSendCmdStr(item, funMode, itemData, CTRL_EOT, readData, 10)
                 If iRet <> 0 Then Return iRet
 
                 ' The command is sent again until the echoed payload equals the one sent, for
                 ' MaxRetry + 1 attempts at most, then -5.
                 If itemData = readData.Substring(10, itemData.Length) Then Exit Do
-                If ds > g_Setting.MaxRetry Then Return -5
-                ds += 1
+                If retry > g_Setting.MaxRetry Then Return Cls_DockingE2.Ret.SettingError
+                retry += 1
             Loop
 
             ' Read is refreshed from the device's echo, so it reflects what the device accepted.
@@ -314,9 +314,9 @@ Partial Public Class GX2012
                 End With
             Next
 
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As System.Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
     ''' <summary>
@@ -334,7 +334,7 @@ Partial Public Class GX2012
             Dim sensValue As String
 
             m_CommTimeOut = g_Setting.TimeOutA
-            iRet = MakeCmdStrAndSendCmdStr(item, funMode, itemData, Chr(4), readData, 10)
+            iRet = MakeCmdStrAndSendCmdStr(item, funMode, itemData, CTRL_EOT, readData, 10)
             If iRet <> 0 Then Return iRet
 
             For sens = 1 To SensorCmdCount
@@ -343,9 +343,9 @@ Partial Public Class GX2012
                     .SensorValue(sens - 1) = g_ClsOther.CheckToGasValuePoint(True, sensValue, m_Point.Read.Point(sens - 1))
                 End With
             Next
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As System.Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
     ''' <summary>
@@ -357,8 +357,8 @@ Partial Public Class GX2012
             Dim item As String = "A2"
             Dim funMode As String = "W"
             Dim itemData As String = ""
-            Dim curItem As String = ""
-            Dim ds As Integer
+            Dim separator As String = ""
+            Dim retry As Integer
             Dim iRet As Integer
             Dim readData As String
             Dim sensValue As String
@@ -366,18 +366,18 @@ Partial Public Class GX2012
             m_CommTimeOut = g_Setting.TimeOutA
             For sens As Integer = 0 To SensorCmdCount - 1
                 sensValue = g_ClsOther.GasValueAtFormatSendPoint(True, sensorValue(sens), m_Point.Read.Point(sens))
-                itemData &= curItem & sensValue.PadLeft(5, " ")
-                curItem = ","
+                itemData &= separator & sensValue.PadLeft(5, " ")
+                separator = ","
             Next
             readData = ""
-            ds = 1
+            retry = 1
             Do
-                iRet = MakeCmdStrAndSendCmdStr(item, funMode, itemData, Chr(4), readData, 10)
+                iRet = MakeCmdStrAndSendCmdStr(item, funMode, itemData, CTRL_EOT, readData, 10)
                 If iRet <> 0 Then Return iRet
 
                 If itemData = readData.Substring(10, itemData.Length) Then Exit Do
-                If ds > g_Setting.MaxRetry Then Return -5
-                ds += 1
+                If retry > g_Setting.MaxRetry Then Return Cls_DockingE2.Ret.SettingError
+                retry += 1
             Loop
 
             For sens As Integer = 1 To SensorCmdCount
@@ -386,9 +386,9 @@ Partial Public Class GX2012
                     .SensorValue(sens - 1) = g_ClsOther.CheckToGasValuePoint(True, sensValue, m_Point.Read.Point(sens - 1))
                 End With
             Next
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As System.Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
     ''' <summary>
@@ -406,7 +406,7 @@ Partial Public Class GX2012
             Dim sensValue As String
 
             m_CommTimeOut = g_Setting.TimeOutA
-            iRet = MakeCmdStrAndSendCmdStr(item, funMode, itemData, Chr(4), readData, 10)
+            iRet = MakeCmdStrAndSendCmdStr(item, funMode, itemData, CTRL_EOT, readData, 10)
             If iRet <> 0 Then Return iRet
 
             For sens = 1 To SensorCmdCount
@@ -415,9 +415,9 @@ Partial Public Class GX2012
                     .SensorValue(sens - 1) = g_ClsOther.CheckToGasValuePoint(True, sensValue, m_Point.Read.Point(sens - 1))
                 End With
             Next
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As System.Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
     ''' <summary>
@@ -429,8 +429,8 @@ Partial Public Class GX2012
             Dim item As String = "AS"
             Dim funMode As String = "W"
             Dim itemData As String = ""
-            Dim curItem As String = ""
-            Dim ds As Integer
+            Dim separator As String = ""
+            Dim retry As Integer
             Dim iRet As Integer
             Dim readData As String
             Dim sensValue As String
@@ -438,18 +438,18 @@ Partial Public Class GX2012
             m_CommTimeOut = g_Setting.TimeOutA
             For sens As Integer = 0 To SensorCmdCount - 1
                 sensValue = g_ClsOther.GasValueAtFormatSendPoint(True, sensorValue(sens), m_Point.Read.Point(sens))
-                itemData &= curItem & sensValue.PadLeft(5, " ")
-                curItem = ","
+                itemData &= separator & sensValue.PadLeft(5, " ")
+                separator = ","
             Next
             readData = ""
-            ds = 1
+            retry = 1
             Do
-                iRet = MakeCmdStrAndSendCmdStr(item, funMode, itemData, Chr(4), readData, 10)
+                iRet = MakeCmdStrAndSendCmdStr(item, funMode, itemData, CTRL_EOT, readData, 10)
                 If iRet <> 0 Then Return iRet
 
                 If itemData = readData.Substring(10, itemData.Length) Then Exit Do
-                If ds > g_Setting.MaxRetry Then Return -5
-                ds += 1
+                If retry > g_Setting.MaxRetry Then Return Cls_DockingE2.Ret.SettingError
+                retry += 1
             Loop
 
             For sens As Integer = 1 To SensorCmdCount
@@ -459,9 +459,9 @@ Partial Public Class GX2012
                 End With
             Next
 
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As System.Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
     ''' <summary>
@@ -479,7 +479,7 @@ Partial Public Class GX2012
             Dim sensValue As String
 
             m_CommTimeOut = g_Setting.TimeOutA
-            iRet = MakeCmdStrAndSendCmdStr(item, funMode, itemData, Chr(4), readData, 10)
+            iRet = MakeCmdStrAndSendCmdStr(item, funMode, itemData, CTRL_EOT, readData, 10)
             If iRet <> 0 Then Return iRet
 
             For sens = 1 To SensorCmdCount
@@ -488,9 +488,9 @@ Partial Public Class GX2012
                     .SensorValue(sens - 1) = g_ClsOther.CheckToGasValuePoint(True, sensValue, m_Point.Read.Point(sens - 1))
                 End With
             Next
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As System.Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
     ''' <summary>
@@ -502,8 +502,8 @@ Partial Public Class GX2012
             Dim item As String = "AW"
             Dim funMode As String = "W"
             Dim itemData As String = ""
-            Dim curItem As String = ""
-            Dim ds As Integer
+            Dim separator As String = ""
+            Dim retry As Integer
             Dim iRet As Integer
             Dim readData As String
             Dim sensValue As String
@@ -511,18 +511,18 @@ Partial Public Class GX2012
             m_CommTimeOut = g_Setting.TimeOutA
             For sens As Integer = 0 To SensorCmdCount - 1
                 sensValue = g_ClsOther.GasValueAtFormatSendPoint(True, sensorValue(sens), m_Point.Read.Point(sens))
-                itemData &= curItem & sensValue.PadLeft(5, " ")
-                curItem = ","
+                itemData &= separator & sensValue.PadLeft(5, " ")
+                separator = ","
             Next
             readData = ""
-            ds = 1
+            retry = 1
             Do
-                iRet = MakeCmdStrAndSendCmdStr(item, funMode, itemData, Chr(4), readData, 10)
+                iRet = MakeCmdStrAndSendCmdStr(item, funMode, itemData, CTRL_EOT, readData, 10)
                 If iRet <> 0 Then Return iRet
 
                 If itemData = readData.Substring(10, itemData.Length) Then Exit Do
-                If ds > g_Setting.MaxRetry Then Return -5
-                ds += 1
+                If retry > g_Setting.MaxRetry Then Return Cls_DockingE2.Ret.SettingError
+                retry += 1
             Loop
 
             For sens As Integer = 1 To SensorCmdCount
@@ -531,9 +531,9 @@ Partial Public Class GX2012
                     .SensorValue(sens - 1) = g_ClsOther.CheckToGasValuePoint(True, sensValue, m_Point.Read.Point(sens - 1))
                 End With
             Next
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As System.Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
     ''' <summary>
@@ -551,7 +551,7 @@ Partial Public Class GX2012
             Dim sensValue As String
 
             m_CommTimeOut = g_Setting.TimeOutA
-            iRet = MakeCmdStrAndSendCmdStr(item, funMode, itemData, Chr(4), readData, 10)
+            iRet = MakeCmdStrAndSendCmdStr(item, funMode, itemData, CTRL_EOT, readData, 10)
             If iRet <> 0 Then Return iRet
 
             For sens = 1 To SensorCmdCount
@@ -560,9 +560,9 @@ Partial Public Class GX2012
                     .SensorValue(sens - 1) = g_ClsOther.CheckToGasValuePoint(True, sensValue, m_Point.Read.Point(sens - 1))
                 End With
             Next
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As System.Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
     Public Overrides Function AutoCALDensityWrite(ByVal sensorValue() As Single) As Integer
@@ -571,8 +571,8 @@ Partial Public Class GX2012
             Dim item As String = "SA"
             Dim funMode As String = "W"
             Dim itemData As String = ""
-            Dim curItem As String = ""
-            Dim ds As Integer
+            Dim separator As String = ""
+            Dim retry As Integer
             Dim iRet As Integer
             Dim readData As String
             Dim sensValue As String
@@ -582,17 +582,17 @@ Partial Public Class GX2012
                 ' As in the alarm writes, the formatted values are left-padded to 5 characters
                 ' here. The echo check still needs the reply to repeat the string exactly as
                 ' built.
-                itemData &= curItem & g_ClsOther.GasValueAtFormatSendPoint(True, sensorValue(sens), m_Point.Read.Point(sens)).PadLeft(5, " ")
-                curItem = ","
+                itemData &= separator & g_ClsOther.GasValueAtFormatSendPoint(True, sensorValue(sens), m_Point.Read.Point(sens)).PadLeft(5, " ")
+                separator = ","
             Next
             readData = ""
-            ds = 1
+            retry = 1
             Do
-                iRet = MakeCmdStrAndSendCmdStr(item, funMode, itemData, Chr(4), readData, 10)
+                iRet = MakeCmdStrAndSendCmdStr(item, funMode, itemData, CTRL_EOT, readData, 10)
                 If iRet <> 0 Then Return iRet
                 If itemData = readData.Substring(10, itemData.Length) Then Exit Do
-                If ds > g_Setting.MaxRetry Then Return -5
-                ds += 1
+                If retry > g_Setting.MaxRetry Then Return Cls_DockingE2.Ret.SettingError
+                retry += 1
             Loop
 
             ' The echo is parsed with the fixed 6-character stride.
@@ -602,9 +602,9 @@ Partial Public Class GX2012
                     .SensorValue(sens - 1) = g_ClsOther.CheckToGasValuePoint(True, sensValue, m_Point.Read.Point(sens - 1))
                 End With
             Next
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As System.Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
 
@@ -622,16 +622,16 @@ Partial Public Class GX2012
             Dim iRet As Integer
             Dim readData As String = ""
 
-            iRet = MakeCmdStrAndSendCmdStr(item, funMode, itemData, Chr(4), readData, 10)
+            iRet = MakeCmdStrAndSendCmdStr(item, funMode, itemData, CTRL_EOT, readData, 10)
             If iRet <> 0 Then Return iRet
 
             ' If the first payload character is ASCII ACK (Chr 6), the pattern stays None.
             ' Otherwise that single character is read as a digit, and a non-digit throws and
             ' returns -9.
-            If readData.Substring(10, 1) <> Chr(6) Then m_AlarmPattern.Read = CInt(readData.Substring(10, 1))
-            Return 0
+            If readData.Substring(10, 1) <> CTRL_ACK Then m_AlarmPattern.Read = CInt(readData.Substring(10, 1))
+            Return Cls_DockingE2.Ret.Success
         Catch ex As System.Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
     ''' <summary>
@@ -651,19 +651,19 @@ Partial Public Class GX2012
             readData = ""
             retry = 1
             Do
-                iRet = MakeCmdStrAndSendCmdStr(item, funMode, itemData, Chr(4), readData, 10)
+                iRet = MakeCmdStrAndSendCmdStr(item, funMode, itemData, CTRL_EOT, readData, 10)
                 If iRet <> 0 Then Return iRet
 
                 If itemData = readData.Substring(10, itemData.Length) Then Exit Do
-                If retry > g_Setting.MaxRetry Then Return -5
+                If retry > g_Setting.MaxRetry Then Return Cls_DockingE2.Ret.SettingError
                 retry += 1
             Loop
 
             ' Only the first echoed character is kept, so the stored pattern is one digit.
             m_AlarmPattern.Read = CInt(readData.Substring(10, 1))
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As System.Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
 
@@ -681,16 +681,16 @@ Partial Public Class GX2012
             Dim iRet As Integer
             Dim readData As String = ""
 
-            iRet = MakeCmdStrAndSendCmdStr(item, funMode, itemData, Chr(4), readData, 10)
+            iRet = MakeCmdStrAndSendCmdStr(item, funMode, itemData, CTRL_EOT, readData, 10)
             If iRet <> 0 Then Return iRet
 
             ' The interval comes as 4 hex digits, e.g. "001E" gives 30. Non-hex text throws and
             ' returns -9.
             m_IntervalTrendCycle.Read = CInt("&H" & readData.Substring(10, 4))
 
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As System.Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
 

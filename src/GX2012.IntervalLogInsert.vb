@@ -376,9 +376,9 @@ Partial Public Class GX2012
                 sqlLogHead &= "'" & g_ClsOther.ChkNulls(GasBase.SerialNo, 20) & "',"
                 ' Types is 1 for GM_Interval sampling and 9 for any other value.
                 If GasBase.Sampling = enumStnSampling.GM_Interval Then
-                    sqlLogHead &= 1 & ","
+                    sqlLogHead &= CStr(HeaderTypeEnums.enumHeadInterval) & ","
                 Else
-                    sqlLogHead &= 9 & ","
+                    sqlLogHead &= CStr(HeaderTypeEnums.enumHeadBarhole) & ","
                 End If
                 ' A Customize value of 1 swaps the model name written to the header.
                 If m_Customize.Read = 1 Then

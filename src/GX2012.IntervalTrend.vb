@@ -14,11 +14,11 @@ Partial Public Class GX2012
         Dim NewLogFlag As Boolean
 
         Dim GasPtr As Integer
-        Dim Terr As Integer
+        Dim readPos As Integer
         Dim IsSucc As Boolean
         Dim BufferSz As Integer
         Dim datatyp As Byte
-        Dim errC As Integer
+        Dim datFileNo As Integer
         Dim filename As String
 
 
@@ -45,7 +45,7 @@ Partial Public Class GX2012
 
             CurrentPtr = start
             EndPtr = ending + IntervalSectorSz - 1
-            Terr = 0
+            readPos = 0
             IsData = False
             Vdata = getFlashDump(fileno, CurrentPtr, BufferSz)
             NewLogFlag = True
@@ -54,8 +54,8 @@ Partial Public Class GX2012
 
                 ' Each record begins with EE EE, and its fifth byte selects header, trailer or
                 ' data.
-                If (Vdata(Terr) = &HEE And Vdata(Terr + 1) = &HEE) Then
-                    datatyp = Vdata(Terr + 4)
+                If (Vdata(readPos) = &HEE And Vdata(readPos + 1) = &HEE) Then
+                    datatyp = Vdata(readPos + 4)
                     Select Case datatyp
                         Case 0, &H40
 
@@ -68,7 +68,7 @@ Partial Public Class GX2012
                             End If
 
                             Call ClearIntervalBuffer()
-                            Call SetHeader(Vdata, Terr, logOleDB, 0)
+                            Call SetHeader(Vdata, readPos, logOleDB, 0)
                             NewLogFlag = False
                             IsData = True
 
@@ -77,9 +77,9 @@ Partial Public Class GX2012
                             ' A trailer counts only right after a header; a stray one just
                             ' advances to the next buffer.
                             If IsData = True Then
-                                Call SetTrailer(Vdata, Terr, logOleDB)
+                                Call SetTrailer(Vdata, readPos, logOleDB)
                             Else
-                                If Not NextOne(GasPtr, fileno, ending, CurrentPtr, Terr, BufferSz, Vdata) Then
+                                If Not NextOne(GasPtr, fileno, ending, CurrentPtr, readPos, BufferSz, Vdata) Then
                                     Exit Do
                                 End If
                             End If
@@ -88,9 +88,9 @@ Partial Public Class GX2012
                         Case &H60, &H61, &H62, &H63, &H64, &H65
 
                             If IsData = True Then
-                                Call SetTrailer(Vdata, Terr, logOleDB)
+                                Call SetTrailer(Vdata, readPos, logOleDB)
                             Else
-                                If Not NextOne(GasPtr, fileno, ending, CurrentPtr, Terr, BufferSz, Vdata) Then
+                                If Not NextOne(GasPtr, fileno, ending, CurrentPtr, readPos, BufferSz, Vdata) Then
                                     Exit Do
                                 End If
                             End If
@@ -102,29 +102,29 @@ Partial Public Class GX2012
                                 ' The output path is built from GasBase, so it must already hold
                                 ' this log's serial, folder and name.
                                 filename = g_ClsStringHandler.GetMainFileName(g_Setting.DataLocation) & "_Trend\" & ValideName(Trim(GasBase.SerialNo)) & "\" & g_ClsOther.SwitchRL(GasBase.FolderID) & "\" & GasBase.Names & ".Dat"
-                                errC = FreeFile()
-                                FileOpen(errC, filename, OpenMode.Binary, OpenAccess.Write)
+                                datFileNo = FreeFile()
+                                FileOpen(datFileNo, filename, OpenMode.Binary, OpenAccess.Write)
                                 ' Skips the EE EE pair so the inner loop starts on reading bytes.
-                                Terr += 2
+                                readPos += 2
                                 Do
-                                    If (Vdata(Terr) = &HEE And Vdata(Terr + 1) = &HEE) Then
+                                    If (Vdata(readPos) = &HEE And Vdata(readPos + 1) = &HEE) Then
                                         Exit Do
                                     Else
 
-                                        ' SetData must advance Terr, or this loop never reaches a
+                                        ' SetData must advance readPos, or this loop never reaches a
                                         ' marker, the buffer end or an &HFF byte.
-                                        Call SetData(Vdata, Terr, logOleDB, errC)
+                                        Call SetData(Vdata, readPos, logOleDB, datFileNo)
 
-                                        If Terr > UBound(Vdata) Then
-                                            If Not NextOne(GasPtr, fileno, ending, CurrentPtr, Terr, BufferSz, Vdata) Then
+                                        If readPos > UBound(Vdata) Then
+                                            If Not NextOne(GasPtr, fileno, ending, CurrentPtr, readPos, BufferSz, Vdata) Then
                                                 Exit Do
                                             End If
                                         Else
                                             ' An &HFF byte where a reading would start means the
                                             ' rest of this buffer is empty, so move to the next
                                             ' one.
-                                            If Vdata(Terr) = &HFF Then
-                                                If Not NextOne(GasPtr, fileno, ending, CurrentPtr, Terr, BufferSz, Vdata) Then
+                                            If Vdata(readPos) = &HFF Then
+                                                If Not NextOne(GasPtr, fileno, ending, CurrentPtr, readPos, BufferSz, Vdata) Then
                                                     Exit Do
                                                 End If
                                             End If
@@ -132,26 +132,26 @@ Partial Public Class GX2012
                                         End If
                                     End If
                                 Loop
-                                FileClose(errC)
-                                errC = 0
+                                FileClose(datFileNo)
+                                datFileNo = 0
                             Else
-                                If Not NextOne(GasPtr, fileno, ending, CurrentPtr, Terr, BufferSz, Vdata) Then
+                                If Not NextOne(GasPtr, fileno, ending, CurrentPtr, readPos, BufferSz, Vdata) Then
                                     Exit Do
                                 End If
                             End If
                     End Select
                 Else
-                    If Not NextOne(GasPtr, fileno, ending, CurrentPtr, Terr, BufferSz, Vdata) Then
+                    If Not NextOne(GasPtr, fileno, ending, CurrentPtr, readPos, BufferSz, Vdata) Then
                         Exit Do
                     End If
                 End If
-                If Terr > UBound(Vdata) Then
-                    If Not NextOne(GasPtr, fileno, ending, CurrentPtr, Terr, BufferSz, Vdata) Then
+                If readPos > UBound(Vdata) Then
+                    If Not NextOne(GasPtr, fileno, ending, CurrentPtr, readPos, BufferSz, Vdata) Then
                         Exit Do
                     End If
                 Else
-                    If Vdata(Terr) = &HFF Then
-                        If Not NextOne(GasPtr, fileno, ending, CurrentPtr, Terr, BufferSz, Vdata) Then
+                    If Vdata(readPos) = &HFF Then
+                        If Not NextOne(GasPtr, fileno, ending, CurrentPtr, readPos, BufferSz, Vdata) Then
                             Exit Do
                         End If
                     End If
@@ -178,8 +178,8 @@ Partial Public Class GX2012
             IntervalTrendFileRead = -9
 
         Finally
-            If errC <> 0 Then
-                FileClose(errC)
+            If datFileNo <> 0 Then
+                FileClose(datFileNo)
             End If
             FileClose(fileno)
 
@@ -251,40 +251,40 @@ Partial Public Class GX2012
             ' Pairs DD DD, FE FE and FF FF are not values; they map to -121, -118 and -101, and
             ' the same mapping repeats for Alarm, Stel and Twa.
             If vData(st + 16) = &HDD And vData(st + 17) = &HDD Then
-                tmpGasLists(i).Warning = -121
+                tmpGasLists(i).Warning = enumGasEventNODATA
             ElseIf vData(st + 16) = &HFE And vData(st + 17) = &HFE Then
-                tmpGasLists(i).Warning = -118
+                tmpGasLists(i).Warning = enumGasEventIMPOSSIBLE
             ElseIf vData(st + 16) = &HFF And vData(st + 17) = &HFF Then
-                tmpGasLists(i).Warning = -101
+                tmpGasLists(i).Warning = enumGasEventNONE
             Else
                 tmpGasLists(i).Warning = ((CInt(vData(st + 16)) * 256) + vData(st + 17)) / Math.Pow(10, tmpGasLists(i).Points)
             End If
 
             If vData(st + 18) = &HDD And vData(st + 19) = &HDD Then
-                tmpGasLists(i).Alarm = -121
+                tmpGasLists(i).Alarm = enumGasEventNODATA
             ElseIf vData(st + 18) = &HFE And vData(st + 19) = &HFE Then
-                tmpGasLists(i).Alarm = -118
+                tmpGasLists(i).Alarm = enumGasEventIMPOSSIBLE
             ElseIf vData(st + 18) = &HFF And vData(st + 19) = &HFF Then
-                tmpGasLists(i).Alarm = -101
+                tmpGasLists(i).Alarm = enumGasEventNONE
             Else
                 tmpGasLists(i).Alarm = ((CInt(vData(st + 18)) * 256) + vData(st + 19)) / Math.Pow(10, tmpGasLists(i).Points)
             End If
             If vData(st + 20) = &HDD And vData(st + 21) = &HDD Then
-                tmpGasLists(i).Stel = -121
+                tmpGasLists(i).Stel = enumGasEventNODATA
             ElseIf vData(st + 20) = &HFE And vData(st + 21) = &HFE Then
-                tmpGasLists(i).Stel = -118
+                tmpGasLists(i).Stel = enumGasEventIMPOSSIBLE
             ElseIf vData(st + 20) = &HFF And vData(st + 21) = &HFF Then
-                tmpGasLists(i).Stel = -101
+                tmpGasLists(i).Stel = enumGasEventNONE
             Else
                 tmpGasLists(i).Stel = ((CInt(vData(st + 20)) * 256) + vData(st + 21)) / Math.Pow(10, tmpGasLists(i).Points)
             End If
 
             If vData(st + 22) = &HDD And vData(st + 23) = &HDD Then
-                tmpGasLists(i).Twa = -121
+                tmpGasLists(i).Twa = enumGasEventNODATA
             ElseIf vData(st + 22) = &HFE And vData(st + 23) = &HFE Then
-                tmpGasLists(i).Twa = -118
+                tmpGasLists(i).Twa = enumGasEventIMPOSSIBLE
             ElseIf vData(st + 22) = &HFF And vData(st + 23) = &HFF Then
-                tmpGasLists(i).Twa = -101
+                tmpGasLists(i).Twa = enumGasEventNONE
             Else
                 tmpGasLists(i).Twa = ((CInt(vData(st + 22)) * 256) + vData(st + 23)) / Math.Pow(10, tmpGasLists(i).Points)
             End If
@@ -298,10 +298,10 @@ Partial Public Class GX2012
             If useRatio = 1 Then
                 ' The ratio is read only for %LEL channels whose pair is not DD DD; any other
                 ' channel gets -121 whatever the bytes hold.
-                d = g_ClsOther.code2ppm(CInt(CInt(vData(st + 24)) * 256) + CInt(vData(st + 25)))
+                d = g_ClsOther.code2ppm(CInt(vData(st + 24)) * 256 + CInt(vData(st + 25)))
                 tmpGasLists(i).Ratio = d / Math.Pow(10, tmpGasLists(i).Points)
             Else
-                tmpGasLists(i).Ratio = -121
+                tmpGasLists(i).Ratio = enumGasEventNODATA
             End If
             tmpGasLists(i).Enabled = True
 
@@ -316,37 +316,37 @@ Partial Public Class GX2012
             If Not (vData(st) = &HDD And vData(st + 1) = &HDD) Then
                 tmpGasBase.LEL_lo = (vData(st) * 256) + vData(st + 1)
             Else
-                tmpGasBase.LEL_lo = -121
+                tmpGasBase.LEL_lo = enumGasEventNODATA
             End If
             st += 2
             If Not (vData(st) = &HDD And vData(st + 1) = &HDD) Then
                 tmpGasBase.LEL_hi = (vData(st) * 256) + vData(st + 1)
             Else
-                tmpGasBase.LEL_hi = -121
+                tmpGasBase.LEL_hi = enumGasEventNODATA
             End If
             st += 2
             If Not (vData(st) = &HDD And vData(st + 1) = &HDD) Then
                 tmpGasBase.ppm_lo = (vData(st) * 256) + vData(st + 1)
             Else
-                tmpGasBase.ppm_lo = -121
+                tmpGasBase.ppm_lo = enumGasEventNODATA
             End If
             st += 2
             If Not (vData(st) = &HDD And vData(st + 1) = &HDD) Then
                 tmpGasBase.ppm_hi = (vData(st) * 256) + vData(st + 1)
             Else
-                tmpGasBase.ppm_hi = -121
+                tmpGasBase.ppm_hi = enumGasEventNODATA
             End If
             st += 2
             If Not (vData(st) = &HDD And vData(st + 1) = &HDD) Then
                 tmpGasBase.vol_lo = (vData(st) * 256) + vData(st + 1)
             Else
-                tmpGasBase.vol_lo = -121
+                tmpGasBase.vol_lo = enumGasEventNODATA
             End If
             st += 2
             If Not (vData(st) = &HDD And vData(st + 1) = &HDD) Then
                 tmpGasBase.vol_hi = (vData(st) * 256) + vData(st + 1)
             Else
-                tmpGasBase.vol_hi = -121
+                tmpGasBase.vol_hi = enumGasEventNODATA
             End If
             st += 2
         End If

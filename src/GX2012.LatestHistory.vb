@@ -60,7 +60,7 @@ Partial Public Class GX2012
             If i = 0 Then
                 strSQL = strSQL & logOleDB.Val2SqlStr(Ratio.Read.Data(i)) & ","
             Else
-                strSQL = strSQL & logOleDB.Val2SqlStr(-101) & ","
+                strSQL = strSQL & logOleDB.Val2SqlStr(enumGasEventNONE) & ","
             End If
             ' The gas is marked enabled when ch2port does not return -1 for this index.
             strSQL = strSQL & (IIf(ch2port(CShort(i)) <> -1, "True", "False")) & ","
@@ -70,7 +70,7 @@ Partial Public Class GX2012
             strSQL = strSQL & logOleDB.Val2SqlStr(LastCalibration.Read.Before(i)) & ","
             strSQL = strSQL & logOleDB.Val2SqlStr(LastCalibration.Read.After(i)) & ","
             ' All four IR columns get -101; the IRHiUnit column takes text, so its -101 is quoted.
-            strSQL = strSQL & (-101) & "," & (-101) & "," & (-101) & ",'" & (-101) & "'"
+            strSQL = strSQL & enumGasEventNONE & "," & enumGasEventNONE & "," & enumGasEventNONE & ",'" & enumGasEventNONE & "'"
             ' The last sensor closes the value list instead of adding a comma.
             strSQL = strSQL & (IIf(i = SensorCmdCount - 1, ");", ","))
         Next i

@@ -21,7 +21,6 @@ Partial Public Class GX2012
         Dim intRetryCount As Integer
         Dim sDAT As String
         Dim intRet As Integer
-        Dim sSndData As String
         Dim sRcvData As String
 
         Try
@@ -30,28 +29,28 @@ Partial Public Class GX2012
             sCMN = "SQ"
             sCTL = "W"
             sDAT = CStr(isDry)
-            sSndData = ""
+            sRcvData = ""
 
             intRetryCount = 1
             While True
-                ' The reply is read back from sSndData from index 10 onward. A reply too short for
+                ' The reply is read back from sRcvData from index 10 onward. A reply too short for
                 ' the Substring throws, and the method returns -9.
-                intRet = MakeCmdStrAndSendCmdStr(sCMN, sCTL, sDAT, ChrW(4), sSndData, 10)
+                intRet = MakeCmdStrAndSendCmdStr(sCMN, sCTL, sDAT, CTRL_EOT, sRcvData, 10)
                 If intRet <> 0 Then Return intRet
                 ' A write counts as accepted only when the reply's data field, starting at index
                 ' 10, echoes sDAT exactly. A mismatch resends the same command.
-                If sDAT = sSndData.Substring(10, sDAT.Length) Then Exit While
+                If sDAT = sRcvData.Substring(10, sDAT.Length) Then Exit While
                 ' The count is checked after each send, so MaxRetry = 3 gives four sends before
                 ' -5. A non-zero result from the send returns at once without a retry.
-                If intRetryCount > g_Setting.MaxRetry Then Return -5
+                If intRetryCount > g_Setting.MaxRetry Then Return Cls_DockingE2.Ret.SettingError
                 intRetryCount = intRetryCount + 1
             End While
             ' Only the first echoed character is stored.
-            m_ShDry.Read = CInt(sSndData.Substring(10, 1))
+            m_ShDry.Read = CInt(sRcvData.Substring(10, 1))
 
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As System.Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
 
@@ -71,7 +70,6 @@ Partial Public Class GX2012
         Dim intRetryCount As Integer
         Dim sDAT As String
         Dim intRet As Integer
-        Dim sSndData As String
         Dim sRcvData As String
         Dim sAdj As String
 
@@ -81,20 +79,20 @@ Partial Public Class GX2012
             sCMN = "SP"
             sCTL = "R"
             sDAT = ""
-            sSndData = ""
+            sRcvData = ""
 
             intRetryCount = 1
             While True
-                intRet = MakeCmdStrAndSendCmdStr(sCMN, sCTL, sDAT, ChrW(4), sSndData, 10)
+                intRet = MakeCmdStrAndSendCmdStr(sCMN, sCTL, sDAT, CTRL_EOT, sRcvData, 10)
                 If intRet <> 0 Then Return intRet
                 ' sDAT is empty, so the echo test compares two empty strings and always passes.
                 ' The loop ends after the first send that returns 0.
-                If sDAT = sSndData.Substring(10, sDAT.Length) Then Exit While
-                If intRetryCount > g_Setting.MaxRetry Then Return -5
+                If sDAT = sRcvData.Substring(10, sDAT.Length) Then Exit While
+                If intRetryCount > g_Setting.MaxRetry Then Return Cls_DockingE2.Ret.SettingError
                 intRetryCount = intRetryCount + 1
             End While
 
-            sAdj = sSndData.Substring(10, 8).Trim
+            sAdj = sRcvData.Substring(10, 8).Trim
             ' This exact reply is stored as -1 instead of being converted.
             If sAdj = "DDDDDDDD" Then
                 m_ShDryAir.Read = -1
@@ -102,9 +100,9 @@ Partial Public Class GX2012
                 ' CInt rounds the Single half to even, so 2.5 becomes 2 and 3.5 becomes 4.
                 m_ShDryAir.Read = CInt(Hex2Single(sAdj))
             End If
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As System.Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
 
     End Function
@@ -117,26 +115,25 @@ Partial Public Class GX2012
         Dim sCTL As String
         Dim sDAT As String
         Dim intRet As Integer
-        Dim sSndData As String
         Dim sRcvData As String
         Try
             m_CommTimeOut = g_Setting.TimeOutA
             sCMN = "MP"
             sCTL = "R"
             sDAT = ""
-            sSndData = ""
-            intRet = MakeCmdStrAndSendCmdStr(sCMN, sCTL, sDAT, ChrW(4), sSndData, 10)
+            sRcvData = ""
+            intRet = MakeCmdStrAndSendCmdStr(sCMN, sCTL, sDAT, CTRL_EOT, sRcvData, 10)
 
             If intRet <> 0 Then Return intRet
 
             ' The reply layout is the on/off digit at index 10, a separator at 11, then exactly
             ' four password characters from index 12.
-            m_PasswordOnOff.Read = CInt(sSndData.Substring(10, 1))
-            m_Password.Read = sSndData.Substring(12, 4)
+            m_PasswordOnOff.Read = CInt(sRcvData.Substring(10, 1))
+            m_Password.Read = sRcvData.Substring(12, 4)
 
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As System.Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
     Public Function PasswordSetWrite(ByVal isOn As Integer, ByVal dat As String) As Integer
@@ -144,7 +141,6 @@ Partial Public Class GX2012
         Dim sCTL As String
         Dim sDAT As String
         Dim intRet As Integer
-        Dim sSndData As String
         Dim sRcvData As String
         Try
             m_CommTimeOut = g_Setting.TimeOutA
@@ -153,19 +149,19 @@ Partial Public Class GX2012
             ' The data field is "on,password", for example isOn = 1 and dat = "ABCD" send
             ' "1,ABCD".
             sDAT = CStr(isOn) & "," & dat
-            sSndData = ""
+            sRcvData = ""
             ' The password write is sent once, with no echo check or retry. The reply is parsed
             ' the same way as in PasswordSetRead.
-            intRet = MakeCmdStrAndSendCmdStr(sCMN, sCTL, sDAT, ChrW(4), sSndData, 10)
+            intRet = MakeCmdStrAndSendCmdStr(sCMN, sCTL, sDAT, CTRL_EOT, sRcvData, 10)
 
             If intRet <> 0 Then Return intRet
 
-            m_PasswordOnOff.Read = CInt(sSndData.Substring(10, 1))
-            m_Password.Read = sSndData.Substring(12, 4)
+            m_PasswordOnOff.Read = CInt(sRcvData.Substring(10, 1))
+            m_Password.Read = sRcvData.Substring(12, 4)
 
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As System.Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
     Public ReadOnly Property CalLimitChekALL() As Short
@@ -181,7 +177,6 @@ Partial Public Class GX2012
         Dim sCTL As String
         Dim sDAT As String
         Dim intRet As Integer
-        Dim sSndData As String
         Dim sRcvData As String
         Try
             ' The value is reset first, so a failed read leaves 0 rather than a stale setting.
@@ -190,21 +185,21 @@ Partial Public Class GX2012
             sCMN = "SW"
             sCTL = "R"
             sDAT = ""
-            sSndData = ""
+            sRcvData = ""
 
-            intRet = MakeCmdStrAndSendCmdStr(sCMN, sCTL, sDAT, ChrW(4), sSndData, 10)
+            intRet = MakeCmdStrAndSendCmdStr(sCMN, sCTL, sDAT, CTRL_EOT, sRcvData, 10)
             ' A NAK (ChrW(21)) in the first data character is stored as -1. Any other character
             ' must be a digit, or CShort throws and the method returns -9 with the value still 0.
             ' The result of the send is not checked before parsing.
-            If sSndData.Substring(10, 1) <> ChrW(21) Then
-                m_CalLimitChekALL = CShort(sSndData.Substring(10, 1))
+            If sRcvData.Substring(10, 1) <> NAK Then
+                m_CalLimitChekALL = CShort(sRcvData.Substring(10, 1))
             Else
                 m_CalLimitChekALL = -1
             End If
 
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As System.Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
     ''' <summary>
@@ -216,7 +211,6 @@ Partial Public Class GX2012
         Dim intRetryCount As Integer
         Dim sDAT As String
         Dim intRet As Integer
-        Dim sSndData As String
         Dim sRcvData As String
 
         Try
@@ -225,24 +219,24 @@ Partial Public Class GX2012
             sCMN = "SW"
             sCTL = "W"
             sDAT = CStr(isOn)
-            sSndData = ""
+            sRcvData = ""
 
             intRetryCount = 1
             While True
-                intRet = MakeCmdStrAndSendCmdStr(sCMN, sCTL, sDAT, ChrW(4), sSndData, 10)
+                intRet = MakeCmdStrAndSendCmdStr(sCMN, sCTL, sDAT, CTRL_EOT, sRcvData, 10)
                 If intRet <> 0 Then Return intRet
-                If sDAT = sSndData.Substring(10, sDAT.Length) Then Exit While
-                If intRetryCount > g_Setting.MaxRetry Then Return -5
+                If sDAT = sRcvData.Substring(10, sDAT.Length) Then Exit While
+                If intRetryCount > g_Setting.MaxRetry Then Return Cls_DockingE2.Ret.SettingError
                 intRetryCount = intRetryCount + 1
             End While
 
             ' The echoed first character becomes the cached value, so only single-digit settings
             ' are kept whole.
-            m_CalLimitChekALL = CShort(CInt(sSndData.Substring(10, 1)))
+            m_CalLimitChekALL = CShort(sRcvData.Substring(10, 1))
 
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As System.Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
     Public ReadOnly Property BumpLimitChekALL() As Short
@@ -258,7 +252,6 @@ Partial Public Class GX2012
         Dim sCTL As String
         Dim sDAT As String
         Dim intRet As Integer
-        Dim sSndData As String
         Dim sRcvData As String
         Try
             ' The value is reset first, so a failed read leaves 0. A NAK reply gives -1.
@@ -267,18 +260,18 @@ Partial Public Class GX2012
             sCMN = "BW"
             sCTL = "R"
             sDAT = ""
-            sSndData = ""
+            sRcvData = ""
 
-            intRet = MakeCmdStrAndSendCmdStr(sCMN, sCTL, sDAT, ChrW(4), sSndData, 10)
-            If sSndData.Substring(10, 1) <> ChrW(21) Then
-                m_BumpLimitChekALL = CShort(sSndData.Substring(10, 1))
+            intRet = MakeCmdStrAndSendCmdStr(sCMN, sCTL, sDAT, CTRL_EOT, sRcvData, 10)
+            If sRcvData.Substring(10, 1) <> NAK Then
+                m_BumpLimitChekALL = CShort(sRcvData.Substring(10, 1))
             Else
                 m_BumpLimitChekALL = -1
             End If
 
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As System.Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
     ''' <summary>
@@ -290,7 +283,6 @@ Partial Public Class GX2012
         Dim intRetryCount As Integer
         Dim sDAT As String
         Dim intRet As Integer
-        Dim sSndData As String
         Dim sRcvData As String
 
         Try
@@ -299,22 +291,22 @@ Partial Public Class GX2012
             sCMN = "BW"
             sCTL = "W"
             sDAT = CStr(isOn)
-            sSndData = ""
+            sRcvData = ""
 
             intRetryCount = 1
             While True
-                intRet = MakeCmdStrAndSendCmdStr(sCMN, sCTL, sDAT, ChrW(4), sSndData, 10)
+                intRet = MakeCmdStrAndSendCmdStr(sCMN, sCTL, sDAT, CTRL_EOT, sRcvData, 10)
                 If intRet <> 0 Then Return intRet
-                If sDAT = sSndData.Substring(10, sDAT.Length) Then Exit While
-                If intRetryCount > g_Setting.MaxRetry Then Return -5
+                If sDAT = sRcvData.Substring(10, sDAT.Length) Then Exit While
+                If intRetryCount > g_Setting.MaxRetry Then Return Cls_DockingE2.Ret.SettingError
                 intRetryCount = intRetryCount + 1
             End While
 
-            m_BumpLimitChekALL = CShort(CInt(sSndData.Substring(10, 1)))
+            m_BumpLimitChekALL = CShort(sRcvData.Substring(10, 1))
 
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As System.Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
     Public ReadOnly Property PumpOffDisplay() As Short
@@ -330,7 +322,6 @@ Partial Public Class GX2012
         Dim sCTL As String
         Dim sDAT As String
         Dim intRet As Integer
-        Dim sSndData As String
         Dim sRcvData As String
         Try
             ' The value is reset first, so a failed read leaves 0. A NAK reply gives -1.
@@ -339,19 +330,19 @@ Partial Public Class GX2012
             sCMN = "X8"
             sCTL = "R"
             sDAT = ""
-            sSndData = ""
+            sRcvData = ""
 
-            intRet = MakeCmdStrAndSendCmdStr(sCMN, sCTL, sDAT, ChrW(4), sSndData, 10)
+            intRet = MakeCmdStrAndSendCmdStr(sCMN, sCTL, sDAT, CTRL_EOT, sRcvData, 10)
             If intRet <> 0 AndAlso intRet <> -3 Then Return intRet
-            If sSndData.Substring(10, 1) <> ChrW(21) Then
-                m_PumpOffDisplay = CShort(sSndData.Substring(10, 1))
+            If sRcvData.Substring(10, 1) <> NAK Then
+                m_PumpOffDisplay = CShort(sRcvData.Substring(10, 1))
             Else
                 m_PumpOffDisplay = -1
             End If
 
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As System.Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
     ''' <summary>
@@ -363,7 +354,6 @@ Partial Public Class GX2012
         Dim intRetryCount As Integer
         Dim sDAT As String
         Dim intRet As Integer
-        Dim sSndData As String
         Dim sRcvData As String
 
         Try
@@ -372,22 +362,22 @@ Partial Public Class GX2012
             sCMN = "X8"
             sCTL = "W"
             sDAT = CStr(isOn)
-            sSndData = ""
+            sRcvData = ""
 
             intRetryCount = 1
             While True
-                intRet = MakeCmdStrAndSendCmdStr(sCMN, sCTL, sDAT, ChrW(4), sSndData, 10)
+                intRet = MakeCmdStrAndSendCmdStr(sCMN, sCTL, sDAT, CTRL_EOT, sRcvData, 10)
                 If intRet <> 0 Then Return intRet
-                If sDAT = sSndData.Substring(10, sDAT.Length) Then Exit While
-                If intRetryCount > g_Setting.MaxRetry Then Return -5
+                If sDAT = sRcvData.Substring(10, sDAT.Length) Then Exit While
+                If intRetryCount > g_Setting.MaxRetry Then Return Cls_DockingE2.Ret.SettingError
                 intRetryCount = intRetryCount + 1
             End While
 
-            m_PumpOffDisplay = CShort(CInt(sSndData.Substring(10, 1)))
+            m_PumpOffDisplay = CShort(sRcvData.Substring(10, 1))
 
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As System.Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
     ''' <summary>
@@ -398,7 +388,6 @@ Partial Public Class GX2012
         Dim sCTL As String
         Dim sDAT As String
         Dim intRet As Integer
-        Dim sSndData As String
         Dim sRcvData As String
         Try
             m_battery.Read = 0
@@ -406,16 +395,16 @@ Partial Public Class GX2012
             sCMN = "HB"
             sCTL = "R"
             sDAT = ""
-            sSndData = ""
+            sRcvData = ""
 
-            intRet = MakeCmdStrAndSendCmdStr(sCMN, sCTL, sDAT, ChrW(4), sSndData, 10)
+            intRet = MakeCmdStrAndSendCmdStr(sCMN, sCTL, sDAT, CTRL_EOT, sRcvData, 10)
             If intRet <> 0 Then Return intRet
 
             ' The battery value is one hex digit, so it is 0 to 15.
-            m_battery.Read = CInt("&H" & sSndData.Substring(10, 1))
-            Return 0
+            m_battery.Read = CInt("&H" & sRcvData.Substring(10, 1))
+            Return Cls_DockingE2.Ret.Success
         Catch ex As System.Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
 
@@ -424,7 +413,6 @@ Partial Public Class GX2012
         Dim sCTL As String
         Dim sDAT As String
         Dim intRet As Integer
-        Dim sSndData As String
         Dim sRcvData As String
         Try
             m_CommTimeOut = g_Setting.TimeOutA
@@ -432,16 +420,16 @@ Partial Public Class GX2012
             sCTL = "W"
             ' Hex gives uppercase digits without padding, so 10 gives "A" and 26 gives "1A".
             sDAT = Hex(dat)
-            sSndData = ""
+            sRcvData = ""
 
-            intRet = MakeCmdStrAndSendCmdStr(sCMN, sCTL, sDAT, ChrW(4), sSndData, 10)
+            intRet = MakeCmdStrAndSendCmdStr(sCMN, sCTL, sDAT, CTRL_EOT, sRcvData, 10)
             If intRet <> 0 Then Return intRet
 
             ' The cached value comes from the instrument's reply, not from dat.
-            m_battery.Read = CInt("&H" & sSndData.Substring(10, 1))
-            Return 0
+            m_battery.Read = CInt("&H" & sRcvData.Substring(10, 1))
+            Return Cls_DockingE2.Ret.Success
         Catch ex As System.Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
     Public Overrides Function CATAlarmRead() As Integer
@@ -668,7 +656,6 @@ Partial Public Class GX2012
         Dim sCTL As String
         Dim sDAT As String
         Dim intRet As Integer
-        Dim sSndData As String
         Dim sRcvData As String
 
         Try
@@ -678,16 +665,16 @@ Partial Public Class GX2012
             ' The data is padded on the right to at least seven characters. Longer input is sent
             ' as is.
             sDAT = dat.PadRight(7, " "c)
-            sSndData = ""
+            sRcvData = ""
 
-            intRet = MakeCmdStrAndSendCmdStr(sCMN, sCTL, sDAT, ChrW(4), sSndData, 10)
+            intRet = MakeCmdStrAndSendCmdStr(sCMN, sCTL, sDAT, CTRL_EOT, sRcvData, 10)
 
             ' Only the result of the send is checked. The reply content is not examined.
             If intRet <> 0 Then Return intRet
 
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As System.Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
 
@@ -698,7 +685,6 @@ Partial Public Class GX2012
         Dim intRetryCount As Integer
         Dim sDAT As String
         Dim intRet As Integer
-        Dim sSndData As String
         Dim sRcvData As String
 
         Try
@@ -707,22 +693,22 @@ Partial Public Class GX2012
             sCMN = "EX"
             sCTL = "W"
             sDAT = dat
-            sSndData = ""
+            sRcvData = ""
 
             intRetryCount = 1
             While True
-                intRet = MakeCmdStrAndSendCmdStr(sCMN, sCTL, sDAT, ChrW(4), sSndData, 10)
+                intRet = MakeCmdStrAndSendCmdStr(sCMN, sCTL, sDAT, CTRL_EOT, sRcvData, 10)
                 If intRet <> 0 Then Return intRet
                 ' The display command is confirmed by an ACK (ChrW(6)) at index 10, not by an echo
                 ' of the data.
-                If ChrW(6) = sSndData.Substring(10, 1) Then Exit While
-                If intRetryCount > g_Setting.MaxRetry Then Return -5
+                If CTRL_ACK = sRcvData.Substring(10, 1) Then Exit While
+                If intRetryCount > g_Setting.MaxRetry Then Return Cls_DockingE2.Ret.SettingError
                 intRetryCount = intRetryCount + 1
             End While
 
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As System.Exception
-            Return -9
+            Return Cls_DockingE2.Ret.Others
         End Try
     End Function
     Public Overrides Function catOnOffRead() As Integer
@@ -737,7 +723,6 @@ Partial Public Class GX2012
         Dim sCTL As String
         Dim sDAT As String
         Dim intRet As Integer
-        Dim sSndData As String
         Dim sRcvData As String
         Dim i As Integer
 
@@ -746,10 +731,10 @@ Partial Public Class GX2012
             sCMN = "C"
             sCTL = ""
             sDAT = ""
-            sSndData = ""
+            sRcvData = ""
             ' The arguments shift here: cmd goes in the command-name position and "C" in the
             ' control position, with empty data.
-            intRet = MakeCmdStrAndSendCmdStr(cmd, sCMN, sCTL, ChrW(4), sSndData, 10)
+            intRet = MakeCmdStrAndSendCmdStr(cmd, sCMN, sCTL, CTRL_EOT, sRcvData, 10)
             ' The raw send result is kept in Ret. Complete is True only when the send returned 0.
             m_Complete.Ret = intRet
             If intRet = 0 Then
@@ -866,7 +851,7 @@ Partial Public Class GX2012
     ''' </summary>
     Friend Overrides Function FlashMemoryPartRead(ByVal FilePath As String, ByVal cradle As String, ByVal calDatePc As Date) As Integer
         Dim intRet As Integer
-        Dim intSP, intEP, intSPRATIO As Integer
+        Dim intSP, intEP, intSPLast As Integer
         Dim tmpCon As OleDbCon = Nothing
         ' The path is kept so later steps can reach the same dump file.
         mBinDumpPath = FilePath
@@ -881,23 +866,21 @@ Partial Public Class GX2012
 
             ' This is the last block index of the sector, inclusive. For example, intSP = 16 with
             ' CalibrationSectorSz / IRDA_GETN = 8 covers blocks 16 to 23.
-            intSPRATIO = intSP + CalibrationSectorSz / IRDA_GETN - 1
-            Dim intEPRATIO As Integer = intEP + CalibrationSectorSz / IRDA_GETN - 1
+            intSPLast = intSP + CalibrationSectorSz / IRDA_GETN - 1
+            Dim intEPLast As Integer = intEP + CalibrationSectorSz / IRDA_GETN - 1
             ' Only the first block of the start sector is fetched here. inRecord then decides
             ' whether to read the sector at the end offset (1), the rest of the start sector (2),
             ' or nothing more (3).
             GetBinDump2(FilePath, intSP, intSP, 0)
             Select Case inRecord(CalibrationSectorSp, LG_CALIBRATION_SZ, False)
                 Case 1
-                    GetBinDump2(FilePath, intEP, intEPRATIO, LG_CALIBRATION_SZ)
+                    GetBinDump2(FilePath, intEP, intEPLast, LG_CALIBRATION_SZ)
                 Case 2
-                    GetBinDump2(FilePath, intSP + 1, intSPRATIO, LG_CALIBRATION_SZ)
+                    GetBinDump2(FilePath, intSP + 1, intSPLast, LG_CALIBRATION_SZ)
                 Case 3
             End Select
-            Dim sTempFilePath As String = FilePath
             tmpCon = New OleDbCon(g_Setting.DataLocation, "<DB_PASSWORD>", 1000, 10)
-            Dim tblBinary As Boolean = False
-            intRet = CalibrationHistoryFileRead(cradle, calDatePc, tmpCon, sTempFilePath, tblBinary)
+            intRet = CalibrationHistoryFileRead(cradle, calDatePc, tmpCon, FilePath, False)
 
         Catch ex As Exception
             intRet = -9

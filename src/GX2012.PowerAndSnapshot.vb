@@ -114,8 +114,8 @@ Partial Public Class GX2012
     Private Sub InsertPowerEvent(ByVal logOleDB As OleDbCon)
         ' Writes or refreshes one Log_Head row per import, then one Power_Event row for each event
         ' not already stored under that header.
-        Dim exitSeqNo As Long
-        Dim relNo As Long
+        Dim headSeqNo As Long
+        Dim eventSeqNo As Long
         Dim i As Long
         Dim sqlStr As String
         Dim result As Object
@@ -123,21 +123,21 @@ Partial Public Class GX2012
 
         ' A negative result means no matching header exists; otherwise it is the SeqNo of the
         ' header to reuse.
-        exitSeqNo = CheckDuplicate(logOleDB, HeaderTypeEnums.enumHeadPower)
+        headSeqNo = CheckDuplicate(logOleDB, HeaderTypeEnums.enumHeadPower)
 
-        If exitSeqNo < 0 Then
+        If headSeqNo < 0 Then
 
             sqlStr = "SELECT MAX(SEQNO)+1"
             sqlStr = sqlStr + " FROM Log_Head"
 
-            result = CType(logOleDB.SelectSqlScalar(sqlStr), Object)
+            result = logOleDB.SelectSqlScalar(sqlStr)
 
             ' MAX over an empty table returns NULL, so numbering starts at 1. With a highest SeqNo
             ' of 41, the new header gets 42.
             If (result Is DBNull.Value) Then
-                exitSeqNo = 1
+                headSeqNo = 1
             Else
-                exitSeqNo = CType(result, Long)
+                headSeqNo = CType(result, Long)
             End If
 
             'Insert Log_Head Sql Create
@@ -158,14 +158,14 @@ Partial Public Class GX2012
             sqlStr = sqlStr + "Gas5Max,Gas5Avr,Gas5Min,Gas5MaxDate,Gas5MinDate,Gas5Warning,Gas5Alarm,Gas5Stel,Gas5Twa,Gas5Ratio,"
             sqlStr = sqlStr + "Gas5_IRHiFs, Gas5_IRHiChg, Gas5_IRHiPnt, Gas5_IRHiUnit"
             sqlStr = sqlStr + ") Values ("
-            sqlStr = sqlStr & exitSeqNo & ","
+            sqlStr = sqlStr & headSeqNo & ","
             sqlStr = sqlStr + "'Power Events',"
             sqlStr = sqlStr + "#" & Format(Now, LocaleDateFormat) & "#,"
             sqlStr = sqlStr + "#" & Format(Now, LocaleDateFormat) & "#,"
             sqlStr = sqlStr + "'" & g_ClsOther.ChkNullsQuotes(GasBase.UserID, 16) & "',"
             sqlStr = sqlStr + "'" & g_ClsOther.ChkNullsQuotes(GasBase.StationID, 16) & "',"
             sqlStr = sqlStr + "'" & g_ClsOther.ChkNulls(GasBase.SerialNo, 20) & "',"
-            sqlStr = sqlStr & 7 & ","
+            sqlStr = sqlStr & CStr(HeaderTypeEnums.enumHeadPower) & ","
             If (m_Customize.Read = 1) Then
                 sqlStr = sqlStr & "'Gas Tracer',"
             Else
@@ -202,7 +202,7 @@ Partial Public Class GX2012
         Else
 
             ' A repeat import only moves [Last]; Dates keeps the time of the first import.
-            sqlStr = "UPDATE LOG_HEAD SET [LAST] = #" & Format(Now, LocaleDateFormat) & "# where SeqNo = " & exitSeqNo
+            sqlStr = "UPDATE LOG_HEAD SET [LAST] = #" & Format(Now, LocaleDateFormat) & "# where SeqNo = " & headSeqNo
 
         End If
 
@@ -215,7 +215,7 @@ Partial Public Class GX2012
 
             sqlStr = "SELECT count(*)"
             sqlStr = sqlStr + " FROM Power_Event"
-            sqlStr = sqlStr + " Where RelNo=" & exitSeqNo
+            sqlStr = sqlStr + " Where RelNo=" & headSeqNo
             sqlStr = sqlStr + " And Dates=#" & Format(GasDatas(i).Dates, LocaleDateFormat) & "# ;"
 
 
@@ -223,7 +223,7 @@ Partial Public Class GX2012
 
             If (result = 0) Then
 
-                ' relNo holds the new row's own SeqNo, while the header's SeqNo goes into the
+                ' eventSeqNo holds the new row's own SeqNo, while the header's SeqNo goes into the
                 ' RelNo column. MAX over an empty table gives NULL, so numbering then starts at 1.
                 sqlStr = "SELECT MAX(SEQNO)+1"
                 sqlStr = sqlStr + " FROM Power_Event"
@@ -231,15 +231,15 @@ Partial Public Class GX2012
                 result = logOleDB.SelectSqlScalar(sqlStr)
 
                 If (result Is DBNull.Value) Then
-                    relNo = 1
+                    eventSeqNo = 1
                 Else
-                    relNo = CType(result, Long)
+                    eventSeqNo = CType(result, Long)
                 End If
 
 
                 sqlStr = "Insert Into Power_Event(SeqNo,RelNo,LogCnt,Dates,Power_Type) Values ("
-                sqlStr = sqlStr & relNo & ","
-                sqlStr = sqlStr & exitSeqNo & ","
+                sqlStr = sqlStr & eventSeqNo & ","
+                sqlStr = sqlStr & headSeqNo & ","
                 sqlStr = sqlStr & GasDatas(i).GasNo & ","
                 sqlStr = sqlStr + "#" & Format(GasDatas(i).Dates, LocaleDateFormat) & "#,"
                 sqlStr = sqlStr & GasDatas(i).Events & ");"

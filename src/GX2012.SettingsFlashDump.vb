@@ -40,7 +40,7 @@ Partial Public Class GX2012
             ' a retry.
             Do
                 nResult = MakeCmdStrAndSendCmdStr(sCmdFlag, sCmdKind, sSendParameter, _
-                                                      ChrW(4), sReceiveParameter, 10)
+                                                      CTRL_EOT, sReceiveParameter, 10)
                 If nResult <> 0 Then Return nResult
 
                 If sSendParameter = sReceiveParameter.Substring(10, sSendParameter.Length) Then
@@ -48,7 +48,7 @@ Partial Public Class GX2012
                 End If
 
                 If index > g_Setting.MaxRetry Then
-                    Return -5
+                    Return Cls_DockingE2.Ret.SettingError
                 End If
                 index += 1
             Loop
@@ -56,9 +56,9 @@ Partial Public Class GX2012
             ' Read holds what the device echoed, not the argument.
             m_IntervalTrendCycle.Read = CInt("&H" & sReceiveParameter.Substring(10, 4))
 
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9                  '通迅系統本身有問題
+            Return Cls_DockingE2.Ret.Others                  '通迅系統本身有問題
         End Try
     End Function
 #End Region
@@ -82,18 +82,18 @@ Partial Public Class GX2012
 
             Dim nResult As Integer
             nResult = MakeCmdStrAndSendCmdStr(sCmdFlag, sCmdKind, sSendParameter, _
-                                              ChrW(4), sReceiveParameter, 10)
+                                              CTRL_EOT, sReceiveParameter, 10)
             If nResult <> 0 Then Return nResult
 
             ' A reply with ACK (ChrW(6)) at character 10 instead of data leaves Read at 0 and
             ' still returns 0.
-            If sReceiveParameter.Substring(10, 1) <> ChrW(6) Then                              '讀未加密直有回應
+            If sReceiveParameter.Substring(10, 1) <> CTRL_ACK Then                              '讀未加密直有回應
                 m_CalibrationReminder.Read = sReceiveParameter.Substring(10, 1)
             End If
 
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9                          '通迅系統本身有問題
+            Return Cls_DockingE2.Ret.Others                          '通迅系統本身有問題
         End Try
     End Function
 
@@ -117,7 +117,7 @@ Partial Public Class GX2012
             Dim nResult As Integer
             Do
                 nResult = MakeCmdStrAndSendCmdStr(sCmdFlag, sCmdKind, sSendParameter, _
-                                                      ChrW(4), sReceiveParameter, 10)
+                                                      CTRL_EOT, sReceiveParameter, 10)
                 If nResult <> 0 Then Return nResult
 
                 If sSendParameter = sReceiveParameter.Substring(10, sSendParameter.Length) Then
@@ -125,15 +125,15 @@ Partial Public Class GX2012
                 End If
 
                 If index > g_Setting.MaxRetry Then
-                    Return -5
+                    Return Cls_DockingE2.Ret.SettingError
                 End If
                 index += 1
             Loop
 
             m_CalibrationReminder.Read = sReceiveParameter.Substring(10, 1)
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9                          '通迅系統本身有問題
+            Return Cls_DockingE2.Ret.Others                          '通迅系統本身有問題
         End Try
     End Function
 #End Region
@@ -157,16 +157,16 @@ Partial Public Class GX2012
 
             Dim nResult As Integer
             nResult = MakeCmdStrAndSendCmdStr(sCmdFlag, sCmdKind, sSendParameter, _
-                                              ChrW(4), sReceiveParameter, 10)
+                                              CTRL_EOT, sReceiveParameter, 10)
             If nResult <> 0 Then Return nResult
 
-            If sReceiveParameter.Substring(10, 1) <> ChrW(6) Then                              '讀未加密直有回應
+            If sReceiveParameter.Substring(10, 1) <> CTRL_ACK Then                              '讀未加密直有回應
                 m_CalibrationPeriodCheckMethod.Read = sReceiveParameter.Substring(10, 1).Trim
             End If
 
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9                          '通迅系統本身有問題
+            Return Cls_DockingE2.Ret.Others                          '通迅系統本身有問題
         End Try
     End Function
 
@@ -189,7 +189,7 @@ Partial Public Class GX2012
             Dim nResult As Integer
             Do
                 nResult = MakeCmdStrAndSendCmdStr(sCmdFlag, sCmdKind, sSendParameter, _
-                                                      ChrW(4), sReceiveParameter, 10)
+                                                      CTRL_EOT, sReceiveParameter, 10)
                 If nResult <> 0 Then Return nResult
 
                 If sSendParameter = sReceiveParameter.Substring(10, sSendParameter.Length) Then
@@ -197,15 +197,15 @@ Partial Public Class GX2012
                 End If
 
                 If index > g_Setting.MaxRetry Then
-                    Return -5
+                    Return Cls_DockingE2.Ret.SettingError
                 End If
                 index += 1
             Loop
 
             m_CalibrationPeriodCheckMethod.Read = sReceiveParameter.Substring(10, 1).Trim
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9                          '通迅系統本身有問題
+            Return Cls_DockingE2.Ret.Others                          '通迅系統本身有問題
         End Try
     End Function
 #End Region
@@ -229,17 +229,17 @@ Partial Public Class GX2012
 
             Dim nResult As Integer
             nResult = MakeCmdStrAndSendCmdStr(sCmdFlag, sCmdKind, sSendParameter, _
-                                              ChrW(4), sReceiveParameter, 10)
+                                              CTRL_EOT, sReceiveParameter, 10)
             If nResult <> 0 Then Return nResult
 
-            If sReceiveParameter.Substring(10, 1) <> ChrW(6) Then                              '讀未加密直有回應
+            If sReceiveParameter.Substring(10, 1) <> CTRL_ACK Then                              '讀未加密直有回應
                 ' Four hex digits, e.g. "001E" gives 30.
                 m_CalibrationInterval.Read = CInt("&H" & sReceiveParameter.Substring(10, 4))
             End If
 
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9                          '通迅系統本身有問題
+            Return Cls_DockingE2.Ret.Others                          '通迅系統本身有問題
         End Try
     End Function
 
@@ -262,7 +262,7 @@ Partial Public Class GX2012
             Dim nResult As Integer
             Do
                 nResult = MakeCmdStrAndSendCmdStr(sCmdFlag, sCmdKind, sSendParameter, _
-                                                      ChrW(4), sReceiveParameter, 10)
+                                                      CTRL_EOT, sReceiveParameter, 10)
                 If nResult <> 0 Then Return nResult
 
                 If sSendParameter = sReceiveParameter.Substring(10, sSendParameter.Length) Then
@@ -270,15 +270,15 @@ Partial Public Class GX2012
                 End If
 
                 If index > g_Setting.MaxRetry Then
-                    Return -5
+                    Return Cls_DockingE2.Ret.SettingError
                 End If
                 index += 1
             Loop
 
             m_CalibrationInterval.Read = CInt("&H" & sReceiveParameter.Substring(10, 4))
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9                          '通迅系統本身有問題
+            Return Cls_DockingE2.Ret.Others                          '通迅系統本身有問題
         End Try
     End Function
 #End Region
@@ -302,16 +302,16 @@ Partial Public Class GX2012
 
             Dim nResult As Integer
             nResult = MakeCmdStrAndSendCmdStr(sCmdFlag, sCmdKind, sSendParameter, _
-                                              ChrW(4), sReceiveParameter, 10)
+                                              CTRL_EOT, sReceiveParameter, 10)
             If nResult <> 0 Then Return nResult
 
-            If sReceiveParameter.Substring(10, 1) <> ChrW(6) Then                              '讀未加密直有回應
+            If sReceiveParameter.Substring(10, 1) <> CTRL_ACK Then                              '讀未加密直有回應
                 m_DataLogOverwriteOnOff.Read = sReceiveParameter.Substring(10, 1)
             End If
 
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9                          '通迅系統本身有問題
+            Return Cls_DockingE2.Ret.Others                          '通迅系統本身有問題
         End Try
     End Function
 
@@ -333,7 +333,7 @@ Partial Public Class GX2012
             Dim nResult As Integer
             Do
                 nResult = MakeCmdStrAndSendCmdStr(sCmdFlag, sCmdKind, sSendParameter, _
-                                                      ChrW(4), sReceiveParameter, 10)
+                                                      CTRL_EOT, sReceiveParameter, 10)
                 If nResult <> 0 Then Return nResult
 
                 If sSendParameter = sReceiveParameter.Substring(10, sSendParameter.Length) Then
@@ -341,15 +341,15 @@ Partial Public Class GX2012
                 End If
 
                 If index > g_Setting.MaxRetry Then
-                    Return -5
+                    Return Cls_DockingE2.Ret.SettingError
                 End If
                 index += 1
             Loop
 
             m_DataLogOverwriteOnOff.Read = sReceiveParameter.Substring(10, 1)
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9                          '通迅系統本身有問題
+            Return Cls_DockingE2.Ret.Others                          '通迅系統本身有問題
         End Try
     End Function
 #End Region
@@ -366,16 +366,16 @@ Partial Public Class GX2012
 
             Dim nResult As Integer
             nResult = MakeCmdStrAndSendCmdStr(sCmdFlag, sCmdKind, sSendParameter, _
-                                              ChrW(4), sReceiveParameter, 10)
+                                              CTRL_EOT, sReceiveParameter, 10)
             If nResult <> 0 Then Return nResult
 
             ' There is no ACK check here. An ACK reply is not hex, so the conversion throws and
             ' the method returns -9.
             m_LCDBacklightTime.Read = CInt("&H" & sReceiveParameter.Substring(10, 4))
 
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9                  '通迅系統本身有問題
+            Return Cls_DockingE2.Ret.Others                  '通迅系統本身有問題
         End Try
     End Function
 
@@ -391,7 +391,7 @@ Partial Public Class GX2012
             Dim nResult As Integer
             Do
                 nResult = MakeCmdStrAndSendCmdStr(sCmdFlag, sCmdKind, sSendParameter, _
-                                                      ChrW(4), sReceiveParameter, 10)
+                                                      CTRL_EOT, sReceiveParameter, 10)
                 If nResult <> 0 Then Return nResult
 
                 If sSendParameter = sReceiveParameter.Substring(10, sSendParameter.Length) Then
@@ -399,15 +399,15 @@ Partial Public Class GX2012
                 End If
 
                 If index > g_Setting.MaxRetry Then
-                    Return -5
+                    Return Cls_DockingE2.Ret.SettingError
                 End If
                 index += 1
             Loop
 
             m_LCDBacklightTime.Read = CInt("&H" & sReceiveParameter.Substring(10, 4).Trim)
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9                  '通迅系統本身有問題
+            Return Cls_DockingE2.Ret.Others                  '通迅系統本身有問題
         End Try
     End Function
 #End Region
@@ -425,12 +425,12 @@ Partial Public Class GX2012
 
             Dim nResult As Integer
             nResult = MakeCmdStrAndSendCmdStr(sCmdFlag, sCmdKind, sSendParameter, _
-                                              ChrW(4), sReceiveParameter, 10)
+                                              CTRL_EOT, sReceiveParameter, 10)
             If nResult <> 0 Then Return nResult
 
             ' ACK instead of readings counts as a failure (-5), unlike the settings reads, which
             ' return 0.
-            If sReceiveParameter.Substring(10, 1) <> ChrW(6) Then
+            If sReceiveParameter.Substring(10, 1) <> CTRL_ACK Then
                 For i As Integer = 1 To SensorCmdCount
                     ' Sensor fields are 5 characters wide on a 6-character stride from character
                     ' 10: sensor 1 starts at 10, sensor 3 at 22. Entries past SensorCmdCount keep
@@ -450,9 +450,9 @@ Partial Public Class GX2012
                 Return -5
             End If
 
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9                          '通迅系統本身有問題
+            Return Cls_DockingE2.Ret.Others                          '通迅系統本身有問題
         End Try
     End Function
 #End Region
@@ -469,13 +469,13 @@ Partial Public Class GX2012
 
             Dim nResult As Integer
             nResult = MakeCmdStrAndSendCmdStr(sCmdFlag, sCmdKind, sSendParameter, _
-                                              ChrW(4), sReceiveParameter, 10)
+                                              CTRL_EOT, sReceiveParameter, 10)
             If nResult <> 0 Then Return nResult
             m_RomNumber.Read = sReceiveParameter.Substring(10, 5).Trim
 
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9                          '通迅系統本身有問題
+            Return Cls_DockingE2.Ret.Others                          '通迅系統本身有問題
         End Try
     End Function
 #End Region
@@ -492,18 +492,18 @@ Partial Public Class GX2012
 
             Dim nResult As Integer
             nResult = MakeCmdStrAndSendCmdStr(sCmdFlag, sCmdKind, sSendParameter, _
-                                              ChrW(4), sReceiveParameter, 10)
+                                              CTRL_EOT, sReceiveParameter, 10)
             If nResult <> 0 Then Return nResult
-            If sReceiveParameter.Substring(10, 1) <> ChrW(6) Then
+            If sReceiveParameter.Substring(10, 1) <> CTRL_ACK Then
                 ' Kept as text, not converted. An ACK reply gives "----" rather than Nothing.
                 m_SUMValue.Read = sReceiveParameter.Substring(10, 4)
             Else
                 m_SUMValue.Read = "----"
             End If
 
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9                          '通迅系統本身有問題
+            Return Cls_DockingE2.Ret.Others                          '通迅系統本身有問題
         End Try
     End Function
 #End Region
@@ -519,7 +519,7 @@ Partial Public Class GX2012
 
             Dim nResult As Integer
             nResult = MakeCmdStrAndSendCmdStr(sCmdFlag, sCmdKind, sSendParameter, _
-                                              ChrW(4), sReceiveParameter, 10)
+                                              CTRL_EOT, sReceiveParameter, 10)
             If nResult <> 0 Then Return nResult
 
             Dim index As Integer
@@ -536,9 +536,9 @@ Partial Public Class GX2012
             m_ADValueAdd.externalAd = Hex2Single(sReceiveParameter.Substring(45, 8))
             m_ADValueAdd.data1 = CInt("&H" & sReceiveParameter.Substring(54, 4))
             m_ADValueAdd.data2 = CInt("&H" & sReceiveParameter.Substring(59, 4))
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9                          '通迅系統本身有問題
+            Return Cls_DockingE2.Ret.Others                          '通迅系統本身有問題
         End Try
     End Function
 #End Region
@@ -564,15 +564,15 @@ Partial Public Class GX2012
 
             Dim nResult As Integer
             nResult = MakeCmdStrAndSendCmdStr(sCmdFlag, sCmdKind, sSendParameter, _
-                                              ChrW(4), sReceiveParameter, 10)
+                                              CTRL_EOT, sReceiveParameter, 10)
             If nResult <> 0 Then Return nResult
 
-            If sReceiveParameter.Substring(10, 1) = ChrW(6) Then
+            If sReceiveParameter.Substring(10, 1) = CTRL_ACK Then
                 m_DataLogClear.Complete = True
             End If
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9                          '通迅系統本身有問題
+            Return Cls_DockingE2.Ret.Others                          '通迅系統本身有問題
         End Try
     End Function
 #End Region
@@ -599,17 +599,17 @@ Partial Public Class GX2012
 
             Dim nResult As Integer
             nResult = MakeCmdStrAndSendCmdStr(sCmdFlag, sCmdKind, sSendParameter, _
-                                              ChrW(4), sReceiveParameter, 10)
+                                              CTRL_EOT, sReceiveParameter, 10)
             If nResult <> 0 Then Return nResult
 
-            If sReceiveParameter.Substring(10, 1) = ChrW(6) Then
+            If sReceiveParameter.Substring(10, 1) = CTRL_ACK Then
                 m_PowerOff.Write = True
             Else
                 m_PowerOff.Write = False
             End If
-            Return 0
+            Return Cls_DockingE2.Ret.Success
         Catch ex As Exception
-            Return -9                          '通迅系統本身有問題
+            Return Cls_DockingE2.Ret.Others                          '通迅系統本身有問題
         End Try
     End Function
 #End Region
@@ -761,19 +761,19 @@ Partial Public Class GX2012
     Private Function GetBinDump2(ByVal FilePath As String, ByVal sb As Integer, ByVal eb As Integer, Optional ByVal recsize As Integer = 0) As Boolean
         m_CommTimeOut = g_Setting.TimeOutA
         Dim i As Long
-        Dim readString, startINHex, readAddress As String
+        Dim blockNo, startINHex, cmd As String
         Dim readFlash(IRDA_GETN - 1) As Byte
 
-        readAddress = "EP"
+        cmd = "EP"
 
         Dim nResult As Integer
         Dim code As String = "R"
-        readString = sb
+        blockNo = sb
         Do
-            i = IRDA_GETN * CDbl(readString)
+            i = IRDA_GETN * CDbl(blockNo)
             ' The block number is sent as four hex digits. Right keeps only the last four.
-            startINHex = Right("0000" & Hex(readString), 4)
-            nResult = SendStrReceiveBin(readAddress, code, startINHex, ChrW(4), readFlash, IRDA_GETN)
+            startINHex = Right("0000" & Hex(blockNo), 4)
+            nResult = SendStrReceiveBin(cmd, code, startINHex, CTRL_EOT, readFlash, IRDA_GETN)
             If nResult <> 0 Then
                 Return False
             End If
@@ -792,8 +792,8 @@ Partial Public Class GX2012
                 End If
             End If
 
-            readString = readString + 1
-            If readString > eb Then
+            blockNo = blockNo + 1
+            If blockNo > eb Then
                 Exit Do
             End If
         Loop

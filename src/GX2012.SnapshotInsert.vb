@@ -13,19 +13,19 @@ Partial Public Class GX2012
     Private Sub InsertSnapShot(ByVal logOleDB As DockingE2.General.OleDbCon)
 
         Dim i As Integer, x As Integer
-        Dim MainIsntSeq As Long
+        Dim SnapSeqNo As Long
         ' Only a negative result means no matching header exists; any other value skips both
         ' inserts, so a repeat read is not logged twice.
-        Dim IsntSeq As Long = CheckDuplicate(logOleDB, HeaderTypeEnums.enumHeadSnapShot)
+        Dim HeadSeqNo As Long = CheckDuplicate(logOleDB, HeaderTypeEnums.enumHeadSnapShot)
 
-        If IsntSeq < 0 Then
+        If HeadSeqNo < 0 Then
 
             Dim sSQL As String = "SELECT MAX(SEQNO)+1" : sSQL &= " FROM Log_Head"
             Dim SeqNo As Object = logOleDB.SelectSqlScalar(sSQL)
 
             ' MAX over an empty table returns NULL, so numbering starts at 1.
-            If SeqNo Is DBNull.Value Then : IsntSeq = 1
-            Else : IsntSeq = SeqNo
+            If SeqNo Is DBNull.Value Then : HeadSeqNo = 1
+            Else : HeadSeqNo = SeqNo
             End If
 
             ' The column list always names five gas groups, while the loop emits one group per
@@ -47,7 +47,7 @@ Partial Public Class GX2012
             sSQL &= "Gas5Max,Gas5Avr,Gas5Min,Gas5MaxDate,Gas5MinDate,Gas5Warning,Gas5Alarm,Gas5Stel,Gas5Twa,Gas5Ratio,"
             sSQL &= "Gas5_IRHiFs, Gas5_IRHiChg, Gas5_IRHiPnt, Gas5_IRHiUnit"
             sSQL &= ") Values ("
-            sSQL &= IsntSeq & ","
+            sSQL &= HeadSeqNo & ","
             ' A blank name is stored as a single space, and quotes are doubled to stay inside the
             ' SQL literal.
             sSQL &= "'" & IIf(Len(GasBase.Names) > 0, Replace(GasBase.Names, "'", "''"), " ") & "',"
@@ -59,7 +59,7 @@ Partial Public Class GX2012
             sSQL &= "'" & g_ClsOther.ChkNullsQuotes(GasBase.UserID, 16) & "',"
             sSQL &= "'" & g_ClsOther.ChkNullsQuotes(GasBase.StationID, 16) & "',"
             sSQL &= "'" & g_ClsOther.ChkNullsQuotes(GasBase.SerialNo, 20) & "',"
-            sSQL &= 11 & ","
+            sSQL &= CStr(HeaderTypeEnums.enumHeadSnapShot) & ","
             ' The model text comes from the customize response rather than being fixed.
             If m_Customize.Read = 1 Then sSQL &= "'Gas Tracer'," Else sSQL &= "'GX-2012',"
             sSQL &= RomNumber.Read & ","
@@ -98,9 +98,9 @@ Partial Public Class GX2012
 
             SeqNo = logOleDB.SelectSqlScalar(sSQL)
             If SeqNo Is DBNull.Value Then
-                MainIsntSeq = 1
+                SnapSeqNo = 1
             Else
-                MainIsntSeq = SeqNo
+                SnapSeqNo = SeqNo
             End If
 
             sSQL = "Insert Into SnapShot (SeqNo,"
@@ -110,7 +110,7 @@ Partial Public Class GX2012
             sSQL &= "Gas3Name,Gas3Full,Gas3Desit,Gas3Point,Gas3Unit,Gas3Enable,Gas3val,Gas3sts,"
             sSQL &= "Gas4Name,Gas4Full,Gas4Desit,Gas4Point,Gas4Unit,Gas4Enable,Gas4val,Gas4sts,"
             sSQL &= "Gas5Name,Gas5Full,Gas5Desit,Gas5Point,Gas5Unit,Gas5Enable,Gas5val,Gas5sts) values ("
-            sSQL &= MainIsntSeq & "," & IsntSeq & ","
+            sSQL &= SnapSeqNo & "," & HeadSeqNo & ","
             sSQL &= "'" & g_ClsOther.ChkNullsQuotes(GasBase.UserID, 16) & "',"
             sSQL &= "'" & g_ClsOther.ChkNullsQuotes(GasBase.StationID, 16) & "',"
             sSQL &= "'" & g_ClsOther.ChkNullsQuotes(GasBase.SerialNo, 16) & "',"

@@ -21,8 +21,8 @@ Partial Public Class GX2012
         Dim i As Integer
         Dim ii As Integer
         Dim gTmp As Integer
-        Dim lfile As String
-        Dim dfile As String
+        Dim yrs As String
+        Dim Mons As String
 
         Try
 
@@ -83,50 +83,50 @@ Partial Public Class GX2012
 
                 ' Points must be decoded before these divisions, since every scaled value in the
                 ' block divides by 10 ^ Points.
-                GasLists(pointer).FullScale = CType(vData(st + 11) * 256 + vData(st + 12), Integer) / (10 ^ (GasLists(pointer).Points))
-                GasLists(pointer).Digit = CType(vData(st + 13) * 256 + vData(st + 14), Integer) / (10 ^ (GasLists(pointer).Points))
+                GasLists(pointer).FullScale = (vData(st + 11) * 256 + vData(st + 12)) / (10 ^ (GasLists(pointer).Points))
+                GasLists(pointer).Digit = (vData(st + 13) * 256 + vData(st + 14)) / (10 ^ (GasLists(pointer).Points))
 
                 ' A level of two identical marker bytes becomes a fixed value: &HDD &HDD gives
                 ' -121, &HFE &HFE gives -118 and &HFF &HFF gives -101. Any other pair is a
                 ' big-endian value scaled by Points. The trailer uses the same markers.
                 If vData(st + 16) = &HDD And vData(st + 17) = &HDD Then
-                    GasLists(pointer).Warning = -121
+                    GasLists(pointer).Warning = enumGasEventNODATA
                 ElseIf vData(st + 16) = &HFE And vData(st + 17) = &HFE Then
-                    GasLists(pointer).Warning = -118
+                    GasLists(pointer).Warning = enumGasEventIMPOSSIBLE
                 ElseIf vData(st + 16) = &HFF And vData(st + 17) = &HFF Then
-                    GasLists(pointer).Warning = -101
+                    GasLists(pointer).Warning = enumGasEventNONE
                 Else
-                    GasLists(pointer).Warning = CType(vData(st + 16) * 256 + vData(st + 17), Integer) / (10 ^ (GasLists(pointer).Points))
+                    GasLists(pointer).Warning = (vData(st + 16) * 256 + vData(st + 17)) / (10 ^ (GasLists(pointer).Points))
                 End If
 
                 If vData(st + 18) = &HDD And vData(st + 19) = &HDD Then
-                    GasLists(pointer).Alarm = -121
+                    GasLists(pointer).Alarm = enumGasEventNODATA
                 ElseIf vData(st + 18) = &HFE And vData(st + 19) = &HFE Then
-                    GasLists(pointer).Alarm = -118
+                    GasLists(pointer).Alarm = enumGasEventIMPOSSIBLE
                 ElseIf vData(st + 18) = &HFF And vData(st + 19) = &HFF Then
-                    GasLists(pointer).Alarm = -101
+                    GasLists(pointer).Alarm = enumGasEventNONE
                 Else
-                    GasLists(pointer).Alarm = CType(vData(st + 18) * 256 + vData(st + 19), Integer) / (10 ^ (GasLists(pointer).Points))
+                    GasLists(pointer).Alarm = (vData(st + 18) * 256 + vData(st + 19)) / (10 ^ (GasLists(pointer).Points))
                 End If
 
                 If vData(st + 20) = &HDD And vData(st + 21) = &HDD Then
-                    GasLists(pointer).Stel = -121
+                    GasLists(pointer).Stel = enumGasEventNODATA
                 ElseIf vData(st + 20) = &HFE And vData(st + 21) = &HFE Then
-                    GasLists(pointer).Stel = -118
+                    GasLists(pointer).Stel = enumGasEventIMPOSSIBLE
                 ElseIf vData(st + 20) = &HFF And vData(st + 21) = &HFF Then
-                    GasLists(pointer).Stel = -101
+                    GasLists(pointer).Stel = enumGasEventNONE
                 Else
-                    GasLists(pointer).Stel = CType(vData(st + 20) * 256 + vData(st + 21), Integer) / (10 ^ (GasLists(pointer).Points))
+                    GasLists(pointer).Stel = (vData(st + 20) * 256 + vData(st + 21)) / (10 ^ (GasLists(pointer).Points))
                 End If
 
                 If vData(st + 22) = &HDD And vData(st + 23) = &HDD Then
-                    GasLists(pointer).Twa = -121
+                    GasLists(pointer).Twa = enumGasEventNODATA
                 ElseIf vData(st + 22) = &HFE And vData(st + 23) = &HFE Then
-                    GasLists(pointer).Twa = -118
+                    GasLists(pointer).Twa = enumGasEventIMPOSSIBLE
                 ElseIf vData(st + 22) = &HFF And vData(st + 23) = &HFF Then
-                    GasLists(pointer).Twa = -101
+                    GasLists(pointer).Twa = enumGasEventNONE
                 Else
-                    GasLists(pointer).Twa = CType(vData(st + 22) * 256 + vData(st + 23), Integer) / (10 ^ (GasLists(pointer).Points))
+                    GasLists(pointer).Twa = (vData(st + 22) * 256 + vData(st + 23)) / (10 ^ (GasLists(pointer).Points))
                 End If
                 ' Ratio is decoded only for %LEL sensors, so Units must be set before this test.
                 ' Otherwise, or when the bytes are &HDD &HDD, Ratio is -121.
@@ -138,10 +138,10 @@ Partial Public Class GX2012
                 If i Then
                     ' Unlike the other levels, the raw Ratio passes through code2ppm before
                     ' scaling.
-                    gTmp = g_ClsOther.code2ppm(CType(vData(st + 24) * 256, Integer) + CType(vData(st + 25), Integer))
+                    gTmp = g_ClsOther.code2ppm(vData(st + 24) * 256 + CType(vData(st + 25), Integer))
                     GasLists(pointer).Ratio = gTmp / (10 ^ (GasLists(pointer).Points))
                 Else
-                    GasLists(pointer).Ratio = -121
+                    GasLists(pointer).Ratio = enumGasEventNODATA
                 End If
 
                 ' Only slots named in this loop become enabled. ClearHeaderBuffer disables all of
@@ -156,44 +156,44 @@ Partial Public Class GX2012
             If (vData(st) = &H8) Or (vData(st) = &H28) Or (vData(st) = &H48) Then
                 st += 1
                 If Not (vData(st) = &HDD And vData(st + 1) = &HDD) Then
-                    GasBase.LEL_lo = CType(vData(st) * 256, Integer) + CType(vData(st + 1), Integer)
+                    GasBase.LEL_lo = vData(st) * 256 + CType(vData(st + 1), Integer)
                 Else
-                    GasBase.LEL_lo = -121
+                    GasBase.LEL_lo = enumGasEventNODATA
                 End If
 
                 st += 2
                 If Not (vData(st) = &HDD And vData(st + 1) = &HDD) Then
-                    GasBase.LEL_hi = CType(vData(st) * 256, Integer) + CType(vData(st + 1), Integer)
+                    GasBase.LEL_hi = vData(st) * 256 + CType(vData(st + 1), Integer)
                 Else
-                    GasBase.LEL_hi = -121
+                    GasBase.LEL_hi = enumGasEventNODATA
                 End If
 
                 st += 2
                 If Not (vData(st) = &HDD And vData(st + 1) = &HDD) Then
-                    GasBase.ppm_lo = CType(vData(st) * 256, Integer) + CType(vData(st + 1), Integer)
+                    GasBase.ppm_lo = vData(st) * 256 + CType(vData(st + 1), Integer)
                 Else
-                    GasBase.ppm_lo = -121
+                    GasBase.ppm_lo = enumGasEventNODATA
                 End If
 
                 st += 2
                 If Not (vData(st) = &HDD And vData(st + 1) = &HDD) Then
-                    GasBase.ppm_hi = CType(vData(st) * 256, Integer) + CType(vData(st + 1), Integer)
+                    GasBase.ppm_hi = vData(st) * 256 + CType(vData(st + 1), Integer)
                 Else
-                    GasBase.ppm_hi = -121
+                    GasBase.ppm_hi = enumGasEventNODATA
                 End If
 
                 st += 2
                 If Not (vData(st) = &HDD And vData(st + 1) = &HDD) Then
-                    GasBase.vol_lo = CType(vData(st) * 256, Integer) + CType(vData(st + 1), Integer)
+                    GasBase.vol_lo = vData(st) * 256 + CType(vData(st + 1), Integer)
                 Else
-                    GasBase.vol_lo = -121
+                    GasBase.vol_lo = enumGasEventNODATA
                 End If
 
                 st += 2
                 If Not (vData(st) = &HDD And vData(st + 1) = &HDD) Then
-                    GasBase.vol_hi = CType(vData(st) * 256, Integer) + CType(vData(st + 1), Integer)
+                    GasBase.vol_hi = vData(st) * 256 + CType(vData(st + 1), Integer)
                 Else
-                    GasBase.vol_hi = -121
+                    GasBase.vol_hi = enumGasEventNODATA
                 End If
 
                 st += 2
@@ -207,8 +207,8 @@ Partial Public Class GX2012
             GasBase.Dates = logDate(vData, st)
             ' The first two bytes of the 6-byte start date also name the trend folder, each
             ' zero-padded to two digits. Bytes 5 and 12 give FolderID "12/05".
-            dfile = VB.Right("0" & CStr(vData(st)), 2)
-            lfile = VB.Right("0" & CStr(vData(st + 1)), 2)
+            Mons = VB.Right("0" & CStr(vData(st)), 2)
+            yrs = VB.Right("0" & CStr(vData(st + 1)), 2)
 
             st += 6
             GasBase.LunchBreak = vData(st)
@@ -264,10 +264,10 @@ Partial Public Class GX2012
                 'ラインサンプラーの場合
                 If GasBase.LunchBreak < 2 Then
                     GasBase.Names = "ss" & Format(GasBase.Dates, "ddHHmmss") & "_" & ValideName(Trim(GasBase.SerialNo))
-                    GasBase.FolderID = lfile & "/" & dfile
+                    GasBase.FolderID = yrs & "/" & Mons
                 Else
                     GasBase.Names = "lk" & Format(GasBase.Dates, "ddHHmmss") & "_" & ValideName(Trim(GasBase.SerialNo))
-                    GasBase.FolderID = lfile & "/" & dfile
+                    GasBase.FolderID = yrs & "/" & Mons
                 End If
             Else
                 'スナップショットファイルの場合
@@ -275,9 +275,8 @@ Partial Public Class GX2012
 
             ' Only typ 0 and 1 create the trend folder. typ 3 sets FolderID but creates nothing.
             If typ = 0 Or typ = 1 Then
-                GasBase.FolderID = lfile & "/" & dfile
+                GasBase.FolderID = yrs & "/" & Mons
 
-                '=== Add begin 2005.05.17 ===
                 Dim m_Path() As String
                 ReDim m_Path(4)
                 m_Path(0) = g_ClsStringHandler.GetMainFileName(g_Setting.DataLocation)
@@ -297,7 +296,6 @@ Partial Public Class GX2012
                     m_Path2(4) = g_ClsOther.SwitchRL(GasBase.FolderID)
                     System.IO.Directory.CreateDirectory(String.Concat(m_Path2))
                 End If
-                '=== Add end ===
             End If
 
             SetHeader = True
@@ -351,7 +349,7 @@ Partial Public Class GX2012
                 Event_Kind = isConcentration(vData(st), vData(st + 1))
 
                 If Event_Kind = 0 Then
-                    GasIntValue = g_ClsOther.code2ppm(CType(vData(st) * 256, Integer) + CType(vData(st + 1), Integer))
+                    GasIntValue = g_ClsOther.code2ppm(vData(st) * 256 + CType(vData(st + 1), Integer))
                     GasValues = GasIntValue / (10 ^ (GasLists(i).Points))
                 Else
                     ' A non-zero code from isConcentration is stored as it is, in place of a
@@ -378,13 +376,13 @@ Partial Public Class GX2012
 
             For ii = pLocation To curSelectGas
                 If Not GasLists(ii).Names = "" Then
-                    GasLongValue = CType(vData(st) * 256, Integer) + CType(vData(st + 1), Integer)
+                    GasLongValue = vData(st) * 256 + CType(vData(st + 1), Integer)
                     ' Bytes 0-1 of an event are a seconds offset from the slot's last reading
                     ' time. Events do not advance TimeCount.
                     Times = DateAdd("s", CType(GasLongValue + (TimeCount(ii) * GasBase.Interval), Double), GasBase.Dates)
                     ' Event -182 carries 16 text bytes after the 4-byte record. They are read
                     ' again for each sensor, but st skips them only once below.
-                    If cMsg = -182 Then
+                    If cMsg = enumGasEventOpeSTATION Then
                         EventMsg = ""
                         For jj = 1 To 16
                             EventMsg = EventMsg & Chr(vData(st + 3 + jj))
@@ -400,7 +398,7 @@ Partial Public Class GX2012
                 End If
             Next ii
 
-            If cMsg = -182 Then
+            If cMsg = enumGasEventOpeSTATION Then
                 st = st + 16
             End If
         End If
@@ -442,21 +440,21 @@ ErrF:
             End Select
 
             If (vData(st + 1) = &HDD And vData(st + 2) = &HDD) Then
-                GasLists(pointer).Avr = -121
+                GasLists(pointer).Avr = enumGasEventNODATA
             ElseIf (vData(st + 1) = &HFE And vData(st + 2) = &HFE) Then
-                GasLists(pointer).Avr = -118
+                GasLists(pointer).Avr = enumGasEventIMPOSSIBLE
             ElseIf (vData(st + 1) = &HFF And vData(st + 2) = &HFF) Then
-                GasLists(pointer).Avr = -101
+                GasLists(pointer).Avr = enumGasEventNONE
             Else
                 GasLists(pointer).Avr = (vData(st + 1) * 256 + vData(st + 2)) / (10 ^ (GasLists(pointer).Points))
             End If
 
             If (vData(st + 3) = &HDD And vData(st + 4) = &HDD) Then
-                GasLists(pointer).Max = -121
+                GasLists(pointer).Max = enumGasEventNODATA
             ElseIf (vData(st + 3) = &HFE And vData(st + 4) = &HFE) Then
-                GasLists(pointer).Max = -118
+                GasLists(pointer).Max = enumGasEventIMPOSSIBLE
             ElseIf (vData(st + 3) = &HFF And vData(st + 4) = &HFF) Then
-                GasLists(pointer).Max = -101
+                GasLists(pointer).Max = enumGasEventNONE
             Else
                 GasLists(pointer).Max = (vData(st + 3) * 256 + vData(st + 4)) / (10 ^ (GasLists(pointer).Points))
             End If
@@ -471,11 +469,11 @@ ErrF:
 
 
             If (vData(st + 11) = &HDD And vData(st + 12) = &HDD) Then
-                GasLists(pointer).Min = -121
+                GasLists(pointer).Min = enumGasEventNODATA
             ElseIf (vData(st + 11) = &HFE And vData(st + 12) = &HFE) Then
-                GasLists(pointer).Min = -118
+                GasLists(pointer).Min = enumGasEventIMPOSSIBLE
             ElseIf (vData(st + 11) = &HFF And vData(st + 12) = &HFF) Then
-                GasLists(pointer).Min = -101
+                GasLists(pointer).Min = enumGasEventNONE
             Else
                 GasLists(pointer).Min = (vData(st + 11) * 256 + vData(st + 12)) / (10 ^ (GasLists(pointer).Points))
             End If
@@ -599,20 +597,20 @@ ErrF:
         For i = 0 To UBound(GasDataHist) - 1
             For j = 0 To 5
                 GasDataHist(j, i).SeqNo = -1
-                GasDataHist(j, i).After = -101
-                GasDataHist(j, i).Before = -101
+                GasDataHist(j, i).After = EnumControllerValue.Start
+                GasDataHist(j, i).Before = EnumControllerValue.Start
                 GasDataHist(j, i).BumpJudge = 0
                 GasDataHist(j, i).Digit = 0
                 GasDataHist(j, i).FullScale = 0
                 GasDataHist(j, i).GasName = ""
                 GasDataHist(j, i).unit = ""
-                GasDataHist(j, i).Ratio = -101
+                GasDataHist(j, i).Ratio = EnumControllerValue.Start
 
                 'G1NX-MINI-PLUS Parameter
-                GasDataHist(j, i).LunchBreak = -101
-                GasDataHist(j, i).IR_Hi_Chg = -101
-                GasDataHist(j, i).IR_Hi_FullScale = -101
-                GasDataHist(j, i).IR_Hi_Point = -101
+                GasDataHist(j, i).LunchBreak = EnumControllerValue.Start
+                GasDataHist(j, i).IR_Hi_Chg = EnumControllerValue.Start
+                GasDataHist(j, i).IR_Hi_FullScale = EnumControllerValue.Start
+                GasDataHist(j, i).IR_Hi_Point = EnumControllerValue.Start
                 GasDataHist(j, i).IR_Hi_Unit = -101
 
             Next j
@@ -652,26 +650,26 @@ ErrF:
         For i = 0 To GasLists.Length - 1
             With GasLists(i)
                 .Names = ""
-                .FullScale = -101
-                .Digit = -101
-                .Points = -101
+                .FullScale = EnumControllerValue.Start
+                .Digit = EnumControllerValue.Start
+                .Points = EnumControllerValue.Start
                 .Units = ""
-                .Avr = -101
-                .Max = -101
-                .Min = -101
+                .Avr = EnumControllerValue.Start
+                .Max = EnumControllerValue.Start
+                .Min = EnumControllerValue.Start
                 .MaxDate = #1/1/1900#
                 .MinDate = #1/1/1900#
                 .Enabled = False '10個なのに15まで存在するので注意
-                .Warning = -101
-                .Alarm = -101
-                .Stel = -101
-                .Twa = -101
-                .Ratio = -101
+                .Warning = EnumControllerValue.Start
+                .Alarm = EnumControllerValue.Start
+                .Stel = EnumControllerValue.Start
+                .Twa = EnumControllerValue.Start
+                .Ratio = EnumControllerValue.Start
 
                 'G1NX-MINI-PLUS Parameter
-                .IR_Hi_Chg = -101
-                .IR_Hi_FullScale = -101
-                .IR_Hi_Point = -101
+                .IR_Hi_Chg = EnumControllerValue.Start
+                .IR_Hi_FullScale = EnumControllerValue.Start
+                .IR_Hi_Point = EnumControllerValue.Start
                 .IR_Hi_Unit = ""
             End With
 

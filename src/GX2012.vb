@@ -40,7 +40,7 @@ Partial Public Class GX2012
     ''' </summary>
     Private GasDatas(1024) As GasAlarmValuesType
     Private mDataCount As Long
-    'für GX-2780 kommt noch dazu, daß die Daten-Nummer nun auch mehrere Berichte Enthält 99000101
+    'für GX-2780 kommt noch dazu, daß die Daten-Nummer nun auch mehrere Berichte Enthält
     Private GasDataHist(6, 512) As GasHistoryValuesType
 
     Private GasDatasSnap(4) As SnapValuesType
@@ -331,7 +331,7 @@ Partial Public Class GX2012
                 ' chkPos 10 is the first data character: 1 STX + 2 "00" + 2 "02" + 2 cmd + comma +
                 ' 1 subcmd + comma. A longer cmd or subcmd moves it. &H15 there gives -3 and is
                 ' retried; &H1A gives -5.
-                If retStr.Substring(chkPos, 1) = Chr(&H15) Then ' Check Response Position
+                If retStr.Substring(chkPos, 1) = NAK Then ' Check Response Position
                     ComRet = -3
                 End If
                 If retStr.Substring(chkPos, 1) = Chr(&H1A) Then ' Error
@@ -359,7 +359,7 @@ Partial Public Class GX2012
                 ' After a checksum error, or any negative code other than -1, -3 and -4, the
                 ' resend carries NAK (&H15) in place of the data. Every other failed attempt
                 ' rebuilds and resends the original frame.
-                SndStr = Chr(&H2) & BD & EX & cmd & "," & subcmd & "," & Chr(&H15) & Chr(&H3)
+                SndStr = Chr(&H2) & BD & EX & cmd & "," & subcmd & "," & NAK & Chr(&H3)
                 SndStr = SndStr & CalculateSum(SndStr) & endStr
             Else
                 ' If the command is incorrect response string
@@ -511,7 +511,7 @@ Partial Public Class GX2012
             Dim strData As String = ""
             Dim cmdRet As String = ""
 
-            Dim Ret As Integer = MakeCmdStrAndSendCmdStr(CmdStr, SubCmd, strData, Chr(&H4), cmdRet)
+            Dim Ret As Integer = MakeCmdStrAndSendCmdStr(CmdStr, SubCmd, strData, CTRL_EOT, cmdRet)
 
             ' Check Return Value 
             If Ret <> 0 Then
@@ -534,11 +534,11 @@ Partial Public Class GX2012
             Next
 
             ' Return Value
-            Return 0
+            Return Cls_DockingE2.Ret.Success
 
         Catch ex As Exception
 
-            Return -9
+            Return Cls_DockingE2.Ret.Others
 
         End Try
 
@@ -559,18 +559,18 @@ Partial Public Class GX2012
             Dim Ret As Integer
             Dim strData As String = ""
             Dim cmdRet As String = ""
-            Ret = MakeCmdStrAndSendCmdStr(CmdStr, SubCmd, strData, Chr(&H4), cmdRet)
+            Ret = MakeCmdStrAndSendCmdStr(CmdStr, SubCmd, strData, CTRL_EOT, cmdRet)
             ' Check Return Value 
             If Ret <> 0 Then
                 Return Ret
             End If
 
             ' Return Value
-            Return 0
+            Return Cls_DockingE2.Ret.Success
 
         Catch ex As Exception
 
-            Return -9
+            Return Cls_DockingE2.Ret.Others
 
         End Try
 
@@ -589,7 +589,7 @@ Partial Public Class GX2012
             Dim cmdRet As String = ""
             Dim Ret As Integer
 
-            Ret = MakeCmdStrAndSendCmdStr(CmdStr, SubCmd, strData, Chr(&H4), cmdRet)
+            Ret = MakeCmdStrAndSendCmdStr(CmdStr, SubCmd, strData, CTRL_EOT, cmdRet)
 
             ' Check Return Value 
             If Ret <> 0 Then
@@ -608,10 +608,10 @@ Partial Public Class GX2012
 
 
             ' Return Value
-            ZeroCalibrationCheck = 0
+            ZeroCalibrationCheck = Cls_DockingE2.Ret.Success
 
         Catch ex As Exception
-            ZeroCalibrationCheck = -9
+            ZeroCalibrationCheck = Cls_DockingE2.Ret.Others
 
         End Try
     End Function
@@ -629,14 +629,14 @@ Partial Public Class GX2012
             Dim strData As String = ""
             Dim cmdRet As String = ""
             Dim tmp As String
-            Ret = MakeCmdStrAndSendCmdStr(CmdStr, SubCmd, strData, Chr(&H4), cmdRet)
+            Ret = MakeCmdStrAndSendCmdStr(CmdStr, SubCmd, strData, CTRL_EOT, cmdRet)
             ' Check Return Value 
             If Ret <> 0 Then
                 Return Ret
             End If
 
             ' Calibration Flag
-            If cmdRet.Substring(10, 1) <> ChrW(&H6) Then
+            If cmdRet.Substring(10, 1) <> CTRL_ACK Then
                 For i As Integer = 1 To SensorCmdCount
                     tmp = cmdRet.Substring(10 + (i - 1) * 9, 8).Trim ' To ASCII 
                     If tmp = "DDDDDDDD" Then
@@ -649,10 +649,10 @@ Partial Public Class GX2012
             End If
 
             ' Return Value
-            GasCalibrationRead = 0
+            GasCalibrationRead = Cls_DockingE2.Ret.Success
 
         Catch ex As Exception
-            GasCalibrationRead = -9
+            GasCalibrationRead = Cls_DockingE2.Ret.Others
 
         End Try
     End Function
@@ -674,7 +674,7 @@ Partial Public Class GX2012
             strData = dat
             Dim cmdRet As String = ""
             Dim Ret As Integer
-            Ret = MakeCmdStrAndSendCmdStr(CmdStr, SubCmd, strData, Chr(&H4), cmdRet)
+            Ret = MakeCmdStrAndSendCmdStr(CmdStr, SubCmd, strData, CTRL_EOT, cmdRet)
             ' Check Return Value 
             If Ret <> 0 Then
                 Return Ret
@@ -692,10 +692,10 @@ Partial Public Class GX2012
             Next
 
             ' Return Value
-            GasCalibrationWrite = 0
+            GasCalibrationWrite = Cls_DockingE2.Ret.Success
 
         Catch ex As Exception
-            GasCalibrationWrite = -9
+            GasCalibrationWrite = Cls_DockingE2.Ret.Others
 
         End Try
     End Function
@@ -718,7 +718,7 @@ Partial Public Class GX2012
             Dim Ret As Integer
             Dim strData As String = ""
             Dim cmdRet As String = ""
-            Ret = MakeCmdStrAndSendCmdStr(CmdStr, SubCmd, strData, Chr(&H4), cmdRet)
+            Ret = MakeCmdStrAndSendCmdStr(CmdStr, SubCmd, strData, CTRL_EOT, cmdRet)
 
             ' Check Return Value 
             If Ret <> 0 Then
@@ -735,10 +735,10 @@ Partial Public Class GX2012
 
 
             ' Return Value
-            SerialNumberRead = 0
+            SerialNumberRead = Cls_DockingE2.Ret.Success
 
         Catch ex As Exception
-            SerialNumberRead = -9
+            SerialNumberRead = Cls_DockingE2.Ret.Others
 
         End Try
 
@@ -763,7 +763,7 @@ Partial Public Class GX2012
             ' is at most 4 writes, each with its own retries inside MakeCmdStrAndSendCmdStr. The
             ' -5 returned here has the same value as an &H1A reply.
             Do
-                Ret = MakeCmdStrAndSendCmdStr(CmdStr, SubCmd, strData, Chr(&H4), cmdRet)
+                Ret = MakeCmdStrAndSendCmdStr(CmdStr, SubCmd, strData, CTRL_EOT, cmdRet)
 
                 ' Check Return Value 
                 If Ret <> 0 Then
@@ -775,16 +775,16 @@ Partial Public Class GX2012
                     Exit Do
                 End If
                 If i > g_Setting.MaxRetry Then
-                    Return -5
+                    Return Cls_DockingE2.Ret.SettingError
                 End If
                 i += 1
             Loop
             m_SerialNumber.Read = cmdRet.Substring(10, 20)
             ' Return Value
-            SerialNumberWrite = 0
+            SerialNumberWrite = Cls_DockingE2.Ret.Success
 
         Catch ex As Exception
-            SerialNumberWrite = -9
+            SerialNumberWrite = Cls_DockingE2.Ret.Others
         End Try
     End Function
 #End Region
@@ -803,7 +803,7 @@ Partial Public Class GX2012
             Dim Ret As Integer
             Dim strData As String = ""
             Dim cmdRet As String = ""
-            Ret = MakeCmdStrAndSendCmdStr(CmdStr, SubCmd, strData, Chr(&H4), cmdRet)
+            Ret = MakeCmdStrAndSendCmdStr(CmdStr, SubCmd, strData, CTRL_EOT, cmdRet)
 
             ' Check Return Value 
             If Ret <> 0 Then
@@ -814,11 +814,11 @@ Partial Public Class GX2012
             m_ManufactureNumber.Read = cmdRet.Substring(10, 20)
 
             ' Return Value
-            ManufactureNumberRead = 0
+            ManufactureNumberRead = Cls_DockingE2.Ret.Success
 
         Catch ex As Exception
 
-            ManufactureNumberRead = -9
+            ManufactureNumberRead = Cls_DockingE2.Ret.Others
 
         End Try
 
@@ -840,7 +840,7 @@ Partial Public Class GX2012
             Dim cmdRet As String = ""
             Dim i As Integer = 1
             Do
-                Ret = MakeCmdStrAndSendCmdStr(CmdStr, SubCmd, strData, Chr(&H4), cmdRet)
+                Ret = MakeCmdStrAndSendCmdStr(CmdStr, SubCmd, strData, CTRL_EOT, cmdRet)
 
                 ' Check Return Value 
                 If Ret <> 0 Then
@@ -852,17 +852,17 @@ Partial Public Class GX2012
                     Exit Do
                 End If
                 If i > g_Setting.MaxRetry Then
-                    Return -5
+                    Return Cls_DockingE2.Ret.SettingError
                 End If
                 i += 1
             Loop
             ' Manufacture Number
             m_ManufactureNumber.Read = cmdRet.Substring(10, 20)
             ' Return Value
-            ManufactureNumberWrite = 0
+            ManufactureNumberWrite = Cls_DockingE2.Ret.Success
 
         Catch ex As Exception
-            ManufactureNumberWrite = -9
+            ManufactureNumberWrite = Cls_DockingE2.Ret.Others
         End Try
 
 
@@ -892,7 +892,7 @@ Partial Public Class GX2012
                 ' Index as 4 uppercase hex digits: 10 gives "000A", 127 gives "007F".
                 strData = Hex(i).PadLeft(4, "0"c)
                 cmdRet = ""
-                Ret = MakeCmdStrAndSendCmdStr(CmdStr, SubCmd, strData, Chr(&H4), cmdRet)
+                Ret = MakeCmdStrAndSendCmdStr(CmdStr, SubCmd, strData, CTRL_EOT, cmdRet)
 
                 ' Check Return Value 
                 If Ret <> 0 Then
@@ -905,12 +905,12 @@ Partial Public Class GX2012
             Next
 
             ' Return Value
-            StationIDRead = 0
+            StationIDRead = Cls_DockingE2.Ret.Success
 
         Catch ex As Exception
             ' Logs the exception before returning -9.
             g_AppLog.WriteLine(DockingE2.General.AppLog.EnumLogMode.RELEASE, ex.Message + vbCrLf + ex.StackTrace)
-            StationIDRead = -9
+            StationIDRead = Cls_DockingE2.Ret.Others
 
         End Try
 
