@@ -10,7 +10,7 @@ Partial Public Class EAGLE2
     Private Sub InsertAlarmTrend(ByVal logOleDB As OleDbCon)
         Dim indx As Integer
         Dim fNo As Integer
-        Dim strExt As String
+        Dim trendFilePath As String
         Dim SQL As String
         Dim lRelNo As Long
         Dim vBuf As Object
@@ -22,10 +22,10 @@ Partial Public Class EAGLE2
         ' Dcount is recomputed only when the header has a name. Otherwise it keeps its current
         ' value.
         If GasBase.Names <> "" Then
-            strExt = g_ClsStringHandler.GetMainFileName(g_Setting.DataLocation) & "_Trend\" & ValideName(Trim$(GasBase.SerialNo)) & "\" & g_ClsOther.SwitchRL(GasBase.FolderID) & "\" & ValideName(GasBase.Names) & ".Dat"
+            trendFilePath = g_ClsStringHandler.GetMainFileName(g_Setting.DataLocation) & "_Trend\" & ValideName(Trim$(GasBase.SerialNo)) & "\" & g_ClsOther.SwitchRL(GasBase.FolderID) & "\" & ValideName(GasBase.Names) & ".Dat"
 
             fNo = FreeFile()
-            FileOpen(fNo, strExt, OpenMode.Binary, OpenAccess.Read)
+            FileOpen(fNo, trendFilePath, OpenMode.Binary, OpenAccess.Read)
             ' Dcount is the trend file's 32-byte records plus the events not yet counted by the
             ' unit. For example, a 3200-byte file holds 100 records; with mEventCount 5 and
             ' mUnitEventCount 2 this gives 103.
@@ -78,7 +78,7 @@ Partial Public Class EAGLE2
         SQL = SQL & "'" & g_ClsOther.ChkNullsQuotes(GasBase.SerialNo, 20) & "',"
         ' Type 2 marks this header as trend data. InsertAlarmEvent writes 5 for alarm-event
         ' headers.
-        SQL = SQL & 2 & ","
+        SQL = SQL & CStr(HeaderTypeEnums.enumHeadAlarm) & ","
         SQL = SQL & "'" & Me.Model & "',"
         SQL = SQL & Me.RomNumber.Read & ","
         SQL = SQL & GasBase.Interval & ","
@@ -277,7 +277,7 @@ Partial Public Class EAGLE2
                 SQL = SQL & "'" & g_ClsOther.ChkNullsQuotes(GasBase.SerialNo, 20) & "',"
                 ' Type 5 marks an alarm-event header. The fixed name 'Alarm Events' and FolderID
                 ' '-----' apply to every such header.
-                SQL = SQL & 5 & ","
+                SQL = SQL & CStr(HeaderTypeEnums.enumHeadAlarmEvent) & ","
                 SQL = SQL & "'" & Me.Model & "',"
                 SQL = SQL & Me.RomNumber.Read & ","
                 SQL = SQL & GasBase.Interval & ","

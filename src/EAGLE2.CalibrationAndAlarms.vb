@@ -34,7 +34,7 @@ Partial Public Class EAGLE2
 
             count = 1
             Do
-                result = MakeCmdStrAndSendCmdStr(CmdHeader, CmdType, CmdData, Chr(4), RcvCmdData, 10)
+                result = MakeCmdStrAndSendCmdStr(CmdHeader, CmdType, CmdData, MES_EOT, RcvCmdData, 10)
                 If result <> Rs232Result.NoError Then
                     Return result
                 End If
@@ -85,7 +85,7 @@ Partial Public Class EAGLE2
             Dim RcvCmdData As String = ""
             Dim result As Integer
 
-            result = MakeCmdStrAndSendCmdStr(CmdHeader, CmdType, CmdData, Chr(4), RcvCmdData, 10)
+            result = MakeCmdStrAndSendCmdStr(CmdHeader, CmdType, CmdData, MES_EOT, RcvCmdData, 10)
             If result = Rs232Result.NoError Then
                 Dim Unit As String
                 For i As Integer = 1 To SensorCmdCount
@@ -131,7 +131,7 @@ Partial Public Class EAGLE2
 
             count = 1
             Do
-                result = MakeCmdStrAndSendCmdStr(CmdHeader, CmdType, CmdData, Chr(4), RcvCmdData, 10)
+                result = MakeCmdStrAndSendCmdStr(CmdHeader, CmdType, CmdData, MES_EOT, RcvCmdData, 10)
                 If result <> Rs232Result.NoError Then
                     Return result
                 End If
@@ -170,7 +170,7 @@ Partial Public Class EAGLE2
             Dim result As Integer
             Dim TempStr As String
 
-            result = MakeCmdStrAndSendCmdStr(CmdHeader, CmdType, CmdData, Chr(4), RcvCmdData, 10)
+            result = MakeCmdStrAndSendCmdStr(CmdHeader, CmdType, CmdData, MES_EOT, RcvCmdData, 10)
             If result = Rs232Result.NoError Then
                 ' This is a fixed 9 fields rather than SensorCmdCount. Each field is 4 characters
                 ' at a stride of 5, so field 9 starts at index 50 and the reply must be at least
@@ -209,7 +209,7 @@ Partial Public Class EAGLE2
 
             ' Sent with no data; the reply content is ignored and only the comm result is
             ' returned.
-            result = MakeCmdStrAndSendCmdStr(CmdHeader, CmdType, CmdData, Chr(4), RcvCmdData, 10)
+            result = MakeCmdStrAndSendCmdStr(CmdHeader, CmdType, CmdData, MES_EOT, RcvCmdData, 10)
 
             If result <> Rs232Result.NoError Then
                 Return result
@@ -233,7 +233,7 @@ Partial Public Class EAGLE2
             Dim result As Integer
             Dim TempStr As String
 
-            result = MakeCmdStrAndSendCmdStr(CmdHeader, CmdType, CmdData, Chr(4), RcvCmdData, 10)
+            result = MakeCmdStrAndSendCmdStr(CmdHeader, CmdType, CmdData, MES_EOT, RcvCmdData, 10)
             If result <> Rs232Result.NoError Then
                 Return result
             End If
@@ -277,14 +277,14 @@ Partial Public Class EAGLE2
             Dim result As Integer
             Dim TempStr As String
 
-            result = MakeCmdStrAndSendCmdStr(CmdHeader, CmdType, CmdData, Chr(4), RcvCmdData, 10)
+            result = MakeCmdStrAndSendCmdStr(CmdHeader, CmdType, CmdData, MES_EOT, RcvCmdData, 10)
 
             If result <> Rs232Result.NoError Then
                 Return result
             Else
                 ' A reply whose first data character is Chr(6) carries no values, so the stored
                 ' readings keep their previous contents and the function still returns 0.
-                If RcvCmdData.Substring(10, 1) <> Chr(6) Then
+                If RcvCmdData.Substring(10, 1) <> ASCII.ACK Then
 
                     For i As Integer = 1 To SensorCmdCount
                         TempStr = RcvCmdData.Substring(10 + (i - 1) * 5, 4).Trim
@@ -314,7 +314,7 @@ Partial Public Class EAGLE2
             Dim result As Integer
 
             ' isExec is not used in building the frame; S1 W is always sent with empty data.
-            result = MakeCmdStrAndSendCmdStr(CmdHeader, CmdType, CmdData, Chr(4), RcvCmdData, 10)
+            result = MakeCmdStrAndSendCmdStr(CmdHeader, CmdType, CmdData, MES_EOT, RcvCmdData, 10)
 
             If result <> Rs232Result.NoError Then
                 Return result
@@ -337,7 +337,7 @@ Partial Public Class EAGLE2
             Dim result As Integer
             Dim TempStr As String
 
-            result = MakeCmdStrAndSendCmdStr(CmdHeader, CmdType, CmdData, Chr(4), RcvCmdData, 10)
+            result = MakeCmdStrAndSendCmdStr(CmdHeader, CmdType, CmdData, MES_EOT, RcvCmdData, 10)
             If result <> Rs232Result.NoError Then
                 Return result
             End If
@@ -409,7 +409,7 @@ Partial Public Class EAGLE2
             CmdData = CmdData & sClientSep & sGasData
 
             RcvCmdData = ""
-            result = MakeCmdStrAndSendCmdStr(CmdHeader, CmdType, CmdData, Chr(4), RcvCmdData, 10)
+            result = MakeCmdStrAndSendCmdStr(CmdHeader, CmdType, CmdData, MES_EOT, RcvCmdData, 10)
 
             If result <> Rs232Result.NoError Then
                 Return result
@@ -432,7 +432,7 @@ Partial Public Class EAGLE2
             Dim result As Integer
             Dim TempStr As String
 
-            result = MakeCmdStrAndSendCmdStr(CmdHeader, CmdType, CmdData, Chr(4), RcvCmdData, 10)
+            result = MakeCmdStrAndSendCmdStr(CmdHeader, CmdType, CmdData, MES_EOT, RcvCmdData, 10)
             If result <> Rs232Result.NoError Then
                 Return result
             End If
@@ -473,7 +473,7 @@ Partial Public Class EAGLE2
             Dim result As Integer
             Dim TempStr As String
 
-            result = MakeCmdStrAndSendCmdStr(CmdHeader, CmdType, CmdData, Chr(4), RcvCmdData, 10)
+            result = MakeCmdStrAndSendCmdStr(CmdHeader, CmdType, CmdData, MES_EOT, RcvCmdData, 10)
 
             If result <> Rs232Result.NoError Then
                 Return result
@@ -509,7 +509,7 @@ Partial Public Class EAGLE2
             ' The same 12-character yyMMddHHmmss form the read parses; anything finer than a
             ' second is dropped.
             CmdData = Format(dateTimeData, "yyMMddHHmmss")
-            result = MakeCmdStrAndSendCmdStr(CmdHeader, CmdType, CmdData, Chr(4), RcvCmdData, 10)
+            result = MakeCmdStrAndSendCmdStr(CmdHeader, CmdType, CmdData, MES_EOT, RcvCmdData, 10)
 
             If result <> Rs232Result.NoError Then
                 Return result
@@ -546,7 +546,7 @@ Partial Public Class EAGLE2
             Dim result As Integer
             Dim TempStr As String
 
-            result = MakeCmdStrAndSendCmdStr(CmdHeader, CmdType, CmdData, Chr(4), RcvCmdData, 10)
+            result = MakeCmdStrAndSendCmdStr(CmdHeader, CmdType, CmdData, MES_EOT, RcvCmdData, 10)
 
             If result <> Rs232Result.NoError Then
                 Return result
@@ -594,7 +594,7 @@ Partial Public Class EAGLE2
             RcvCmdData = ""
             count = 1
             Do
-                result = MakeCmdStrAndSendCmdStr(CmdHeader, CmdType, CmdData, Chr(4), RcvCmdData, 10)
+                result = MakeCmdStrAndSendCmdStr(CmdHeader, CmdType, CmdData, MES_EOT, RcvCmdData, 10)
                 If result <> Rs232Result.NoError Then
                     Return result
                 End If
@@ -634,7 +634,7 @@ Partial Public Class EAGLE2
             Dim result As Integer
             Dim TempStr As String
 
-            result = MakeCmdStrAndSendCmdStr(CmdHeader, CmdType, CmdData, Chr(4), RcvCmdData, 10)
+            result = MakeCmdStrAndSendCmdStr(CmdHeader, CmdType, CmdData, MES_EOT, RcvCmdData, 10)
 
             If result <> Rs232Result.NoError Then
                 Return result
@@ -679,7 +679,7 @@ Partial Public Class EAGLE2
             RcvCmdData = ""
             count = 1
             Do
-                result = MakeCmdStrAndSendCmdStr(CmdHeader, CmdType, CmdData, Chr(4), RcvCmdData, 10)
+                result = MakeCmdStrAndSendCmdStr(CmdHeader, CmdType, CmdData, MES_EOT, RcvCmdData, 10)
                 If result <> Rs232Result.NoError Then
                     Return result
                 End If
@@ -718,7 +718,7 @@ Partial Public Class EAGLE2
             Dim TempStr As String
             Dim Point As Integer
 
-            result = MakeCmdStrAndSendCmdStr(CmdHeader, CmdType, CmdData, Chr(4), RcvCmdData, 10)
+            result = MakeCmdStrAndSendCmdStr(CmdHeader, CmdType, CmdData, MES_EOT, RcvCmdData, 10)
             If result <> Rs232Result.NoError Then
                 Return result
 

@@ -61,7 +61,7 @@ Partial Public Class EAGLE2
             sSql = sSql & "'" & g_ClsOther.ChkNullsQuotes(GasBase.UserID, 16) & "',"
             sSql = sSql & "'" & g_ClsOther.ChkNullsQuotes(GasBase.StationID, 16) & "',"
             sSql = sSql & "'" & Replace(g_ClsOther.ChkNulls(GasBase.SerialNo, 20), "'", "''") & "',"
-            sSql = sSql & 3 & ","
+            sSql = sSql & CStr(mdlCalibrationStation.HeaderTypeEnums.enumHeadHistory) & ","
             sSql = sSql & "'" & Replace(Model, "'", "''") & "',"
             sSql = sSql & RomNumber.Read & ","
             sSql = sSql & GasBase.Interval & ","

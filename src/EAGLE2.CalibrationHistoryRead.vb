@@ -61,7 +61,7 @@ Partial Public Class EAGLE2
             SQLString &= "'" & g_ClsOther.ChkNullsQuotes(GasBase.UserID, 16) & "',"
             SQLString &= "'" & g_ClsOther.ChkNullsQuotes(GasBase.StationID, 16) & "',"
             SQLString &= "'" & g_ClsOther.ChkNulls(GasBase.SerialNo, 20) & "',"
-            SQLString &= 7 & ","
+            SQLString &= CStr(HeaderTypeEnums.enumHeadPower) & ","
             SQLString &= "'" & Replace(Model, "'", "''") & "',"
             SQLString &= RomNumber.Read & ","
             SQLString &= "0,"
@@ -255,7 +255,7 @@ Partial Public Class EAGLE2
     ''' advanced past the record.
     ''' </summary>
     Public Function SetCalData(ByVal vData() As Byte, ByRef st As Integer, ByVal logOleDB As General.OleDbCon) As Boolean
-        Dim offset As Integer
+        Dim unitTag As Integer
         Dim tmpVal As Long
         Dim ptr As Integer
         Dim pNum As Integer
@@ -274,14 +274,14 @@ Partial Public Class EAGLE2
             mDates(mCount) = GasBase.Dates
             ' A 254,254 pair stores -118 instead of a reading.
             If vData(st + 1) = 254 And vData(st + 2) = 254 Then
-                GasDataHist(ptr, mCount).Before = -118
+                GasDataHist(ptr, mCount).Before = enumGasEventIMPOSSIBLE
             Else
                 tmpVal = g_ClsOther.code2ppm(vData(st + 1) * &H100& + vData(st + 2))
                 ' Scaled by the gas's decimal points, e.g. 1234 with 2 points gives 12.34.
                 GasDataHist(ptr, mCount).Before = tmpVal / (10 ^ pNum)
             End If
             If vData(st + 3) = 254 And vData(st + 4) = 254 Then
-                GasDataHist(ptr, mCount).After = -118
+                GasDataHist(ptr, mCount).After = enumGasEventIMPOSSIBLE
             Else
                 tmpVal = g_ClsOther.code2ppm(vData(st + 3) * &H100& + vData(st + 4))
                 GasDataHist(ptr, mCount).After = tmpVal / (10 ^ pNum)
@@ -290,12 +290,12 @@ Partial Public Class EAGLE2
             st += 5
             ' When the IR block starts with 221,221, the gas keeps its previous IR settings.
             If Not (vData(st) = 221 And vData(st + 1) = 221) Then
-                offset = vData(st + 4)
+                unitTag = vData(st + 4)
                 ' The low nibble gives the decimal points, e.g. &H25 gives 5.
-                GasLists(ptr).IR_Hi_Point = (offset And 1) + (offset And 2) + (offset And 4) + (offset And 8)
+                GasLists(ptr).IR_Hi_Point = (unitTag And 1) + (unitTag And 2) + (unitTag And 4) + (unitTag And 8)
                 ' The high nibble picks the unit, e.g. &H25 gives 2, which is ppm.
-                offset = IIf((offset And 16) = 16, 1, 0) + IIf((offset And 32) = 32, 2, 0) + IIf((offset And 64) = 64, 4, 0) + IIf((offset And 128) = 128, 8, 0)
-                Select Case offset
+                unitTag = IIf((unitTag And 16) = 16, 1, 0) + IIf((unitTag And 32) = 32, 2, 0) + IIf((unitTag And 64) = 64, 4, 0) + IIf((unitTag And 128) = 128, 8, 0)
+                Select Case unitTag
                     Case 0
                         GasLists(ptr).IR_Hi_Unit = "vol%"
                     Case 1

@@ -19,13 +19,13 @@ Partial Public Class EAGLE2
             m_CommTimeOut = g_Setting.TimeOutA
 
             Dim cmd As String = "HH"
-            Dim datIn As String = "R"
+            Dim subCmd As String = "R"
             Dim datOut As String = ""
             Dim strRev As String = ""
             Dim res As Integer
             Dim strTemp As String = ""
 
-            res = MakeCmdStrAndSendCmdStr(cmd, datIn, datOut, ChrW(4), strRev, 10)
+            res = MakeCmdStrAndSendCmdStr(cmd, subCmd, datOut, MES_EOT, strRev, 10)
             If res <> 0 Then Return res
 
             'extract cat,me,ev
@@ -41,7 +41,7 @@ Partial Public Class EAGLE2
 
         Catch ex As Exception
             g_AppLog.WriteLine(EnumLogMode.RELEASE, ex.Message + ControlChars.NewLine + ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function
@@ -57,7 +57,7 @@ Partial Public Class EAGLE2
 
             Dim cmd As String = "HH"
 
-            Dim datIn As String = "W"
+            Dim subCmd As String = "W"
             ' Each value is padded to two hex digits, so 10 and 255 give "0A,FF". Values must stay
             ' within 0 to 255, because the echo is read back at the fixed positions 10 and 13.
             Dim datOut As String = Hex(CATData).PadLeft(2, "0"c) & "," & Hex(MEData).PadLeft(2, "0"c)
@@ -69,7 +69,7 @@ Partial Public Class EAGLE2
                 ' Each pass resends the whole command. numTrial starts at 1 and is checked only
                 ' after a mismatch, so with MaxRetry = 3 the value is sent up to four times before
                 ' -5 is returned. A nonzero send result is returned at once, with no retry.
-                res = MakeCmdStrAndSendCmdStr(cmd, datIn, datOut, ChrW(4), strRev, 10)
+                res = MakeCmdStrAndSendCmdStr(cmd, subCmd, datOut, MES_EOT, strRev, 10)
                 If res <> 0 Then Return res
 
                 ' The reply payload starts at index 10. The write counts as accepted only when the
@@ -79,7 +79,7 @@ Partial Public Class EAGLE2
                 End If
 
                 If numTrial > g_Setting.MaxRetry Then
-                    Return -5
+                    Return Rs232Result.SetCommandWriteError
                 End If
 
                 numTrial += 1
@@ -93,7 +93,7 @@ Partial Public Class EAGLE2
 
         Catch ex As Exception
             g_AppLog.WriteLine(EnumLogMode.RELEASE, ex.Message + ControlChars.NewLine + ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function
@@ -111,14 +111,14 @@ Partial Public Class EAGLE2
 
             Dim cmd As String = "HE"
 
-            Dim datIn As String = "R"
+            Dim subCmd As String = "R"
             Dim datOut As String = ""
             Dim res As Integer
             Dim strRev As String = ""
             Dim strTemp As String
             Dim values() As String
 
-            res = MakeCmdStrAndSendCmdStr(cmd, datIn, datOut, ChrW(4), strRev, 10)
+            res = MakeCmdStrAndSendCmdStr(cmd, subCmd, datOut, MES_EOT, strRev, 10)
             If res <> 0 Then Return res
 
             strTemp = strRev.Substring(10)
@@ -142,7 +142,7 @@ Partial Public Class EAGLE2
 
         Catch ex As Exception
             g_AppLog.WriteLine(EnumLogMode.RELEASE, ex.Message + ControlChars.NewLine + ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function
@@ -157,7 +157,7 @@ Partial Public Class EAGLE2
 
             Dim cmd As String = "HE"
 
-            Dim datIn As String = "W"
+            Dim subCmd As String = "W"
             ' Each of the three fields is two hex digits in the range 0 to 255, so 1, 2 and 171
             ' give "01,02,AB".
             Dim datOut As String = Hex(CATData).PadLeft(2, "0"c) & "," & Hex(MEData).PadLeft(2, "0"c) & "," & Hex(H2Data).PadLeft(2, "0"c)
@@ -166,7 +166,7 @@ Partial Public Class EAGLE2
             Dim numTrial As Integer = 1
 
             Do
-                res = MakeCmdStrAndSendCmdStr(cmd, datIn, datOut, ChrW(4), strRev, 10)
+                res = MakeCmdStrAndSendCmdStr(cmd, subCmd, datOut, MES_EOT, strRev, 10)
                 If res <> 0 Then Return res
 
                 If datOut = strRev.Substring(10, datOut.Length) Then
@@ -174,7 +174,7 @@ Partial Public Class EAGLE2
                 End If
 
                 If numTrial > g_Setting.MaxRetry Then
-                    Return -5
+                    Return Rs232Result.SetCommandWriteError
                 End If
 
                 numTrial += 1
@@ -191,7 +191,7 @@ Partial Public Class EAGLE2
 
         Catch ex As Exception
             g_AppLog.WriteLine(EnumLogMode.RELEASE, ex.Message + ControlChars.NewLine + ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function
@@ -206,13 +206,13 @@ Partial Public Class EAGLE2
             m_CommTimeOut = g_Setting.TimeOutA
 
             Dim cmd As String = "RP"
-            Dim datIn As String = "R"
+            Dim subCmd As String = "R"
             Dim datOut As String = ""
             Dim strRev As String = ""
             Dim res As Integer
             Dim strTemp As String
 
-            res = MakeCmdStrAndSendCmdStr(cmd, datIn, datOut, ChrW(4), strRev, 10)
+            res = MakeCmdStrAndSendCmdStr(cmd, subCmd, datOut, MES_EOT, strRev, 10)
             If res <> 0 Then Return res
 
             'extract cat,me zero
@@ -228,7 +228,7 @@ Partial Public Class EAGLE2
 
         Catch ex As Exception
             g_AppLog.WriteLine(EnumLogMode.RELEASE, ex.Message + ControlChars.NewLine + ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function
@@ -241,13 +241,13 @@ Partial Public Class EAGLE2
 
             Dim cmd As String = "SI"
 
-            Dim datIn As String = "R"
+            Dim subCmd As String = "R"
             Dim datOut As String = ""
             Dim res As Integer
             Dim strRev As String = ""
             Dim i As Integer
 
-            res = MakeCmdStrAndSendCmdStr(cmd, datIn, datOut, ChrW(4), strRev, 10)
+            res = MakeCmdStrAndSendCmdStr(cmd, subCmd, datOut, MES_EOT, strRev, 10)
             If res <> 0 Then Return res
 
             'extract me,me,me,me
@@ -262,7 +262,7 @@ Partial Public Class EAGLE2
 
         Catch ex As Exception
             g_AppLog.WriteLine(EnumLogMode.RELEASE, ex.Message + ControlChars.NewLine + ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function
@@ -279,14 +279,14 @@ Partial Public Class EAGLE2
 
             Dim cmd As String = "WB"
 
-            Dim datIn As String = "R"
+            Dim subCmd As String = "R"
             Dim datOut As String = ""
             Dim res As Integer
             Dim strRev As String = ""
             Dim strTemp As String
             Dim values() As String
 
-            res = MakeCmdStrAndSendCmdStr(cmd, datIn, datOut, ChrW(4), strRev, 10)
+            res = MakeCmdStrAndSendCmdStr(cmd, subCmd, datOut, MES_EOT, strRev, 10)
             If res <> 0 Then Return res
 
             strTemp = strRev.Substring(10)
@@ -307,7 +307,7 @@ Partial Public Class EAGLE2
 
         Catch ex As Exception
             g_AppLog.WriteLine(EnumLogMode.RELEASE, ex.Message + ControlChars.NewLine + ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function
@@ -323,7 +323,7 @@ Partial Public Class EAGLE2
 
             Dim cmd As String = "WB"
 
-            Dim datIn As String = "W"
+            Dim subCmd As String = "W"
             ' The digits are not padded and are read back as single characters at 10, 12 and 14,
             ' so each argument must be 0 to 15. For example, 1, 10 and 0 give "1,A,0".
             Dim datOut As String = Hex(LBMenu) & "," & Hex(BarTime) & "," & Hex(LeakBuzzer)
@@ -332,7 +332,7 @@ Partial Public Class EAGLE2
             Dim numTrial As Integer = 1
 
             Do
-                res = MakeCmdStrAndSendCmdStr(cmd, datIn, datOut, ChrW(4), strRev, 10)
+                res = MakeCmdStrAndSendCmdStr(cmd, subCmd, datOut, MES_EOT, strRev, 10)
                 If res <> 0 Then Return res
 
                 If datOut = strRev.Substring(10, datOut.Length) Then
@@ -340,7 +340,7 @@ Partial Public Class EAGLE2
                 End If
 
                 If numTrial > g_Setting.MaxRetry Then
-                    Return -5
+                    Return Rs232Result.SetCommandWriteError
                 End If
 
                 numTrial += 1
@@ -355,7 +355,7 @@ Partial Public Class EAGLE2
 
         Catch ex As Exception
             g_AppLog.WriteLine(EnumLogMode.RELEASE, ex.Message + ControlChars.NewLine + ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function
@@ -368,12 +368,12 @@ Partial Public Class EAGLE2
             m_CommTimeOut = g_Setting.TimeOutA
 
             Dim cmd As String = "SJ"
-            Dim datIn As String = "R"
+            Dim subCmd As String = "R"
             Dim datOut As String = ""
             Dim strRev As String = ""
             Dim res As Integer
 
-            res = MakeCmdStrAndSendCmdStr(cmd, datIn, datOut, ChrW(4), strRev, 10)
+            res = MakeCmdStrAndSendCmdStr(cmd, subCmd, datOut, MES_EOT, strRev, 10)
             If res <> 0 Then Return res
 
             'extract auto zero
@@ -386,7 +386,7 @@ Partial Public Class EAGLE2
 
         Catch ex As Exception
             g_AppLog.WriteLine(EnumLogMode.RELEASE, ex.Message + ControlChars.NewLine + ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function
@@ -399,7 +399,7 @@ Partial Public Class EAGLE2
 
             Dim cmd As String = "SJ"
 
-            Dim datIn As String = "W"
+            Dim subCmd As String = "W"
             ' The Integer becomes its decimal text, so 1 gives "1". Only the first echoed
             ' character is stored below, so only single-digit values are kept in full.
             Dim datOut As String = AutoZero
@@ -408,7 +408,7 @@ Partial Public Class EAGLE2
             Dim numTrial As Integer = 1
 
             Do
-                res = MakeCmdStrAndSendCmdStr(cmd, datIn, datOut, ChrW(4), strRev, 10)
+                res = MakeCmdStrAndSendCmdStr(cmd, subCmd, datOut, MES_EOT, strRev, 10)
                 If res <> 0 Then Return res
 
                 If datOut = strRev.Substring(10, datOut.Length) Then
@@ -416,7 +416,7 @@ Partial Public Class EAGLE2
                 End If
 
                 If numTrial > g_Setting.MaxRetry Then
-                    Return -5
+                    Return Rs232Result.SetCommandWriteError
                 End If
 
                 numTrial += 1
@@ -429,7 +429,7 @@ Partial Public Class EAGLE2
 
         Catch ex As Exception
             g_AppLog.WriteLine(EnumLogMode.RELEASE, ex.Message + ControlChars.NewLine + ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function
@@ -442,16 +442,16 @@ Partial Public Class EAGLE2
             m_CommTimeOut = g_Setting.TimeOutA
 
             Dim cmd As String = "LF"
-            Dim datIn As String = "R"
+            Dim subCmd As String = "R"
             Dim datOut As String = ""
             Dim strRev As String = ""
             Dim res As Integer
 
-            res = MakeCmdStrAndSendCmdStr(cmd, datIn, datOut, ChrW(4), strRev, 10)
+            res = MakeCmdStrAndSendCmdStr(cmd, subCmd, datOut, MES_EOT, strRev, 10)
             If res <> 0 Then Return res
 
             'extract conversion on/off
-            If strRev.Substring(10, 1) <> ChrW(6) Then
+            If strRev.Substring(10, 1) <> ASCII.ACK Then
                 ' An ACK character (ChrW(6)) at the value position leaves Read at 0. Any other
                 ' non-digit makes CInt throw, and the call returns -9.
                 m_ConversionOnOff.Read = CInt(strRev.Substring(10, 1))
@@ -461,7 +461,7 @@ Partial Public Class EAGLE2
 
         Catch ex As Exception
             g_AppLog.WriteLine(EnumLogMode.RELEASE, ex.Message + ControlChars.NewLine + ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function
@@ -474,7 +474,7 @@ Partial Public Class EAGLE2
 
             Dim cmd As String = "LF"
 
-            Dim datIn As String = "W"
+            Dim subCmd As String = "W"
             ' The Integer becomes its decimal text. Only the first echoed character is stored, so
             ' only single-digit values are kept in full.
             Dim datOut As String = isOn
@@ -483,7 +483,7 @@ Partial Public Class EAGLE2
             Dim numTrial As Integer = 1
 
             Do
-                res = MakeCmdStrAndSendCmdStr(cmd, datIn, datOut, ChrW(4), strRev, 10)
+                res = MakeCmdStrAndSendCmdStr(cmd, subCmd, datOut, MES_EOT, strRev, 10)
                 If res <> 0 Then Return res
 
                 If datOut = strRev.Substring(10, datOut.Length) Then
@@ -491,7 +491,7 @@ Partial Public Class EAGLE2
                 End If
 
                 If numTrial > g_Setting.MaxRetry Then
-                    Return -5
+                    Return Rs232Result.SetCommandWriteError
                 End If
 
                 numTrial += 1
@@ -504,7 +504,7 @@ Partial Public Class EAGLE2
 
         Catch ex As Exception
             g_AppLog.WriteLine(EnumLogMode.RELEASE, ex.Message + ControlChars.NewLine + ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function
@@ -519,12 +519,12 @@ Partial Public Class EAGLE2
             m_CommTimeOut = g_Setting.TimeOutA
 
             Dim cmd As String = "LR"
-            Dim datIn As String = "R"
+            Dim subCmd As String = "R"
             Dim datOut As String = ""
             Dim strRev As String = ""
             Dim res As Integer
 
-            res = MakeCmdStrAndSendCmdStr(cmd, datIn, datOut, ChrW(4), strRev, 10)
+            res = MakeCmdStrAndSendCmdStr(cmd, subCmd, datOut, MES_EOT, strRev, 10)
             If res <> 0 Then Return res
 
             'extract value
@@ -541,7 +541,7 @@ Partial Public Class EAGLE2
 
         Catch ex As Exception
             g_AppLog.WriteLine(EnumLogMode.RELEASE, ex.Message + ControlChars.NewLine + ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function
@@ -553,7 +553,7 @@ Partial Public Class EAGLE2
 
             Dim cmd As String = "LR"
 
-            Dim datIn As String = "W"
+            Dim subCmd As String = "W"
             ' The arguments are the weights 0 or 2, 0 or 4, and 0 or 8. Their sum must fit in one
             ' hex digit, because only one character is decoded from the echo. For example, 2 + 0 +
             ' 8 = 10 is sent as "A".
@@ -563,7 +563,7 @@ Partial Public Class EAGLE2
             Dim numTrial As Integer = 1
 
             Do
-                res = MakeCmdStrAndSendCmdStr(cmd, datIn, datOut, ChrW(4), strRev, 10)
+                res = MakeCmdStrAndSendCmdStr(cmd, subCmd, datOut, MES_EOT, strRev, 10)
                 If res <> 0 Then Return res
 
                 If datOut = strRev.Substring(10, datOut.Length) Then
@@ -571,7 +571,7 @@ Partial Public Class EAGLE2
                 End If
 
                 If numTrial > g_Setting.MaxRetry Then
-                    Return -5
+                    Return Rs232Result.SetCommandWriteError
                 End If
 
                 numTrial += 1
@@ -588,7 +588,7 @@ Partial Public Class EAGLE2
 
         Catch ex As Exception
             g_AppLog.WriteLine(EnumLogMode.RELEASE, ex.Message + ControlChars.NewLine + ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function
@@ -601,12 +601,12 @@ Partial Public Class EAGLE2
             m_CommTimeOut = g_Setting.TimeOutA
 
             Dim cmd As String = "AL"
-            Dim datIn As String = "R"
+            Dim subCmd As String = "R"
             Dim datOut As String = ""
             Dim strRev As String = ""
             Dim res As Integer
 
-            res = MakeCmdStrAndSendCmdStr(cmd, datIn, datOut, ChrW(4), strRev, 10)
+            res = MakeCmdStrAndSendCmdStr(cmd, subCmd, datOut, MES_EOT, strRev, 10)
             If res <> 0 Then Return res
 
             'extract password on/off
@@ -616,7 +616,7 @@ Partial Public Class EAGLE2
 
         Catch ex As Exception
             g_AppLog.WriteLine(EnumLogMode.RELEASE, ex.Message + ControlChars.NewLine + ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function
@@ -629,14 +629,14 @@ Partial Public Class EAGLE2
 
             Dim cmd As String = "AL"
 
-            Dim datIn As String = "W"
+            Dim subCmd As String = "W"
             Dim datOut As String = isOn
             Dim strRev As String = ""
             Dim res As Integer
             Dim numTrial As Integer = 1
 
             Do
-                res = MakeCmdStrAndSendCmdStr(cmd, datIn, datOut, ChrW(4), strRev, 10)
+                res = MakeCmdStrAndSendCmdStr(cmd, subCmd, datOut, MES_EOT, strRev, 10)
                 If res <> 0 Then Return res
 
                 If datOut = strRev.Substring(10, datOut.Length) Then
@@ -644,7 +644,7 @@ Partial Public Class EAGLE2
                 End If
 
                 If numTrial > g_Setting.MaxRetry Then
-                    Return -5
+                    Return Rs232Result.SetCommandWriteError
                 End If
 
                 numTrial += 1
@@ -657,7 +657,7 @@ Partial Public Class EAGLE2
 
         Catch ex As Exception
             g_AppLog.WriteLine(EnumLogMode.RELEASE, ex.Message + ControlChars.NewLine + ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function
@@ -674,12 +674,12 @@ Partial Public Class EAGLE2
             m_CommTimeOut = g_Setting.TimeOutA
 
             Dim cmd As String = "AQ"
-            Dim datIn As String = "R"
+            Dim subCmd As String = "R"
             Dim datOut As String = ""
             Dim strRev As String = ""
             Dim res As Integer
 
-            res = MakeCmdStrAndSendCmdStr(cmd, datIn, datOut, ChrW(4), strRev, 10)
+            res = MakeCmdStrAndSendCmdStr(cmd, subCmd, datOut, MES_EOT, strRev, 10)
             If res <> 0 Then Return res
 
             'extract password
@@ -689,7 +689,7 @@ Partial Public Class EAGLE2
 
         Catch ex As Exception
             g_AppLog.WriteLine(EnumLogMode.RELEASE, ex.Message + ControlChars.NewLine + ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function
@@ -702,7 +702,7 @@ Partial Public Class EAGLE2
 
             Dim cmd As String = "AQ"
 
-            Dim datIn As String = "W"
+            Dim subCmd As String = "W"
             ' The whole string must be echoed, but only its first four characters are stored. A
             ' reply with fewer than four characters after index 10 throws, and the call returns
             ' -9.
@@ -712,7 +712,7 @@ Partial Public Class EAGLE2
             Dim numTrial As Integer = 1
 
             Do
-                res = MakeCmdStrAndSendCmdStr(cmd, datIn, datOut, ChrW(4), strRev, 10)
+                res = MakeCmdStrAndSendCmdStr(cmd, subCmd, datOut, MES_EOT, strRev, 10)
                 If res <> 0 Then Return res
 
                 If datOut = strRev.Substring(10, datOut.Length) Then
@@ -720,7 +720,7 @@ Partial Public Class EAGLE2
                 End If
 
                 If numTrial > g_Setting.MaxRetry Then
-                    Return -5
+                    Return Rs232Result.SetCommandWriteError
                 End If
 
                 numTrial += 1
@@ -733,7 +733,7 @@ Partial Public Class EAGLE2
 
         Catch ex As Exception
             g_AppLog.WriteLine(EnumLogMode.RELEASE, ex.Message + ControlChars.NewLine + ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function
@@ -746,12 +746,12 @@ Partial Public Class EAGLE2
             m_CommTimeOut = g_Setting.TimeOutA
 
             Dim cmd As String = "UJ"
-            Dim datIn As String = "R"
+            Dim subCmd As String = "R"
             Dim datOut As String = ""
             Dim strRev As String = ""
             Dim res As Integer
 
-            res = MakeCmdStrAndSendCmdStr(cmd, datIn, datOut, ChrW(4), strRev, 10)
+            res = MakeCmdStrAndSendCmdStr(cmd, subCmd, datOut, MES_EOT, strRev, 10)
             If res <> 0 Then Return res
 
             'extract language
@@ -764,7 +764,7 @@ Partial Public Class EAGLE2
 
         Catch ex As Exception
             g_AppLog.WriteLine(EnumLogMode.RELEASE, ex.Message + ControlChars.NewLine + ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function

@@ -47,21 +47,19 @@ Partial Public Class EAGLE2
             datetimeTmp = Now
         End If
 
-        Dim tmp As Short
+        ' intTmp is 1 when logs must be read and are due, and 2 otherwise.
         If g_Setting.MustReadLogs Then
             ' When no earlier log exists or the query fails, getLastLoadDate yields Date.MinValue,
             ' so the interval has always passed and logs count as due. Example: last load 10 days
-            ' ago with DownLoadInterval 7 gives tmp = 1.
-            If getLastLoadDate(SerialNo, CStr(Station), CStr(User)).AddDays(g_Setting.DownLoadInterval) < Now Then
-                tmp = 1
+            ' ago with DownLoadInterval 7 gives intTmp = 1.
+            If getLastLoadDate(SerialNo, Station, User).AddDays(g_Setting.DownLoadInterval) < Now Then
+                intTmp = 1
             Else
-                tmp = 2
+                intTmp = 2
             End If
         Else
-            tmp = 2
+            intTmp = 2
         End If
-        ' intTmp is 1 when logs must be read and are due, and 2 otherwise.
-        intTmp = tmp
 
         Err = PreInserDeviceLog(Me)
         If Err <> 0 Then Debug.WriteLine("???")
@@ -71,7 +69,7 @@ Partial Public Class EAGLE2
         Cradle.CradleStatus = BaseCradle.EnumStatus.STS_NORMAL
         Cradle.CradleErrorCount = 0
         g_MainForm.RefreshDeviceList()
-        ErrMsg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message068"), CStr(Trim(SerialNumber.Read)), Cradle.CommPort, "")
+        ErrMsg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message068"), Trim(SerialNumber.Read), Cradle.CommPort, "")
         g_MainForm.WriteLogList(1, ErrMsg)
 
 
@@ -165,7 +163,7 @@ Partial Public Class EAGLE2
 
                 ' dev.ID is set only after the commit succeeds.
                 logOleDB.CommitTrans()
-                dev.ID = CInt(newID)
+                dev.ID = newID
             Finally
                 If Not logOleDB Is Nothing Then
                     logOleDB.Disconnect()
@@ -196,10 +194,8 @@ Partial Public Class EAGLE2
             sqlStr &= " MAX(ID)"
             sqlStr &= " FROM IDS "
             sqlStr &= " WHERE SERIALNO = " & edb.Val2SqlStr(SerialNo) & " "
-            Dim tmp As Object
-            tmp = edb.SelectSqlScalar(sqlStr)
             ' The highest ID for this serial selects the PORT row of its latest download.
-            Dim lastIDs As Integer = CInt(tmp)
+            Dim lastIDs As Integer = CInt(edb.SelectSqlScalar(sqlStr))
 
             sqlStr = " SELECT "
             ' There are seven sensors with three columns each, in this order. The reader below
@@ -220,8 +216,8 @@ Partial Public Class EAGLE2
             If Not tmpbol Then
                 For i = 0 To 7 - 1
                     LastBump.Read.CalDate(i) = #1/1/1900#
-                    LastBump.Read.Before(i) = -121
-                    LastBump.Read.After(i) = -121
+                    LastBump.Read.Before(i) = enumGasEventNODATA
+                    LastBump.Read.After(i) = enumGasEventNODATA
                 Next
             Else
                 For i = 0 To 7 - 1
@@ -229,8 +225,8 @@ Partial Public Class EAGLE2
                     ' row.
                     If rdr.GetValue(i * 3 + 0) Is DBNull.Value Then
                         LastBump.Read.CalDate(i) = #1/1/1900#
-                        LastBump.Read.Before(i) = -121
-                        LastBump.Read.After(i) = -121
+                        LastBump.Read.Before(i) = enumGasEventNODATA
+                        LastBump.Read.After(i) = enumGasEventNODATA
                     Else
                         LastBump.Read.CalDate(i) = rdr.GetValue(i * 3 + 0)
                         LastBump.Read.Before(i) = rdr.GetValue(i * 3 + 1)

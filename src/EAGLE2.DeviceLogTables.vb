@@ -120,7 +120,7 @@ Partial Public Class EAGLE2
         ' five values, so the 15 option columns stay aligned whatever the sensor types are.
         For i = 0 To 2
             ' Type 4 keeps the full auto-range settings for the slot.
-            If SensorType.Read.Type(i + 4) = 4 Then
+            If SensorType.Read.Type(i + 4) = SensorTypePID.Ir Then
                 '濃度レンジ切り替え
                 Data = Data & logOleDB.Val2SqlStr(IRAutoRange.Read.SubAutoRange(i)) & ","
                 Data = Data & logOleDB.Val2SqlStr(IRAutoRange.Read.changeDenst(i)) & ","
@@ -129,7 +129,7 @@ Partial Public Class EAGLE2
                 ' The comma is left off after slot 3 (i = 2) because it is the last value before
                 ' the closing bracket.
                 Data = Data & logOleDB.Val2SqlStr(IRAutoRange.Read.IR_HiUnit(i)) & IIf(i < 2, ",", "")
-            ElseIf SensorType.Read.Type(i + 4) = 5 Then
+            ElseIf SensorType.Read.Type(i + 4) = SensorTypePID.PID Then
                 'PID
                 Data = Data & logOleDB.Val2SqlStr(IRAutoRange.Read.PIDLowRange(i)) & ","
                 ' Type 5 keeps only the PID low range, in the TYPE_FLAG column; the other four
@@ -155,7 +155,6 @@ Partial Public Class EAGLE2
 		
 		Data = "INSERT INTO FACTORY("
 		Data = Data & "ID, "
-        '--------20110131 add-------
         Data = Data & "IR_AUTO_RANGE,"
         Data = Data & "LOGO_DISP,"
         Data = Data & "DEMAND_ZERO,"
@@ -166,7 +165,6 @@ Partial Public Class EAGLE2
         Data = Data & "GAS_NAME_DISP,"
         Data = Data & "USER_LOGO,"
         Data = Data & "ALTERNATE_RANGE"
-        '---------------------------------
 		Data = Data & ") VALUES ("
 		Data = Data & CStr(newID) & ","
         Data = Data & logOleDB.Val2SqlStr(IRAutoRange.Read.AutoRange) & ","
@@ -474,9 +472,9 @@ Partial Public Class EAGLE2
 			' The factor is written with two decimals, e.g. 0.5 becomes "0.50". Format here and
 			' CSng on read-back both use the current culture.
 			nam(4) = Format(UserConv.Read(i).factor, "0.00") & sep
-			nam(5) = g_ClsOther.GasValueAtFormat(ConvInfo.Read(i + 30).Warn, Point.Read.Point(0), -101, -101, -101, -101, "", False) & sep
-            nam(6) = g_ClsOther.GasValueAtFormat(ConvInfo.Read(i + 30).Alarm, Point.Read.Point(0), -101, -101, -101, -101, "", False) & sep
-            nam(7) = g_ClsOther.GasValueAtFormat(ConvInfo.Read(i + 30).Ratio, Point.Read.Point(0), -101, -101, -101, -101, "", False) & sep
+			nam(5) = g_ClsOther.GasValueAtFormat(ConvInfo.Read(i + 30).Warn, Point.Read.Point(0), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False) & sep
+            nam(6) = g_ClsOther.GasValueAtFormat(ConvInfo.Read(i + 30).Alarm, Point.Read.Point(0), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False) & sep
+            nam(7) = g_ClsOther.GasValueAtFormat(ConvInfo.Read(i + 30).Ratio, Point.Read.Point(0), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False) & sep
 			' A type of 1 is written as "ME"; any other type is written as "Normal".
 			ret = nam(0) & nam(1) & nam(2) & nam(3) & nam(4) & nam(5) & nam(6) & nam(7) & IIf(ConvInfo.Read(i + 30).type = 1, "ME", "Normal") & vbNewLine
 		Next 
@@ -486,9 +484,9 @@ Partial Public Class EAGLE2
             nam(2) = PreDefConv.Read(i).Sname & sep
             nam(3) = PreDefConv.Read(i).Lname & sep
             nam(4) = Format(PreDefConv.Read(i).factor, "0.00") & sep
-            nam(5) = g_ClsOther.GasValueAtFormat(ConvInfo.Read(i).Warn, Point.Read.Point(0), -101, -101, -101, -101, "", False) & sep
-            nam(6) = g_ClsOther.GasValueAtFormat(ConvInfo.Read(i).Alarm, Point.Read.Point(0), -101, -101, -101, -101, "", False) & sep
-            nam(7) = g_ClsOther.GasValueAtFormat(ConvInfo.Read(i).Ratio, Point.Read.Point(0), -101, -101, -101, -101, "", False) & sep
+            nam(5) = g_ClsOther.GasValueAtFormat(ConvInfo.Read(i).Warn, Point.Read.Point(0), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False) & sep
+            nam(6) = g_ClsOther.GasValueAtFormat(ConvInfo.Read(i).Alarm, Point.Read.Point(0), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False) & sep
+            nam(7) = g_ClsOther.GasValueAtFormat(ConvInfo.Read(i).Ratio, Point.Read.Point(0), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False) & sep
             ret = nam(0) & nam(1) & nam(2) & nam(3) & nam(4) & nam(5) & nam(6) & nam(7) & IIf(ConvInfo.Read(i).type = 1, "ME", "Normal") & vbNewLine
 		Next 
 		
@@ -526,17 +524,17 @@ Partial Public Class EAGLE2
 			c = IIf(i < 5, 30, -5)
 			' The text "*****" is read back as -121 rather than passed to CSng.
 			If nam(4) = "*****" Then
-				ConvInfo.Read(i + c).Warn = -121
+				ConvInfo.Read(i + c).Warn = enumGasEventNODATA
 			Else
 				ConvInfo.Read(i + c).Warn = CSng(nam(4))
 			End If
 			If nam(5) = "*****" Then
-				ConvInfo.Read(i + c).Alarm = -121
+				ConvInfo.Read(i + c).Alarm = enumGasEventNODATA
 			Else
 				ConvInfo.Read(i + c).Alarm = CSng(nam(5))
 			End If
 			If nam(6) = "*****" Then
-				ConvInfo.Read(i + c).Ratio = -121
+				ConvInfo.Read(i + c).Ratio = enumGasEventNODATA
 			Else
 				ConvInfo.Read(i + c).Ratio = CSng(nam(6))
 			End If

@@ -48,7 +48,7 @@ Partial Public Class EAGLE2
                     Exit Do
 
                 ElseIf (RetryCount > g_Setting.MaxRetry) Then
-                    DemandZeroSpanFCDispWrite = -5
+                    DemandZeroSpanFCDispWrite = Rs232Result.SetCommandWriteError
                     Exit Function
 
                 Else
@@ -64,7 +64,7 @@ Partial Public Class EAGLE2
 
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.Release, ex.Message & ControlChars.CrLf & ex.StackTrace)
-            DemandZeroSpanFCDispWrite = -9
+            DemandZeroSpanFCDispWrite = Rs232Result.CmdUnknowError
 
         End Try
     End Function
@@ -106,7 +106,7 @@ Partial Public Class EAGLE2
 
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.Release, ex.Message & ControlChars.CrLf & ex.StackTrace)
-            MEDispAliveDispRead = -9
+            MEDispAliveDispRead = Rs232Result.CmdUnknowError
 
         End Try
     End Function
@@ -138,7 +138,7 @@ Partial Public Class EAGLE2
                     Exit Do
 
                 ElseIf (RetryCount > g_Setting.MaxRetry) Then
-                    MEDispAliveDispWrite = -5
+                    MEDispAliveDispWrite = Rs232Result.SetCommandWriteError
                     Exit Function
 
                 Else
@@ -153,7 +153,7 @@ Partial Public Class EAGLE2
 
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.Release, ex.Message & ControlChars.CrLf & ex.StackTrace)
-            MEDispAliveDispWrite = -9
+            MEDispAliveDispWrite = Rs232Result.CmdUnknowError
 
         End Try
     End Function
@@ -194,7 +194,7 @@ Partial Public Class EAGLE2
 
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.Release, ex.Message & ControlChars.CrLf & ex.StackTrace)
-            LogaRemainDispRead = -9
+            LogaRemainDispRead = Rs232Result.CmdUnknowError
 
         End Try
     End Function
@@ -226,7 +226,7 @@ Partial Public Class EAGLE2
 
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.Release, ex.Message & ControlChars.CrLf & ex.StackTrace)
-            LogaRemainDispWrite = -9
+            LogaRemainDispWrite = Rs232Result.CmdUnknowError
 
         End Try
     End Function
@@ -241,7 +241,7 @@ Partial Public Class EAGLE2
     ''' </summary>
     Public Overrides Function FlashMemoryDumpRead(ByVal FilePath As String) As Integer
         Dim StartSector As Long
-        Dim RetunCode As Integer
+        Dim ReturnCode As Integer
         Dim RecordNum As Integer
 
         ' inRecord reads from this path during the alarm trend loop, so it is set before any
@@ -261,9 +261,9 @@ Partial Public Class EAGLE2
 
                 If RecordNum > 0 Then
 
-                    RetunCode = GetBinDump2(FilePath, StartSector, RecordNum)
-                    If RetunCode <> 0 Then
-                        Return RetunCode
+                    ReturnCode = GetBinDump2(FilePath, StartSector, RecordNum)
+                    If ReturnCode <> 0 Then
+                        Return ReturnCode
                     End If
                 End If
 
@@ -275,9 +275,9 @@ Partial Public Class EAGLE2
                                IIf((m_LoggerPointer.uc_interval_pnt * IntervalSectorSz + m_LoggerPointer.ui_interval_offset) Mod IRDA_GETN = 0, 0, 1)
                 If RecordNum > 0 Then
 
-                    RetunCode = GetBinDump2(FilePath, StartSector, RecordNum)
-                    If RetunCode <> 0 Then
-                        Return RetunCode
+                    ReturnCode = GetBinDump2(FilePath, StartSector, RecordNum)
+                    If ReturnCode <> 0 Then
+                        Return ReturnCode
                     End If
                 End If
             End If
@@ -294,9 +294,9 @@ Partial Public Class EAGLE2
                             IIf((m_LoggerPointer.uc_calibration_cnt * LG_CALIBRATION_SZ) Mod IRDA_GETN = 0, 0, 1)
             If RecordNum > 0 Then
 
-                RetunCode = GetBinDump2(FilePath, StartSector, RecordNum)
-                If RetunCode <> 0 Then
-                    Return RetunCode
+                ReturnCode = GetBinDump2(FilePath, StartSector, RecordNum)
+                If ReturnCode <> 0 Then
+                    Return ReturnCode
                 End If
             End If
 
@@ -324,17 +324,17 @@ Partial Public Class EAGLE2
                     ' The header block goes into the dump file first because inRecord reads it
                     ' back from that file, not from memory. Swapping these two calls would test
                     ' stale bytes.
-                    RetunCode = GetBinDump2(FilePath, troundwork, 1)
-                    If RetunCode <> 0 Then
-                        Return RetunCode
+                    ReturnCode = GetBinDump2(FilePath, troundwork, 1)
+                    If ReturnCode <> 0 Then
+                        Return ReturnCode
                     End If
                     ' inRecord returns 1 only when the header is all &HFF. Any other result means
                     ' the page holds a header, so its trend data is fetched.
                     If inRecord(troundwork, LG_ALARM_HEAD_SZ) <> 1 Then
                         StartSector = troundwork + AlarmTrendSectorGap
-                        RetunCode = GetBinDump2(FilePath, StartSector, RecordNum)
-                        If RetunCode <> 0 Then
-                            Return RetunCode
+                        ReturnCode = GetBinDump2(FilePath, StartSector, RecordNum)
+                        If ReturnCode <> 0 Then
+                            Return ReturnCode
                         End If
                     End If
                 End If
@@ -350,9 +350,9 @@ Partial Public Class EAGLE2
             RecordNum = (m_LoggerPointer.uc_alarm_event_cnt * LG_ALARM_EVENT_SZ) \ IRDA_GETN +
                                 IIf((m_LoggerPointer.uc_alarm_event_cnt * LG_ALARM_EVENT_SZ) Mod IRDA_GETN = 0, 0, 1)
             If RecordNum > 0 Then
-                RetunCode = GetBinDump2(FilePath, StartSector, RecordNum)
-                If RetunCode <> 0 Then
-                    Return RetunCode
+                ReturnCode = GetBinDump2(FilePath, StartSector, RecordNum)
+                If ReturnCode <> 0 Then
+                    Return ReturnCode
                 End If
             End If
 
@@ -366,9 +366,9 @@ Partial Public Class EAGLE2
                             IIf((m_LoggerPointer.uc_trouble_cnt * LG_TROUBLE_EVENT_SZ) Mod IRDA_GETN = 0, 0, 1)
             If RecordNum > 0 Then
 
-                RetunCode = GetBinDump2(FilePath, StartSector, RecordNum)
-                If RetunCode <> 0 Then
-                    Return RetunCode
+                ReturnCode = GetBinDump2(FilePath, StartSector, RecordNum)
+                If ReturnCode <> 0 Then
+                    Return ReturnCode
                 End If
             End If
 
@@ -381,9 +381,9 @@ Partial Public Class EAGLE2
                             IIf((m_LoggerPointer.ui_power_cnt * LG_POWER_SZ) Mod IRDA_GETN = 0, 0, 1)
             If RecordNum > 0 Then
 
-                RetunCode = GetBinDump2(FilePath, StartSector, RecordNum)
-                If RetunCode <> 0 Then
-                    Return RetunCode
+                ReturnCode = GetBinDump2(FilePath, StartSector, RecordNum)
+                If ReturnCode <> 0 Then
+                    Return ReturnCode
                 End If
             End If
 
@@ -535,7 +535,7 @@ Partial Public Class EAGLE2
 
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.Release, ex.Message & ControlChars.CrLf & ex.StackTrace)
-            LoggerPointerRead = -9
+            LoggerPointerRead = Rs232Result.CmdUnknowError
 
         End Try
     End Function
@@ -577,7 +577,7 @@ Partial Public Class EAGLE2
 
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.Release, ex.Message & ControlChars.CrLf & ex.StackTrace)
-            AlarmPointDispRead = -9
+            AlarmPointDispRead = Rs232Result.CmdUnknowError
 
         End Try
     End Function
@@ -615,7 +615,7 @@ Partial Public Class EAGLE2
 
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.Release, ex.Message & ControlChars.CrLf & ex.StackTrace)
-            AlarmPointDispWrite = -9
+            AlarmPointDispWrite = Rs232Result.CmdUnknowError
 
         End Try
     End Function
@@ -661,7 +661,7 @@ Partial Public Class EAGLE2
 
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.Release, ex.Message & ControlChars.CrLf & ex.StackTrace)
-            GasNameDispRead = -9
+            GasNameDispRead = Rs232Result.CmdUnknowError
 
         End Try
     End Function
@@ -697,7 +697,7 @@ Partial Public Class EAGLE2
 
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.Release, ex.Message & ControlChars.CrLf & ex.StackTrace)
-            GasNameDispWrite = -9
+            GasNameDispWrite = Rs232Result.CmdUnknowError
 
         End Try
     End Function
@@ -738,7 +738,7 @@ Partial Public Class EAGLE2
 
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.Release, ex.Message & ControlChars.CrLf & ex.StackTrace)
-            DateTimeDispRead = -9
+            DateTimeDispRead = Rs232Result.CmdUnknowError
 
         End Try
     End Function
@@ -774,7 +774,7 @@ Partial Public Class EAGLE2
 
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.Release, ex.Message & ControlChars.CrLf & ex.StackTrace)
-            DateTimeDispWrite = -9
+            DateTimeDispWrite = Rs232Result.CmdUnknowError
 
         End Try
     End Function
@@ -816,7 +816,7 @@ Partial Public Class EAGLE2
 
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.Release, ex.Message & ControlChars.CrLf & ex.StackTrace)
-            UserLogoRead = -9
+            UserLogoRead = Rs232Result.CmdUnknowError
 
         End Try
     End Function
@@ -855,7 +855,7 @@ Partial Public Class EAGLE2
                     Exit Do
 
                 ElseIf (RetryCount > g_Setting.MaxRetry) Then
-                    UserLogoWrite = -5
+                    UserLogoWrite = Rs232Result.SetCommandWriteError
                     Exit Function
 
                 Else
@@ -869,7 +869,7 @@ Partial Public Class EAGLE2
             UserLogoWrite = 0
 
         Catch ex As Exception
-            UserLogoWrite = -9
+            UserLogoWrite = Rs232Result.CmdUnknowError
 
         End Try
     End Function

@@ -21,21 +21,21 @@ Partial Public Class EAGLE2 : Inherits BaseDevice
             Dim Mode As String = "W"
             Dim Param As String = CStr(language)
             Dim ReadString As String = ""
-            Dim ReadLen As Integer
+            Dim ReturnCode As Integer
             Dim iRetry As Integer = 1
             ' Sends at most MaxRetry + 1 times, because iRetry starts at 1 and is tested after
             ' each mismatch. With MaxRetry = 3 that is four sends. A nonzero send result ends the
             ' loop at once without a retry.
             Do While 1
-                ReadLen = MakeCmdStrAndSendCmdStr(CmdString, Mode, Param, Chr(4), ReadString, 10)
-                If ReadLen <> 0 Then
-                    Return ReadLen
+                ReturnCode = MakeCmdStrAndSendCmdStr(CmdString, Mode, Param, MES_EOT, ReadString, 10)
+                If ReturnCode <> 0 Then
+                    Return ReturnCode
                 End If
 
                 ' The echoed payload starts at offset 10 of the reply. A reply too short for this
                 ' comparison throws and ends as -9.
                 If Param = ReadString.Substring(10, Param.Length()) Then Exit Do
-                If iRetry > g_Setting.MaxRetry Then Return -5
+                If iRetry > g_Setting.MaxRetry Then Return Rs232Result.SetCommandWriteError
                 iRetry += 1
             Loop
 
@@ -44,7 +44,7 @@ Partial Public Class EAGLE2 : Inherits BaseDevice
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message + vbCrLf + ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
     ''' <summary>
@@ -59,10 +59,10 @@ Partial Public Class EAGLE2 : Inherits BaseDevice
             Dim Mode As String = "R"
             Dim Param As String = ""
             Dim ReadString As String = ""
-            Dim ReadLen As Integer
-            ReadLen = MakeCmdStrAndSendCmdStr(CmdString, Mode, Param, Chr(4), ReadString, 10)
-            If ReadLen <> 0 Then
-                Return ReadLen
+            Dim ReturnCode As Integer
+            ReturnCode = MakeCmdStrAndSendCmdStr(CmdString, Mode, Param, MES_EOT, ReadString, 10)
+            If ReturnCode <> 0 Then
+                Return ReturnCode
             End If
 
             Dim strTmp As String
@@ -177,7 +177,7 @@ Partial Public Class EAGLE2 : Inherits BaseDevice
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message + vbCrLf + ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
     ''' <summary>
@@ -196,17 +196,17 @@ Partial Public Class EAGLE2 : Inherits BaseDevice
             Dim Param As String = CStr(dat) & "," & CStr(Subdat(0)) & "," & CStr(Subdat(1)) & "," & CStr(Subdat(2))
 
             Dim ReadString As String = ""
-            Dim ReadLen As Integer
+            Dim ReturnCode As Integer
             Dim iRetry As Integer = 1
 
             Do While 1
-                ReadLen = MakeCmdStrAndSendCmdStr(CmdString, Mode, Param, Chr(4), ReadString, 10)
-                If ReadLen <> 0 Then
-                    Return ReadLen
+                ReturnCode = MakeCmdStrAndSendCmdStr(CmdString, Mode, Param, MES_EOT, ReadString, 10)
+                If ReturnCode <> 0 Then
+                    Return ReturnCode
                 End If
 
                 If Param = ReadString.Substring(10, Param.Length()) Then Exit Do
-                If iRetry > g_Setting.MaxRetry Then Return -5
+                If iRetry > g_Setting.MaxRetry Then Return Rs232Result.SetCommandWriteError
                 iRetry += 1
             Loop
             m_IRAutoRange.Read.AutoRange = CInt(ReadString.Substring(10, 1))
@@ -238,7 +238,7 @@ Partial Public Class EAGLE2 : Inherits BaseDevice
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message + vbCrLf + ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
 
@@ -255,16 +255,16 @@ Partial Public Class EAGLE2 : Inherits BaseDevice
             Dim Param As String = CStr(typ)
             Dim ReadString As String = ""
             Dim RecPtr As String
-            Dim ReadLen As Integer
+            Dim ReturnCode As Integer
 
-            ReadLen = MakeCmdStrAndSendCmdStr(CmdString, Mode, Param, Chr(4), ReadString, 10)
-            If ReadLen <> 0 Then
-                If ReadLen = -3 Then
+            ReturnCode = MakeCmdStrAndSendCmdStr(CmdString, Mode, Param, MES_EOT, ReadString, 10)
+            If ReturnCode <> 0 Then
+                If ReturnCode = -3 Then
                     NAK_G1 = True
                     m_invalidG1 = True
                     Return 0
                 End If
-                Return ReadLen
+                Return ReturnCode
             Else
                 ' Takes the payload after the 10-character header and drops its last 4 characters.
                 ' Field 1 of the comma split is the name.
@@ -278,7 +278,7 @@ Partial Public Class EAGLE2 : Inherits BaseDevice
             End If
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message + vbCrLf + ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
 
@@ -298,17 +298,17 @@ Partial Public Class EAGLE2 : Inherits BaseDevice
             Dim Param As String = CStr(typ) & "," & dat.PadRight(20, " "c)
 
             Dim ReadString As String = ""
-            Dim ReadLen As Integer
+            Dim ReturnCode As Integer
 
             Dim iRetry As Integer = 1
             Do While 1
-                ReadLen = MakeCmdStrAndSendCmdStr(CmdString, Mode, Param, Chr(4), ReadString, 10)
-                If ReadLen <> 0 Then
-                    Return ReadLen
+                ReturnCode = MakeCmdStrAndSendCmdStr(CmdString, Mode, Param, MES_EOT, ReadString, 10)
+                If ReturnCode <> 0 Then
+                    Return ReturnCode
                 End If
 
                 If Param = ReadString.Substring(10, Param.Length()) Then Exit Do
-                If iRetry > g_Setting.MaxRetry Then Return -5
+                If iRetry > g_Setting.MaxRetry Then Return Rs232Result.SetCommandWriteError
                 iRetry += 1
             Loop
 
@@ -318,7 +318,7 @@ Partial Public Class EAGLE2 : Inherits BaseDevice
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message + vbCrLf + ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
 
@@ -335,11 +335,11 @@ Partial Public Class EAGLE2 : Inherits BaseDevice
             Dim Param As String = Hex(No)
             Dim ReadString As String = ""
             Dim RecPtr As String
-            Dim ReadLen As Integer
+            Dim ReturnCode As Integer
 
-            ReadLen = MakeCmdStrAndSendCmdStr(CmdString, Mode, Param, Chr(4), ReadString, 10)
-            If ReadLen <> 0 Then
-                Return ReadLen
+            ReturnCode = MakeCmdStrAndSendCmdStr(CmdString, Mode, Param, MES_EOT, ReadString, 10)
+            If ReturnCode <> 0 Then
+                Return ReturnCode
             End If
 
             RecPtr = ReadString.Substring(10)
@@ -361,7 +361,7 @@ Partial Public Class EAGLE2 : Inherits BaseDevice
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message + vbCrLf + ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
     ''' <summary>
@@ -381,7 +381,7 @@ Partial Public Class EAGLE2 : Inherits BaseDevice
             Dim ReadString As String = ""
 
             Dim comma As String = ""
-            Dim ReadLen As Integer
+            Dim ReturnCode As Integer
             Dim ValueAtString As String
             Dim iRetry As Integer = 1
 
@@ -394,13 +394,13 @@ Partial Public Class EAGLE2 : Inherits BaseDevice
 
 
             Do While 1
-                ReadLen = MakeCmdStrAndSendCmdStr(CmdString, Mode, Param, Chr(4), ReadString, 10)
-                If ReadLen <> 0 Then
-                    Return ReadLen
+                ReturnCode = MakeCmdStrAndSendCmdStr(CmdString, Mode, Param, MES_EOT, ReadString, 10)
+                If ReturnCode <> 0 Then
+                    Return ReturnCode
                 End If
 
                 If Param = ReadString.Substring(10, Param.Length()) Then Exit Do
-                If iRetry > g_Setting.MaxRetry Then Return -5
+                If iRetry > g_Setting.MaxRetry Then Return Rs232Result.SetCommandWriteError
                 iRetry += 1
             Loop
             ' These fixed offsets hold only when No is below 16 and the names fit their widths:
@@ -413,7 +413,7 @@ Partial Public Class EAGLE2 : Inherits BaseDevice
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message + vbCrLf + ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
     ''' <summary>
@@ -427,13 +427,13 @@ Partial Public Class EAGLE2 : Inherits BaseDevice
             Dim Mode As String = "R"
             Dim Param As String = ""
             Dim ReadString As String = ""
-            Dim ReadLen As Integer
+            Dim ReturnCode As Integer
 
             Dim strTmp As String
 
-            ReadLen = MakeCmdStrAndSendCmdStr(CmdString, Mode, Param, Chr(4), ReadString, 10)
-            If ReadLen <> 0 Then
-                Return ReadLen
+            ReturnCode = MakeCmdStrAndSendCmdStr(CmdString, Mode, Param, MES_EOT, ReadString, 10)
+            If ReturnCode <> 0 Then
+                Return ReturnCode
             End If
 
             ' 19 is four 4-digit fields plus three commas. The 14 taken off is the 10-character
@@ -456,7 +456,7 @@ Partial Public Class EAGLE2 : Inherits BaseDevice
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message + vbCrLf + ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
     ''' <summary>
@@ -475,7 +475,7 @@ Partial Public Class EAGLE2 : Inherits BaseDevice
             Dim Param As String = ""
             Dim ReadString As String = ""
             Dim comma As String = ""
-            Dim ReadLen As Integer
+            Dim ReturnCode As Integer
             Dim strTmp As String
 
             Dim index As Integer = 0
@@ -486,13 +486,13 @@ Partial Public Class EAGLE2 : Inherits BaseDevice
             Next
             Dim iRetry As Integer = 1
             Do While 1
-                ReadLen = MakeCmdStrAndSendCmdStr(CmdString, Mode, Param, Chr(4), ReadString, 10)
-                If ReadLen <> 0 Then
-                    Return ReadLen
+                ReturnCode = MakeCmdStrAndSendCmdStr(CmdString, Mode, Param, MES_EOT, ReadString, 10)
+                If ReturnCode <> 0 Then
+                    Return ReturnCode
                 End If
 
                 If Param = ReadString.Substring(10, Param.Length()) Then Exit Do
-                If iRetry > g_Setting.MaxRetry Then Return -5
+                If iRetry > g_Setting.MaxRetry Then Return Rs232Result.SetCommandWriteError
                 iRetry += 1
             Loop
 
@@ -504,7 +504,7 @@ Partial Public Class EAGLE2 : Inherits BaseDevice
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message + vbCrLf + ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
     ''' <summary>
@@ -520,11 +520,11 @@ Partial Public Class EAGLE2 : Inherits BaseDevice
             Dim Mode As String = "R"
             Dim Param As String = ""
             Dim ReadString As String = ""
-            Dim ReadLen As Integer
+            Dim ReturnCode As Integer
 
-            ReadLen = MakeCmdStrAndSendCmdStr(CmdString, Mode, Param, Chr(4), ReadString, 10)
-            If ReadLen <> 0 Then
-                Return ReadLen
+            ReturnCode = MakeCmdStrAndSendCmdStr(CmdString, Mode, Param, MES_EOT, ReadString, 10)
+            If ReturnCode <> 0 Then
+                Return ReturnCode
             End If
 
             m_ConvCnt.Read = CInt("&H" + ReadString.Substring(10, 2))
@@ -532,7 +532,7 @@ Partial Public Class EAGLE2 : Inherits BaseDevice
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message + vbCrLf + ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
     ''' <summary>
@@ -547,11 +547,11 @@ Partial Public Class EAGLE2 : Inherits BaseDevice
             Dim Mode As String = "W"
             Dim Param As String = Hex(cnt).PadLeft(2, "0"c)
             Dim ReadString As String = ""
-            Dim ReadLen As Integer
+            Dim ReturnCode As Integer
 
-            ReadLen = MakeCmdStrAndSendCmdStr(CmdString, Mode, Param, Chr(4), ReadString, 10)
-            If ReadLen <> 0 Then
-                Return ReadLen
+            ReturnCode = MakeCmdStrAndSendCmdStr(CmdString, Mode, Param, MES_EOT, ReadString, 10)
+            If ReturnCode <> 0 Then
+                Return ReturnCode
             End If
 
             m_ConvCnt.Read = CInt("&H" + ReadString.Substring(10, 2))
@@ -559,7 +559,7 @@ Partial Public Class EAGLE2 : Inherits BaseDevice
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message + vbCrLf + ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
 
@@ -576,16 +576,16 @@ Partial Public Class EAGLE2 : Inherits BaseDevice
             Dim Param As String = Hex(No).PadLeft(2, "0"c)
             Dim ReadString As String = ""
             Dim RecPtr As String
-            Dim ReadLen As Integer
+            Dim ReturnCode As Integer
 
-            ReadLen = MakeCmdStrAndSendCmdStr(CmdString, Mode, Param, Chr(4), ReadString, 10)
-            If ReadLen <> 0 Then
-                If ReadLen = -3 Then
+            ReturnCode = MakeCmdStrAndSendCmdStr(CmdString, Mode, Param, MES_EOT, ReadString, 10)
+            If ReturnCode <> 0 Then
+                If ReturnCode = -3 Then
                     NAK_LB = True
                     m_invalidLB = True
                     Return 0
                 End If
-                Return ReadLen
+                Return ReturnCode
             Else
                 RecPtr = ReadString.Substring(10)
                 RecPtr = Microsoft.VisualBasic.Left(RecPtr, Len(RecPtr) - 4)
@@ -606,7 +606,7 @@ Partial Public Class EAGLE2 : Inherits BaseDevice
             End If
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message + vbCrLf + ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
 

@@ -54,7 +54,7 @@ Partial Public Class EAGLE2
 
                 ' Retry Count 확인
                 If nRetry > g_Setting.MaxRetry Then ' Response Data 오류.
-                    Return -5
+                    Return Rs232Result.SetCommandWriteError
                 End If
                 nRetry += 1
             Loop
@@ -70,7 +70,7 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message + vbCrLf + ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function
@@ -122,7 +122,7 @@ Partial Public Class EAGLE2
 
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message + vbCrLf + ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function
@@ -166,7 +166,7 @@ Partial Public Class EAGLE2
 
                 ' Retry Count 확인
                 If nRetry > g_Setting.MaxRetry Then ' Response Data 오류.
-                    Return -5
+                    Return Rs232Result.SetCommandWriteError
                 End If
                 nRetry += 1
             Loop
@@ -184,7 +184,7 @@ Partial Public Class EAGLE2
 
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message + vbCrLf + ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
 
@@ -218,7 +218,7 @@ Partial Public Class EAGLE2
 
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message + vbCrLf + ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function
@@ -251,7 +251,7 @@ Partial Public Class EAGLE2
 
                 ' Retry Count 확인
                 If nRetry > g_Setting.MaxRetry Then ' Response Data 오류.
-                    Return -5
+                    Return Rs232Result.SetCommandWriteError
                 End If
                 nRetry += 1
             Loop
@@ -261,7 +261,7 @@ Partial Public Class EAGLE2
 
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message + vbCrLf + ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function
@@ -291,7 +291,7 @@ Partial Public Class EAGLE2
 
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message + vbCrLf + ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function
@@ -323,7 +323,7 @@ Partial Public Class EAGLE2
 
                 ' Retry Count 확인
                 If nRetry > g_Setting.MaxRetry Then ' Response Data 오류.
-                    Return -5
+                    Return Rs232Result.SetCommandWriteError
                 End If
                 nRetry += 1
             Loop
@@ -333,7 +333,7 @@ Partial Public Class EAGLE2
 
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message + vbCrLf + ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function
@@ -381,7 +381,7 @@ Partial Public Class EAGLE2
 
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message + vbCrLf + ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function
@@ -419,7 +419,7 @@ Partial Public Class EAGLE2
 
                     ' Retry Count 확인
                     If nRetry > g_Setting.MaxRetry Then ' Response Data 오류.
-                        Return -5
+                        Return Rs232Result.SetCommandWriteError
                     End If
                     nRetry += 1
                 Loop
@@ -432,7 +432,7 @@ Partial Public Class EAGLE2
 
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message + vbCrLf + ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function
@@ -465,7 +465,7 @@ Partial Public Class EAGLE2
 
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message + vbCrLf + ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function
@@ -499,7 +499,7 @@ Partial Public Class EAGLE2
 
                     ' Retry Count 확인
                     If nRetry > g_Setting.MaxRetry Then ' Response Data 오류.
-                        Return -5
+                        Return Rs232Result.SetCommandWriteError
                     End If
                     nRetry += 1
                 Loop
@@ -511,7 +511,7 @@ Partial Public Class EAGLE2
 
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message + vbCrLf + ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function
@@ -548,7 +548,7 @@ Partial Public Class EAGLE2
             Return 0
 
         Catch ex As Exception
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function
@@ -578,7 +578,7 @@ Partial Public Class EAGLE2
 
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message + vbCrLf + ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function
@@ -608,7 +608,7 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message + vbCrLf + ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function
@@ -645,7 +645,7 @@ Partial Public Class EAGLE2
 
                 ' Retry Count 확인
                 If nRetry > g_Setting.MaxRetry Then ' Response Data 오류.
-                    Return -5
+                    Return Rs232Result.SetCommandWriteError
                 End If
                 nRetry += 1
             Loop
@@ -660,7 +660,7 @@ Partial Public Class EAGLE2
 
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message + vbCrLf + ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function
@@ -694,7 +694,7 @@ Partial Public Class EAGLE2
 
         Catch ex As Exception
             ' This catch returns -9 without writing a log entry.
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function
@@ -732,7 +732,7 @@ Partial Public Class EAGLE2
 
                 ' Retry Count 확인
                 If nRetry > g_Setting.MaxRetry Then ' Response Data 오류.
-                    Return -5
+                    Return Rs232Result.SetCommandWriteError
                 End If
                 nRetry += 1
             Loop
@@ -745,7 +745,7 @@ Partial Public Class EAGLE2
 
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message + vbCrLf + ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function
@@ -778,7 +778,7 @@ Partial Public Class EAGLE2
 
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message + vbCrLf + ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function

@@ -184,7 +184,7 @@ Partial Public Class EAGLE2
     ''' </summary>
     Private Function GetHeader(ByVal vData() As Byte, ByVal st As Integer, ByVal typ As Integer) As Boolean
         Dim vPage As Integer, j As Integer
-        Dim tmp As Integer, bStatus As String, Y As String, d As Integer
+        Dim tmp As Integer, strYear As String, strMonth As String, d As Integer
         With tmpGasBase
             ' All 16-bit fields are big-endian. For example, bytes 01 2C give 300.
             .LogNo = CInt(vData(st + 2)) * 256 + vData(st + 3)
@@ -232,52 +232,52 @@ Partial Public Class EAGLE2
                 ' DDDD, FEFE and FFFF are stored as the marker values -121, -118 and -101
                 ' instead of a level. The same applies to Alarm, Stel and Twa.
                 If vData(st + 16) = &HDD And vData(st + 17) = &HDD Then
-                    tmpGasLists(j).Warning = -121
+                    tmpGasLists(j).Warning = enumGasEventNODATA
                 Else
                     If vData(st + 16) = &HFE And vData(st + 17) = &HFE Then
-                        tmpGasLists(j).Warning = -118
+                        tmpGasLists(j).Warning = enumGasEventIMPOSSIBLE
                     Else
                         If vData(st + 16) = &HFF And vData(st + 17) = &HFF Then
-                            tmpGasLists(j).Warning = -101
+                            tmpGasLists(j).Warning = enumGasEventNONE
                         Else
                             tmpGasLists(j).Warning = CSng((CInt(vData(st + 16)) * 256 + vData(st + 17)) / (10 ^ tmpGasLists(j).Points))
                         End If
                     End If
                 End If
                 If vData(st + 18) = &HDD And vData(st + 19) = &HDD Then
-                    tmpGasLists(j).Alarm = -121
+                    tmpGasLists(j).Alarm = enumGasEventNODATA
                 Else
                     If vData(st + 18) = &HFE And vData(st + 19) = &HFE Then
-                        tmpGasLists(j).Alarm = -118
+                        tmpGasLists(j).Alarm = enumGasEventIMPOSSIBLE
                     Else
                         If vData(st + 18) = &HFF And vData(st + 19) = &HFF Then
-                            tmpGasLists(j).Alarm = -101
+                            tmpGasLists(j).Alarm = enumGasEventNONE
                         Else
                             tmpGasLists(j).Alarm = CSng((CInt(vData(st + 18)) * 256 + vData(st + 19)) / (10 ^ tmpGasLists(j).Points))
                         End If
                     End If
                 End If
                 If vData(st + 20) = &HDD And vData(st + 21) = &HDD Then
-                    tmpGasLists(j).Stel = -121
+                    tmpGasLists(j).Stel = enumGasEventNODATA
                 Else
                     If vData(st + 20) = &HFE And vData(st + 21) = &HFE Then
-                        tmpGasLists(j).Stel = -118
+                        tmpGasLists(j).Stel = enumGasEventIMPOSSIBLE
                     Else
                         If vData(st + 20) = &HFF And vData(st + 21) = &HFF Then
-                            tmpGasLists(j).Stel = -101
+                            tmpGasLists(j).Stel = enumGasEventNONE
                         Else
                             tmpGasLists(j).Stel = CSng((CInt(vData(st + 20)) * 256 + vData(st + 21)) / (10 ^ tmpGasLists(j).Points))
                         End If
                     End If
                 End If
                 If vData(st + 22) = &HDD And vData(st + 23) = &HDD Then
-                    tmpGasLists(j).Twa = -121
+                    tmpGasLists(j).Twa = enumGasEventNODATA
                 Else
                     If vData(st + 22) = &HFE And vData(st + 23) = &HFE Then
-                        tmpGasLists(j).Twa = -118
+                        tmpGasLists(j).Twa = enumGasEventIMPOSSIBLE
                     Else
                         If vData(st + 22) = &HFF And vData(st + 23) = &HFF Then
-                            tmpGasLists(j).Twa = -101
+                            tmpGasLists(j).Twa = enumGasEventNONE
                         Else
                             tmpGasLists(j).Twa = CSng((CInt(vData(st + 22)) * 256 + vData(st + 23)) / (10 ^ tmpGasLists(j).Points))
                         End If
@@ -288,7 +288,7 @@ Partial Public Class EAGLE2
                     d = g_ClsOther.code2ppm(CInt(vData(st + 24)) * 256 + vData(st + 25))
                     tmpGasLists(j).Ratio = CSng(d / (10 ^ tmpGasLists(j).Points))
                 Else
-                    tmpGasLists(j).Ratio = -121
+                    tmpGasLists(j).Ratio = enumGasEventNODATA
                 End If
                 tmpGasLists(j).Enabled = True
                 st = st + 26
@@ -298,26 +298,26 @@ Partial Public Class EAGLE2
             ' DDDD in any of them becomes -121.
             If vData(st) = &H8 Or vData(st) = &H28 Or vData(st) = &H48 Then
                 st = st + 1
-                If Not (vData(st) = &HDD And vData(st + 1) = &HDD) Then .LEL_lo = CInt(vData(st)) * 256 + vData(st + 1) Else .LEL_lo = -121
+                If Not (vData(st) = &HDD And vData(st + 1) = &HDD) Then .LEL_lo = CInt(vData(st)) * 256 + vData(st + 1) Else .LEL_lo = enumGasEventNODATA
                 st = st + 2
-                If Not (vData(st) = &HDD And vData(st + 1) = &HDD) Then .LEL_hi = CInt(vData(st)) * 256 + vData(st + 1) Else .LEL_hi = -121
+                If Not (vData(st) = &HDD And vData(st + 1) = &HDD) Then .LEL_hi = CInt(vData(st)) * 256 + vData(st + 1) Else .LEL_hi = enumGasEventNODATA
                 st = st + 2
-                If Not (vData(st) = &HDD And vData(st + 1) = &HDD) Then .ppm_lo = CInt(vData(st)) * 256 + vData(st + 1) Else .ppm_lo = -121
+                If Not (vData(st) = &HDD And vData(st + 1) = &HDD) Then .ppm_lo = CInt(vData(st)) * 256 + vData(st + 1) Else .ppm_lo = enumGasEventNODATA
                 st = st + 2
-                If Not (vData(st) = &HDD And vData(st + 1) = &HDD) Then .ppm_hi = CInt(vData(st)) * 256 + vData(st + 1) Else .ppm_hi = -121
+                If Not (vData(st) = &HDD And vData(st + 1) = &HDD) Then .ppm_hi = CInt(vData(st)) * 256 + vData(st + 1) Else .ppm_hi = enumGasEventNODATA
                 st = st + 2
-                If Not (vData(st) = &HDD And vData(st + 1) = &HDD) Then .vol_lo = CInt(vData(st)) * 256 + vData(st + 1) Else .vol_lo = -121
+                If Not (vData(st) = &HDD And vData(st + 1) = &HDD) Then .vol_lo = CInt(vData(st)) * 256 + vData(st + 1) Else .vol_lo = enumGasEventNODATA
                 st = st + 2
-                If Not (vData(st) = &HDD And vData(st + 1) = &HDD) Then .vol_hi = CInt(vData(st)) * 256 + vData(st + 1) Else .vol_hi = -121
+                If Not (vData(st) = &HDD And vData(st + 1) = &HDD) Then .vol_hi = CInt(vData(st)) * 256 + vData(st + 1) Else .vol_hi = enumGasEventNODATA
                 st = st + 2
             End If
             ' Skip one byte, then read the 6-byte date.
             st = st + 1
             .Dates = logDate(vData, st)
             ' The first two date bytes become two-digit strings that form FolderID as
-            ' "Y/bStatus".
-            bStatus = Right("0" & CStr(vData(st)), 2)
-            Y = Right("0" & CStr(vData(st + 1)), 2)
+            ' "strMonth/strYear".
+            strYear = Right("0" & CStr(vData(st)), 2)
+            strMonth = Right("0" & CStr(vData(st + 1)), 2)
             st = st + 6
             .LunchBreak = vData(st)
             st = st + 1
@@ -357,7 +357,7 @@ Partial Public Class EAGLE2
             End If
             ' For any other typ, Names, FolderID and the directory are left as they were.
             If typ = 0 Or typ = 1 Then
-                tmpGasBase.FolderID = Y & "/" & bStatus
+                tmpGasBase.FolderID = strMonth & "/" & strYear
                 Dim path As String = g_ClsStringHandler.GetMainFileName(g_Setting.DataLocation) & "_Trend\" & ValideName(Trim(tmpGasBase.SerialNo)) & "\" & g_ClsOther.SwitchRL(tmpGasBase.FolderID)
                 If System.IO.Directory.Exists(path) = False Then
                     System.IO.Directory.CreateDirectory(g_ClsStringHandler.GetMainFileName(g_Setting.DataLocation) & "_Trend\" & ValideName(Trim(tmpGasBase.SerialNo)) & "\" & g_ClsOther.SwitchRL(tmpGasBase.FolderID))

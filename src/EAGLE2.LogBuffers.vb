@@ -24,8 +24,8 @@ Partial Public Class EAGLE2
             .Last = Now()
             .SerialNo = SerialNumber.Read
             ' Station and user numbers are 1-based, so number 1 selects List(0).
-            .StationID = CType(StationID.Read.List(CType(Station_User.Read.Station, Short) - 1), String)
-            .UserID = CType(UserID.Read.List(CType(Station_User.Read.User, Short) - 1), String)
+            .StationID = StationID.Read.List(CType(Station_User.Read.Station, Short) - 1)
+            .UserID = UserID.Read.List(CType(Station_User.Read.User, Short) - 1)
             .FolderID = ""
             .Interval = IntervalTrendCycle.Read
             .Sampling = 0
@@ -232,7 +232,7 @@ Partial Public Class EAGLE2
                 '現在のEvent1 レコードを検索
                 For index As Integer = 0 To CType(mEventCount - 1, Integer)
                     If GasEvents(index).Dates = Dates Then '日付が同じ時
-                        If GasEvents(index).Gas1Event = -101 Then '前段のガスイベントがない時
+                        If GasEvents(index).Gas1Event = enumGasEventNONE Then '前段のガスイベントがない時
                             lngEvtCnt = index ' レコードが発見されたのでここを上書き
                             Exit For
                         End If
@@ -242,7 +242,7 @@ Partial Public Class EAGLE2
                 '現在のEvent2 レコードを検索
                 For index As Integer = 0 To CType(mEventCount - 1, Integer)
                     If GasEvents(index).Dates = Dates Then '日付が同じ時
-                        If GasEvents(index).Gas2Event = -101 Then '前段のガスイベントがない時
+                        If GasEvents(index).Gas2Event = enumGasEventNONE Then '前段のガスイベントがない時
                             lngEvtCnt = index ' レコードが発見されたのでここを上書き
                             Exit For
                         End If
@@ -252,7 +252,7 @@ Partial Public Class EAGLE2
                 '現在のEvent3 レコードを検索
                 For index As Integer = 0 To CType(mEventCount - 1, Integer)
                     If GasEvents(index).Dates = Dates Then '日付が同じ時
-                        If GasEvents(index).Gas3Event = -101 Then '前段のガスイベントがない時
+                        If GasEvents(index).Gas3Event = enumGasEventNONE Then '前段のガスイベントがない時
                             lngEvtCnt = index ' レコードが発見されたのでここを上書き
                             Exit For
                         End If
@@ -262,7 +262,7 @@ Partial Public Class EAGLE2
                 '現在のEvent4 レコードを検索
                 For index As Integer = 0 To CType(mEventCount - 1, Integer)
                     If GasEvents(index).Dates = Dates Then '日付が同じ時
-                        If GasEvents(index).Gas4Event = -101 Then '前段のガスイベントがない時
+                        If GasEvents(index).Gas4Event = enumGasEventNONE Then '前段のガスイベントがない時
                             lngEvtCnt = index ' レコードが発見されたのでここを上書き
                             Exit For
                         End If
@@ -272,7 +272,7 @@ Partial Public Class EAGLE2
                 '現在のEvent5 レコードを検索
                 For index As Integer = 0 To CType(mEventCount - 1, Integer)
                     If GasEvents(index).Dates = Dates Then '日付が同じ時
-                        If GasEvents(index).Gas5Event = -101 Then '前段のガスイベントがない時
+                        If GasEvents(index).Gas5Event = enumGasEventNONE Then '前段のガスイベントがない時
                             lngEvtCnt = index ' レコードが発見されたのでここを上書き
                             Exit For
                         End If
@@ -282,7 +282,7 @@ Partial Public Class EAGLE2
                 '現在のEvent6 レコードを検索
                 For index As Integer = 0 To CType(mEventCount - 1, Integer)
                     If GasEvents(index).Dates = Dates Then '日付が同じ時
-                        If GasEvents(index).Gas6Event = -101 Then '前段のガスイベントがない時
+                        If GasEvents(index).Gas6Event = enumGasEventNONE Then '前段のガスイベントがない時
                             lngEvtCnt = index ' レコードが発見されたのでここを上書き
                             Exit For
                         End If
@@ -296,12 +296,12 @@ Partial Public Class EAGLE2
             ' for it; this method never resizes the array. All six slots start at -101 so later
             ' events with the same time can merge into this record.
             lngEvtCnt = CType(Me.mEventCount, Integer)
-            GasEvents(lngEvtCnt).Gas1Event = -101
-            GasEvents(lngEvtCnt).Gas2Event = -101
-            GasEvents(lngEvtCnt).Gas3Event = -101
-            GasEvents(lngEvtCnt).Gas4Event = -101
-            GasEvents(lngEvtCnt).Gas5Event = -101
-            GasEvents(lngEvtCnt).Gas6Event = -101
+            GasEvents(lngEvtCnt).Gas1Event = enumGasEventNONE
+            GasEvents(lngEvtCnt).Gas2Event = enumGasEventNONE
+            GasEvents(lngEvtCnt).Gas3Event = enumGasEventNONE
+            GasEvents(lngEvtCnt).Gas4Event = enumGasEventNONE
+            GasEvents(lngEvtCnt).Gas5Event = enumGasEventNONE
+            GasEvents(lngEvtCnt).Gas6Event = enumGasEventNONE
             mEventCount = mEventCount + 1
         End If
 

@@ -17,11 +17,12 @@ Partial Public Class EAGLE2
 
 #Region "Method"
     Public Overrides Function FlowValueThresholdRead() As Integer
-        Dim Cmd As String
+        Dim DataString As String
         Dim Ret As Integer
-        Dim AnsCmd As String
-        Dim SubAnsCmd As String
+        Dim SubCmd As String
+        Dim CmdCode As String
         Dim ValString As String
+        Dim HexValue As String
 
         Try
             m_FlowValueThreshold.Read = 0
@@ -29,11 +30,11 @@ Partial Public Class EAGLE2
             ' Every command sets the shared timeout first, because m_CommTimeOut applies to
             ' whichever command sends next.
             m_CommTimeOut = g_Setting.TimeOutA
-            SubAnsCmd = "HF"
-            AnsCmd = "R"
-            Cmd = ""
+            CmdCode = "HF"
+            SubCmd = "R"
+            DataString = ""
             ValString = ""
-            Ret = MakeCmdStrAndSendCmdStr(SubAnsCmd, AnsCmd, Cmd, ChrW(4), ValString, 10)
+            Ret = MakeCmdStrAndSendCmdStr(CmdCode, SubCmd, DataString, MES_EOT, ValString, 10)
             If Not Ret = 0 Then
                 ' On a communication failure the error marker goes into Read, but the method still
                 ' returns 0. Callers must check Read, not the return code.
@@ -41,44 +42,45 @@ Partial Public Class EAGLE2
             Else
                 ' The value is a 4-character hex field at offset 10 of the reply. A reply shorter
                 ' than 14 characters throws and returns -9. A blank field leaves Read at 0.
-                SubAnsCmd = ValString.Substring(10, 4).Trim
-                If Not SubAnsCmd = "" Then
+                HexValue = ValString.Substring(10, 4).Trim
+                If Not HexValue = "" Then
                     ' For example, "01F4" becomes 500.
-                    m_FlowValueThreshold.Read = CInt("&H" & SubAnsCmd)
+                    m_FlowValueThreshold.Read = CInt("&H" & HexValue)
                 End If
             End If
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(General.AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
     Public Overrides Function FlowVolumeRead() As Integer
-        Dim Cmd As String
+        Dim DataString As String
         Dim Ret As Integer
-        Dim AnsCmd As String
-        Dim SubAnsCmd As String
+        Dim SubCmd As String
+        Dim CmdCode As String
         Dim ValString As String
+        Dim HexValue As String
         Try
             m_FlowVolume.Read = 0
             m_FlowVolume.OptRead = 0
             m_CommTimeOut = g_Setting.TimeOutA
-            SubAnsCmd = "DD"
-            AnsCmd = "R"
-            Cmd = ""
+            CmdCode = "DD"
+            SubCmd = "R"
+            DataString = ""
             ValString = ""
-            Ret = MakeCmdStrAndSendCmdStr(SubAnsCmd, AnsCmd, Cmd, ChrW(4), ValString, 10)
+            Ret = MakeCmdStrAndSendCmdStr(CmdCode, SubCmd, DataString, MES_EOT, ValString, 10)
             If Not Ret = 0 Then
                 Return Ret
             End If
-            SubAnsCmd = ValString.Substring(10, 4).Trim
-            If Not SubAnsCmd = "" Then
-                m_FlowVolume.Read = CInt("&H" & SubAnsCmd)
+            HexValue = ValString.Substring(10, 4).Trim
+            If Not HexValue = "" Then
+                m_FlowVolume.Read = CInt("&H" & HexValue)
             End If
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(General.AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
 
@@ -92,19 +94,19 @@ Partial Public Class EAGLE2
     End Property
 
     Public Function InertOnOffRead() As Integer
-        Dim SubAnsCmd As String
-        Dim AnsCmd As String
-        Dim Cmd As String
+        Dim CmdCode As String
+        Dim SubCmd As String
+        Dim DataString As String
         Dim Ret As Integer
         Dim ResponseValue As String
         Try
             m_InertOnoff.Read = 0
             m_CommTimeOut = g_Setting.TimeOutA
-            SubAnsCmd = "IF"
-            AnsCmd = "R"
-            Cmd = ""
+            CmdCode = "IF"
+            SubCmd = "R"
+            DataString = ""
             ResponseValue = ""
-            Ret = MakeCmdStrAndSendCmdStr(SubAnsCmd, AnsCmd, Cmd, ChrW(4), ResponseValue, 10)
+            Ret = MakeCmdStrAndSendCmdStr(CmdCode, SubCmd, DataString, MES_EOT, ResponseValue, 10)
             If Not Ret = 0 Then
                 ' On failure the flag is -1 while the method returns 0. Otherwise it is one hex
                 ' digit at offset 10, so "A" gives 10.
@@ -115,13 +117,13 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(General.AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
     Public Function InertOnOffWrite(ByVal dat As Int16) As Integer
-        Dim SubAnsCmd As String
-        Dim AnsCmd As String
-        Dim Cmd As String
+        Dim CmdCode As String
+        Dim SubCmd As String
+        Dim DataString As String
         Dim Ret As Integer
         Dim ResponseValue As String
         Try
@@ -129,12 +131,12 @@ Partial Public Class EAGLE2
             ' read leaves.
             m_InertOnoff.Read = 0
             m_CommTimeOut = g_Setting.TimeOutA
-            SubAnsCmd = "IF"
-            AnsCmd = "W"
+            CmdCode = "IF"
+            SubCmd = "W"
             ' The value goes out as decimal text, but the echoed reply is parsed as one hex digit.
-            Cmd = CStr(dat)
+            DataString = CStr(dat)
             ResponseValue = ""
-            Ret = MakeCmdStrAndSendCmdStr(SubAnsCmd, AnsCmd, Cmd, ChrW(4), ResponseValue, 10)
+            Ret = MakeCmdStrAndSendCmdStr(CmdCode, SubCmd, DataString, MES_EOT, ResponseValue, 10)
             If Not Ret = 0 Then
                 Return Ret
             End If
@@ -142,7 +144,7 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(General.AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
 
@@ -156,68 +158,70 @@ Partial Public Class EAGLE2
     End Property
 
     Public Function Inert1stRead() As Integer
-        Dim Cmd As String
+        Dim DataString As String
         Dim Ret As Integer
-        Dim AnsCmd As String
-        Dim SubAnsCmd As String
+        Dim SubCmd As String
+        Dim CmdCode As String
         Dim ValString As String
+        Dim HexValue As String
         Try
             m_Inert1st = 0
             m_CommTimeOut = g_Setting.TimeOutA
-            SubAnsCmd = "I1"
-            AnsCmd = "R"
-            Cmd = ""
+            CmdCode = "I1"
+            SubCmd = "R"
+            DataString = ""
             ValString = ""
-            Ret = MakeCmdStrAndSendCmdStr(SubAnsCmd, AnsCmd, Cmd, ChrW(4), ValString, 10)
+            Ret = MakeCmdStrAndSendCmdStr(CmdCode, SubCmd, DataString, MES_EOT, ValString, 10)
             If Not Ret = 0 Then
                 Return Ret
             End If
-            SubAnsCmd = ValString.Substring(10, 4).Trim
-            If Not SubAnsCmd = "" Then
+            HexValue = ValString.Substring(10, 4).Trim
+            If Not HexValue = "" Then
                 ' The scaling depends on m_Point.Read.Point(1), so the point setting must already
                 ' have been read from this instrument.
-                m_Inert1st = g_ClsOther.CheckToGasValuePoint(("&H" & SubAnsCmd), Me.m_Point.Read.Point(1))
+                m_Inert1st = g_ClsOther.CheckToGasValuePoint(("&H" & HexValue), Me.m_Point.Read.Point(1))
             End If
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(General.AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
 
     Public Function Inert1stWrite(ByVal dat As Single) As Integer
-        Dim Cmd As String
+        Dim DataString As String
         Dim Ret As Integer
-        Dim AnsCmd As String
-        Dim SubAnsCmd As String
+        Dim SubCmd As String
+        Dim CmdCode As String
         Dim ValString As String
+        Dim HexValue As String
         Dim Temp As String
         Try
             ' Cleared before sending, so a failed write leaves 0 rather than the previous value.
             m_Inert1st = 0
             m_CommTimeOut = g_Setting.TimeOutA
-            SubAnsCmd = "I1"
-            AnsCmd = "W"
-            Cmd = ""
+            CmdCode = "I1"
+            SubCmd = "W"
+            DataString = ""
             ValString = ""
             ' The value is formatted for the device's decimal point and left-padded to four
             ' characters, so "5" is sent as "0005". PadLeft leaves a longer string unchanged.
             Temp = g_ClsOther.GasValueAtFormatSendPoint(dat, Me.m_Point.Read.Point(1))
-            Cmd = Cmd & Temp.PadLeft(4, "0"c)
-            Ret = MakeCmdStrAndSendCmdStr(SubAnsCmd, AnsCmd, Cmd, ChrW(4), ValString, 10)
+            DataString = DataString & Temp.PadLeft(4, "0"c)
+            Ret = MakeCmdStrAndSendCmdStr(CmdCode, SubCmd, DataString, MES_EOT, ValString, 10)
             If Not Ret = 0 Then
                 Return Ret
             End If
             ' The instrument echoes the stored value, and that echo, not dat, becomes the property
             ' value.
-            SubAnsCmd = ValString.Substring(10, 4).Trim
-            If Not SubAnsCmd = "" Then
-                m_Inert1st = g_ClsOther.CheckToGasValuePoint(("&H" & SubAnsCmd), Me.m_Point.Read.Point(1))
+            HexValue = ValString.Substring(10, 4).Trim
+            If Not HexValue = "" Then
+                m_Inert1st = g_ClsOther.CheckToGasValuePoint(("&H" & HexValue), Me.m_Point.Read.Point(1))
             End If
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(General.AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
 
@@ -231,60 +235,62 @@ Partial Public Class EAGLE2
     End Property
 
     Public Function Inert2ndRead() As Integer
-        Dim Cmd As String
+        Dim DataString As String
         Dim Ret As Integer
-        Dim AnsCmd As String
-        Dim SubAnsCmd As String
+        Dim SubCmd As String
+        Dim CmdCode As String
         Dim ValString As String
+        Dim HexValue As String
         Try
             m_Inert2nd = 0
             m_CommTimeOut = g_Setting.TimeOutA
-            SubAnsCmd = "I2"
-            AnsCmd = "R"
-            Cmd = ""
+            CmdCode = "I2"
+            SubCmd = "R"
+            DataString = ""
             ValString = ""
-            Ret = MakeCmdStrAndSendCmdStr(SubAnsCmd, AnsCmd, Cmd, ChrW(4), ValString, 10)
+            Ret = MakeCmdStrAndSendCmdStr(CmdCode, SubCmd, DataString, MES_EOT, ValString, 10)
             If Not Ret = 0 Then
                 Return Ret
             End If
-            SubAnsCmd = ValString.Substring(10, 4).Trim
-            If Not SubAnsCmd = "" Then
-                m_Inert2nd = g_ClsOther.CheckToGasValuePoint(("&H" & SubAnsCmd), Me.m_Point.Read.Point(1))
+            HexValue = ValString.Substring(10, 4).Trim
+            If Not HexValue = "" Then
+                m_Inert2nd = g_ClsOther.CheckToGasValuePoint(("&H" & HexValue), Me.m_Point.Read.Point(1))
             End If
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(General.AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
     Public Function Inert2ndWrite(ByVal dat As Single) As Integer
-        Dim Cmd As String
+        Dim DataString As String
         Dim Ret As Integer
-        Dim AnsCmd As String
-        Dim SubAnsCmd As String
+        Dim SubCmd As String
+        Dim CmdCode As String
         Dim ValString As String
+        Dim HexValue As String
         Dim Temp As String
         Try
             m_Inert2nd = 0
             m_CommTimeOut = g_Setting.TimeOutA
-            SubAnsCmd = "I2"
-            AnsCmd = "W"
-            Cmd = ""
+            CmdCode = "I2"
+            SubCmd = "W"
+            DataString = ""
             ValString = ""
             Temp = g_ClsOther.GasValueAtFormatSendPoint(dat, Me.m_Point.Read.Point(1))
-            Cmd = Cmd & Temp.PadLeft(4, "0"c)
-            Ret = MakeCmdStrAndSendCmdStr(SubAnsCmd, AnsCmd, Cmd, ChrW(4), ValString, 10)
+            DataString = DataString & Temp.PadLeft(4, "0"c)
+            Ret = MakeCmdStrAndSendCmdStr(CmdCode, SubCmd, DataString, MES_EOT, ValString, 10)
             If Not Ret = 0 Then
                 Return Ret
             End If
-            SubAnsCmd = ValString.Substring(10, 4).Trim
-            If Not SubAnsCmd = "" Then
-                m_Inert2nd = g_ClsOther.CheckToGasValuePoint(("&H" & SubAnsCmd), Me.m_Point.Read.Point(1))
+            HexValue = ValString.Substring(10, 4).Trim
+            If Not HexValue = "" Then
+                m_Inert2nd = g_ClsOther.CheckToGasValuePoint(("&H" & HexValue), Me.m_Point.Read.Point(1))
             End If
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(General.AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
 
@@ -298,19 +304,19 @@ Partial Public Class EAGLE2
     End Property
 
     Public Function isCATOtherRead() As Integer
-        Dim SubAnsCmd As String
-        Dim AnsCmd As String
-        Dim Cmd As String
+        Dim CmdCode As String
+        Dim SubCmd As String
+        Dim DataString As String
         Dim Ret As Integer
         Dim ResponseValue As String
         Try
             m_isCATOther = 0
             m_CommTimeOut = g_Setting.TimeOutA
-            SubAnsCmd = "OC"
-            AnsCmd = "R"
-            Cmd = ""
+            CmdCode = "OC"
+            SubCmd = "R"
+            DataString = ""
             ResponseValue = ""
-            Ret = MakeCmdStrAndSendCmdStr(SubAnsCmd, AnsCmd, Cmd, ChrW(4), ResponseValue, 10)
+            Ret = MakeCmdStrAndSendCmdStr(CmdCode, SubCmd, DataString, MES_EOT, ResponseValue, 10)
             If Not Ret = 0 Then
                 ' On failure this is -1 while the method returns 0.
                 m_isCATOther = -1
@@ -320,23 +326,23 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(General.AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
     Public Function isCATOtherWrite(ByVal dat As Int16) As Integer
-        Dim SubAnsCmd As String
-        Dim AnsCmd As String
-        Dim Cmd As String
+        Dim CmdCode As String
+        Dim SubCmd As String
+        Dim DataString As String
         Dim Ret As Integer
         Dim ResponseValue As String
         Try
             m_isCATOther = 0
             m_CommTimeOut = g_Setting.TimeOutA
-            SubAnsCmd = "OC"
-            AnsCmd = "W"
-            Cmd = CStr(dat)
+            CmdCode = "OC"
+            SubCmd = "W"
+            DataString = CStr(dat)
             ResponseValue = ""
-            Ret = MakeCmdStrAndSendCmdStr(SubAnsCmd, AnsCmd, Cmd, ChrW(4), ResponseValue, 10)
+            Ret = MakeCmdStrAndSendCmdStr(CmdCode, SubCmd, DataString, MES_EOT, ResponseValue, 10)
             If Not Ret = 0 Then
                 Return Ret
             End If
@@ -344,21 +350,21 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(General.AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
     Friend Overrides Function RefreshDisplay(ByVal dat As String) As Integer
-        Dim cmd As String
+        Dim DataString As String
         Dim ValString As String
         Dim Ret As Integer
-        Dim AnsCmd As String
-        Dim SubAnsCmd As String
+        Dim SubCmd As String
+        Dim CmdCode As String
         Dim RetryCount As Integer
         Try
             m_CommTimeOut = g_Setting.TimeOutA
-            SubAnsCmd = "EX"
-            AnsCmd = "W"
-            cmd = dat
+            CmdCode = "EX"
+            SubCmd = "W"
+            DataString = dat
             ValString = ""
 
             ' The command is sent up to MaxRetry + 1 times until the reply carries ACK (ChrW(6))
@@ -366,66 +372,66 @@ Partial Public Class EAGLE2
             ' error returns at once without retrying.
             RetryCount = 1
             Do
-                Ret = MakeCmdStrAndSendCmdStr(SubAnsCmd, AnsCmd, cmd, ChrW(4), ValString, 10)
+                Ret = MakeCmdStrAndSendCmdStr(CmdCode, SubCmd, DataString, MES_EOT, ValString, 10)
                 If Not Ret = 0 Then
                     Return Ret
                 End If
-                If ChrW(6) = ValString.Substring(10, 1) Then Exit Do
+                If ASCII.ACK = ValString.Substring(10, 1) Then Exit Do
                 If RetryCount > g_Setting.MaxRetry Then Return -5
                 RetryCount += 1
             Loop
 
             Return 0
         Catch ex As Exception
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
     Public Overrides Function DeviceConnectionConfirmRead(ByVal dat As String) As Integer
-        Dim SubAnsCmd As String
-        Dim AnsCmd As String
-        Dim Cmd As String
+        Dim CmdCode As String
+        Dim SubCmd As String
+        Dim DataString As String
         Dim Ret As Integer
         Dim ResponseValue As String
 
         Try
             m_CommTimeOut = g_Setting.TimeOutA
-            SubAnsCmd = "RC"
-            AnsCmd = "R"
+            CmdCode = "RC"
+            SubCmd = "R"
             ' The argument is space-padded to six characters. Only the communication result
             ' matters; the reply content is ignored.
-            Cmd = dat.PadRight(6, " "c)
+            DataString = dat.PadRight(6, " "c)
             ResponseValue = ""
 
-            Ret = MakeCmdStrAndSendCmdStr(SubAnsCmd, AnsCmd, Cmd, ChrW(4), ResponseValue, 10)
+            Ret = MakeCmdStrAndSendCmdStr(CmdCode, SubCmd, DataString, MES_EOT, ResponseValue, 10)
             If Not Ret = 0 Then
                 Return Ret
             End If
             Return 0
         Catch ex As Exception
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
     Public Overrides Function catOnOffRead() As Integer
-        Dim Cmd As String
+        Dim DataString As String
         Dim Ret As Integer
-        Dim AnsCmd As String
-        Dim SubAnsCmd As String
+        Dim SubCmd As String
+        Dim CmdCode As String
         Dim ValString As String
         Try
             ' Preset to -1, which stays if the read fails. The method returns 0 either way.
             m_catOnOff = -1
             m_CommTimeOut = g_Setting.TimeOutA
-            SubAnsCmd = "LE"
-            AnsCmd = "R"
-            Cmd = ""
+            CmdCode = "LE"
+            SubCmd = "R"
+            DataString = ""
             ValString = ""
-            Ret = MakeCmdStrAndSendCmdStr(SubAnsCmd, AnsCmd, Cmd, ChrW(4), ValString, 10)
+            Ret = MakeCmdStrAndSendCmdStr(CmdCode, SubCmd, DataString, MES_EOT, ValString, 10)
             If Ret = 0 Then
                 m_catOnOff = CInt("&H" & ValString.Substring(10, 1))
             End If
             Return 0
         Catch ex As Exception
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
     ''' <summary>
@@ -433,18 +439,18 @@ Partial Public Class EAGLE2
     ''' value.
     ''' </summary>
     Public Overrides Function catOnOffWrite(ByVal data1 As Integer) As Integer
-        Dim Cmd As String
+        Dim DataString As String
         Dim Ret As Integer
-        Dim AnsCmd As String
-        Dim SubAnsCmd As String
+        Dim SubCmd As String
+        Dim CmdCode As String
         Dim ValString As String
         Try
             m_CommTimeOut = g_Setting.TimeOutA
-            SubAnsCmd = "LE"
-            AnsCmd = "W"
-            Cmd = CStr(data1)
+            CmdCode = "LE"
+            SubCmd = "W"
+            DataString = CStr(data1)
             ValString = ""
-            Ret = MakeCmdStrAndSendCmdStr(SubAnsCmd, AnsCmd, Cmd, ChrW(4), ValString, 10)
+            Ret = MakeCmdStrAndSendCmdStr(CmdCode, SubCmd, DataString, MES_EOT, ValString, 10)
             If Not Ret = 0 Then
                 Return Ret
             End If
@@ -453,17 +459,17 @@ Partial Public Class EAGLE2
 
             Return 0
         Catch ex As Exception
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
     Public Overrides Function CheckComplete(ByVal cmd As String) As Boolean
         Try
             m_CommTimeOut = g_Setting.TimeOutA
             Dim CmdData As String, Ret As Integer, ResponseValue As String
-            Dim AnsCmd As String = "C"
+            Dim SubCmd As String = "C"
             CmdData = ""
             ResponseValue = ""
-            Ret = MakeCmdStrAndSendCmdStr(cmd, AnsCmd, CmdData, ChrW(4), ResponseValue, 10)
+            Ret = MakeCmdStrAndSendCmdStr(cmd, SubCmd, CmdData, MES_EOT, ResponseValue, 10)
             ' m_Complete.Ret keeps the raw code so callers can tell why Complete is False.
             m_Complete.Ret = Ret
             If Ret = 0 Then
@@ -478,24 +484,23 @@ Partial Public Class EAGLE2
         End Try
     End Function
     Friend Overrides Function DownloadLogs() As Integer
-        Dim BumpTestFilePath As String = ""
+        Dim DumpFilePath As String = ""
         Dim mOleDbCon As General.OleDbCon = Nothing
         Dim Ret As Integer
-        Dim Msg, tmp() As String
+        Dim Msg As String
         Try
             Msg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message548"), Trim(SerialNo), "", "")
             g_MainForm.WriteLogList(1, Msg)
 
             ' This builds StartupPath\log\<serial>_<model>.DAT. ValideName is applied to the
             ' serial number before it becomes part of the file name.
-            tmp = New String() {Application.StartupPath, "\log\", modTrendFile.ValideName(SerialNo), "_", Model, ".DAT"}
-            BumpTestFilePath = String.Concat(tmp)
+            DumpFilePath = String.Concat(New String() {Application.StartupPath, "\log\", modTrendFile.ValideName(SerialNo), "_", Model, ".DAT"})
             ' Set before the dump and cleared below if the dump fails.
             Downloaded = True
             If Not NAK_UA Then
-                Ret = FlashMemoryDumpRead(BumpTestFilePath)
+                Ret = FlashMemoryDumpRead(DumpFilePath)
             Else
-                Ret = GetBinDump(BumpTestFilePath)
+                Ret = GetBinDump(DumpFilePath)
             End If
 
             If Not Ret = 0 Then
@@ -520,35 +525,35 @@ Partial Public Class EAGLE2
                     ' set after the dump. Later readers only clear it, so any failed reader leaves
                     ' it False. Every reader still runs and the transaction still commits after a
                     ' partial failure; only an exception rolls back.
-                    Ret = IntervalTrendFileRead(tmpid, mOleDbCon, BumpTestFilePath)
+                    Ret = IntervalTrendFileRead(tmpid, mOleDbCon, DumpFilePath)
                     If Not Ret = 0 Then
                         Downloaded = False
                     Else
                         Downloaded = True
                     End If
-                    Ret = AlarmTrendFileRead(tmpid, mOleDbCon, BumpTestFilePath)
+                    Ret = AlarmTrendFileRead(tmpid, mOleDbCon, DumpFilePath)
                     If Not Ret = 0 Then
                         Downloaded = False
                     End If
 
-                    Ret = AlarmEventFileRead(tmpid, mOleDbCon, BumpTestFilePath)
+                    Ret = AlarmEventFileRead(tmpid, mOleDbCon, DumpFilePath)
                     If Not Ret = 0 Then
                         Downloaded = False
                     End If
 
-                    Ret = TroubleEventFileRead(tmpid, mOleDbCon, BumpTestFilePath)
+                    Ret = TroubleEventFileRead(tmpid, mOleDbCon, DumpFilePath)
                     If Not Ret = 0 Then
                         Downloaded = False
                     End If
 
                     ' Unlike the other readers, this takes an empty cradle, a fixed date and True.
                     ' FlashMemoryPartRead passes the real cradle, the PC date and False.
-                    Ret = CalibrationHistoryFileRead("", New DateTime(1899, 12, 31), mOleDbCon, BumpTestFilePath, True)
+                    Ret = CalibrationHistoryFileRead("", New DateTime(1899, 12, 31), mOleDbCon, DumpFilePath, True)
                     If Not Ret = 0 Then
                         Downloaded = False
                     End If
 
-                    Ret = PowerOnOffEventFileRead(tmpid, mOleDbCon, BumpTestFilePath)
+                    Ret = PowerOnOffEventFileRead(tmpid, mOleDbCon, DumpFilePath)
                     If Not Ret = 0 Then
                         Downloaded = False
                     End If

@@ -101,17 +101,17 @@ Partial Public Class EAGLE2
             Points = PIDtable.Read(i).Point(HighLow)
             PidCSV = PidCSV & (i + 1) & sep
             PidCSV = PidCSV & PIDtable.Read(i).Name & sep & PIDtable.Read(i).LongName & sep
-            PidCSV = PidCSV & mdlCalibrationStation.g_ClsOther.GasValueAtFormat(PIDtable.Read(i).FullScale(HighLow), Points, -101.0F, -101.0F, -101, -101.0F, "", False) & sep
+            PidCSV = PidCSV & mdlCalibrationStation.g_ClsOther.GasValueAtFormat(PIDtable.Read(i).FullScale(HighLow), Points, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False) & sep
             ' Shows the resolution as a fraction, e.g. Points 2 gives "1/100". Csv2Pid turns "1/1"
             ' to "1/1000" back into 0 to 3.
             PidCSV = PidCSV & "1/" & (10 ^ Points) & sep
             PidCSV = PidCSV & PIDtable.Read(i).Unit(HighLow) & sep
             PidCSV = PidCSV & PIDtable.Read(i).Digit(HighLow) & sep
-            PidCSV = PidCSV & mdlCalibrationStation.g_ClsOther.GasValueAtFormat(PIDtable.Read(i).Warn(HighLow), Points, -101.0F, -101.0F, -101, -101.0F, "", False) & sep
-            PidCSV = PidCSV & mdlCalibrationStation.g_ClsOther.GasValueAtFormat(PIDtable.Read(i).Alarm(HighLow), Points, -101.0F, -101.0F, -101, -101.0F, "", False) & sep
-            PidCSV = PidCSV & mdlCalibrationStation.g_ClsOther.GasValueAtFormat(PIDtable.Read(i).Stel(HighLow), Points, -101.0F, -101.0F, -101, -101.0F, "", False) & sep
-            PidCSV = PidCSV & mdlCalibrationStation.g_ClsOther.GasValueAtFormat(PIDtable.Read(i).Twa(HighLow), Points, -101.0F, -101.0F, -101, -101.0F, "", False) & sep
-            PidCSV = PidCSV & mdlCalibrationStation.g_ClsOther.GasValueAtFormat(PIDtable.Read(i).AutoCal(HighLow), Points, -101.0F, -101.0F, -101, -101.0F, "", False) & sep
+            PidCSV = PidCSV & mdlCalibrationStation.g_ClsOther.GasValueAtFormat(PIDtable.Read(i).Warn(HighLow), Points, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False) & sep
+            PidCSV = PidCSV & mdlCalibrationStation.g_ClsOther.GasValueAtFormat(PIDtable.Read(i).Alarm(HighLow), Points, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False) & sep
+            PidCSV = PidCSV & mdlCalibrationStation.g_ClsOther.GasValueAtFormat(PIDtable.Read(i).Stel(HighLow), Points, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False) & sep
+            PidCSV = PidCSV & mdlCalibrationStation.g_ClsOther.GasValueAtFormat(PIDtable.Read(i).Twa(HighLow), Points, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False) & sep
+            PidCSV = PidCSV & mdlCalibrationStation.g_ClsOther.GasValueAtFormat(PIDtable.Read(i).AutoCal(HighLow), Points, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False) & sep
             ' Two decimals, e.g. 0.456 is written "0.46". Reading it back with CSng gives 0.46,
             ' not the first value. Format and CSng both follow the current culture, so writer and
             ' reader should share it.
@@ -161,27 +161,27 @@ Partial Public Class EAGLE2
             PIDtable.Read(col).Digit(HighLow) = CSng(separator(6))
             ' A "*****" cell is stored as -121.0F.
             If separator(7) = "*****" Then      '' 警報が設定されていない
-                PIDtable.Read(col).Warn(HighLow) = -121.0F
+                PIDtable.Read(col).Warn(HighLow) = enumGasEventNODATA
             Else
                 PIDtable.Read(col).Warn(HighLow) = CSng(separator(7))
             End If
             If separator(8) = "*****" Then      '' 警報が設定されていない
-                PIDtable.Read(col).Alarm(HighLow) = -121.0F
+                PIDtable.Read(col).Alarm(HighLow) = enumGasEventNODATA
             Else
                 PIDtable.Read(col).Alarm(HighLow) = CSng(separator(8))
             End If
             If separator(9) = "*****" Then      '' 警報が設定されていない
-                PIDtable.Read(col).Stel(HighLow) = -121.0F
+                PIDtable.Read(col).Stel(HighLow) = enumGasEventNODATA
             Else
                 PIDtable.Read(col).Stel(HighLow) = CSng(separator(9))
             End If
             If separator(10) = "*****" Then      '' 警報が設定されていない
-                PIDtable.Read(col).Twa(HighLow) = -121.0F
+                PIDtable.Read(col).Twa(HighLow) = enumGasEventNODATA
             Else
                 PIDtable.Read(col).Twa(HighLow) = CSng(separator(10))
             End If
             If separator(11) = "*****" Then      '' 警報が設定されていない
-                PIDtable.Read(col).AutoCal(HighLow) = -121.0F
+                PIDtable.Read(col).AutoCal(HighLow) = enumGasEventNODATA
             Else
                 PIDtable.Read(col).AutoCal(HighLow) = CSng(separator(11))
             End If

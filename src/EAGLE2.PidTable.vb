@@ -19,12 +19,12 @@ Partial Public Class EAGLE2
 
             '[Recieve Value]
             Dim RData As String = ""
-            Dim num As Integer
+            Dim pointValue As Integer
 
             'MR_B, MR_C, MR_E には未対応
 
             'Make & Send
-            Dim iRtn As Integer = MakeCmdStrAndSendCmdStr(Command, Com, Data, Chr(4), RData, 10)
+            Dim iRtn As Integer = MakeCmdStrAndSendCmdStr(Command, Com, Data, MES_EOT, RData, 10)
             If iRtn <> 0 Then
                 ' A -3 result marks LJ as unsupported instead of failing. The method returns 0 so
                 ' a read pass continues, and the flags later make PIDHighWrite and PIDNameWrite do
@@ -41,16 +41,16 @@ Partial Public Class EAGLE2
             ' (18), unit (20), digit (22-23), then warn, alarm, STEL, TWA, auto-cal and factor in
             ' 4-digit fields at 25, 30, 35, 40, 45 and 50. The point digit has to be read first
             ' because every other value is scaled by it.
-            num = CInt(RData.Substring(18, 1))
-            m_PIDtable.Read(No).Point(0) = num
-            m_PIDtable.Read(No).FullScale(0) = g_ClsOther.CheckToGasValuePoint("&H" & RData.Substring(13, 4), num)
+            pointValue = CInt(RData.Substring(18, 1))
+            m_PIDtable.Read(No).Point(0) = pointValue
+            m_PIDtable.Read(No).FullScale(0) = g_ClsOther.CheckToGasValuePoint("&H" & RData.Substring(13, 4), pointValue)
             m_PIDtable.Read(No).Unit(0) = g_ClsOther.CodeUnitStr(CInt("&H" & RData.Substring(20, 1)))
-            m_PIDtable.Read(No).Digit(0) = g_ClsOther.CheckToGasValuePoint("&H" & RData.Substring(22, 2), num)
-            m_PIDtable.Read(No).Warn(0) = g_ClsOther.CheckToGasValuePoint("&H" & RData.Substring(25, 4), num)
-            m_PIDtable.Read(No).Alarm(0) = g_ClsOther.CheckToGasValuePoint("&H" & RData.Substring(30, 4), num)
-            m_PIDtable.Read(No).Stel(0) = g_ClsOther.CheckToGasValuePoint("&H" & RData.Substring(35, 4), num)
-            m_PIDtable.Read(No).Twa(0) = g_ClsOther.CheckToGasValuePoint("&H" & RData.Substring(40, 4), num)
-            m_PIDtable.Read(No).AutoCal(0) = g_ClsOther.CheckToGasValuePoint("&H" & RData.Substring(45, 4), num)
+            m_PIDtable.Read(No).Digit(0) = g_ClsOther.CheckToGasValuePoint("&H" & RData.Substring(22, 2), pointValue)
+            m_PIDtable.Read(No).Warn(0) = g_ClsOther.CheckToGasValuePoint("&H" & RData.Substring(25, 4), pointValue)
+            m_PIDtable.Read(No).Alarm(0) = g_ClsOther.CheckToGasValuePoint("&H" & RData.Substring(30, 4), pointValue)
+            m_PIDtable.Read(No).Stel(0) = g_ClsOther.CheckToGasValuePoint("&H" & RData.Substring(35, 4), pointValue)
+            m_PIDtable.Read(No).Twa(0) = g_ClsOther.CheckToGasValuePoint("&H" & RData.Substring(40, 4), pointValue)
+            m_PIDtable.Read(No).AutoCal(0) = g_ClsOther.CheckToGasValuePoint("&H" & RData.Substring(45, 4), pointValue)
             ' ここはポイントはｓ２だから（で問題はない) 中はは1をpointにしている
             m_PIDtable.Read(No).Factor(0) = g_ClsOther.CheckToGasValuePoint("&H" & RData.Substring(50, 4), 2)
 
@@ -58,7 +58,7 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
 
@@ -96,11 +96,11 @@ Partial Public Class EAGLE2
 
             '[Recieve Value]
             Dim RData As String = ""
-            Dim num As Integer
+            Dim pointValue As Integer
             Dim iRtn As Integer
             Dim iCnt As Integer = 1
             While True
-                iRtn = MakeCmdStrAndSendCmdStr(Command, Com, Data, Chr(4), RData, 10)
+                iRtn = MakeCmdStrAndSendCmdStr(Command, Com, Data, MES_EOT, RData, 10)
                 If iRtn <> 0 Then
                     Return iRtn
                 End If
@@ -112,30 +112,30 @@ Partial Public Class EAGLE2
                     Exit While
                 End If
                 If iCnt > g_Setting.MaxRetry Then
-                    Return -5
+                    Return Rs232Result.SetCommandWriteError
                 End If
                 iCnt += 1
             End While
 
             ' The stored values come from the device echo, not from the arguments, so the table
             ' holds what the device accepted.
-            num = CInt(RData.Substring(18, 1))
-            m_PIDtable.Read(No).Point(0) = num
-            m_PIDtable.Read(No).FullScale(0) = g_ClsOther.CheckToGasValuePoint("&H" & RData.Substring(13, 4), num)
+            pointValue = CInt(RData.Substring(18, 1))
+            m_PIDtable.Read(No).Point(0) = pointValue
+            m_PIDtable.Read(No).FullScale(0) = g_ClsOther.CheckToGasValuePoint("&H" & RData.Substring(13, 4), pointValue)
             m_PIDtable.Read(No).Unit(0) = g_ClsOther.CodeUnitStr(CInt("&H" & RData.Substring(20, 1)))
-            m_PIDtable.Read(No).Digit(0) = g_ClsOther.CheckToGasValuePoint("&H" & RData.Substring(22, 2), num)
-            m_PIDtable.Read(No).Warn(0) = g_ClsOther.CheckToGasValuePoint("&H" & RData.Substring(25, 4), num)
-            m_PIDtable.Read(No).Alarm(0) = g_ClsOther.CheckToGasValuePoint("&H" & RData.Substring(30, 4), num)
-            m_PIDtable.Read(No).Stel(0) = g_ClsOther.CheckToGasValuePoint("&H" & RData.Substring(35, 4), num)
-            m_PIDtable.Read(No).Twa(0) = g_ClsOther.CheckToGasValuePoint("&H" & RData.Substring(40, 4), num)
-            m_PIDtable.Read(No).AutoCal(0) = g_ClsOther.CheckToGasValuePoint("&H" & RData.Substring(45, 4), num)
+            m_PIDtable.Read(No).Digit(0) = g_ClsOther.CheckToGasValuePoint("&H" & RData.Substring(22, 2), pointValue)
+            m_PIDtable.Read(No).Warn(0) = g_ClsOther.CheckToGasValuePoint("&H" & RData.Substring(25, 4), pointValue)
+            m_PIDtable.Read(No).Alarm(0) = g_ClsOther.CheckToGasValuePoint("&H" & RData.Substring(30, 4), pointValue)
+            m_PIDtable.Read(No).Stel(0) = g_ClsOther.CheckToGasValuePoint("&H" & RData.Substring(35, 4), pointValue)
+            m_PIDtable.Read(No).Twa(0) = g_ClsOther.CheckToGasValuePoint("&H" & RData.Substring(40, 4), pointValue)
+            m_PIDtable.Read(No).AutoCal(0) = g_ClsOther.CheckToGasValuePoint("&H" & RData.Substring(45, 4), pointValue)
             m_PIDtable.Read(No).Factor(0) = g_ClsOther.CheckToGasValuePoint("&H" & RData.Substring(50, 4), 2)
 
             Return 0
 
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
 
@@ -157,7 +157,7 @@ Partial Public Class EAGLE2
             Dim RData As String = ""
             Dim iRtn As Integer
 
-            iRtn = MakeCmdStrAndSendCmdStr(Command, Com, Data, Chr(4), RData, 10)
+            iRtn = MakeCmdStrAndSendCmdStr(Command, Com, Data, MES_EOT, RData, 10)
             If iRtn <> 0 Then
                 Return iRtn
             End If
@@ -166,7 +166,7 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
 
@@ -198,7 +198,7 @@ Partial Public Class EAGLE2
             Dim iRtn As Integer
             Dim iCnt As Integer = 1
             While True
-                iRtn = MakeCmdStrAndSendCmdStr(Command, Com, Data, Chr(4), RData, 10)
+                iRtn = MakeCmdStrAndSendCmdStr(Command, Com, Data, MES_EOT, RData, 10)
                 If iRtn <> 0 Then
                     Return iRtn
                 End If
@@ -206,7 +206,7 @@ Partial Public Class EAGLE2
                     Exit While
                 End If
                 If iCnt > g_Setting.MaxRetry Then
-                    Return -5
+                    Return Rs232Result.SetCommandWriteError
                 End If
                 iCnt += 1
             End While
@@ -215,7 +215,7 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
 
@@ -236,7 +236,7 @@ Partial Public Class EAGLE2
             Dim RData As String = ""
 
             'Make & Send
-            Dim iRtn As Integer = MakeCmdStrAndSendCmdStr(Command, Com, Data, Chr(4), RData, 10)
+            Dim iRtn As Integer = MakeCmdStrAndSendCmdStr(Command, Com, Data, MES_EOT, RData, 10)
             If iRtn <> 0 Then
                 Return iRtn
             End If
@@ -249,7 +249,7 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
 
@@ -264,7 +264,7 @@ Partial Public Class EAGLE2
             Dim RData As String = ""
 
             'Make & Send
-            Dim iRtn As Integer = MakeCmdStrAndSendCmdStr(Command, Com, Data, Chr(4), RData, 10)
+            Dim iRtn As Integer = MakeCmdStrAndSendCmdStr(Command, Com, Data, MES_EOT, RData, 10)
             If iRtn <> 0 Then
                 Return iRtn
             End If
@@ -273,7 +273,7 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
 #End Region
@@ -296,7 +296,7 @@ Partial Public Class EAGLE2
         'バイナリをスルーする
         InitializeBinary(FilePath, 8192)
 
-        Dim iRtn As Integer = SendStrReceiveBin(Command, Com, Data, Chr(4), RData, 8192)
+        Dim iRtn As Integer = SendStrReceiveBin(Command, Com, Data, MES_EOT, RData, 8192)
         If iRtn <> 0 Then
             Return iRtn
         End If
@@ -322,14 +322,14 @@ Partial Public Class EAGLE2
             Dim RData As String = ""
 
             'Make & Send
-            Dim iRtn As Integer = MakeCmdStrAndSendCmdStr(Command, Com, Data, Chr(4), RData, 10)
+            Dim iRtn As Integer = MakeCmdStrAndSendCmdStr(Command, Com, Data, MES_EOT, RData, 10)
             If iRtn <> 0 Then
                 Return iRtn
             End If
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
 #End Region
@@ -348,7 +348,7 @@ Partial Public Class EAGLE2
             '[Recieve Value]
             Dim RData As String = ""
 
-            Dim iRtn As Integer = MakeCmdStrAndSendCmdStr(Command, Com, Data, Chr(4), RData, 10)
+            Dim iRtn As Integer = MakeCmdStrAndSendCmdStr(Command, Com, Data, MES_EOT, RData, 10)
             If iRtn <> 0 Then
                 Return iRtn
             End If
@@ -358,7 +358,7 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
 
@@ -374,7 +374,7 @@ Partial Public Class EAGLE2
             Dim Data As String = Hex$(dat)
             Dim RData As String = ""
 
-            Dim iRtn As Integer = MakeCmdStrAndSendCmdStr(Command, Com, Data, Chr(4), RData, 10)
+            Dim iRtn As Integer = MakeCmdStrAndSendCmdStr(Command, Com, Data, MES_EOT, RData, 10)
             If iRtn <> 0 Then
                 Return iRtn
             End If
@@ -382,7 +382,7 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
 
@@ -404,7 +404,7 @@ Partial Public Class EAGLE2
             Dim RetArrayStr() As String
 
             'Make & Send
-            Dim iRtn As Integer = MakeCmdStrAndSendCmdStr(Command, Com, Data, Chr(4), RData, 10)
+            Dim iRtn As Integer = MakeCmdStrAndSendCmdStr(Command, Com, Data, MES_EOT, RData, 10)
             If iRtn <> 0 Then
                 If iRtn = -3 Then
                     NAK_LA = True
@@ -442,7 +442,7 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
 
@@ -474,7 +474,7 @@ Partial Public Class EAGLE2
             Dim iRtn As Integer
             Dim iCnt As Integer = 1
             While True
-                iRtn = MakeCmdStrAndSendCmdStr(Command, Com, Data, Chr(4), RData, 10)
+                iRtn = MakeCmdStrAndSendCmdStr(Command, Com, Data, MES_EOT, RData, 10)
                 If iRtn <> 0 Then
                     Return iRtn
                 End If
@@ -482,7 +482,7 @@ Partial Public Class EAGLE2
                     Exit While
                 End If
                 If iCnt > g_Setting.MaxRetry Then
-                    Return -5
+                    Return Rs232Result.SetCommandWriteError
                 End If
                 iCnt += 1
             End While
@@ -495,7 +495,7 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
 #End Region
@@ -512,7 +512,7 @@ Partial Public Class EAGLE2
         Dim RData() As Byte
         ReDim RData(CInt(FLASH_SIZE) - 1)
 
-        Dim iRtn As Integer = SendStrReceiveBin(Command, Com, Data, Chr(4), RData, CInt(FLASH_SIZE))
+        Dim iRtn As Integer = SendStrReceiveBin(Command, Com, Data, MES_EOT, RData, CInt(FLASH_SIZE))
         If iRtn <> 0 Then
             Return iRtn
         End If
@@ -543,7 +543,7 @@ Partial Public Class EAGLE2
             Dim RData As String = ""
 
             'Make & Send
-            Dim iRtn As Integer = MakeCmdStrAndSendCmdStr(Command, Com, Data, Chr(4), RData, 10)
+            Dim iRtn As Integer = MakeCmdStrAndSendCmdStr(Command, Com, Data, MES_EOT, RData, 10)
             If iRtn <> 0 Then
                 Return iRtn
             End If
@@ -553,7 +553,7 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
 
@@ -570,7 +570,7 @@ Partial Public Class EAGLE2
             Dim RData As String = ""
 
             'Make & Send
-            Dim iRtn As Integer = MakeCmdStrAndSendCmdStr(Command, Com, Data, Chr(4), RData, 10)
+            Dim iRtn As Integer = MakeCmdStrAndSendCmdStr(Command, Com, Data, MES_EOT, RData, 10)
             If iRtn <> 0 Then
                 Return iRtn
             End If
@@ -579,7 +579,7 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
 
@@ -600,7 +600,7 @@ Partial Public Class EAGLE2
             Dim RData As String = ""
 
             'Make & Send
-            Dim iRtn As Integer = MakeCmdStrAndSendCmdStr(Command, Com, Data, Chr(4), RData, 10)
+            Dim iRtn As Integer = MakeCmdStrAndSendCmdStr(Command, Com, Data, MES_EOT, RData, 10)
             If iRtn <> 0 Then
                 Return iRtn
             End If
@@ -609,7 +609,7 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
 
@@ -626,7 +626,7 @@ Partial Public Class EAGLE2
             Dim RData As String = ""
 
             'Make & Send
-            Dim iRtn As Integer = MakeCmdStrAndSendCmdStr(Command, Com, Data, Chr(4), RData, 10)
+            Dim iRtn As Integer = MakeCmdStrAndSendCmdStr(Command, Com, Data, MES_EOT, RData, 10)
             If iRtn <> 0 Then
                 Return iRtn
             End If
@@ -635,7 +635,7 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
 
@@ -659,7 +659,7 @@ Partial Public Class EAGLE2
             Dim RData As String = ""
 
             'Make & Send
-            Dim iRtn As Integer = MakeCmdStrAndSendCmdStr(Command, Com, Data, Chr(4), RData, 10)
+            Dim iRtn As Integer = MakeCmdStrAndSendCmdStr(Command, Com, Data, MES_EOT, RData, 10)
             If iRtn <> 0 Then
                 Return iRtn
             End If
@@ -673,7 +673,7 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
 

@@ -18,24 +18,24 @@ Partial Public Class EAGLE2
         Dim lRet As Integer
         ' Set by any failed read or write and by a serial number mismatch. At the end it turns the
         ' cradle status to STS_FAILURE and logs Message598, but the session is still saved.
-        Dim lChanged As Boolean = False
+        Dim lFailed As Boolean = False
         Dim sMsg As String
         Dim i As Integer
         Dim indxGAS As Integer
         Dim dtmDateTime As DateTime
         Dim connDB As General.OleDbCon
         Dim dtmNow As DateTime
-        Dim sProcased As String
+        Dim sSql As String
         Try
 
-            ' Every step below follows one pattern. A nonzero result marks the session as changed,
+            ' Every step below follows one pattern. A nonzero result marks the session as failed,
             ' then the cradle is asked whether the instrument is still connected. Reading goes on
             ' unless that check fails or reports "NOTUSED". In that case the jump skips everything
             ' left, including the clock write and the database update. An instrument removed
             ' between two successful reads is only noticed at the next failed read.
             lRet = GasNameRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 ' lRet now holds the confirmation result, not the read result, and only that value
                 ' decides whether to go on.
                 lRet = Cradle.DeviceConnectionConfirmRead()
@@ -46,7 +46,7 @@ Partial Public Class EAGLE2
 
             lRet = GasPointRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -55,7 +55,7 @@ Partial Public Class EAGLE2
 
             lRet = GasFullScaleRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -64,7 +64,7 @@ Partial Public Class EAGLE2
 
             lRet = GasDigitRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -73,7 +73,7 @@ Partial Public Class EAGLE2
 
             lRet = GasUnitRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -82,7 +82,7 @@ Partial Public Class EAGLE2
 
             lRet = GasSensorTypeRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -91,7 +91,7 @@ Partial Public Class EAGLE2
 
             lRet = GasRatioRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -100,7 +100,7 @@ Partial Public Class EAGLE2
 
             lRet = GasCombinationRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -110,7 +110,7 @@ Partial Public Class EAGLE2
             ' ahead of that loop.
             lRet = AllGasDataRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -132,7 +132,7 @@ Partial Public Class EAGLE2
 
             lRet = RomNumberRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -141,7 +141,7 @@ Partial Public Class EAGLE2
 
             lRet = SUMValueRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -150,7 +150,7 @@ Partial Public Class EAGLE2
 
             lRet = FlowValueThresholdRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -158,7 +158,7 @@ Partial Public Class EAGLE2
             End If
             lRet = ADValueRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -167,7 +167,7 @@ Partial Public Class EAGLE2
 
             lRet = SubADValueRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -176,7 +176,7 @@ Partial Public Class EAGLE2
 
             lRet = FlammablePatternRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -185,7 +185,7 @@ Partial Public Class EAGLE2
 
             lRet = AlarmPatternRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -194,7 +194,7 @@ Partial Public Class EAGLE2
 
             lRet = CalibrationIntervalRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -203,7 +203,7 @@ Partial Public Class EAGLE2
 
             lRet = CalibrationReminderRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -212,7 +212,7 @@ Partial Public Class EAGLE2
 
             lRet = CalibrationPeriodCheckMethodRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -221,7 +221,7 @@ Partial Public Class EAGLE2
 
             lRet = IntervalTrendCycleRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -230,7 +230,7 @@ Partial Public Class EAGLE2
 
             lRet = IDVisibleOnOffRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -239,7 +239,7 @@ Partial Public Class EAGLE2
 
             lRet = LaunchBreakOnOffRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -248,7 +248,7 @@ Partial Public Class EAGLE2
 
             lRet = AlarmSilenceOnOffRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -257,7 +257,7 @@ Partial Public Class EAGLE2
 
             lRet = ConfirmationBeepRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -266,7 +266,7 @@ Partial Public Class EAGLE2
 
             lRet = DataLogOverwriteOnOffRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -275,7 +275,7 @@ Partial Public Class EAGLE2
 
             lRet = LCDBacklightTimeRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -284,7 +284,7 @@ Partial Public Class EAGLE2
 
             lRet = LCDContrastRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -293,7 +293,7 @@ Partial Public Class EAGLE2
 
             lRet = ZeroSuppressRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -302,7 +302,7 @@ Partial Public Class EAGLE2
 
             lRet = ZeroFollowerRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -311,7 +311,7 @@ Partial Public Class EAGLE2
 
             lRet = MEZeroSpanRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -320,7 +320,7 @@ Partial Public Class EAGLE2
 
             lRet = OxyAlarmTypeRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -329,7 +329,7 @@ Partial Public Class EAGLE2
 
             lRet = DemandZeroSpanFCDispRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -338,7 +338,7 @@ Partial Public Class EAGLE2
 
             lRet = MEDispAliveDispRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -346,7 +346,7 @@ Partial Public Class EAGLE2
             End If
             lRet = CatMeEVRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -354,7 +354,7 @@ Partial Public Class EAGLE2
             End If
             lRet = CatMeH2DARead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -363,7 +363,7 @@ Partial Public Class EAGLE2
 
             lRet = CatMeZeroDARead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -372,7 +372,7 @@ Partial Public Class EAGLE2
 
             lRet = LBModeRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -381,7 +381,7 @@ Partial Public Class EAGLE2
 
             lRet = ConversionOnOffRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -390,7 +390,7 @@ Partial Public Class EAGLE2
 
             lRet = AlrRangeOnOffRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -399,7 +399,7 @@ Partial Public Class EAGLE2
 
             lRet = PasswordOnOffRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -408,7 +408,7 @@ Partial Public Class EAGLE2
 
             lRet = PasswordRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -417,7 +417,7 @@ Partial Public Class EAGLE2
 
             lRet = IRAutoRangeRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -429,7 +429,7 @@ Partial Public Class EAGLE2
             For i = 0 To 5
                 lRet = LongNameRead(i)
                 If lRet <> 0 Then
-                    lChanged = True
+                    lFailed = True
                     lRet = Cradle.DeviceConnectionConfirmRead()
                     If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                         GoTo GetAllParameter_ReadingCancel
@@ -440,7 +440,7 @@ Partial Public Class EAGLE2
 
             lRet = CATAlarmRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -449,7 +449,7 @@ Partial Public Class EAGLE2
 
             lRet = LoggerPointerRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -460,7 +460,7 @@ Partial Public Class EAGLE2
             For i = 0 To 4
                 lRet = UserConvRead(i)
                 If lRet <> 0 Then
-                    lChanged = True
+                    lFailed = True
                     lRet = Cradle.DeviceConnectionConfirmRead()
                     If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                         GoTo GetAllParameter_ReadingCancel
@@ -472,7 +472,7 @@ Partial Public Class EAGLE2
             For i = 0 To 29
                 lRet = PreDefConvRead(i)
                 If lRet <> 0 Then
-                    lChanged = True
+                    lFailed = True
                     lRet = Cradle.DeviceConnectionConfirmRead()
                     If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                         GoTo GetAllParameter_ReadingCancel
@@ -484,7 +484,7 @@ Partial Public Class EAGLE2
             For i = 0 To 34
                 lRet = ConvInfoRead(i)
                 If lRet <> 0 Then
-                    lChanged = True
+                    lFailed = True
                     lRet = Cradle.DeviceConnectionConfirmRead()
                     If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                         GoTo GetAllParameter_ReadingCancel
@@ -494,7 +494,7 @@ Partial Public Class EAGLE2
 
             lRet = ConvCntRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -505,7 +505,7 @@ Partial Public Class EAGLE2
             For i = 0 To 16
                 lRet = PIDNameRead(i)
                 If lRet <> 0 Then
-                    lChanged = True
+                    lFailed = True
                     lRet = Cradle.DeviceConnectionConfirmRead()
                     If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                         GoTo GetAllParameter_ReadingCancel
@@ -516,7 +516,7 @@ Partial Public Class EAGLE2
 
                 lRet = PIDHighRead(i)
                 If lRet <> 0 Then
-                    lChanged = True
+                    lFailed = True
                     lRet = Cradle.DeviceConnectionConfirmRead()
                     If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                         GoTo GetAllParameter_ReadingCancel
@@ -528,7 +528,7 @@ Partial Public Class EAGLE2
 
                 lRet = PIDLowRead(i)
                 If lRet <> 0 Then
-                    lChanged = True
+                    lFailed = True
                     lRet = Cradle.DeviceConnectionConfirmRead()
                     If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                         GoTo GetAllParameter_ReadingCancel
@@ -538,7 +538,7 @@ Partial Public Class EAGLE2
 
             lRet = AutoZeroRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -547,7 +547,7 @@ Partial Public Class EAGLE2
 
             lRet = LanguageRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -556,7 +556,7 @@ Partial Public Class EAGLE2
 
             lRet = BatteryRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -565,7 +565,7 @@ Partial Public Class EAGLE2
 
             lRet = OtherEVRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -574,7 +574,7 @@ Partial Public Class EAGLE2
 
             lRet = LogoDispRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -583,7 +583,7 @@ Partial Public Class EAGLE2
 
             lRet = LogaRemainDispRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -592,7 +592,7 @@ Partial Public Class EAGLE2
 
             lRet = AlarmPointDispRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -600,7 +600,7 @@ Partial Public Class EAGLE2
             End If
             lRet = GasNameDispRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -608,7 +608,7 @@ Partial Public Class EAGLE2
             End If
             lRet = DateTimeDispRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -616,7 +616,7 @@ Partial Public Class EAGLE2
             End If
             lRet = UserLogoRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -626,7 +626,7 @@ Partial Public Class EAGLE2
             ' PC time, so the value read is the instrument's own time as docked.
             lRet = DateTimeRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -638,7 +638,7 @@ Partial Public Class EAGLE2
 
             lRet = FirstAlarmRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -646,7 +646,7 @@ Partial Public Class EAGLE2
             End If
             lRet = SecondAlarmRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -654,7 +654,7 @@ Partial Public Class EAGLE2
             End If
             lRet = STELAlarmRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -662,7 +662,7 @@ Partial Public Class EAGLE2
             End If
             lRet = TWAAlarmRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -671,7 +671,7 @@ Partial Public Class EAGLE2
 
             lRet = AutoCALDensityRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -680,7 +680,7 @@ Partial Public Class EAGLE2
 
             lRet = LastCalibrationRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -689,7 +689,7 @@ Partial Public Class EAGLE2
 
             lRet = catOnOffRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -698,7 +698,7 @@ Partial Public Class EAGLE2
 
             lRet = DataLogClearRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -707,7 +707,7 @@ Partial Public Class EAGLE2
 
             lRet = InertOnOffRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -719,7 +719,7 @@ Partial Public Class EAGLE2
             If m_InertOnoff.Read <> -1 Then
                 lRet = Inert1stRead()
                 If lRet <> 0 Then
-                    lChanged = True
+                    lFailed = True
                     lRet = Cradle.DeviceConnectionConfirmRead()
                     If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                         GoTo GetAllParameter_ReadingCancel
@@ -727,7 +727,7 @@ Partial Public Class EAGLE2
                 End If
                 lRet = Inert2ndRead()
                 If lRet <> 0 Then
-                    lChanged = True
+                    lFailed = True
                     lRet = Cradle.DeviceConnectionConfirmRead()
                     If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                         GoTo GetAllParameter_ReadingCancel
@@ -737,7 +737,7 @@ Partial Public Class EAGLE2
 
             lRet = isCATOtherRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -747,24 +747,24 @@ Partial Public Class EAGLE2
             ' SerialNumber.Read must be filled before the comparison below.
             lRet = SerialNumberRead()
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
                 End If
             End If
 
-            ' A serial number that differs from SerialNo counts as a change even when every read
+            ' A serial number that differs from SerialNo counts as a failure even when every read
             ' succeeded.
             If SerialNo <> SerialNumber.Read Then
-                lChanged = True
+                lFailed = True
             End If
             ' The clock is set only after all reads. A failed write is handled like a failed read
             ' and can still end the session through the cancel jump.
             dtmNow = Now
             lRet = DateTimeWrite(dtmNow)
             If lRet <> 0 Then
-                lChanged = True
+                lFailed = True
                 lRet = Cradle.DeviceConnectionConfirmRead()
                 If Not (lRet = 0 AndAlso Cradle.DeviceConnectionConfirm.Read <> "NOTUSED") Then
                     GoTo GetAllParameter_ReadingCancel
@@ -784,27 +784,27 @@ Partial Public Class EAGLE2
                     connDB.BeginTrans()
                     Try
 
-                        '20130819 DELETE DATA AS THEY WILL BE DOWNLOAD INTO SYSTEM AFTER
-                        sProcased = "DELETE"
-                        sProcased = sProcased & " FROM IDS"
-                        sProcased = sProcased & " WHERE ID = " & ID
-                        connDB.ExecuteSql(sProcased)
+                        ' DELETE DATA AS THEY WILL BE DOWNLOAD INTO SYSTEM AFTER
+                        sSql = "DELETE"
+                        sSql = sSql & " FROM IDS"
+                        sSql = sSql & " WHERE ID = " & ID
+                        connDB.ExecuteSql(sSql)
 
-                        sProcased = "DELETE"
-                        sProcased = sProcased & " FROM SETUP"
-                        sProcased = sProcased & " WHERE ID = " & ID
-                        connDB.ExecuteSql(sProcased)
+                        sSql = "DELETE"
+                        sSql = sSql & " FROM SETUP"
+                        sSql = sSql & " WHERE ID = " & ID
+                        connDB.ExecuteSql(sSql)
 
-                        sProcased = "DELETE"
-                        sProcased = sProcased & " FROM FACTORY"
-                        sProcased = sProcased & " WHERE ID = " & ID
-                        connDB.ExecuteSql(sProcased)
+                        sSql = "DELETE"
+                        sSql = sSql & " FROM FACTORY"
+                        sSql = sSql & " WHERE ID = " & ID
+                        connDB.ExecuteSql(sSql)
                         ' Written in the same transaction as the deletes, using the PC time taken
                         ' right after DateTimeRead.
                         InsertDeviceLog(0, ID, connDB, dtmDateTime)
-                        ' The session is committed even when lChanged is set; only the status and
+                        ' The session is committed even when lFailed is set; only the status and
                         ' the extra Message598 differ.
-                        If lChanged Then
+                        If lFailed Then
                             Cradle.CradleStatus = BaseCradle.EnumStatus.STS_FAILURE
                             sMsg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message598"), Trim(SerialNo), "", "")
                             g_MainForm.WriteLogList(1, sMsg)

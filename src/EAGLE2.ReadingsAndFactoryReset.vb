@@ -25,12 +25,12 @@ Partial Public Class EAGLE2
             Dim strSignal As String = "R"
             Dim strData As String = ""
             Dim strRecvStr As String = ""
-            Dim nRet = MakeCmdStrAndSendCmdStr(strCmdStr, strSignal, strData, ChrW(4), strRecvStr, 10)
+            Dim nRet = MakeCmdStrAndSendCmdStr(strCmdStr, strSignal, strData, MES_EOT, strRecvStr, 10)
             If nRet <> 0 Then Return nRet
 
             ' Payload starts at index 10. An ACK there instead of data means the unit sent no
             ' readings.
-            If strRecvStr.Substring(10, 1) <> ChrW(6) Then
+            If strRecvStr.Substring(10, 1) <> ASCII.ACK Then
                 Dim i As Integer
                 For i = 1 To Me.SensorCmdCount
                     ' Each sensor field is 5 characters wide: 4 hex digits plus a separator.
@@ -40,7 +40,7 @@ Partial Public Class EAGLE2
                     If m_SensorType.Read.Type(i - 1) = EnumSensorType.WIRE_TYPE Then
                         ' The value 56797 is stored as is. It is never scaled or converted by
                         ' code2ppm.
-                        If CInt("&H" & getData) <> 56797 Then
+                        If CInt("&H" & getData) <> mdlBinaryDump.NODATA Then
                             ' The high byte times 256 plus the low byte gives the 4-digit hex
                             ' value. For example, "01F4" is 1 * 256 + 244 = 500.
                             Dim dTemp As Integer = g_ClsOther.code2ppm(CInt("&H" & Mid$(getData, 1, 2)) * 256 + CInt("&H" & Mid$(getData, 3, 2)))
@@ -49,14 +49,14 @@ Partial Public Class EAGLE2
                             ' by 2.
                             dData = dTemp * (m_FullScale.Read.Data(i - 1) / m_Ratio.Read.Data(0))
                         Else
-                            dData = 56797
+                            dData = mdlBinaryDump.NODATA
                         End If
                         m_NowDensityValue.Read.SensorValue(i - 1) = g_ClsOther.CheckToGasValuePoint(CStr(dData), m_Point.Read.Point(i - 1))
                     Else
-                        If CInt("&H" & getData) <> 56797 Then
+                        If CInt("&H" & getData) <> mdlBinaryDump.NODATA Then
                             dData = CInt("&H" & Mid$(getData, 1, 2)) * 256 + CInt("&H" & Mid$(getData, 3, 2))
                         Else
-                            dData = 56797
+                            dData = mdlBinaryDump.NODATA
                         End If
                         m_NowDensityValue.Read.SensorValue(i - 1) = g_ClsOther.CheckToGasValuePoint(CStr(dData), m_Point.Read.Point(i - 1))
                     End If
@@ -67,7 +67,7 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
 
@@ -84,7 +84,7 @@ Partial Public Class EAGLE2
             Dim strSignal As String = "R"
             Dim strData As String = ""
             Dim strRecvStr As String = ""
-            Dim nRet = MakeCmdStrAndSendCmdStr(strCmdStr, strSignal, strData, ChrW(4), strRecvStr, 10)
+            Dim nRet = MakeCmdStrAndSendCmdStr(strCmdStr, strSignal, strData, MES_EOT, strRecvStr, 10)
             If nRet <> 0 Then Return nRet
 
             ' Version is the 5 characters after the header, trimmed.
@@ -92,7 +92,7 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
 
@@ -108,11 +108,11 @@ Partial Public Class EAGLE2
             Dim strSignal As String = "R"
             Dim strData As String = ""
             Dim strRecvStr As String = ""
-            Dim nRet = MakeCmdStrAndSendCmdStr(strCmdStr, strSignal, strData, ChrW(4), strRecvStr, 10)
+            Dim nRet = MakeCmdStrAndSendCmdStr(strCmdStr, strSignal, strData, MES_EOT, strRecvStr, 10)
             If nRet <> 0 Then Return nRet
 
             ' An ACK-only reply is shown as "----" and still returns 0.
-            If strRecvStr.Substring(10, 1) <> ChrW(6) Then
+            If strRecvStr.Substring(10, 1) <> ASCII.ACK Then
                 m_SUMValue.Read = strRecvStr.Substring(10, 4)
             Else
                 m_SUMValue.Read = "----"
@@ -120,7 +120,7 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
 
@@ -134,7 +134,7 @@ Partial Public Class EAGLE2
             Dim strSignal As String = "R"
             Dim strData As String = ""
             Dim strRecvStr As String = ""
-            Dim nRet = MakeCmdStrAndSendCmdStr(strCmdStr, strSignal, strData, ChrW(4), strRecvStr, 10)
+            Dim nRet = MakeCmdStrAndSendCmdStr(strCmdStr, strSignal, strData, MES_EOT, strRecvStr, 10)
             If nRet <> 0 Then Return nRet
 
             ' Main converter channels fill Ch(0) to Ch(13). Each is a 4-digit hex field in a
@@ -146,7 +146,7 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
 
@@ -166,7 +166,7 @@ Partial Public Class EAGLE2
             Dim strSignal As String = "R"
             Dim strData As String = ""
             Dim strRecvStr As String = ""
-            Dim nRet = MakeCmdStrAndSendCmdStr(strCmdStr, strSignal, strData, ChrW(4), strRecvStr, 10)
+            Dim nRet = MakeCmdStrAndSendCmdStr(strCmdStr, strSignal, strData, MES_EOT, strRecvStr, 10)
             If nRet <> 0 Then Return nRet
 
             For i As Integer = 0 To 11
@@ -176,7 +176,7 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
 
@@ -190,7 +190,7 @@ Partial Public Class EAGLE2
             Dim strSignal As String = "R"
             Dim strData As String = ""
             Dim strRecvStr As String = ""
-            Dim nRet = MakeCmdStrAndSendCmdStr(strCmdStr, strSignal, strData, ChrW(4), strRecvStr, 10)
+            Dim nRet = MakeCmdStrAndSendCmdStr(strCmdStr, strSignal, strData, MES_EOT, strRecvStr, 10)
             If nRet <> 0 Then Return nRet
 
             ' Each sensor record is 14 characters: 3-character name at offset 0, 4-hex full scale
@@ -220,7 +220,7 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
 
@@ -243,18 +243,18 @@ Partial Public Class EAGLE2
             Dim strSignal As String = "E"
             Dim strData As String = ""
             Dim strRecvStr As String = ""
-            Dim nRet = MakeCmdStrAndSendCmdStr(strCmdStr, strSignal, strData, ChrW(4), strRecvStr, 10)
+            Dim nRet = MakeCmdStrAndSendCmdStr(strCmdStr, strSignal, strData, MES_EOT, strRecvStr, 10)
             If nRet <> 0 Then Return nRet
 
             ' Any reply other than ACK leaves Complete False but still returns 0. Callers must
             ' check Complete.
-            If strRecvStr.Substring(10, 1) = ChrW(6) Then
+            If strRecvStr.Substring(10, 1) = ASCII.ACK Then
                 m_DataLogClear.Complete = True
             End If
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
 
@@ -270,17 +270,17 @@ Partial Public Class EAGLE2
             Dim strSignal As String = "R"
             Dim strData As String = ""
             Dim strRecvStr As String = ""
-            Dim nRet = MakeCmdStrAndSendCmdStr(strCmdStr, strSignal, strData, ChrW(4), strRecvStr, 10)
+            Dim nRet = MakeCmdStrAndSendCmdStr(strCmdStr, strSignal, strData, MES_EOT, strRecvStr, 10)
             If nRet <> 0 Then Return nRet
 
-            If strRecvStr.Substring(10, 1) <> ChrW(6) Then
+            If strRecvStr.Substring(10, 1) <> ASCII.ACK Then
                 ' The setting is a single decimal digit at the start of the payload.
                 m_DataLogClear.Read = CInt(strRecvStr.Substring(10, 1))
             End If
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
 
@@ -298,14 +298,14 @@ Partial Public Class EAGLE2
             ' MaxRetry + 1 attempts in total: with MaxRetry 3, the fourth mismatch returns -5.
             Dim wCount As Integer = 1
             Do
-                Dim nRet = MakeCmdStrAndSendCmdStr(strCmdStr, strSignal, strData, ChrW(4), strRecvStr, 10)
+                Dim nRet = MakeCmdStrAndSendCmdStr(strCmdStr, strSignal, strData, MES_EOT, strRecvStr, 10)
                 If nRet <> 0 Then Return nRet
 
                 ' A reply shorter than strData makes Substring throw, which ends as -9 rather than
                 ' a retry.
                 If strData = strRecvStr.Substring(10, strData.Length) Then Exit Do
 
-                If wCount > g_Setting.MaxRetry Then Return -5
+                If wCount > g_Setting.MaxRetry Then Return Rs232Result.SetCommandWriteError
                 wCount += 1
             Loop
 
@@ -313,7 +313,7 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
 
@@ -329,10 +329,10 @@ Partial Public Class EAGLE2
             Dim strSignal As String = "W"
             Dim strData As String = ""
             Dim strRecvStr As String = ""
-            Dim nRet = MakeCmdStrAndSendCmdStr(strCmdStr, strSignal, strData, ChrW(4), strRecvStr, 10)
+            Dim nRet = MakeCmdStrAndSendCmdStr(strCmdStr, strSignal, strData, MES_EOT, strRecvStr, 10)
             If nRet <> 0 Then Return nRet
 
-            If strRecvStr.Substring(10, 1) = ChrW(6) Then
+            If strRecvStr.Substring(10, 1) = ASCII.ACK Then
                 m_PowerOff.Write = True
             Else
                 m_PowerOff.Write = False
@@ -340,7 +340,7 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
 
@@ -356,10 +356,10 @@ Partial Public Class EAGLE2
             Dim strSignal As String = "W"
             Dim strData As String = ""
             Dim strRecvStr As String = ""
-            Dim nRet = MakeCmdStrAndSendCmdStr(strCmdStr, strSignal, strData, ChrW(4), strRecvStr, 10)
+            Dim nRet = MakeCmdStrAndSendCmdStr(strCmdStr, strSignal, strData, MES_EOT, strRecvStr, 10)
             If nRet <> 0 Then Return nRet
 
-            If strRecvStr.Substring(10, 1) = ChrW(6) Then
+            If strRecvStr.Substring(10, 1) = ASCII.ACK Then
                 m_DefaultSet.Write = True
             Else
                 m_DefaultSet.Write = False
@@ -367,7 +367,7 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
 
@@ -383,10 +383,10 @@ Partial Public Class EAGLE2
             Dim strSignal As String = "W"
             Dim strData As String = ""
             Dim strRecvStr As String = ""
-            Dim nRet = MakeCmdStrAndSendCmdStr(strCmdStr, strSignal, strData, ChrW(4), strRecvStr, 10)
+            Dim nRet = MakeCmdStrAndSendCmdStr(strCmdStr, strSignal, strData, MES_EOT, strRecvStr, 10)
             If nRet <> 0 Then Return nRet
 
-            If strRecvStr.Substring(10, 1) = ChrW(6) Then
+            If strRecvStr.Substring(10, 1) = ASCII.ACK Then
                 m_FactorySaveSet.Write = True
             Else
                 m_FactorySaveSet.Write = False
@@ -394,7 +394,7 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
 
@@ -410,10 +410,10 @@ Partial Public Class EAGLE2
             Dim strSignal As String = "W"
             Dim strData As String = ""
             Dim strRecvStr As String = ""
-            Dim nRet = MakeCmdStrAndSendCmdStr(strCmdStr, strSignal, strData, ChrW(4), strRecvStr, 10)
+            Dim nRet = MakeCmdStrAndSendCmdStr(strCmdStr, strSignal, strData, MES_EOT, strRecvStr, 10)
             If nRet <> 0 Then Return nRet
 
-            If strRecvStr.Substring(10, 1) = ChrW(6) Then
+            If strRecvStr.Substring(10, 1) = ASCII.ACK Then
                 m_FactoryRestore.Write = True
             Else
                 m_FactoryRestore.Write = False
@@ -421,7 +421,7 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
 
@@ -438,7 +438,7 @@ Partial Public Class EAGLE2
             Dim strSignal As String = "R"
             Dim strData As String = ""
             Dim strRecvStr As String = ""
-            Dim nRet = MakeCmdStrAndSendCmdStr(strCmdStr, strSignal, strData, ChrW(4), strRecvStr, 10)
+            Dim nRet = MakeCmdStrAndSendCmdStr(strCmdStr, strSignal, strData, MES_EOT, strRecvStr, 10)
             If nRet <> 0 Then Return nRet
 
             ' Data1 is taken only when the first payload character is a digit.
@@ -457,7 +457,7 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
 
@@ -479,12 +479,12 @@ Partial Public Class EAGLE2
             Dim strRecvStr As String = ""
             Dim wCount As Integer = 1
             Do
-                Dim nRet = MakeCmdStrAndSendCmdStr(strCmdStr, strSignal, strData, ChrW(4), strRecvStr, 10)
+                Dim nRet = MakeCmdStrAndSendCmdStr(strCmdStr, strSignal, strData, MES_EOT, strRecvStr, 10)
                 If nRet <> 0 Then Return nRet
 
                 If strData = strRecvStr.Substring(10, strData.Length) Then Exit Do
 
-                If wCount > g_Setting.MaxRetry Then Return -5
+                If wCount > g_Setting.MaxRetry Then Return Rs232Result.SetCommandWriteError
                 wCount += 1
             Loop
 
@@ -493,7 +493,7 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
 
@@ -508,7 +508,7 @@ Partial Public Class EAGLE2
             ' Id is sent as 2 hex digits. For example, No = 10 becomes "0A".
             Dim strData As String = Hex(No).PadLeft(2, CChar("0"))
             Dim strRecvStr As String = ""
-            Dim nRet = MakeCmdStrAndSendCmdStr(strCmdStr, strSignal, strData, ChrW(4), strRecvStr, 10)
+            Dim nRet = MakeCmdStrAndSendCmdStr(strCmdStr, strSignal, strData, MES_EOT, strRecvStr, 10)
             If nRet <> 0 Then Return nRet
 
             Dim getData = strRecvStr.Substring(10)
@@ -542,7 +542,7 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
 
@@ -584,12 +584,12 @@ Partial Public Class EAGLE2
             ' Same echo check as the other writes: MaxRetry + 1 attempts in total, then -5.
             Dim wCount As Integer = 1
             Do
-                Dim nRet = MakeCmdStrAndSendCmdStr(strCmdStr, strSignal, strData, ChrW(4), strRecvStr, 10)
+                Dim nRet = MakeCmdStrAndSendCmdStr(strCmdStr, strSignal, strData, MES_EOT, strRecvStr, 10)
                 If nRet <> 0 Then Return nRet
 
                 If strData = strRecvStr.Substring(10, strData.Length) Then Exit Do
 
-                If wCount > g_Setting.MaxRetry Then Return -5
+                If wCount > g_Setting.MaxRetry Then Return Rs232Result.SetCommandWriteError
                 wCount += 1
             Loop
 
@@ -611,7 +611,7 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
 

@@ -348,7 +348,7 @@ Partial Public Class EAGLE2
                 ' For type-0 sensors, a field other than "DDDD" is converted with code2ppm and
                 ' then scaled by FullScale(n) / Ratio(0). Other sensor types and "DDDD" fields
                 ' take the plain hex path.
-                If (m_SensorType.Read.Type(iCurrentSensorNumber - 1) = 0) AndAlso (iTmpSensorValue <> "DDDD") Then
+                If (m_SensorType.Read.Type(iCurrentSensorNumber - 1) = EnumSensorType.e_SensorType.e_Gas) AndAlso (iTmpSensorValue <> "DDDD") Then
                     ppm = g_ClsOther.code2ppm(CInt("&H" & iTmpSensorValue))
                     tmp = ppm * (m_FullScale.Read.Data(iCurrentSensorNumber - 1) / m_Ratio.Read.Data(0))
                     m_AutoCALDensity.Read.SensorValue(iCurrentSensorNumber - 1) = g_ClsOther.CheckToGasValuePoint(CStr(tmp), m_Point.Read.Point(iCurrentSensorNumber - 1))
@@ -388,7 +388,7 @@ Partial Public Class EAGLE2
                 ' For type-0 sensors, the value is divided by FullScale(n) / Ratio(0) before
                 ' sending, reversing the scaling applied on read. A value of exactly -121 bypasses
                 ' the division and is sent as given.
-                If (m_SensorType.Read.Type(iCurrentSensorNumber) = 0) AndAlso (sensorValue(iCurrentSensorNumber) <> -121) Then
+                If (m_SensorType.Read.Type(iCurrentSensorNumber) = EnumSensorType.e_SensorType.e_Gas) AndAlso (sensorValue(iCurrentSensorNumber) <> enumGasEventNODATA) Then
                     ' Fields here are not padded to 4 characters. The readback below slices at
                     ' stride 5, so it lines up only when each formatted value is already 4
                     ' characters long.
@@ -422,7 +422,7 @@ Partial Public Class EAGLE2
             For iCurrentSensorNumber = 1 To SensorCmdCount
                 iTmpSensorValue = iVB6ResMessage.Substring(10 + (iCurrentSensorNumber - 1) * 5, 4).Trim()
 
-                If (m_SensorType.Read.Type(iCurrentSensorNumber - 1) = 0) AndAlso (iTmpSensorValue <> "DDDD") Then
+                If (m_SensorType.Read.Type(iCurrentSensorNumber - 1) = EnumSensorType.e_SensorType.e_Gas) AndAlso (iTmpSensorValue <> "DDDD") Then
                     ppm = g_ClsOther.code2ppm(CInt("&H" & iTmpSensorValue))
                     tmp = ppm * (m_FullScale.Read.Data(iCurrentSensorNumber - 1) / m_Ratio.Read.Data(0))
                     m_AutoCALDensity.Read.SensorValue(iCurrentSensorNumber - 1) = g_ClsOther.CheckToGasValuePoint(CStr(tmp), m_Point.Read.Point(iCurrentSensorNumber - 1))
@@ -669,21 +669,21 @@ Partial Public Class EAGLE2
             ' The code is sent with CStr (decimal) but decoded as hex. The two agree only while
             ' every Enum_IntervalTrendCycle_PC value is a single digit 0–9.
             Select Case intervalTrendCycle
-                Case 5
+                Case EnumIntervalTrendCycle.s5
                     iVB6CmdParameter = CStr(Enum_IntervalTrendCycle_PC.s5)
-                Case 10
+                Case EnumIntervalTrendCycle.s10
                     iVB6CmdParameter = CStr(Enum_IntervalTrendCycle_PC.s10)
-                Case 20
+                Case EnumIntervalTrendCycle.s20
                     iVB6CmdParameter = CStr(Enum_IntervalTrendCycle_PC.s20)
-                Case 30
+                Case EnumIntervalTrendCycle.s30
                     iVB6CmdParameter = CStr(Enum_IntervalTrendCycle_PC.s30)
-                Case 60
+                Case EnumIntervalTrendCycle.s60
                     iVB6CmdParameter = CStr(Enum_IntervalTrendCycle_PC.s60)
-                Case 180
+                Case EnumIntervalTrendCycle.s180
                     iVB6CmdParameter = CStr(Enum_IntervalTrendCycle_PC.s180)
-                Case 300
+                Case EnumIntervalTrendCycle.s300
                     iVB6CmdParameter = CStr(Enum_IntervalTrendCycle_PC.s300)
-                Case 600
+                Case EnumIntervalTrendCycle.s600
                     iVB6CmdParameter = CStr(Enum_IntervalTrendCycle_PC.s600)
                 ' Any interval outside the listed values is sent as the 300-second code, with no
                 ' error returned.
@@ -711,25 +711,23 @@ Partial Public Class EAGLE2
             Loop
 
             If iVB6ResMessage.Substring(10, 1) <> ASCII.ACK Then
-                ' Unlike the read path, this maps back to literal seconds rather than
-                ' IntervalTrendCycle members. Both must list the same intervals.
                 Select Case CInt("&H" & iVB6ResMessage.Substring(10, 1))
                     Case Enum_IntervalTrendCycle_PC.s5
-                        tmpValue = 5
+                        tmpValue = EnumIntervalTrendCycle.s5
                     Case Enum_IntervalTrendCycle_PC.s10
-                        tmpValue = 10
+                        tmpValue = EnumIntervalTrendCycle.s10
                     Case Enum_IntervalTrendCycle_PC.s20
-                        tmpValue = 20
+                        tmpValue = EnumIntervalTrendCycle.s20
                     Case Enum_IntervalTrendCycle_PC.s30
-                        tmpValue = 30
+                        tmpValue = EnumIntervalTrendCycle.s30
                     Case Enum_IntervalTrendCycle_PC.s60
-                        tmpValue = 60
+                        tmpValue = EnumIntervalTrendCycle.s60
                     Case Enum_IntervalTrendCycle_PC.s180
-                        tmpValue = 180
+                        tmpValue = EnumIntervalTrendCycle.s180
                     Case Enum_IntervalTrendCycle_PC.s300
-                        tmpValue = 300
+                        tmpValue = EnumIntervalTrendCycle.s300
                     Case Enum_IntervalTrendCycle_PC.s600
-                        tmpValue = 600
+                        tmpValue = EnumIntervalTrendCycle.s600
                 End Select
                 m_IntervalTrendCycle.Read = tmpValue
             End If

@@ -44,7 +44,7 @@ Partial Public Class EAGLE2
             ' A bar-hole log that ends within one Interval of its start is not stored. Example:
             ' Dates 10:00:00, Interval 60 and Last 10:00:30 give 10:01:00 > 10:00:30, so it is
             ' skipped.
-            ChkDate = CDate(GasBase.Dates).AddSeconds(CLng(GasBase.Interval)) > CDate(GasBase.Last)
+            ChkDate = GasBase.Dates.AddSeconds(GasBase.Interval) > GasBase.Last
             If ChkDate = True Then Exit Sub
         End If
 
@@ -61,7 +61,7 @@ Partial Public Class EAGLE2
                 blnGas2Sub = False
                 li_Sub_Gas1 = GasEvents(Sub_i).Gas1Event
                 Select Case li_Sub_Gas1
-                    Case -173, -174, -175, -137
+                    Case enumGasEventOpeLEL, enumGasEventOpePPM, enumGasEventOpeVOL, -137
                         blnGas1Sub = True
                 End Select
 
@@ -144,42 +144,36 @@ Partial Public Class EAGLE2
 
             strInsert = strInsert & "Gas1Name,Gas1Full,Gas1DESIT,Gas1Enable,Gas1Point,Gas1Unit,"
 
-            '2009-01-21
             strInsert = strInsert & "Gas1Max,Gas1Avr,Gas1Min,Gas1MaxDate,Gas1MinDate,Gas1Warning,Gas1Alarm,Gas1Stel,Gas1Twa,Gas1Ratio,"
 
             strInsert = strInsert & "Gas1_IRHiFs, Gas1_IRHiChg, Gas1_IRHiPnt, Gas1_IRHiUnit,"
 
             strInsert = strInsert & "Gas2Name,Gas2Full,Gas2Desit,Gas2Enable,Gas2Point,Gas2Unit,"
 
-            '2009-01-21
             strInsert = strInsert & "Gas2Max,Gas2Avr,Gas2Min,Gas2MaxDate,Gas2MinDate,Gas2Warning,Gas2Alarm,Gas2Stel,Gas2Twa,Gas2Ratio,"
 
             strInsert = strInsert & "Gas2_IRHiFs, Gas2_IRHiChg, Gas2_IRHiPnt, Gas2_IRHiUnit,"
 
             strInsert = strInsert & "Gas3Name,Gas3Full,Gas3Desit,Gas3Enable,Gas3Point,Gas3Unit,"
 
-            '2009-01-21
             strInsert = strInsert & "Gas3Max,Gas3Avr,Gas3Min,Gas3MaxDate,Gas3MinDate,Gas3Warning,Gas3Alarm,Gas3Stel,Gas3Twa,Gas3Ratio,"
 
             strInsert = strInsert & "Gas3_IRHiFs, Gas3_IRHiChg, Gas3_IRHiPnt, Gas3_IRHiUnit,"
 
             strInsert = strInsert & "Gas4Name,Gas4Full,Gas4Desit,Gas4Enable,Gas4Point,Gas4Unit,"
 
-            '2009-01-21
             strInsert = strInsert & "Gas4Max,Gas4Avr,Gas4Min,Gas4MaxDate,Gas4MinDate,Gas4Warning,Gas4Alarm,Gas4Stel,Gas4Twa,Gas4Ratio,"
 
             strInsert = strInsert & "Gas4_IRHiFs, Gas4_IRHiChg, Gas4_IRHiPnt, Gas4_IRHiUnit,"
 
             strInsert = strInsert & "Gas5Name,Gas5Full,Gas5Desit,Gas5Enable,Gas5Point,Gas5Unit,"
 
-            '2009-01-21
             strInsert = strInsert & "Gas5Max,Gas5Avr,Gas5Min,Gas5MaxDate,Gas5MinDate,Gas5Warning,Gas5Alarm,Gas5Stel,Gas5Twa,Gas5Ratio,"
 
             strInsert = strInsert & "Gas5_IRHiFs, Gas5_IRHiChg, Gas5_IRHiPnt, Gas5_IRHiUnit,"
 
             strInsert = strInsert & "Gas6Name,Gas6Full,Gas6Desit,Gas6Enable,Gas6Point,Gas6Unit,"
 
-            '2009-01-21
             strInsert = strInsert & "Gas6Max,Gas6Avr,Gas6Min,Gas6MaxDate,Gas6MinDate,Gas6Warning,Gas6Alarm,Gas6Stel,Gas6Twa,Gas6Ratio,"
 
             strInsert = strInsert & "Gas6_IRHiFs, Gas6_IRHiChg, Gas6_IRHiPnt, Gas6_IRHiUnit"
@@ -198,7 +192,6 @@ Partial Public Class EAGLE2
             strInsert = strInsert & "'" & g_ClsOther.ChkNullsQuotes(GasBase.StationID, 16) & "',"
             strInsert = strInsert & "'" & g_ClsOther.ChkNulls(GasBase.SerialNo, 20) & "',"
 
-            '2009-01-21 
             If GasBase.Sampling = 0 Then ' DEBUG
                 ' Types must follow the same Sampling rule as in CheckDuplicate. Otherwise a
                 ' reread log would not be found as a duplicate and would be inserted again.
@@ -207,7 +200,7 @@ Partial Public Class EAGLE2
                 strInsert = strInsert & CStr(HeadTypeCodesEnum.cstNBIType_GB) & ","
             End If
 
-            strInsert = strInsert & "'" & CStr(Model) & "',"
+            strInsert = strInsert & "'" & Model & "',"
             strInsert = strInsert & RomNumber.Read & ","
             strInsert = strInsert & CStr(GasBase.Interval) & ","
             strInsert = strInsert & CStr(GasBase.Sampling) & ","
@@ -233,7 +226,6 @@ Partial Public Class EAGLE2
                 strInsert = strInsert & CStr(GasLists(i).Points) & ",'" & IIf(Len(GasLists(i).Units) > 0, Replace(GasLists(i).Units, "'", "''"), " ") & "',"
 
 
-                '2008-02-01
                 strInsert = strInsert & CStr(GasLists(i).Max) & "," 'Gas " & i & " Max
                 strInsert = strInsert & CStr(GasLists(i).Avr) & "," 'Gas " & i & " Avr
                 strInsert = strInsert & CStr(GasLists(i).Min) & "," 'Gas " & i & " Min
@@ -241,13 +233,11 @@ Partial Public Class EAGLE2
                 strInsert = strInsert & "#" & Format(GasLists(i).MaxDate, LocaleDateFormat) & "#,"
                 strInsert = strInsert & "#" & Format(GasLists(i).MinDate, LocaleDateFormat) & "#,"
 
-                '2008-03-28
                 strInsert = strInsert & CStr(GasLists(i).Warning) & "," 'Gas " & i & " Warning
                 strInsert = strInsert & CStr(GasLists(i).Alarm) & "," 'Gas " & i & " Alarm
                 strInsert = strInsert & CStr(GasLists(i).Stel) & "," 'Gas " & i & " Stel
                 strInsert = strInsert & CStr(GasLists(i).Twa) & "," 'Gas " & i & " Twa
 
-                '2008-02-01
                 strInsert = strInsert & CStr(GasLists(i).Ratio) & "," 'Gas " & i & " Ratio                
 
                 strInsert = strInsert & CStr(GasLists(i).IR_Hi_FullScale) & "," 'Gas " & i & " Conc_FS
@@ -318,7 +308,6 @@ Partial Public Class EAGLE2
             Case HeaderTypeEnums.enumHeadDaily
             Case HeaderTypeEnums.enumHeadInterval
                 strSQL = strSQL & " And Dates=#" & Format(GasBase.Dates, LocaleDateFormat) & "#"
-                '2009-01-21
                 If GasBase.Sampling = 0 Then ' DEBUG
                     strSQL = strSQL & " And Types=" & CStr(HeadTypeCodesEnum.cstNBIType) & ";"
                 Else
@@ -329,18 +318,18 @@ Partial Public Class EAGLE2
             Case HeaderTypeEnums.enumHeadManual
                 strSQL = strSQL & " And Dates=#" & Format(GasBase.Dates, LocaleDateFormat) & "#"
                 strSQL = strSQL & " And Types=" & CStr(HeadTypeCodesEnum.cstBarholeType) & ";"
-            Case HeaderTypeEnums.enumHeadCommon 'Add 2008-02-01
+            Case HeaderTypeEnums.enumHeadCommon
                 strSQL = strSQL & " And Types=" & CStr(HeadTypeCodesEnum.cstCommonType) & ";"
             Case HeaderTypeEnums.enumHeadAlarm
                 strSQL = strSQL & " And Types=" & CStr(HeadTypeCodesEnum.cstAlarmLogType) & ";"
             Case HeaderTypeEnums.enumHeadCalibration
-            Case HeaderTypeEnums.enumHead83CommonFmt 'Add 2008-05-14
+            Case HeaderTypeEnums.enumHead83CommonFmt
                 strSQL = strSQL & " And Types=" & CStr(HeadTypeCodesEnum.cst83CommonFmt) & ";"
             Case HeaderTypeEnums.enumHead26Commonfmt
                 strSQL = strSQL & " And Types=" & CStr(HeadTypeCodesEnum.cst26CommonFmt) & ";"
             Case HeaderTypeEnums.enumHead26Interval
 
-            Case HeaderTypeEnums.enumHead86CommonFmtGB 'Add 2009-03-18
+            Case HeaderTypeEnums.enumHead86CommonFmtGB
                 strSQL = strSQL & " And Types=" & CStr(HeadTypeCodesEnum.cst86CommonFmtGB) & ";"
         End Select
 

@@ -21,7 +21,7 @@ Partial Public Class EAGLE2
 #Region "SET METHODS"
 
     Public Function SetHeader(ByVal vData() As Byte, ByRef st As Integer, ByVal logOleDB As DockingE2.General.OleDbCon, ByVal typ As Integer) As Boolean
-        Dim sDate As String, sTime As String
+        Dim sMonth As String, sYear As String
         Dim unitTag As Integer
         Dim num As Integer
         Dim index As Integer
@@ -77,41 +77,41 @@ Partial Public Class EAGLE2
             GasLists(index).Digit = (CInt(vData(st + 13)) * 256 + vData(st + 14)) / (10 ^ GasLists(index).Points)
 
             If (vData(st + 16) = 221 And vData(st + 17) = 221) Then
-                GasLists(index).Warning = -121
+                GasLists(index).Warning = enumGasEventNODATA
             ElseIf (vData(st + 16) = 254 And vData(st + 17) = 254) Then
-                GasLists(index).Warning = -118
+                GasLists(index).Warning = enumGasEventIMPOSSIBLE
             ElseIf (vData(st + 16) = 255 And vData(st + 17) = 255) Then
-                GasLists(index).Warning = -101
+                GasLists(index).Warning = enumGasEventNONE
             Else
                 GasLists(index).Warning = (CInt(vData(st + 16)) * 256 + vData(st + 17)) / (10 ^ GasLists(index).Points)
             End If
 
             If (vData(st + 18) = 221 And vData(st + 19) = 221) Then
-                GasLists(index).Alarm = -121
+                GasLists(index).Alarm = enumGasEventNODATA
             ElseIf (vData(st + 18) = 254 And vData(st + 19) = 254) Then
-                GasLists(index).Alarm = -118
+                GasLists(index).Alarm = enumGasEventIMPOSSIBLE
             ElseIf (vData(st + 18) = 255 And vData(st + 19) = 255) Then
-                GasLists(index).Alarm = -101
+                GasLists(index).Alarm = enumGasEventNONE
             Else
                 GasLists(index).Alarm = (CInt(vData(st + 18)) * 256 + vData(st + 19)) / (10 ^ GasLists(index).Points)
             End If
 
             If (vData(st + 20) = 221 And vData(st + 21) = 221) Then
-                GasLists(index).Stel = -121
+                GasLists(index).Stel = enumGasEventNODATA
             ElseIf (vData(st + 20) = 254 And vData(st + 21) = 254) Then
-                GasLists(index).Stel = -118
+                GasLists(index).Stel = enumGasEventIMPOSSIBLE
             ElseIf (vData(st + 20) = 255 And vData(st + 21) = 255) Then
-                GasLists(index).Stel = -101
+                GasLists(index).Stel = enumGasEventNONE
             Else
                 GasLists(index).Stel = (CInt(vData(st + 20)) * 256 + vData(st + 21)) / (10 ^ GasLists(index).Points)
             End If
 
             If (vData(st + 22) = 221 And vData(st + 23) = 221) Then
-                GasLists(index).Twa = -121
+                GasLists(index).Twa = enumGasEventNODATA
             ElseIf (vData(st + 22) = 254 And vData(st + 23) = 254) Then
-                GasLists(index).Twa = -118
+                GasLists(index).Twa = enumGasEventIMPOSSIBLE
             ElseIf (vData(st + 22) = 255 And vData(st + 23) = 255) Then
-                GasLists(index).Twa = -101
+                GasLists(index).Twa = enumGasEventNONE
             Else
                 GasLists(index).Twa = (CInt(vData(st + 22)) * 256 + vData(st + 23)) / (10 ^ GasLists(index).Points)
             End If
@@ -120,7 +120,7 @@ Partial Public Class EAGLE2
                 num = g_ClsOther.code2ppm(CInt(vData(st + 24)) * 256 + vData(st + 25))
                 GasLists(index).Ratio = num / (10 ^ GasLists(index).Points)
             Else
-                GasLists(index).Ratio = -121
+                GasLists(index).Ratio = enumGasEventNODATA
             End If
 
             GasLists(index).Enabled = True
@@ -132,42 +132,42 @@ Partial Public Class EAGLE2
             If Not (vData(st) = 221 And vData(st + 1) = 221) Then
                 GasBase.LEL_lo = CLng(vData(st)) * 256 + vData(st + 1)
             Else
-                GasBase.LEL_lo = -121
+                GasBase.LEL_lo = enumGasEventNODATA
             End If
 
             st = st + 2
             If Not (vData(st) = 221 And vData(st + 1) = 221) Then
                 GasBase.LEL_hi = CLng(vData(st)) * 256 + vData(st + 1)
             Else
-                GasBase.LEL_hi = -121
+                GasBase.LEL_hi = enumGasEventNODATA
             End If
 
             st = st + 2
             If Not (vData(st) = 221 And vData(st + 1) = 221) Then
                 GasBase.ppm_lo = CLng(vData(st)) * 256 + vData(st + 1)
             Else
-                GasBase.ppm_lo = -121
+                GasBase.ppm_lo = enumGasEventNODATA
             End If
 
             st = st + 2
             If Not (vData(st) = 221 And vData(st + 1) = 221) Then
                 GasBase.ppm_hi = CLng(vData(st)) * 256 + vData(st + 1)
             Else
-                GasBase.ppm_hi = -121
+                GasBase.ppm_hi = enumGasEventNODATA
             End If
 
             st = st + 2
             If Not (vData(st) = 221 And vData(st + 1) = 221) Then
                 GasBase.vol_lo = CLng(vData(st)) * 256 + vData(st + 1)
             Else
-                GasBase.vol_lo = -121
+                GasBase.vol_lo = enumGasEventNODATA
             End If
 
             st = st + 2
             If Not (vData(st) = 221 And vData(st + 1) = 221) Then
                 GasBase.vol_hi = CLng(vData(st)) * 256 + vData(st + 1)
             Else
-                GasBase.vol_hi = -121
+                GasBase.vol_hi = enumGasEventNODATA
             End If
 
             st = st + 2
@@ -176,8 +176,8 @@ Partial Public Class EAGLE2
         st = st + 1
         GasBase.Dates = logDate(vData, st)
 
-        sTime = Right("0" & vData(st), 2)
-        sDate = Right("0" & vData(st + 1), 2)
+        sYear = Right("0" & vData(st), 2)
+        sMonth = Right("0" & vData(st + 1), 2)
         st = st + 6
 
         GasBase.LunchBreak = vData(st)
@@ -223,7 +223,7 @@ Partial Public Class EAGLE2
         End If
 
         If (typ = 0 Or typ = 1) Then
-            GasBase.FolderID = sDate & "/" & sTime
+            GasBase.FolderID = sMonth & "/" & sYear
 
             If Not Directory.Exists(g_ClsStringHandler.GetMainFileName(g_Setting.DataLocation) + "_Trend\" + ValideName(Trim(GasBase.SerialNo)) + "\" + g_ClsOther.SwitchRL(GasBase.FolderID)) Then
                 Directory.CreateDirectory(g_ClsStringHandler.GetMainFileName(g_Setting.DataLocation) + "_Trend\" + ValideName(Trim(GasBase.SerialNo)) + "\" + g_ClsOther.SwitchRL(GasBase.FolderID))
@@ -288,7 +288,6 @@ ErrorInfo:
 
     Public Function SetTrailer(ByVal vData() As Byte, ByRef st As Integer, ByVal logOleDB As DockingE2.General.OleDbCon) As Boolean
         Dim strSQL As String
-        Dim DnV As Boolean
         Dim index As Integer
 
         st = st + 4
@@ -306,21 +305,21 @@ ErrorInfo:
             End Select
 
             If vData(st + 1) = 221 And vData(st + 2) = 221 Then
-                GasLists(index).Avr = -121
+                GasLists(index).Avr = enumGasEventNODATA
             ElseIf vData(st + 1) = 254 And vData(st + 2) = 254 Then
-                GasLists(index).Avr = -118
+                GasLists(index).Avr = enumGasEventIMPOSSIBLE
             ElseIf vData(st + 1) = 255 And vData(st + 2) = 255 Then
-                GasLists(index).Avr = -101
+                GasLists(index).Avr = enumGasEventNONE
             Else
                 GasLists(index).Avr = (CLng(vData(st + 1)) * 256 + vData(st + 2)) / (10 ^ GasLists(index).Points)
             End If
 
             If vData(st + 3) = 221 And vData(st + 4) = 221 Then
-                GasLists(index).Max = -121
+                GasLists(index).Max = enumGasEventNODATA
             ElseIf vData(st + 3) = 254 And vData(st + 4) = 254 Then
-                GasLists(index).Max = -118
+                GasLists(index).Max = enumGasEventIMPOSSIBLE
             ElseIf vData(st + 3) = 255 And vData(st + 4) = 255 Then
-                GasLists(index).Max = -101
+                GasLists(index).Max = enumGasEventNONE
             Else
                 GasLists(index).Max = (CLng(vData(st + 3)) * 256 + vData(st + 4)) / (10 ^ GasLists(index).Points)
             End If
@@ -332,11 +331,11 @@ ErrorInfo:
             End If
 
             If vData(st + 11) = 221 And vData(st + 12) = 221 Then
-                GasLists(index).Min = -121
+                GasLists(index).Min = enumGasEventNODATA
             ElseIf vData(st + 11) = 254 And vData(st + 12) = 254 Then
-                GasLists(index).Min = -118
+                GasLists(index).Min = enumGasEventIMPOSSIBLE
             ElseIf vData(st + 11) = 255 And vData(st + 12) = 255 Then
-                GasLists(index).Min = -101
+                GasLists(index).Min = enumGasEventNONE
             Else
                 GasLists(index).Min = (CLng(vData(st + 11)) * 256 + vData(st + 12)) / (10 ^ GasLists(index).Points)
             End If
@@ -381,8 +380,7 @@ ErrorInfo:
             Next
         End If
 
-        DnV = True
-        Return DnV
+        Return True
     End Function
 
 #End Region
@@ -390,11 +388,11 @@ ErrorInfo:
 #Region "CLEAR METHODS"
 
     Private Sub ClearIntervalBuffer()
-        Dim mCount As Integer
+        Dim index As Integer
         ClearHeaderBuffer()
 
-        For mCount = 0 To GasEvents.Length - 1
-            With GasEvents(mCount)
+        For index = 0 To GasEvents.Length - 1
+            With GasEvents(index)
                 .SeqNo = 0
                 .BaseDate = #1/1/1900#
                 .Dates = #1/1/1900#
@@ -409,11 +407,11 @@ ErrorInfo:
     End Sub
 
     Private Sub ClearEventBuffer()
-        Dim mCount As Integer
+        Dim index As Integer
 
         mDataCount = 0
-        For mCount = 0 To UBound(GasDatas)
-            With GasDatas(mCount)
+        For index = 0 To UBound(GasDatas)
+            With GasDatas(index)
                 .SeqNo = 0
                 .Events = 0
                 .GasNo = 0

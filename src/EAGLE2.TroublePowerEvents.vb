@@ -94,7 +94,6 @@ Partial Public Class EAGLE2
         Dim LastSeqNo As Long
         Dim lp As Long
         Dim fsql As String
-        Dim RomSerialNumber As BaseCommunication.StructureCommandResponse9
 
         ' A negative value means no matching header row exists. Otherwise that header's number is
         ' reused as RelNo for the events.
@@ -165,14 +164,13 @@ Partial Public Class EAGLE2
             fsql &= "'" & SqlText(g_ClsOther.ChkNulls(GasBase.SerialNo, 20)) & "',"
 
             ' Add the Data Type
-            fsql &= CStr(6) & ","
+            fsql &= CStr(HeaderTypeEnums.enumHeadTrouble) & ","
 
             ' Add MODEL Type
             fsql &= "'" & Model & "',"
 
             ' Add the Rom #
-            RomSerialNumber = RomNumber
-            fsql &= RomSerialNumber.Read & ","
+            fsql &= RomNumber.Read & ","
 
             ' Add the Interval
             fsql &= GasBase.Interval & ","

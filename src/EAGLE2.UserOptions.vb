@@ -28,14 +28,14 @@ Partial Public Class EAGLE2
             ' method at once, without a retry. Because i starts at 1 and -5 comes back only once i
             ' exceeds MaxRetry, a MaxRetry of 3 allows up to 4 sends.
             Do
-                Dim result As Integer = MakeCmdStrAndSendCmdStr(commandID, cmdType, dataCmd, ChrW(4), respCmdStr, 10)
+                Dim result As Integer = MakeCmdStrAndSendCmdStr(commandID, cmdType, dataCmd, MES_EOT, respCmdStr, 10)
                 If result <> 0 Then
                     Return result
                 ElseIf dataCmd = respCmdStr.Substring(10, dataCmd.Length) Then
                     Exit Do
                 Else
                     If i > g_Setting.MaxRetry Then
-                        Return -5
+                        Return Rs232Result.SetCommandWriteError
                     End If
                 End If
                 i += 1
@@ -47,7 +47,7 @@ Partial Public Class EAGLE2
 
             Return 0
         Catch ex As Exception
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function
@@ -67,14 +67,14 @@ Partial Public Class EAGLE2
             dataCmd = ""
             respCmdStr = ""
 
-            Dim result As Integer = MakeCmdStrAndSendCmdStr(commandID, cmdType, dataCmd, ChrW(4), respCmdStr, 10)
+            Dim result As Integer = MakeCmdStrAndSendCmdStr(commandID, cmdType, dataCmd, MES_EOT, respCmdStr, 10)
             If result <> 0 Then
                 Return result
             Else
                 ' ChrW(6) is ASCII ACK. At the data position it means no value was sent, so Read
                 ' keeps the 0 set above. Any other non-digit character makes CInt throw, which
                 ' ends in -9.
-                If respCmdStr.Substring(10, 1) <> ChrW(6) Then
+                If respCmdStr.Substring(10, 1) <> ASCII.ACK Then
                     m_CalibrationPeriodCheckMethod.Read = CInt(respCmdStr.Substring(10, 1).Trim)
                 End If
             End If
@@ -82,7 +82,7 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(DockingE2.General.AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function
@@ -102,14 +102,14 @@ Partial Public Class EAGLE2
             ' This uses the same echo check and retry as IDVisibleOnOffWrite, allowing up to
             ' MaxRetry + 1 sends.
             Do
-                Dim result As Integer = MakeCmdStrAndSendCmdStr(commandID, cmdType, dataCmd, ChrW(4), respCmdStr, 10)
+                Dim result As Integer = MakeCmdStrAndSendCmdStr(commandID, cmdType, dataCmd, MES_EOT, respCmdStr, 10)
                 If result <> 0 Then
                     Return result
                 ElseIf dataCmd = respCmdStr.Substring(10, dataCmd.Length) Then
                     Exit Do
                 Else
                     If i > g_Setting.MaxRetry Then
-                        Return -5
+                        Return Rs232Result.SetCommandWriteError
                     End If
                 End If
                 i += 1
@@ -120,7 +120,7 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(DockingE2.General.AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function
@@ -138,19 +138,19 @@ Partial Public Class EAGLE2
             dataCmd = ""
             respCmdStr = ""
 
-            Dim result As Integer = MakeCmdStrAndSendCmdStr(commandID, cmdType, dataCmd, ChrW(4), respCmdStr, 10)
+            Dim result As Integer = MakeCmdStrAndSendCmdStr(commandID, cmdType, dataCmd, MES_EOT, respCmdStr, 10)
             If result <> 0 Then
                 Return result
             Else
                 ' An ACK at offset 10 means no value was sent, so Read stays 0.
-                If respCmdStr.Substring(10, 1) <> ChrW(6) Then
+                If respCmdStr.Substring(10, 1) <> ASCII.ACK Then
                     m_CalibrationReminder.Read = CInt(respCmdStr.Substring(10, 1))
                 End If
             End If
 
             Return 0
         Catch ex As Exception
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function
@@ -168,14 +168,14 @@ Partial Public Class EAGLE2
             Dim i As Integer = 1
             Do
                 ' Echo check and retry work as in IDVisibleOnOffWrite.
-                Dim result As Integer = MakeCmdStrAndSendCmdStr(commandID, cmdType, dataCmd, ChrW(4), respCmdStr, 10)
+                Dim result As Integer = MakeCmdStrAndSendCmdStr(commandID, cmdType, dataCmd, MES_EOT, respCmdStr, 10)
                 If result <> 0 Then
                     Return result
                 ElseIf dataCmd = respCmdStr.Substring(10, dataCmd.Length) Then
                     Exit Do
                 Else
                     If i > g_Setting.MaxRetry Then
-                        Return -5
+                        Return Rs232Result.SetCommandWriteError
                     End If
                 End If
                 i += 1
@@ -186,7 +186,7 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(DockingE2.General.AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function
@@ -205,18 +205,18 @@ Partial Public Class EAGLE2
             dataCmd = ""
             respCmdStr = ""
 
-            Dim result As Integer = MakeCmdStrAndSendCmdStr(commandID, cmdType, dataCmd, ChrW(4), respCmdStr, 10)
+            Dim result As Integer = MakeCmdStrAndSendCmdStr(commandID, cmdType, dataCmd, MES_EOT, respCmdStr, 10)
             If result <> 0 Then
                 Return result
             Else
-                If respCmdStr.Substring(10, 1) <> ChrW(6) Then
+                If respCmdStr.Substring(10, 1) <> ASCII.ACK Then
                     m_LaunchBreakOnOff.Read = CInt(respCmdStr.Substring(10, 1))
                 End If
             End If
 
             Return 0
         Catch ex As Exception
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function
@@ -234,14 +234,14 @@ Partial Public Class EAGLE2
             Dim i As Integer = 1
             ' Echo check and retry work as in IDVisibleOnOffWrite.
             Do
-                Dim result As Integer = MakeCmdStrAndSendCmdStr(commandID, cmdType, dataCmd, ChrW(4), respCmdStr, 10)
+                Dim result As Integer = MakeCmdStrAndSendCmdStr(commandID, cmdType, dataCmd, MES_EOT, respCmdStr, 10)
                 If result <> 0 Then
                     Return result
                 ElseIf dataCmd = respCmdStr.Substring(10, dataCmd.Length) Then
                     Exit Do
                 Else
                     If i > g_Setting.MaxRetry Then
-                        Return -5
+                        Return Rs232Result.SetCommandWriteError
                     End If
                 End If
                 i += 1
@@ -252,7 +252,7 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(DockingE2.General.AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function
@@ -269,11 +269,11 @@ Partial Public Class EAGLE2
             dataCmd = ""
             respCmdStr = ""
 
-            Dim result As Integer = MakeCmdStrAndSendCmdStr(commandID, cmdType, dataCmd, ChrW(4), respCmdStr, 10)
+            Dim result As Integer = MakeCmdStrAndSendCmdStr(commandID, cmdType, dataCmd, MES_EOT, respCmdStr, 10)
             If result <> 0 Then
                 Return result
             Else
-                If respCmdStr.Substring(10, 1) <> ChrW(6) Then
+                If respCmdStr.Substring(10, 1) <> ASCII.ACK Then
                     m_AlarmSilenceOnOff.Read = CInt(respCmdStr.Substring(10, 1))
                 End If
             End If
@@ -281,7 +281,7 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(DockingE2.General.AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function
@@ -303,14 +303,14 @@ Partial Public Class EAGLE2
             Dim i As Integer = 1
             ' Echo check and retry work as in IDVisibleOnOffWrite.
             Do
-                Dim result As Integer = MakeCmdStrAndSendCmdStr(commandID, cmdType, dataCmd, ChrW(4), respCmdStr, 10)
+                Dim result As Integer = MakeCmdStrAndSendCmdStr(commandID, cmdType, dataCmd, MES_EOT, respCmdStr, 10)
                 If result <> 0 Then
                     Return result
                 ElseIf dataCmd = respCmdStr.Substring(10, dataCmd.Length) Then
                     Exit Do
                 Else
                     If i > g_Setting.MaxRetry Then
-                        Return -5
+                        Return Rs232Result.SetCommandWriteError
                     End If
                 End If
                 i += 1
@@ -321,7 +321,7 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(DockingE2.General.AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function
@@ -339,18 +339,18 @@ Partial Public Class EAGLE2
             dataCmd = ""
             respCmdStr = ""
 
-            Dim result As Integer = MakeCmdStrAndSendCmdStr(commandID, cmdType, dataCmd, ChrW(4), respCmdStr, 10)
+            Dim result As Integer = MakeCmdStrAndSendCmdStr(commandID, cmdType, dataCmd, MES_EOT, respCmdStr, 10)
             If result <> 0 Then
                 Return result
             Else
-                If respCmdStr.Substring(10, 1) <> ChrW(6) Then
+                If respCmdStr.Substring(10, 1) <> ASCII.ACK Then
                     m_ConfirmationBeep.Read = CInt(respCmdStr.Substring(10, 1))
                 End If
             End If
 
             Return 0
         Catch ex As Exception
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function
@@ -368,14 +368,14 @@ Partial Public Class EAGLE2
             Dim i As Integer = 1
             ' Echo check and retry work as in IDVisibleOnOffWrite.
             Do
-                Dim result As Integer = MakeCmdStrAndSendCmdStr(commandID, cmdType, dataCmd, ChrW(4), respCmdStr, 10)
+                Dim result As Integer = MakeCmdStrAndSendCmdStr(commandID, cmdType, dataCmd, MES_EOT, respCmdStr, 10)
                 If result <> 0 Then
                     Return result
                 ElseIf dataCmd = respCmdStr.Substring(10, dataCmd.Length) Then
                     Exit Do
                 Else
                     If i > g_Setting.MaxRetry Then
-                        Return -5
+                        Return Rs232Result.SetCommandWriteError
                     End If
                 End If
                 i += 1
@@ -386,7 +386,7 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(DockingE2.General.AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function
@@ -404,11 +404,11 @@ Partial Public Class EAGLE2
             dataCmd = ""
             respCmdStr = ""
 
-            Dim result As Integer = MakeCmdStrAndSendCmdStr(commandID, cmdType, dataCmd, ChrW(4), respCmdStr, 10)
+            Dim result As Integer = MakeCmdStrAndSendCmdStr(commandID, cmdType, dataCmd, MES_EOT, respCmdStr, 10)
             If result <> 0 Then
                 Return result
             Else
-                If respCmdStr.Substring(10, 1) <> ChrW(6) Then
+                If respCmdStr.Substring(10, 1) <> ASCII.ACK Then
                     m_DataLogOverwriteOnOff.Read = CInt(respCmdStr.Substring(10, 1))
                 End If
             End If
@@ -416,7 +416,7 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(DockingE2.General.AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function
@@ -434,14 +434,14 @@ Partial Public Class EAGLE2
             Dim i As Integer = 1
             ' Echo check and retry work as in IDVisibleOnOffWrite.
             Do
-                Dim result As Integer = MakeCmdStrAndSendCmdStr(commandID, cmdType, dataCmd, ChrW(4), respCmdStr, 10)
+                Dim result As Integer = MakeCmdStrAndSendCmdStr(commandID, cmdType, dataCmd, MES_EOT, respCmdStr, 10)
                 If result <> 0 Then
                     Return result
                 ElseIf dataCmd = respCmdStr.Substring(10, dataCmd.Length) Then
                     Exit Do
                 Else
                     If i > g_Setting.MaxRetry Then
-                        Return -5
+                        Return Rs232Result.SetCommandWriteError
                     End If
                 End If
                 i += 1
@@ -452,7 +452,7 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(DockingE2.General.AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function
@@ -471,11 +471,11 @@ Partial Public Class EAGLE2
             dataCmd = ""
             respCmdStr = ""
 
-            Dim result As Integer = MakeCmdStrAndSendCmdStr(commandID, cmdType, dataCmd, ChrW(4), respCmdStr, 10)
+            Dim result As Integer = MakeCmdStrAndSendCmdStr(commandID, cmdType, dataCmd, MES_EOT, respCmdStr, 10)
             If result <> 0 Then
                 Return result
             Else
-                If respCmdStr.Substring(10, 1) <> ChrW(6) Then
+                If respCmdStr.Substring(10, 1) <> ASCII.ACK Then
                     ' Two hex characters are read from offset 10, so "1E" gives 30.
                     m_LCDBacklightTime.Read = CInt("&H" & respCmdStr.Substring(10, 2))
                 End If
@@ -484,7 +484,7 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(DockingE2.General.AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function
@@ -506,14 +506,14 @@ Partial Public Class EAGLE2
             ' dataCmd is two characters here, so both echoed hex digits must match before the loop
             ' ends.
             Do
-                Dim result As Integer = MakeCmdStrAndSendCmdStr(commandID, cmdType, dataCmd, ChrW(4), respCmdStr, 10)
+                Dim result As Integer = MakeCmdStrAndSendCmdStr(commandID, cmdType, dataCmd, MES_EOT, respCmdStr, 10)
                 If result <> 0 Then
                     Return result
                 ElseIf dataCmd = respCmdStr.Substring(10, dataCmd.Length) Then
                     Exit Do
                 Else
                     If i > g_Setting.MaxRetry Then
-                        Return -5
+                        Return Rs232Result.SetCommandWriteError
                     End If
                 End If
                 i += 1
@@ -524,7 +524,7 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(DockingE2.General.AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function
@@ -544,11 +544,11 @@ Partial Public Class EAGLE2
             dataCmd = ""
             respCmdStr = ""
 
-            Dim result As Integer = MakeCmdStrAndSendCmdStr(commandID, cmdType, dataCmd, ChrW(4), respCmdStr, 10)
+            Dim result As Integer = MakeCmdStrAndSendCmdStr(commandID, cmdType, dataCmd, MES_EOT, respCmdStr, 10)
             If result <> 0 Then
                 Return result
             Else
-                If respCmdStr.Substring(10, 1) <> ChrW(6) Then
+                If respCmdStr.Substring(10, 1) <> ASCII.ACK Then
                     ' One hex character is read, so "C" gives 12.
                     m_LCDContrast.Read = CInt("&H" & respCmdStr.Substring(10, 1))
                 End If
@@ -557,7 +557,7 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(DockingE2.General.AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function
@@ -576,7 +576,7 @@ Partial Public Class EAGLE2
 
             ' There is a single send with no retry and no comparison against the echo. Whatever
             ' the device returns at offset 10 becomes the stored contrast.
-            Dim result As Integer = MakeCmdStrAndSendCmdStr(commandID, cmdType, dataCmd, ChrW(4), respCmdStr, 10)
+            Dim result As Integer = MakeCmdStrAndSendCmdStr(commandID, cmdType, dataCmd, MES_EOT, respCmdStr, 10)
             If result <> 0 Then
                 Return result
             Else
@@ -586,7 +586,7 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(DockingE2.General.AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function
@@ -603,11 +603,11 @@ Partial Public Class EAGLE2
             dataCmd = ""
             respCmdStr = ""
 
-            Dim result As Integer = MakeCmdStrAndSendCmdStr(commandID, cmdType, dataCmd, ChrW(4), respCmdStr, 10)
+            Dim result As Integer = MakeCmdStrAndSendCmdStr(commandID, cmdType, dataCmd, MES_EOT, respCmdStr, 10)
             If result <> 0 Then
                 Return result
             Else
-                If respCmdStr.Substring(10, 1) <> ChrW(6) Then
+                If respCmdStr.Substring(10, 1) <> ASCII.ACK Then
                     ' The setting arrives as two hex digits holding one bit per sensor, widened to
                     ' 7 binary digits. The loop walks the string from its right end, so the least
                     ' significant bit lands in Sensor(0). For example "05" gives 5, then
@@ -625,7 +625,7 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(DockingE2.General.AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function
@@ -653,7 +653,7 @@ Partial Public Class EAGLE2
 
             ' There is no retry or echo comparison here, so the decoded response is stored as it
             ' comes back.
-            Dim result As Integer = MakeCmdStrAndSendCmdStr(commandID, cmdType, dataCmd, ChrW(4), respCmdStr, 10)
+            Dim result As Integer = MakeCmdStrAndSendCmdStr(commandID, cmdType, dataCmd, MES_EOT, respCmdStr, 10)
             If result <> 0 Then
                 Return result
             Else
@@ -670,7 +670,7 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(DockingE2.General.AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
 
     End Function
@@ -688,11 +688,11 @@ Partial Public Class EAGLE2
             dataCmd = ""
             respCmdStr = ""
 
-            Dim result As Integer = MakeCmdStrAndSendCmdStr(commandID, cmdType, dataCmd, ChrW(4), respCmdStr, 10)
+            Dim result As Integer = MakeCmdStrAndSendCmdStr(commandID, cmdType, dataCmd, MES_EOT, respCmdStr, 10)
             If result <> 0 Then
                 Return result
             Else
-                If respCmdStr.Substring(10, 1) <> ChrW(6) Then
+                If respCmdStr.Substring(10, 1) <> ASCII.ACK Then
                     m_OxyAlarmType.Read = CInt(respCmdStr.Substring(10, 1))
                 End If
             End If
@@ -700,7 +700,7 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(DockingE2.General.AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
 
@@ -723,14 +723,14 @@ Partial Public Class EAGLE2
         ' Echo check and retry work as in IDVisibleOnOffWrite, but an exception inside the loop is
         ' not caught here.
         Do
-            Dim result As Integer = MakeCmdStrAndSendCmdStr(commandID, cmdType, dataCmd, ChrW(4), respCmdStr, 10)
+            Dim result As Integer = MakeCmdStrAndSendCmdStr(commandID, cmdType, dataCmd, MES_EOT, respCmdStr, 10)
             If result <> 0 Then
                 Return result
             ElseIf dataCmd = respCmdStr.Substring(10, dataCmd.Length) Then
                 Exit Do
             Else
                 If i > g_Setting.MaxRetry Then
-                    Return -5
+                    Return Rs232Result.SetCommandWriteError
                 End If
             End If
             i += 1

@@ -373,7 +373,7 @@ Partial Public Class EAGLE2
             Dim i As Integer
             Dim wk As String
 
-            ret = MakeCmdStrAndSendCmdStr(cmd, subcmd, data, Chr(&H4), retStr)
+            ret = MakeCmdStrAndSendCmdStr(cmd, subcmd, data, MES_EOT, retStr)
             If ret <> 0 Then
                 Return ret
             End If
@@ -396,7 +396,7 @@ Partial Public Class EAGLE2
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbNewLine & ex.StackTrace)
             ' -9 marks an exception, for example an unparsable character or a reply too short for
             ' the Substring calls. The negative codes above it come from the transport.
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
     ''' <summary>
@@ -428,13 +428,13 @@ Partial Public Class EAGLE2
             ' re-sends up to MaxRetry+1 times in total, each send having its own transport
             ' retries, and then gives -5.
             Do
-                ret = MakeCmdStrAndSendCmdStr(cmd, subcmd, data, Chr(&H4), retStr)
+                ret = MakeCmdStrAndSendCmdStr(cmd, subcmd, data, MES_EOT, retStr)
                 If ret <> 0 Then
                     Return ret
                 End If
                 If data = retStr.Substring(10, data.Length) Then Exit Do
                 If i > g_Setting.MaxRetry Then
-                    Return -5
+                    Return Rs232Result.SetCommandWriteError
                 End If
                 i += 1
             Loop
@@ -453,7 +453,7 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbNewLine & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
 
@@ -469,7 +469,7 @@ Partial Public Class EAGLE2
             Dim i As Integer
             Dim wk As String
 
-            ret = MakeCmdStrAndSendCmdStr(cmd, subcmd, data, Chr(&H4), retStr)
+            ret = MakeCmdStrAndSendCmdStr(cmd, subcmd, data, MES_EOT, retStr)
             If ret <> 0 Then
                 Return ret
             End If
@@ -481,7 +481,7 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbNewLine & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
 
@@ -510,13 +510,13 @@ Partial Public Class EAGLE2
             Next
             i = 1
             Do
-                ret = MakeCmdStrAndSendCmdStr(cmd, subcmd, data, Chr(&H4), retStr)
+                ret = MakeCmdStrAndSendCmdStr(cmd, subcmd, data, MES_EOT, retStr)
                 If ret <> 0 Then
                     Return ret
                 End If
                 If data = retStr.Substring(10, data.Length) Then Exit Do
                 If i > g_Setting.MaxRetry Then
-                    Return -5
+                    Return Rs232Result.SetCommandWriteError
                 End If
                 i += 1
             Loop
@@ -529,7 +529,7 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbNewLine & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
 
@@ -545,7 +545,7 @@ Partial Public Class EAGLE2
             Dim i As Integer
             Dim wk As String
 
-            ret = MakeCmdStrAndSendCmdStr(cmd, subcmd, data, Chr(&H4), retStr)
+            ret = MakeCmdStrAndSendCmdStr(cmd, subcmd, data, MES_EOT, retStr)
             If ret <> 0 Then
                 Return ret
             End If
@@ -563,7 +563,7 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbNewLine & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
 
@@ -592,13 +592,13 @@ Partial Public Class EAGLE2
             Next
             i = 1
             Do
-                ret = MakeCmdStrAndSendCmdStr(cmd, subcmd, data, Chr(&H4), retStr)
+                ret = MakeCmdStrAndSendCmdStr(cmd, subcmd, data, MES_EOT, retStr)
                 If ret <> 0 Then
                     Return ret
                 End If
                 If data = retStr.Substring(10, data.Length) Then Exit Do
                 If i > g_Setting.MaxRetry Then
-                    Return -5
+                    Return Rs232Result.SetCommandWriteError
                 End If
                 i += 1
             Loop
@@ -614,7 +614,7 @@ Partial Public Class EAGLE2
             Return 0
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbNewLine & ex.StackTrace)
-            Return -9
+            Return Rs232Result.CmdUnknowError
         End Try
     End Function
 
