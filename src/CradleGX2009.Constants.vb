@@ -4,7 +4,7 @@ Partial Public Class CradleGX2009
     ''' Status character that ends a command at once, without retry (ERR_FATAL). The cradles
     ''' answer SUB (&amp;H1A) there, as the other cradle classes test, so it is BaseCommunication's SUBS.
     ''' </summary>
-    Private Const CAN As Char = SUBS
+    Private Const SUB_STATUS As Char = SUBS
 
     ''' <summary>
     ''' Results of the cradle commands, the codes of the other cradle classes: 0 success, -1

@@ -120,11 +120,11 @@ Public Class CradleGX2009
             End If
             If retErr = ERR_NONE Then
                 ' Position 10 holds the reply status character. NAK is retried as ERR_RESPONSE.
-                ' CAN becomes ERR_FATAL and is returned without retry.
+                ' SUB_STATUS becomes ERR_FATAL and is returned without retry.
                 If retStr.Substring(10, 1) = NAK Then
                     retErr = ERR_RESPONSE
                 End If
-                If retStr.Substring(10, 1) = CAN Then
+                If retStr.Substring(10, 1) = SUB_STATUS Then
                     retErr = ERR_FATAL
                 End If
             End If
@@ -133,7 +133,7 @@ Public Class CradleGX2009
                 g_MainForm.WriteLogList(2, "#" & CommPort & " [ " & cmd & " " & subcmd & " (" & RetryCnt & ") -> " & retErr & " ]")
                 g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, "#" & CommPort & " [ " & cmd & " " & subcmd & " (" & RetryCnt & ") -> " & retErr & " ]")
             End If
-            ' Success and CAN end the loop at once. Errors below ERR_NONE, other than timeout,
+            ' Success and SUB_STATUS end the loop at once. Errors below ERR_NONE, other than timeout,
             ' response and header, switch the next attempt to the NAK frame built below. All other
             ' errors resend the original frame.
             If retErr = ERR_NONE Or retErr = ERR_FATAL Then
@@ -230,11 +230,11 @@ Public Class CradleGX2009
             m_CommTimeOut = g_Setting.TimeOutA
 
             CmdStr = "EX"
-            Dim getCmdStr As String = CMD_W, getsubCmdStr As String = dat
+            Dim subcmd As String = CMD_W, data As String = dat
             Dim getData As String = ""
             i = 1
             Do
-                geterrnum = MakeCmdStrAndSendCmdStr(CmdStr, getCmdStr, getsubCmdStr, EOT, getData)
+                geterrnum = MakeCmdStrAndSendCmdStr(CmdStr, subcmd, data, EOT, getData)
                 If geterrnum Then
                     Return geterrnum
                 End If
@@ -294,15 +294,15 @@ Public Class CradleGX2009
             m_CommTimeOut = g_Setting.TimeOutA
 
             CmdStr = ENQ_BC
-            Dim getCmdStr As String = CMD_W, getsubCmdStr As String = valveOpenFlag
+            Dim subcmd As String = CMD_W, data As String = valveOpenFlag
             Dim getData As String = ""
             i = 1
             Do
-                geterrnum = MakeCmdStrAndSendCmdStr(CmdStr, getCmdStr, getsubCmdStr, EOT, getData)
+                geterrnum = MakeCmdStrAndSendCmdStr(CmdStr, subcmd, data, EOT, getData)
                 If geterrnum Then
                     Return geterrnum
                 End If
-                If getsubCmdStr = getData.Substring(10, getsubCmdStr.Length) Then
+                If data = getData.Substring(10, data.Length) Then
                     Exit Do
                 End If
                 If i > g_Setting.MaxRetry Then
@@ -382,15 +382,15 @@ Public Class CradleGX2009
             CmdStr = ENQ_RK
             ' Position comes before the LED value, and the reply must echo the whole
             ' "position,LED" text.
-            Dim getCmdStr As String = CMD_W, getsubCmdStr As String = position & "," & Led
+            Dim subcmd As String = CMD_W, data As String = position & "," & Led
             Dim getData As String = ""
             i = 1
             Do
-                geterrnum = MakeCmdStrAndSendCmdStr(CmdStr, getCmdStr, getsubCmdStr, EOT, getData)
+                geterrnum = MakeCmdStrAndSendCmdStr(CmdStr, subcmd, data, EOT, getData)
                 If geterrnum Then
                     Return geterrnum
                 End If
-                If getsubCmdStr = getData.Substring(10, getsubCmdStr.Length) Then
+                If data = getData.Substring(10, data.Length) Then
                     Exit Do
                 End If
                 If i > g_Setting.MaxRetry Then
@@ -399,7 +399,7 @@ Public Class CradleGX2009
                 i = i + 1
             Loop
 
-            m_CradleLED.Read = getData.Substring(10, getsubCmdStr.Length).Split(","c)(1)
+            m_CradleLED.Read = getData.Substring(10, data.Length).Split(","c)(1)
             retErr = ERR_NONE
 
         Catch ex As Exception
@@ -500,15 +500,15 @@ Public Class CradleGX2009
             ' Padded to the fixed 20-character field so the echo compare covers the whole field.
             ' PadRight does not shorten a longer sno, so a longer value is sent and compared at
             ' its own length.
-            Dim getCmdStr As String = CMD_W, getsubCmdStr As String = sno.PadRight(20)
+            Dim subcmd As String = CMD_W, data As String = sno.PadRight(20)
             Dim getData As String = ""
             i = 1
             Do
-                geterrnum = MakeCmdStrAndSendCmdStr(CmdStr, getCmdStr, getsubCmdStr, EOT, getData)
+                geterrnum = MakeCmdStrAndSendCmdStr(CmdStr, subcmd, data, EOT, getData)
                 If geterrnum Then
                     Return geterrnum
                 End If
-                If getsubCmdStr = getData.Substring(10, getsubCmdStr.Length) Then
+                If data = getData.Substring(10, data.Length) Then
                     Exit Do
                 End If
                 If i > g_Setting.MaxRetry Then
@@ -615,17 +615,17 @@ Public Class CradleGX2009
             m_CommTimeOut = g_Setting.TimeOutA
 
             CmdStr = ENQ_JB
-            Dim getCmdStr As String = CMD_S, getsubCmdStr As String = ""
+            Dim subcmd As String = CMD_S, data As String = ""
             Dim getData As String = ""
             i = 1
             Do
-                geterrnum = MakeCmdStrAndSendCmdStr(CmdStr, getCmdStr, getsubCmdStr, EOT, getData)
+                geterrnum = MakeCmdStrAndSendCmdStr(CmdStr, subcmd, data, EOT, getData)
                 If geterrnum Then
                     Return geterrnum
                 End If
                 ' The value is empty, so Substring(10, 0) always equals it and the first
                 ' successful exchange ends the loop.
-                If getsubCmdStr = getData.Substring(10, getsubCmdStr.Length) Then
+                If data = getData.Substring(10, data.Length) Then
                     Exit Do
                 End If
                 If i > g_Setting.MaxRetry Then
@@ -650,16 +650,16 @@ Public Class CradleGX2009
             m_CommTimeOut = g_Setting.TimeOutA
 
             CmdStr = ENQ_JB
-            Dim getCmdStr As String = CMD_E, getsubCmdStr As String = ""
+            Dim subcmd As String = CMD_E, data As String = ""
             Dim getData As String = ""
             i = 1
             Do
-                geterrnum = MakeCmdStrAndSendCmdStr(CmdStr, getCmdStr, getsubCmdStr, EOT, getData)
+                geterrnum = MakeCmdStrAndSendCmdStr(CmdStr, subcmd, data, EOT, getData)
                 If geterrnum Then
                     Return geterrnum
                 End If
                 ' As in ChargeStart, the empty echo always matches.
-                If getsubCmdStr = getData.Substring(10, getsubCmdStr.Length) Then
+                If data = getData.Substring(10, data.Length) Then
                     Exit Do
                 End If
                 If i > g_Setting.MaxRetry Then
@@ -1190,7 +1190,7 @@ Public Class CradleGX2009
 
                     'Indicate error to user
                     CradleErrorCount = g_Setting.TimeOutB + 1
-                    errMsg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), CStr(m_CommPort), "", "")
+                    errMsg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), m_CommPort, "", "")
                     g_MainForm.WriteLogList(1, errMsg)
                     CradleStatus = EnumStatus.STS_ERROR
                     g_MainForm.RefreshDeviceList()
@@ -1212,7 +1212,7 @@ Public Class CradleGX2009
     ''' </summary>
     Friend Function ConfirmCommPort() As Boolean
         Dim ret1 As Boolean = False
-        Dim red As String = ""
+        Dim keyPath As String = ""
 
         Try
             'CHECK EXISTANCE OF PORT (COMMPORTNUMBER)
@@ -1223,17 +1223,17 @@ Public Class CradleGX2009
             For Each mng As ManagementObject In results
                 ' Dependent is a WMI object path in which backslashes are doubled and the device
                 ' ID ends with a closing quote.
-                Dim Antecedent As String = CStr(mng("Dependent")).ToUpper()
+                Dim dependent As String = CStr(mng("Dependent")).ToUpper()
 
-                i = InStr(Antecedent, "\dummy2009\")
+                i = InStr(dependent, "\dummy2009\")
                 If i Then
                     ' The +1 skips the doubled backslash after the marker. The next line drops the
                     ' closing quote.
-                    Dim mainserial As String = Mid(Antecedent, i + Len("\dummy2009\") + 1)
+                    Dim mainserial As String = Mid(dependent, i + Len("\dummy2009\") + 1)
                     mainserial = Mid(mainserial, 1, Len(mainserial) - 1)
-                    red = System.String.Concat("SYSTEM\CurrentControlSet\Enum\USB\\dummy2009\\", mainserial, "\Device Parameters")
+                    keyPath = System.String.Concat("SYSTEM\CurrentControlSet\Enum\USB\\dummy2009\\", mainserial, "\Device Parameters")
 
-                    Dim key As Microsoft.Win32.RegistryKey = LocalMachine.OpenSubKey(red)
+                    Dim key As Microsoft.Win32.RegistryKey = LocalMachine.OpenSubKey(keyPath)
                     If key IsNot Nothing Then
 
                         Dim names As String() = key.GetValueNames()

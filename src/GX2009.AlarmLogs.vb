@@ -23,9 +23,9 @@ Partial Public Class GX2009
 
         duplicateCount = 0
         SqlStrs = "Select SEQNO From Log_Head Where "
-        SqlStrs = SqlStrs & " SerialNo='" & g_ClsOther.ChkNulls(GasBase.SerialNo, 20) & "'"        'Serial Number
-        SqlStrs = SqlStrs & " And UserID='" & g_ClsOther.ChkNullsQuotes(GasBase.UserID, 16) & "'"            'SamplingBy
-        SqlStrs = SqlStrs & " And StationID ='" & g_ClsOther.ChkNullsQuotes(GasBase.StationID, 16) & "'"
+        SqlStrs = SqlStrs & " SerialNo='" & g_ClsOther.ChkNulls(GasBase.SerialNo, SQLNull.chkString20) & "'"        'Serial Number
+        SqlStrs = SqlStrs & " And UserID='" & g_ClsOther.ChkNullsQuotes(GasBase.UserID, SQLNull.chkString16) & "'"            'SamplingBy
+        SqlStrs = SqlStrs & " And StationID ='" & g_ClsOther.ChkNullsQuotes(GasBase.StationID, SQLNull.chkString16) & "'"
 
         Select Case typ
             Case HeaderTypeEnums.enumHeadInstant
@@ -150,28 +150,28 @@ Partial Public Class GX2009
 
 
     Public Function SetAlarmData(ByVal vData() As Byte, ByRef st As Long, ByVal logOleDB As OleDbCon, ByVal Tfno As Integer, ByVal Apnt As Integer) As Boolean
-        Dim i As Integer, sp As Integer, ep As Integer, gap As Single
-        Dim gval As Long, LoggingTime As Date, ch As Integer
+        Dim i As Integer, sampling As Integer, ep As Integer, gasValue As Single
+        Dim gval As Long, LoggingTime As Date, markerCode As Integer
 
-        sp = vData(st + 1) 'Sampling - 1 Byte
+        sampling = vData(st + 1) 'Sampling - 1 Byte
         st += 2
         i = 0
 
         For ep = st To (st + 12 - 1) Step 2
             TimeCount(i) += 1
             LoggingTime = DateAdd("s", Apnt * GasBase.Interval, GasBase.Dates)
-            ch = isConcentration(vData(ep), vData(ep + 1))
-            If ch = 0 Then
+            markerCode = isConcentration(vData(ep), vData(ep + 1))
+            If markerCode = 0 Then
                 If GasLists(i).Points <> -101 Then
                     gval = g_ClsOther.code2ppm((vData(ep) * 256L + vData(ep + 1)))
-                    gap = gval / (10 ^ GasLists(i).Points)
+                    gasValue = gval / (10 ^ GasLists(i).Points)
                 Else
-                    gap = -101
+                    gasValue = -101
                 End If
             Else
-                gap = ch
+                gasValue = markerCode
             End If
-            PutData(TimeCount(i), Tfno, i + 1, gap, LoggingTime)
+            PutData(TimeCount(i), Tfno, i + 1, gasValue, LoggingTime)
             i += 1
         Next
         st += 14
@@ -221,9 +221,9 @@ Partial Public Class GX2009
             insertSqlStrs = insertSqlStrs & "'" & IIf(Len(GasBase.Names) > 0, Replace(GasBase.Names, "'", "''"), " ") & "',"      'Location
             insertSqlStrs = insertSqlStrs & "#" & Format(GasBase.Dates, LocaleDateFormat) & "#,"
             insertSqlStrs = insertSqlStrs & "#" & Format(GasBase.Last, LocaleDateFormat) & "#,"
-            insertSqlStrs = insertSqlStrs & "'" & g_ClsOther.ChkNullsQuotes(GasBase.UserID, 16) & "',"      'SamplingBy
-            insertSqlStrs = insertSqlStrs & "'" & g_ClsOther.ChkNullsQuotes(GasBase.StationID, 16) & "',"
-            insertSqlStrs = insertSqlStrs & "'" & g_ClsOther.ChkNulls(GasBase.SerialNo, 20) & "',"      'Serial Number
+            insertSqlStrs = insertSqlStrs & "'" & g_ClsOther.ChkNullsQuotes(GasBase.UserID, SQLNull.chkString16) & "',"      'SamplingBy
+            insertSqlStrs = insertSqlStrs & "'" & g_ClsOther.ChkNullsQuotes(GasBase.StationID, SQLNull.chkString16) & "',"
+            insertSqlStrs = insertSqlStrs & "'" & g_ClsOther.ChkNulls(GasBase.SerialNo, SQLNull.chkString20) & "',"      'Serial Number
             insertSqlStrs = insertSqlStrs & HeaderTypeEnums.enumHeadAlarm & ","
             insertSqlStrs = insertSqlStrs & "'" & Model & "',"
             insertSqlStrs = insertSqlStrs & RomNumber.Read & ","
@@ -269,8 +269,8 @@ Partial Public Class GX2009
 #Region "Alarm Event"
     Private Function AlarmEventFileRead(ByVal id As Integer, ByVal logOleDB As OleDbCon, ByVal fpath As String) As Integer
         Dim eFno As Integer, sDatas() As Byte, pt As Integer, tRtn As Integer
-        Dim f2corrects As Long
-        Dim scdc As Long, tFlashOffset As Long
+        Dim sFlashOffset As Long
+        Dim logNo As Long, tFlashOffset As Long
 
         Try
             logOleDB.Begin()
@@ -280,15 +280,15 @@ Partial Public Class GX2009
 
             sDatas = getFlashDump(eFno, EventAlarmSectorEp, 2)
             If sDatas(0) = &HFF And sDatas(1) = &HFF Then
-                f2corrects = EventAlarmSectorSp
+                sFlashOffset = EventAlarmSectorSp
             Else
-                f2corrects = EventAlarmSectorEp
+                sFlashOffset = EventAlarmSectorEp
             End If
 
             For tFlashOffset = EventAlarmSectorSp To (EventAlarmSectorEp + EventAlarmSectorSz - 1) Step LG_ALARM_EVENT_SZ
                 sDatas = getFlashDump(eFno, tFlashOffset, LG_ALARM_EVENT_SZ)
                 If sDatas(0) = &HEE And sDatas(1) = &HEE Then
-                    scdc = sDatas(2) * 256L + sDatas(3)
+                    logNo = sDatas(2) * 256L + sDatas(3)
                     Call ClearHeaderBuffer()
                     Call ClearEventBuffer()
 

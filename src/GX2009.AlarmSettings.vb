@@ -25,7 +25,7 @@ Partial Public Class GX2009
             ' The reply payload starts after a 10-character header. The 16 characters at offset 10
             ' become m_User. Unlike the other writes, this one is sent once, without an echo
             ' comparison or retry.
-            Dim returnCode As Integer = MakeCmdStrAndSendCmdStr(cmdDevice, cmdAction, cmdDataSend, Chr(4), cmdDataReceive, 10, "02")
+            Dim returnCode As Integer = MakeCmdStrAndSendCmdStr(cmdDevice, cmdAction, cmdDataSend, EOT, cmdDataReceive, 10, "02")
             If returnCode <> 0 Then
                 Return returnCode
             End If
@@ -55,7 +55,7 @@ Partial Public Class GX2009
 
             Dim cmdDataReceive As String = ""
             Dim returnCode As Integer
-            returnCode = MakeCmdStrAndSendCmdStr(cmdDevice, cmdAction, cmdDataSend, Chr(4), cmdDataReceive, 10, "02")
+            returnCode = MakeCmdStrAndSendCmdStr(cmdDevice, cmdAction, cmdDataSend, EOT, cmdDataReceive, 10, "02")
             If returnCode <> 0 Then
                 Return returnCode
             End If
@@ -89,7 +89,7 @@ Partial Public Class GX2009
             ' dropped.
             Dim cmdDataSend As String = Format(dateTimeData, "yyMMddHHmmss")
             Dim cmdDataReceive As String = ""
-            Dim returnCode As Integer = MakeCmdStrAndSendCmdStr(cmdDevice, cmdAction, cmdDataSend, Chr(4), cmdDataReceive, 10, "02")
+            Dim returnCode As Integer = MakeCmdStrAndSendCmdStr(cmdDevice, cmdAction, cmdDataSend, EOT, cmdDataReceive, 10, "02")
             If returnCode <> 0 Then
                 Return returnCode
             End If
@@ -119,7 +119,7 @@ Partial Public Class GX2009
 
             Dim cmdDataReceive As String = ""
             Dim returnCode As Integer
-            returnCode = MakeCmdStrAndSendCmdStr(cmdDevice, cmdAction, cmdDataSend, Chr(4), cmdDataReceive, 10, "02")
+            returnCode = MakeCmdStrAndSendCmdStr(cmdDevice, cmdAction, cmdDataSend, EOT, cmdDataReceive, 10, "02")
             If returnCode <> 0 Then
                 Return returnCode
             End If
@@ -174,7 +174,7 @@ Partial Public Class GX2009
             ' MaxRetry + 1 sends. For example, MaxRetry 3 allows 4 sends before -5 is returned. A
             ' nonzero send result ends the loop at once, with no retry.
             Do
-                returnCode = MakeCmdStrAndSendCmdStr(cmdDevice, cmdAction, cmdDataSend, Chr(4), cmdDataReceive, 10, "02")
+                returnCode = MakeCmdStrAndSendCmdStr(cmdDevice, cmdAction, cmdDataSend, EOT, cmdDataReceive, 10, "02")
                 If returnCode <> 0 Then
                     Return returnCode
                 End If
@@ -215,7 +215,7 @@ Partial Public Class GX2009
 
             Dim cmdDataReceive As String = ""
             Dim returnCode As Integer
-            returnCode = MakeCmdStrAndSendCmdStr(cmdDevice, cmdAction, cmdDataSend, Chr(4), cmdDataReceive, 10, "02")
+            returnCode = MakeCmdStrAndSendCmdStr(cmdDevice, cmdAction, cmdDataSend, EOT, cmdDataReceive, 10, "02")
             If returnCode <> 0 Then
                 Return returnCode
             End If
@@ -259,7 +259,7 @@ Partial Public Class GX2009
             Dim counter As Integer = 1
 
             Do
-                returnCode = MakeCmdStrAndSendCmdStr(cmdDevice, cmdAction, cmdDataSend, Chr(4), cmdDataReceive, 10, "02")
+                returnCode = MakeCmdStrAndSendCmdStr(cmdDevice, cmdAction, cmdDataSend, EOT, cmdDataReceive, 10, "02")
                 If returnCode <> 0 Then
                     Return returnCode
                 End If
@@ -297,7 +297,7 @@ Partial Public Class GX2009
 
             Dim cmdDataReceive As String = ""
             Dim returnCode As Integer
-            returnCode = MakeCmdStrAndSendCmdStr(cmdDevice, cmdAction, cmdDataSend, Chr(4), cmdDataReceive, 10, "02")
+            returnCode = MakeCmdStrAndSendCmdStr(cmdDevice, cmdAction, cmdDataSend, EOT, cmdDataReceive, 10, "02")
             If returnCode <> 0 Then
                 Return returnCode
             End If
@@ -341,7 +341,7 @@ Partial Public Class GX2009
             Dim counter As Integer = 1
 
             Do
-                returnCode = MakeCmdStrAndSendCmdStr(cmdDevice, cmdAction, cmdDataSend, Chr(4), cmdDataReceive, 10, "02")
+                returnCode = MakeCmdStrAndSendCmdStr(cmdDevice, cmdAction, cmdDataSend, EOT, cmdDataReceive, 10, "02")
                 If returnCode <> 0 Then
                     Return returnCode
                 End If
@@ -378,7 +378,7 @@ Partial Public Class GX2009
 
             Dim cmdDataReceive As String = ""
             Dim returnCode As Integer
-            returnCode = MakeCmdStrAndSendCmdStr(cmdDevice, cmdAction, cmdDataSend, Chr(4), cmdDataReceive, 10, "02")
+            returnCode = MakeCmdStrAndSendCmdStr(cmdDevice, cmdAction, cmdDataSend, EOT, cmdDataReceive, 10, "02")
             If returnCode <> 0 Then
                 Return returnCode
             End If
@@ -422,7 +422,7 @@ Partial Public Class GX2009
             Dim counter As Integer = 1
 
             Do
-                returnCode = MakeCmdStrAndSendCmdStr(cmdDevice, cmdAction, cmdDataSend, Chr(4), cmdDataReceive, 10, "02")
+                returnCode = MakeCmdStrAndSendCmdStr(cmdDevice, cmdAction, cmdDataSend, EOT, cmdDataReceive, 10, "02")
                 If returnCode <> 0 Then
                     Return returnCode
                 End If
@@ -461,7 +461,7 @@ Partial Public Class GX2009
 
             Dim cmdDataReceive As String = ""
             Dim returnCode As Integer
-            returnCode = MakeCmdStrAndSendCmdStr(cmdDevice, cmdAction, cmdDataSend, Chr(4), cmdDataReceive, 10, "02")
+            returnCode = MakeCmdStrAndSendCmdStr(cmdDevice, cmdAction, cmdDataSend, EOT, cmdDataReceive, 10, "02")
             If returnCode <> 0 Then
                 Return returnCode
             End If
@@ -513,7 +513,7 @@ Partial Public Class GX2009
             Dim counter As Integer = 1
 
             Do
-                returnCode = MakeCmdStrAndSendCmdStr(cmdDevice, cmdAction, cmdDataSend, Chr(4), cmdDataReceive, 10, "02")
+                returnCode = MakeCmdStrAndSendCmdStr(cmdDevice, cmdAction, cmdDataSend, EOT, cmdDataReceive, 10, "02")
                 If returnCode <> 0 Then
                     Return returnCode
                 End If
@@ -557,14 +557,14 @@ Partial Public Class GX2009
 
             Dim cmdDataReceive As String = ""
             Dim returnCode As Integer
-            returnCode = MakeCmdStrAndSendCmdStr(cmdDevice, cmdAction, cmdDataSend, Chr(4), cmdDataReceive, 10, "02")
+            returnCode = MakeCmdStrAndSendCmdStr(cmdDevice, cmdAction, cmdDataSend, EOT, cmdDataReceive, 10, "02")
             If returnCode <> 0 Then
                 Return returnCode
             End If
-            ' Chr(6) is ASCII ACK. When the payload begins with ACK rather than a digit, the
+            ' When the payload begins with ACK rather than a digit, the
             ' default 0 set above is kept. Any other non-digit character throws in CInt and
             ' returns -9.
-            If cmdDataReceive.Substring(10, 1) <> Chr(6) Then
+            If cmdDataReceive.Substring(10, 1) <> ACK Then
                 m_AlarmPattern.Read = CInt(cmdDataReceive.Substring(10, 1))
             End If
             Return 0
@@ -592,7 +592,7 @@ Partial Public Class GX2009
             Dim returnCode As Integer
             Dim counter As Integer = 1
             Do
-                returnCode = MakeCmdStrAndSendCmdStr(cmdDevice, cmdAction, cmdDataSend, Chr(4), cmdDataReceive, 10, "02")
+                returnCode = MakeCmdStrAndSendCmdStr(cmdDevice, cmdAction, cmdDataSend, EOT, cmdDataReceive, 10, "02")
                 If returnCode <> 0 Then
                     Return returnCode
                 End If
@@ -629,7 +629,7 @@ Partial Public Class GX2009
 
             Dim cmdDataReceive As String = ""
             Dim returnCode As Integer
-            returnCode = MakeCmdStrAndSendCmdStr(cmdDevice, cmdAction, cmdDataSend, Chr(4), cmdDataReceive, 10, "02")
+            returnCode = MakeCmdStrAndSendCmdStr(cmdDevice, cmdAction, cmdDataSend, EOT, cmdDataReceive, 10, "02")
             If returnCode <> 0 Then
                 Return returnCode
             End If
@@ -662,7 +662,7 @@ Partial Public Class GX2009
             Dim returnCode As Integer
             Dim counter As Integer = 1
             Do
-                returnCode = MakeCmdStrAndSendCmdStr(cmdDevice, cmdAction, cmdDataSend, Chr(4), cmdDataReceive, 10, "02")
+                returnCode = MakeCmdStrAndSendCmdStr(cmdDevice, cmdAction, cmdDataSend, EOT, cmdDataReceive, 10, "02")
                 If returnCode <> 0 Then
                     Return returnCode
                 End If
@@ -698,12 +698,12 @@ Partial Public Class GX2009
             Dim cmdDataSend As String = ""
             Dim cmdDataReceive As String = ""
             Dim returnCode As Integer
-            returnCode = MakeCmdStrAndSendCmdStr(cmdDevice, cmdAction, cmdDataSend, Chr(4), cmdDataReceive, 10, "02")
+            returnCode = MakeCmdStrAndSendCmdStr(cmdDevice, cmdAction, cmdDataSend, EOT, cmdDataReceive, 10, "02")
             If returnCode <> 0 Then
                 Return returnCode
             End If
             '拆解回傳值
-            If cmdDataReceive.Substring(10, 1) <> Chr(6) Then
+            If cmdDataReceive.Substring(10, 1) <> ACK Then
                 ' CInt throws on a non-digit other than ACK, and the method then returns -9 with
                 ' Read still 0.
                 m_CalibrationReminder.Read = CInt(cmdDataReceive.Substring(10, 1))
@@ -728,7 +728,7 @@ Partial Public Class GX2009
             Dim returnCode As Integer
             Dim counter As Integer = 1
             Do
-                returnCode = MakeCmdStrAndSendCmdStr(cmdDevice, cmdAction, cmdDataSend, Chr(4), cmdDataReceive, 10, "02")
+                returnCode = MakeCmdStrAndSendCmdStr(cmdDevice, cmdAction, cmdDataSend, EOT, cmdDataReceive, 10, "02")
                 If returnCode <> 0 Then
                     Return returnCode
                 End If
@@ -768,12 +768,12 @@ Partial Public Class GX2009
 
             Dim cmdDataReceive As String = ""
             Dim returnCode As Integer
-            returnCode = MakeCmdStrAndSendCmdStr(cmdDevice, cmdAction, cmdDataSend, Chr(4), cmdDataReceive, 10, "02")
+            returnCode = MakeCmdStrAndSendCmdStr(cmdDevice, cmdAction, cmdDataSend, EOT, cmdDataReceive, 10, "02")
             If returnCode <> 0 Then
                 Return returnCode
             End If
             '拆解回傳值
-            If cmdDataReceive.Substring(10, 1) <> Chr(6) Then
+            If cmdDataReceive.Substring(10, 1) <> ACK Then
                 ' Trim turns a space into an empty string, which CInt rejects. A blank field
                 ' therefore returns -9, not 0.
                 m_CalibrationPeriodCheckMethod.Read = CInt(cmdDataReceive.Substring(10, 1).Trim)
@@ -798,7 +798,7 @@ Partial Public Class GX2009
             Dim returnCode As Integer
             Dim counter As Integer = 1
             Do
-                returnCode = MakeCmdStrAndSendCmdStr(cmdDevice, cmdAction, cmdDataSend, Chr(4), cmdDataReceive, 10, "02")
+                returnCode = MakeCmdStrAndSendCmdStr(cmdDevice, cmdAction, cmdDataSend, EOT, cmdDataReceive, 10, "02")
                 If returnCode <> 0 Then
                     Return returnCode
                 End If

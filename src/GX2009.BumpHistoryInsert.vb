@@ -23,7 +23,7 @@ Partial Public Class GX2009
         Dim ii As Integer
         Dim bmNo As Integer
         Dim RelNo As Long
-        Dim BlLo As Long
+        Dim bumpSeqNo As Long
         Dim sSql As String
         Dim Temp As Object
         Dim SqlCheck As String
@@ -68,10 +68,10 @@ Partial Public Class GX2009
             sSql = sSql & "'Bump Test',"
             sSql = sSql & "#" & Format$(GasBase.Dates, LocaleDateFormat) & "#,"
             sSql = sSql & "#" & Format$(GasBase.Last, LocaleDateFormat) & "#,"
-            sSql = sSql & "'" & g_ClsOther.ChkNullsQuotes(GasBase.UserID, 16) & "',"
-            sSql = sSql & "'" & g_ClsOther.ChkNullsQuotes(GasBase.StationID, 16) & "',"
-            sSql = sSql & "'" & g_ClsOther.ChkNulls(GasBase.SerialNo, 20) & "',"
-            sSql = sSql & 10 & ","
+            sSql = sSql & "'" & g_ClsOther.ChkNullsQuotes(GasBase.UserID, SQLNull.chkString16) & "',"
+            sSql = sSql & "'" & g_ClsOther.ChkNullsQuotes(GasBase.StationID, SQLNull.chkString16) & "',"
+            sSql = sSql & "'" & g_ClsOther.ChkNulls(GasBase.SerialNo, SQLNull.chkString20) & "',"
+            sSql = sSql & CStr(HeaderTypeEnums.enumHeadBumpTest) & ","
             sSql = sSql & "'" & Replace(Model, "'", "''") & "',"
             sSql = sSql & RomNumber.Read & ","
             sSql = sSql & GasBase.Interval & ","
@@ -133,9 +133,9 @@ Partial Public Class GX2009
                 SqlCheck = SqlCheck & " FROM bump"
                 Temp = logOleDB.SelectSqlScalar(SqlCheck)
                 If Temp Is System.DBNull.Value Then
-                    BlLo = 1
+                    bumpSeqNo = 1
                 Else
-                    BlLo = CLng(Temp)
+                    bumpSeqNo = CLng(Temp)
                 End If
                 sSql = "Insert Into bump (SeqNo,RelNo,UserID,StationID,SerialNo,WriteDates,Dates,LunchBreak, cradle, Date_Pc, process_err,"
                 sSql = sSql & "Gas1Name,Gas1Full,Gas1Desit,Gas1Point,Gas1Unit,Gas1Ratio,Gas1Enable,Gas1Before,Gas1After,Gas1Judge,"
@@ -149,11 +149,11 @@ Partial Public Class GX2009
                 sSql = sSql & "Gas4_IRHiFs, Gas4_IRHiChg, Gas4_IRHiPnt, Gas4_IRHiUnit"
 
                 sSql = sSql & ") Values ("
-                sSql = sSql & BlLo & ","
+                sSql = sSql & bumpSeqNo & ","
                 sSql = sSql & RelNo & ",'"
-                sSql = sSql & g_ClsOther.ChkNullsQuotes(GasBase.UserID, 16) & "','"
-                sSql = sSql & g_ClsOther.ChkNullsQuotes(GasBase.StationID, 16) & "','"
-                sSql = sSql & g_ClsOther.ChkNulls(GasBase.SerialNo, 20) & "',"
+                sSql = sSql & g_ClsOther.ChkNullsQuotes(GasBase.UserID, SQLNull.chkString16) & "','"
+                sSql = sSql & g_ClsOther.ChkNullsQuotes(GasBase.StationID, SQLNull.chkString16) & "','"
+                sSql = sSql & g_ClsOther.ChkNulls(GasBase.SerialNo, SQLNull.chkString20) & "',"
                 ' The date #1/1/1900# means no PC calibration date was given. Cradle, Date_Pc and
                 ' err are recorded only for tests dated on or after calDatePC. Every other row
                 ' gets an empty cradle, #12/31/1899# and 0.

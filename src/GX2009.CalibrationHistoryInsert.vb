@@ -64,7 +64,7 @@ Partial Public Class GX2009
             End If
 
             sqlStr = sqlStr & "'" & Replace(Me.Model, "'", "''") & "',"
-            sqlStr = sqlStr & CStr(Me.RomNumber.Read) & ","
+            sqlStr = sqlStr & Me.RomNumber.Read & ","
 
             sqlStr = sqlStr & CStr(Me.GasBase.Interval) & ","
             sqlStr = sqlStr & CStr(Me.GasBase.Sampling) & ","

@@ -64,10 +64,10 @@ Partial Public Class GX2009
             sSql = sSql & "'Power Events',"
             sSql = sSql & "#" & Format(Now, LocaleDateFormat) & "#,"
             sSql = sSql & "#" & Format(Now, LocaleDateFormat) & "#,"
-            sSql = sSql & "'" & g_ClsOther.ChkNullsQuotes(GasBase.UserID, 16) & "',"
-            sSql = sSql & "'" & g_ClsOther.ChkNullsQuotes(GasBase.StationID, 16) & "',"
-            sSql = sSql & "'" & Replace(g_ClsOther.ChkNulls(GasBase.SerialNo, 20), "'", "''") & "',"
-            sSql = sSql & 7 & ","
+            sSql = sSql & "'" & g_ClsOther.ChkNullsQuotes(GasBase.UserID, SQLNull.chkString16) & "',"
+            sSql = sSql & "'" & g_ClsOther.ChkNullsQuotes(GasBase.StationID, SQLNull.chkString16) & "',"
+            sSql = sSql & "'" & Replace(g_ClsOther.ChkNulls(GasBase.SerialNo, SQLNull.chkString20), "'", "''") & "',"
+            sSql = sSql & CStr(HeaderTypeEnums.enumHeadPower) & ","
             sSql = sSql & "'" & Replace(Model, "'", "''") & "',"
             sSql = sSql & RomNumber.Read & ","
             sSql = sSql & "0,"
@@ -232,7 +232,7 @@ Partial Public Class GX2009
 
                     m_lastCalpage = eDump
 
-                    Dim skipPage As Long = CLng(buffer(2)) * 256 + CLng(buffer(3))
+                    Dim logNo As Long = CLng(buffer(2)) * 256 + CLng(buffer(3))
 
                     Dim sCount As Integer = 0
                     GetHeader(buffer, sCount, 2)
@@ -376,9 +376,9 @@ Partial Public Class GX2009
                     ' calibration records (0x6n) hold Before first, so each branch swaps the
                     ' target field.
                     If GasBase.Sampling = &H1 Then
-                        GasDataHist(i, mCount).After = -118
+                        GasDataHist(i, mCount).After = enumGasEventIMPOSSIBLE
                     Else
-                        GasDataHist(i, mCount).Before = -118
+                        GasDataHist(i, mCount).Before = enumGasEventIMPOSSIBLE
                     End If
                 Else
                     ' The raw big-endian code is converted, then scaled by the sensor's decimal
@@ -393,9 +393,9 @@ Partial Public Class GX2009
 
                 If vData(st + 3) = &HFE And vData(st + 4) = &HFE Then
                     If GasBase.Sampling = &H1 Then
-                        GasDataHist(i, mCount).Before = -118
+                        GasDataHist(i, mCount).Before = enumGasEventIMPOSSIBLE
                     Else
-                        GasDataHist(i, mCount).After = -118
+                        GasDataHist(i, mCount).After = enumGasEventIMPOSSIBLE
                     End If
                 Else
                     tVal = g_ClsOther.code2ppm(CLng(vData(st + 3)) * 256 + vData(st + 4))

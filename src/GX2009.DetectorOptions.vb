@@ -40,16 +40,16 @@ Partial Public Class GX2009
             Dim RecvDat As String = ""
             ' This and every other send below take the timeout from m_CommTimeOut, so it is set
             ' just before each call.
-            Dim Ret As Integer = MakeCmdStrAndSendCmdStr(CommandName, CommMode, SendDat, ChrW(4), RecvDat, 10, "02")
+            Dim Ret As Integer = MakeCmdStrAndSendCmdStr(CommandName, CommMode, SendDat, EOT, RecvDat, 10, "02")
             If Ret <> 0 Then Return Ret
 
             For i As Integer = 1 To SensorCmdCount
                 ' Records in the reply start at offset 10 and are 18 characters plus a comma
                 ' separator, so the stride is 19. Record 3 starts at 10 + 2 * 19 = 48.
-                Dim Command As String = RecvDat.Substring(10 + ((i - 1) * 19), 18)
+                Dim gasRecord As String = RecvDat.Substring(10 + ((i - 1) * 19), 18)
                 ' 18 asterisks mark an empty slot. The -101 and "---" values fill that slot in
                 ' every table so it is never left stale.
-                If Command = "".PadRight(18, "*"c) Then
+                If gasRecord = "".PadRight(18, "*"c) Then
                     ' 센서 없음
                     m_Point.Read.Point(i - 1) = 0
                     m_AllGasData.Read.GasName(i - 1) = "---"
@@ -65,30 +65,30 @@ Partial Public Class GX2009
                     m_SensorType.Read.Type(i - 1) = 0
                 Else
                     ' Sensor, Pont, Max value, Unit
-                    m_Point.Read.Point(i - 1) = g_ClsOther.CheckPointPos(Command.Substring(9, 5))
+                    m_Point.Read.Point(i - 1) = g_ClsOther.CheckPointPos(gasRecord.Substring(9, 5))
                     ' Only the first 3 characters of the 4-wide name field are kept.
-                    m_AllGasData.Read.GasName(i - 1) = Command.Substring(0, 3).Trim
-                    m_AllGasData.Read.FullScale(i - 1) = g_ClsOther.CheckToGasValuePoint(True, Command.Substring(4, 5), m_Point.Read.Point(i - 1))
-                    m_AllGasData.Read.Digit(i - 1) = g_ClsOther.CheckToGasValuePoint(True, Command.Substring(9, 5), m_Point.Read.Point(i - 1))
-                    m_AllGasData.Read.Unit(i - 1) = Command.Substring(14, 4).Trim
+                    m_AllGasData.Read.GasName(i - 1) = gasRecord.Substring(0, 3).Trim
+                    m_AllGasData.Read.FullScale(i - 1) = g_ClsOther.CheckToGasValuePoint(True, gasRecord.Substring(4, 5), m_Point.Read.Point(i - 1))
+                    m_AllGasData.Read.Digit(i - 1) = g_ClsOther.CheckToGasValuePoint(True, gasRecord.Substring(9, 5), m_Point.Read.Point(i - 1))
+                    m_AllGasData.Read.Unit(i - 1) = gasRecord.Substring(14, 4).Trim
 
                     m_GasCombination.Read.Sensor(i - 1) = i
-                    m_name.Read.Data(i - 1) = Command.Substring(0, 3).Trim
-                    m_FullScale.Read.Data(i - 1) = g_ClsOther.CheckToGasValuePoint(True, Command.Substring(4, 5), m_Point.Read.Point(i - 1))
-                    m_digit.Read.Data(i - 1) = g_ClsOther.CheckToGasValuePoint(True, Command.Substring(9, 5), m_Point.Read.Point(i - 1))
-                    m_unit.Read.Data(i - 1) = g_ClsOther.StrUnitCode(Command.Substring(14, 4).Trim)
+                    m_name.Read.Data(i - 1) = gasRecord.Substring(0, 3).Trim
+                    m_FullScale.Read.Data(i - 1) = g_ClsOther.CheckToGasValuePoint(True, gasRecord.Substring(4, 5), m_Point.Read.Point(i - 1))
+                    m_digit.Read.Data(i - 1) = g_ClsOther.CheckToGasValuePoint(True, gasRecord.Substring(9, 5), m_Point.Read.Point(i - 1))
+                    m_unit.Read.Data(i - 1) = g_ClsOther.StrUnitCode(gasRecord.Substring(14, 4).Trim)
 
                     ' Slot 0 gets type 0, slot 1 gets type 1, and slots 2 and 3 get type 2. Slots
                     ' beyond 3 keep whatever Type value they had.
                     Select Case i - 1
                         Case 0
-                            m_SensorType.Read.Type(i - 1) = 0
+                            m_SensorType.Read.Type(i - 1) = EnumSensorType.CatalystCombustible
                         Case 1
-                            m_SensorType.Read.Type(i - 1) = 1
+                            m_SensorType.Read.Type(i - 1) = EnumSensorType.OxygenConcentration
                         Case 2
-                            m_SensorType.Read.Type(i - 1) = 2
+                            m_SensorType.Read.Type(i - 1) = EnumSensorType.ElectrochemicalToxic
                         Case 3
-                            m_SensorType.Read.Type(i - 1) = 2
+                            m_SensorType.Read.Type(i - 1) = EnumSensorType.ElectrochemicalToxic
                     End Select
                 End If
             Next
@@ -111,7 +111,7 @@ Partial Public Class GX2009
             Dim CommMode As String = "W"
             Dim SendDat As String = ""
             Dim RecvDat As String = ""
-            Ret = MakeCmdStrAndSendCmdStr(CommandName, CommMode, SendDat, ChrW(4), RecvDat, 10, "02")
+            Ret = MakeCmdStrAndSendCmdStr(CommandName, CommMode, SendDat, EOT, RecvDat, 10, "02")
 
             If Ret <> 0 Then Return Ret
 
@@ -134,13 +134,13 @@ Partial Public Class GX2009
             Dim ReadData As String = ""
 
             Dim Ret As Integer = MakeCmdStrAndSendCmdStr(CommandName, CommMode, _
-                                                        SendData, ChrW(4), ReadData, 10, "02")
+                                                        SendData, EOT, ReadData, 10, "02")
 
             If Ret <> 0 Then Return Ret
 
-            ' An ACK character (ChrW(6)) in the value position means there is no value, so Read
+            ' An ACK character in the value position means there is no value, so Read
             ' stays 0.
-            If ReadData.Substring(10, 1) <> ChrW(6) Then
+            If ReadData.Substring(10, 1) <> ACK Then
                 m_OxyAlarmType.Read = CInt(ReadData.Substring(10, 1))
             End If
 
@@ -171,7 +171,7 @@ Partial Public Class GX2009
         ' the loop at once.
         Do
             Ret = MakeCmdStrAndSendCmdStr(CommandName, CommMode, _
-                                                        SendData, ChrW(4), ReadData, 10, "02")
+                                                        SendData, EOT, ReadData, 10, "02")
             If Ret <> 0 Then Return Ret
 
             If ReadData.Substring(10, SendData.Length) = SendData Then Exit Do
@@ -204,7 +204,7 @@ Partial Public Class GX2009
             Dim ReadData As String = ""
 
             Dim Ret As Integer = MakeCmdStrAndSendCmdStr(CommandName, CommMode, _
-                                                        SendData, ChrW(4), ReadData, 10, "02")
+                                                        SendData, EOT, ReadData, 10, "02")
 
             If Ret <> 0 Then Return Ret
 
@@ -236,7 +236,7 @@ Partial Public Class GX2009
             i = 1
             Do
                 Ret = MakeCmdStrAndSendCmdStr(CommandName, CommMode, _
-                                                            SendData, ChrW(4), ReadData, 10, "02")
+                                                            SendData, EOT, ReadData, 10, "02")
                 If Ret <> 0 Then Return Ret
 
                 If ReadData.Substring(10, SendData.Length) = SendData Then Exit Do
@@ -267,7 +267,7 @@ Partial Public Class GX2009
             Dim ReadData As String = ""
 
             Dim Ret As Integer = MakeCmdStrAndSendCmdStr(CommandName, CommMode, _
-                                                        SendData, ChrW(4), ReadData, 10, "02")
+                                                        SendData, EOT, ReadData, 10, "02")
 
             If Ret <> 0 Then Return Ret
 
@@ -296,7 +296,7 @@ Partial Public Class GX2009
             i = 1
             Do
                 Ret = MakeCmdStrAndSendCmdStr(CommandName, CommMode, _
-                                                            SendData, ChrW(4), ReadData, 10, "02")
+                                                            SendData, EOT, ReadData, 10, "02")
                 If Ret <> 0 Then Return Ret
 
                 If ReadData.Substring(10, SendData.Length) = SendData Then Exit Do
@@ -324,7 +324,7 @@ Partial Public Class GX2009
             Dim ReadData As String = ""
 
             Dim Ret As Integer = MakeCmdStrAndSendCmdStr(CommandName, CommMode, _
-                                                        SendData, ChrW(4), ReadData, 10, "02")
+                                                        SendData, EOT, ReadData, 10, "02")
 
             If Ret <> 0 Then Return Ret
 
@@ -354,7 +354,7 @@ Partial Public Class GX2009
             Dim ReadData As String = ""
 
             Dim Ret As Integer = MakeCmdStrAndSendCmdStr(CommandName, CommMode, _
-                                                        SendData, ChrW(4), ReadData, 10, "02")
+                                                        SendData, EOT, ReadData, 10, "02")
 
             If Ret <> 0 Then Return Ret
 
@@ -380,7 +380,7 @@ Partial Public Class GX2009
             Dim ReadData As String = ""
 
             Dim Ret As Integer = MakeCmdStrAndSendCmdStr(CommandName, CommMode, _
-                                                        SendData, ChrW(4), ReadData, 10, "02")
+                                                        SendData, EOT, ReadData, 10, "02")
 
             If Ret <> 0 Then Return Ret
 
@@ -407,7 +407,7 @@ Partial Public Class GX2009
             i = 1
             Do
                 Ret = MakeCmdStrAndSendCmdStr(CommandName, CommMode, _
-                                                            SendData, ChrW(4), ReadData, 10, "02")
+                                                            SendData, EOT, ReadData, 10, "02")
                 If Ret <> 0 Then Return Ret
 
                 If ReadData.Substring(10, SendData.Length) = SendData Then Exit Do
@@ -437,7 +437,7 @@ Partial Public Class GX2009
             Dim ReadData As String = ""
 
             Dim Ret As Integer = MakeCmdStrAndSendCmdStr(CommandName, CommMode, _
-                                                        SendData, ChrW(4), ReadData, 10, "01")
+                                                        SendData, EOT, ReadData, 10, "01")
 
             If Ret <> 0 Then Return Ret
 
@@ -462,7 +462,7 @@ Partial Public Class GX2009
             Dim ReadData As String = ""
 
             Dim Ret As Integer = MakeCmdStrAndSendCmdStr(CommandName, CommMode, _
-                                                        SendData, ChrW(4), ReadData, 10, "01")
+                                                        SendData, EOT, ReadData, 10, "01")
 
             If Ret <> 0 Then Return Ret
 
@@ -488,7 +488,7 @@ Partial Public Class GX2009
             Dim ReadData As String = ""
 
             Dim Ret As Integer = MakeCmdStrAndSendCmdStr(CommandName, CommMode, _
-                                                        SendData, ChrW(4), ReadData, 10, "01")
+                                                        SendData, EOT, ReadData, 10, "01")
 
             If Ret <> 0 Then Return Ret
 
@@ -517,7 +517,7 @@ Partial Public Class GX2009
             Dim ReadData As String = ""
 
             Dim Ret As Integer = MakeCmdStrAndSendCmdStr(CommandName, CommMode, _
-                                                        SendData, ChrW(4), ReadData, 10, "01")
+                                                        SendData, EOT, ReadData, 10, "01")
 
             If Ret <> 0 Then Return Ret
 
@@ -549,7 +549,7 @@ Partial Public Class GX2009
             Dim ReadData As String = ""
 
             Dim Ret As Integer = MakeCmdStrAndSendCmdStr(CommandName, CommMode, _
-                                                        SendData, ChrW(4), ReadData, 10, "02")
+                                                        SendData, EOT, ReadData, 10, "02")
 
             If Ret <> 0 Then Return Ret
 
@@ -671,7 +671,7 @@ Partial Public Class GX2009
         ' mismatches the method returns -5.
         Do
             Dim Ret As Integer = MakeCmdStrAndSendCmdStr(CommandName, CommMode, _
-                                                            SendData, ChrW(4), RecvData, 10, "02")
+                                                            SendData, EOT, RecvData, 10, "02")
             If Ret <> 0 Then Return Ret
 
             If RecvData.Substring(10, SendData.Length) = SendData Then Exit Do
@@ -744,12 +744,12 @@ Partial Public Class GX2009
             Dim ReadData As String = ""
 
             Dim Ret As Integer = MakeCmdStrAndSendCmdStr(CommandName, CommMode, _
-                                                        SendData, ChrW(4), ReadData, 10, "02")
+                                                        SendData, EOT, ReadData, 10, "02")
 
             If Ret <> 0 Then Return Ret
 
             ' An ACK in the value position means there is no value, so Read stays 0.
-            If ReadData.Substring(10, 1) <> ChrW(6) Then
+            If ReadData.Substring(10, 1) <> ACK Then
                 m_BumpReminder.Read = CInt(ReadData.Substring(10, 1))
             End If
 
@@ -775,7 +775,7 @@ Partial Public Class GX2009
             i = 1
             Do
                 Ret = MakeCmdStrAndSendCmdStr(CommandName, CommMode, _
-                                                            SendData, ChrW(4), ReadData, 10, "02")
+                                                            SendData, EOT, ReadData, 10, "02")
                 If Ret <> 0 Then Return Ret
 
                 If ReadData.Substring(10, SendData.Length) = SendData Then Exit Do
@@ -804,12 +804,12 @@ Partial Public Class GX2009
             Dim ReadData As String = ""
 
             Dim Ret As Integer = MakeCmdStrAndSendCmdStr(CommandName, CommMode, _
-                                                        SendData, ChrW(4), ReadData, 10, "02")
+                                                        SendData, EOT, ReadData, 10, "02")
 
             If Ret <> 0 Then Return Ret
 
             ' An ACK means there is no value, so Read stays 0.
-            If ReadData.Substring(10, 1) <> ChrW(6) Then
+            If ReadData.Substring(10, 1) <> ACK Then
                 ' The interval is 4 hex characters, 0 to 65535. For example "001E" gives 30. A
                 ' non-hex field returns -9.
                 m_BumpInterval.Read = CInt("&H" & ReadData.Substring(10, 4))

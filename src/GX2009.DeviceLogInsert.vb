@@ -586,24 +586,24 @@ Partial Public Class GX2009
     ''' </summary>
     Public Overrides Function DeviceConnectionConfirmRead(ByVal dat As String) As Integer
         Dim nReturn As Integer
-        Dim sProtocol As String
+        Dim sCommand As String
         Dim sData As String
         Dim sBuf As String
-        ' ChrW(4) is the ASCII EOT character, passed as the response end marker.
-        Const strEndStr As String = ChrW(4)
+        ' The ASCII EOT character, passed as the response end marker.
+        Const strEndStr As String = EOT
         Try
 
             ' The timeout is set before sending, so this exchange uses TimeOutA.
             m_CommTimeOut = g_Setting.TimeOutA
-            sProtocol = "RC"
-            Dim responseCode As String = "R"
+            sCommand = "RC"
+            Dim sSubCommand As String = "R"
             ' PadRight only lengthens the data. Shorter input is padded with spaces to 7
             ' characters, and longer input is sent as it is.
             sData = dat.PadRight(7, " "c)
             sBuf = ""
 
             'Send "RC<Space>" command to port 
-            nReturn = MakeCmdStrAndSendCmdStr(sProtocol, responseCode, sData, strEndStr, sBuf, 10, "02")
+            nReturn = MakeCmdStrAndSendCmdStr(sCommand, sSubCommand, sData, strEndStr, sBuf, 10, "02")
             If nReturn <> 0 Then Return nReturn
             Return 0
 

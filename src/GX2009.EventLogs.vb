@@ -95,7 +95,7 @@ Partial Public Class GX2009
     Private Function PowerOnOffEventFileRead(ByVal id As Integer, ByVal logOleDB As OleDbCon, ByVal fpath As String) As Integer
         Dim fno As Integer
         Dim vData() As Byte
-        Dim ac As Long
+        Dim tFlashOffset As Long
 
         Try
             logOleDB.Begin()
@@ -111,8 +111,8 @@ Partial Public Class GX2009
             GasBase.SerialNo = SerialNumber.Read
 
             ' Slots whose first two bytes are both FF are empty.
-            For ac = PowerSectorSp To PowerSectorEp + PowerSectorSz - 1 Step LG_POWER_SZ
-                vData = getFlashDump(fno, ac, LG_POWER_SZ)
+            For tFlashOffset = PowerSectorSp To PowerSectorEp + PowerSectorSz - 1 Step LG_POWER_SZ
+                vData = getFlashDump(fno, tFlashOffset, LG_POWER_SZ)
                 If Not (vData(0) = &HFF And vData(1) = &HFF) Then
                     SetPowerData(vData)
                 End If
@@ -166,7 +166,7 @@ Partial Public Class GX2009
         sSql = sSql & "Gas4_IRHiFs, Gas4_IRHiChg, Gas4_IRHiPnt, Gas4_IRHiUnit"
         sSql = sSql & ") Values (?,?,?,?,?,?,?,?,?,?,?,?,'-----',?,?,?,?,?,?,?,?"
         Dim values As New List(Of Object) From {key, names, GasBase.Dates, GasBase.Last,
-            g_ClsOther.ChkNulls(GasBase.UserID, 16), g_ClsOther.ChkNulls(GasBase.StationID, 16), g_ClsOther.ChkNulls(GasBase.SerialNo, 20),
+            g_ClsOther.ChkNulls(GasBase.UserID, SQLNull.chkString16), g_ClsOther.ChkNulls(GasBase.StationID, SQLNull.chkString16), g_ClsOther.ChkNulls(GasBase.SerialNo, SQLNull.chkString20),
             CInt(typ), Model, RomNumber.Read, GasBase.Interval, GasBase.Sampling, GasBase.Dcount, GasBase.LunchBreak,
             GasBase.LEL_lo, GasBase.LEL_hi, GasBase.ppm_lo, GasBase.ppm_hi, GasBase.vol_lo, GasBase.vol_hi}
         For i As Integer = 0 To SensorCount - 1

@@ -21,9 +21,9 @@ Partial Public Class GX2009
             Dim data_get As String = ""
             ' Payload starts at index 10. An ACK there means the device sent no value, and Read
             ' keeps the 0 set above.
-            Dim ret = MakeCmdStrAndSendCmdStr(CMD, SW, DATA, ChrW(4), data_get, 10, "02")
+            Dim ret = MakeCmdStrAndSendCmdStr(CMD, SW, DATA, EOT, data_get, 10, "02")
             If ret <> 0 Then Return ret
-            If data_get.Substring(10, 1) <> ChrW(6) Then
+            If data_get.Substring(10, 1) <> ACK Then
                 ' Four hex digits converted through the "&H" prefix. Example: "001E" gives 30.
                 m_CalibrationInterval.Read = "&H" & data_get.Substring(10, 4)
             End If
@@ -48,7 +48,7 @@ Partial Public Class GX2009
             ' Resends until the device echoes the written value. With i starting at 1, there are
             ' at most MaxRetry + 1 sends before -5. Example: a MaxRetry of 3 allows 4 sends.
             Do
-                ret = MakeCmdStrAndSendCmdStr(CMD, SW, DATA, ChrW(4), data_get, 10, "02")
+                ret = MakeCmdStrAndSendCmdStr(CMD, SW, DATA, EOT, data_get, 10, "02")
                 If ret <> 0 Then Return ret
                 If DATA = data_get.Substring(10, DATA.Length) Then
                     Exit Do
@@ -79,10 +79,10 @@ Partial Public Class GX2009
 
             '// ‘—M‚·‚é
             Dim data_get As String = ""
-            Dim ret = MakeCmdStrAndSendCmdStr(CMD, SW, DATA, ChrW(4), data_get, 10, "02")
+            Dim ret = MakeCmdStrAndSendCmdStr(CMD, SW, DATA, EOT, data_get, 10, "02")
             If ret <> 0 Then Return ret
 
-            If data_get.Substring(10, 1) <> ChrW(6) Then
+            If data_get.Substring(10, 1) <> ACK Then
                 m_DataLogOverwriteOnOff.Read = data_get.Substring(10, 1)
             End If
             Return 0
@@ -104,7 +104,7 @@ Partial Public Class GX2009
             Dim ret As Integer
             Dim i As Integer = 1
             Do
-                ret = MakeCmdStrAndSendCmdStr(CMD, SW, DATA, ChrW(4), data_get, 10, "02")
+                ret = MakeCmdStrAndSendCmdStr(CMD, SW, DATA, EOT, data_get, 10, "02")
                 If ret <> 0 Then Return ret
                 If DATA = data_get.Substring(10, DATA.Length) Then
                     Exit Do
@@ -138,7 +138,7 @@ Partial Public Class GX2009
             Const SW As String = "R"
             Const DATA As String = ""
             Dim data_get As String = ""
-            Dim ret = MakeCmdStrAndSendCmdStr(CMD, SW, DATA, ChrW(4), data_get, 10, "02")
+            Dim ret = MakeCmdStrAndSendCmdStr(CMD, SW, DATA, EOT, data_get, 10, "02")
             If ret <> 0 Then Return ret
             ' Unlike the other reads there is no ACK check here. A reply without four hex digits
             ' ends in -9.
@@ -159,7 +159,7 @@ Partial Public Class GX2009
             Dim ret As Integer
             Dim i As Integer = 1
             Do
-                ret = MakeCmdStrAndSendCmdStr(CMD, SW, DATA, ChrW(4), data_get, 10, "02")
+                ret = MakeCmdStrAndSendCmdStr(CMD, SW, DATA, EOT, data_get, 10, "02")
                 If ret <> 0 Then Return ret
                 If DATA = data_get.Substring(10, DATA.Length) Then
                     Exit Do
@@ -188,10 +188,10 @@ Partial Public Class GX2009
 
             '// ‘—M‚·‚é
             Dim data_get As String = ""
-            Dim ret = MakeCmdStrAndSendCmdStr(CMD, SW, DATA, ChrW(4), data_get, 10, "02")
+            Dim ret = MakeCmdStrAndSendCmdStr(CMD, SW, DATA, EOT, data_get, 10, "02")
             If ret <> 0 Then Return ret
 
-            If data_get.Substring(10, 1) <> ChrW(6) Then
+            If data_get.Substring(10, 1) <> ACK Then
                 For i As Integer = 1 To SensorCmdCount
                     ' Each sensor has a 6-character field holding 5 characters of value. Example:
                     ' sensor 3 starts at index 22.
@@ -229,7 +229,7 @@ Partial Public Class GX2009
             Const DATA As String = ""
 
             Dim data_get As String = ""
-            Dim ret = MakeCmdStrAndSendCmdStr(CMD, SW, DATA, ChrW(4), data_get, 10, "02")
+            Dim ret = MakeCmdStrAndSendCmdStr(CMD, SW, DATA, EOT, data_get, 10, "02")
             If ret <> 0 Then Return ret
             m_RomNumber.Read = data_get.Substring(10, 5).Trim
             Return 0
@@ -249,9 +249,9 @@ Partial Public Class GX2009
             Const SW As String = "R"
             Const DATA As String = ""
             Dim data_get As String = ""
-            Dim ret = MakeCmdStrAndSendCmdStr(CMD, SW, DATA, ChrW(4), data_get, 10, "02")
+            Dim ret = MakeCmdStrAndSendCmdStr(CMD, SW, DATA, EOT, data_get, 10, "02")
             If ret <> 0 Then Return ret
-            If data_get.Substring(10, 1) <> ChrW(6) Then
+            If data_get.Substring(10, 1) <> ACK Then
                 m_SUMValue.Read = data_get.Substring(10, 4)
             Else
                 ' "----" marks an ACK-only reply.
@@ -274,7 +274,7 @@ Partial Public Class GX2009
             Const SW As String = "R"
             Const DATA As String = ""
             Dim data_get As String = ""
-            Dim ret = MakeCmdStrAndSendCmdStr(CMD, SW, DATA, ChrW(4), data_get, 10, "02")
+            Dim ret = MakeCmdStrAndSendCmdStr(CMD, SW, DATA, EOT, data_get, 10, "02")
             If ret <> 0 Then Return ret
             Dim str As String
             For i As Integer = 0 To 7
@@ -298,10 +298,10 @@ Partial Public Class GX2009
             Const SW As String = "W"
             Const DATA As String = ""
             Dim data_get As String = ""
-            Dim ret = MakeCmdStrAndSendCmdStr(CMD, SW, DATA, ChrW(4), data_get, 10, "02")
+            Dim ret = MakeCmdStrAndSendCmdStr(CMD, SW, DATA, EOT, data_get, 10, "02")
             If ret <> 0 Then Return ret
             ' A reply that is not an ACK still returns 0, so callers must check Complete.
-            If data_get.Substring(10, 1) = ChrW(6) Then
+            If data_get.Substring(10, 1) = ACK Then
                 m_DataLogClear.Complete = True
             End If
             Return 0
@@ -321,10 +321,10 @@ Partial Public Class GX2009
             Const SW As String = "W"
             Const DATA As String = ""
             Dim data_get As String = ""
-            Dim ret = MakeCmdStrAndSendCmdStr(CMD, SW, DATA, ChrW(4), data_get, 10, "02")
+            Dim ret = MakeCmdStrAndSendCmdStr(CMD, SW, DATA, EOT, data_get, 10, "02")
             If ret <> 0 Then Return ret
             ' A reply that is not an ACK still returns 0, so callers must check m_PowerOff.Write.
-            If data_get.Substring(10, 1) = ChrW(6) Then
+            If data_get.Substring(10, 1) = ACK Then
                 m_PowerOff.Write = True
             Else
                 m_PowerOff.Write = False
@@ -482,7 +482,7 @@ Partial Public Class GX2009
             ' &HFFFF. Example: block 300 is sent as "012C".
             sp_hex = Right("0000" & Hex(sbs), 4)
 
-            ret = SendStrReceiveBin(CMD, SW, sp_hex, ChrW(4), read_buf, IRDA_GETN)
+            ret = SendStrReceiveBin(CMD, SW, sp_hex, EOT, read_buf, IRDA_GETN)
             ' A nonzero send result ends this range early. The callers ignore the result, so the
             ' remaining ranges still run.
             If ret Then Return False
@@ -579,11 +579,11 @@ Partial Public Class GX2009
             Const SW As String = "W"
             Const DATA As String = ""
             Dim data_get As String = ""
-            Dim ret = MakeCmdStrAndSendCmdStr(CMD, SW, DATA, ChrW(4), data_get, 10, "02")
+            Dim ret = MakeCmdStrAndSendCmdStr(CMD, SW, DATA, EOT, data_get, 10, "02")
             If ret <> 0 Then Return ret
             ' A reply that is not an ACK still returns 0, so callers must check
             ' m_DefaultSet.Write.
-            If data_get.Substring(10, 1) = ChrW(6) Then
+            If data_get.Substring(10, 1) = ACK Then
                 m_DefaultSet.Write = True
             Else
                 m_DefaultSet.Write = False
@@ -604,7 +604,7 @@ Partial Public Class GX2009
             Dim DATA As String = ""
             Dim data_get As String = ""
             '// ‘—M‚·‚é
-            Dim ret As Integer = MakeCmdStrAndSendCmdStr(CMD, SW, DATA, ChrW(4), data_get, 10, "02")
+            Dim ret As Integer = MakeCmdStrAndSendCmdStr(CMD, SW, DATA, EOT, data_get, 10, "02")
             If ret <> 0 Then Return ret
 
             For i As Integer = 1 To SensorCmdCount
@@ -634,7 +634,7 @@ Partial Public Class GX2009
 
             '// ‘—M‚·‚é
             Dim data_get As String = ""
-            Dim ret = MakeCmdStrAndSendCmdStr(CMD, SW, DATA, ChrW(4), data_get, 10, "02")
+            Dim ret = MakeCmdStrAndSendCmdStr(CMD, SW, DATA, EOT, data_get, 10, "02")
             If ret <> 0 Then Return ret
 
             For i As Integer = 1 To SensorCmdCount

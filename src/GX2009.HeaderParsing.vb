@@ -69,11 +69,11 @@ Partial Public Class GX2009
                     '= Warning
                     '=======================================================
                     If vData(st + 16) = &HDD And vData(st + 17) = &HDD Then
-                        tmpGasLists(i).Warning = -121
+                        tmpGasLists(i).Warning = enumGasEventNODATA
                     ElseIf vData(st + 16) = &HFE And vData(st + 17) = &HFE Then
-                        tmpGasLists(i).Warning = -118
+                        tmpGasLists(i).Warning = enumGasEventIMPOSSIBLE
                     ElseIf vData(st + 16) = &HFF And vData(st + 17) = &HFF Then
-                        tmpGasLists(i).Warning = -101
+                        tmpGasLists(i).Warning = enumGasEventNONE
                     Else
                         tmpGasLists(i).Warning = (CLng(vData(st + 16)) * 256 + vData(st + 17)) / 10 ^ (tmpGasLists(i).Points)
                     End If
@@ -81,11 +81,11 @@ Partial Public Class GX2009
                     '= Alarm
                     '=======================================================
                     If vData(st + 18) = &HDD And vData(st + 19) = &HDD Then
-                        tmpGasLists(i).Alarm = -121
+                        tmpGasLists(i).Alarm = enumGasEventNODATA
                     ElseIf vData(st + 18) = &HFE And vData(st + 19) = &HFE Then
-                        tmpGasLists(i).Alarm = -118
+                        tmpGasLists(i).Alarm = enumGasEventIMPOSSIBLE
                     ElseIf vData(st + 18) = &HFF And vData(st + 19) = &HFF Then
-                        tmpGasLists(i).Alarm = -101
+                        tmpGasLists(i).Alarm = enumGasEventNONE
                     Else
                         tmpGasLists(i).Alarm = (CLng(vData(st + 18)) * 256 + vData(st + 19)) / 10 ^ (tmpGasLists(i).Points)
                     End If
@@ -93,11 +93,11 @@ Partial Public Class GX2009
                     '= STEL
                     '=======================================================
                     If vData(st + 20) = &HDD And vData(st + 21) = &HDD Then
-                        tmpGasLists(i).Stel = -121
+                        tmpGasLists(i).Stel = enumGasEventNODATA
                     ElseIf vData(st + 20) = &HFE And vData(st + 21) = &HFE Then
-                        tmpGasLists(i).Stel = -118
+                        tmpGasLists(i).Stel = enumGasEventIMPOSSIBLE
                     ElseIf vData(st + 20) = &HFF And vData(st + 21) = &HFF Then
-                        tmpGasLists(i).Stel = -101
+                        tmpGasLists(i).Stel = enumGasEventNONE
                     Else
                         tmpGasLists(i).Stel = (CLng(vData(st + 20)) * 256 + vData(st + 21)) / 10 ^ (tmpGasLists(i).Points)
                     End If
@@ -105,11 +105,11 @@ Partial Public Class GX2009
                     '= TWA
                     '=======================================================
                     If vData(st + 22) = &HDD And vData(st + 23) = &HDD Then
-                        tmpGasLists(i).Twa = -121
+                        tmpGasLists(i).Twa = enumGasEventNODATA
                     ElseIf vData(st + 22) = &HFE And vData(st + 23) = &HFE Then
-                        tmpGasLists(i).Twa = -118
+                        tmpGasLists(i).Twa = enumGasEventIMPOSSIBLE
                     ElseIf vData(st + 22) = &HFF And vData(st + 23) = &HFF Then
-                        tmpGasLists(i).Twa = -101
+                        tmpGasLists(i).Twa = enumGasEventNONE
                     Else
                         tmpGasLists(i).Twa = (CLng(vData(st + 22)) * 256 + vData(st + 23)) / 10 ^ (tmpGasLists(i).Points)
                     End If
@@ -121,7 +121,7 @@ Partial Public Class GX2009
                         Dim j1 As Integer = g_ClsOther.code2ppm(CLng(vData(st + 24)) * 256 + vData(st + 25))
                         tmpGasLists(i).Ratio = j1 / 10 ^ (tmpGasLists(i).Points)
                     Else
-                        tmpGasLists(i).Ratio = -121
+                        tmpGasLists(i).Ratio = enumGasEventNODATA
                     End If
                     tmpGasLists(i).Enabled = True
 
@@ -137,37 +137,37 @@ Partial Public Class GX2009
             If Not (vData(st) = &HDD And vData(st + 1) = &HDD) Then
                 tmpGasBase.LEL_lo = CInt(vData(st)) * 256 + vData(st + 1)
             Else
-                tmpGasBase.LEL_lo = -121
+                tmpGasBase.LEL_lo = enumGasEventNODATA
             End If
             st += 2
             If Not (vData(st) = &HDD And vData(st + 1) = &HDD) Then
                 tmpGasBase.LEL_hi = CInt(vData(st)) * 256 + vData(st + 1)
             Else
-                tmpGasBase.LEL_hi = -121
+                tmpGasBase.LEL_hi = enumGasEventNODATA
             End If
             st += 2
             If Not (vData(st) = &HDD And vData(st + 1) = &HDD) Then
                 tmpGasBase.ppm_lo = CInt(vData(st)) * 256 + vData(st + 1)
             Else
-                tmpGasBase.ppm_lo = -121
+                tmpGasBase.ppm_lo = enumGasEventNODATA
             End If
             st += 2
             If Not (vData(st) = &HDD And vData(st + 1) = &HDD) Then
                 tmpGasBase.ppm_hi = CInt(vData(st)) * 256 + vData(st + 1)
             Else
-                tmpGasBase.ppm_hi = -121
+                tmpGasBase.ppm_hi = enumGasEventNODATA
             End If
             st += 2
             If Not (vData(st) = &HDD And vData(st + 1) = &HDD) Then
                 tmpGasBase.vol_lo = CInt(vData(st)) * 256 + vData(st + 1)
             Else
-                tmpGasBase.vol_lo = -121
+                tmpGasBase.vol_lo = enumGasEventNODATA
             End If
             st += 2
             If Not (vData(st) = &HDD And vData(st + 1) = &HDD) Then
                 tmpGasBase.vol_hi = CInt(vData(st)) * 256 + vData(st + 1)
             Else
-                tmpGasBase.vol_hi = -121
+                tmpGasBase.vol_hi = enumGasEventNODATA
             End If
             st += 2
         End If
@@ -176,8 +176,8 @@ Partial Public Class GX2009
         tmpGasBase.Dates = LogDate(vData, st)
         ' Month and year come from the first two date bytes and must be read before st moves past
         ' the date. Padding turns 3 into "03".
-        Dim strMonth As String = Right("0" & vData(st), 2)
-        Dim strYear As String = Right("0" & vData(st + 1), 2)
+        Dim strYear As String = Right("0" & vData(st), 2)
+        Dim strMonth As String = Right("0" & vData(st + 1), 2)
         st += 6
         tmpGasBase.LunchBreak = vData(st)
         st += 1
@@ -229,7 +229,7 @@ Partial Public Class GX2009
         ' Calibration headers get no name and no folder. Trend and alarm files share the same
         ' _Trend tree.
         If typ = 0 Or typ = 1 Then
-            tmpGasBase.FolderID = strYear & "/" & strMonth
+            tmpGasBase.FolderID = strMonth & "/" & strYear
             If Not IO.Directory.Exists(g_ClsStringHandler.GetMainFileName(g_Setting.DataLocation) & "_Trend\" & ValideName(Trim(tmpGasBase.SerialNo)) & "\" & g_ClsOther.SwitchRL(tmpGasBase.FolderID)) Then
                 IO.Directory.CreateDirectory(g_ClsStringHandler.GetMainFileName(g_Setting.DataLocation) & "_Trend\" & ValideName(Trim(tmpGasBase.SerialNo)) & "\" & g_ClsOther.SwitchRL(tmpGasBase.FolderID))
             End If

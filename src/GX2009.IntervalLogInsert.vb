@@ -18,7 +18,7 @@ Partial Public Class GX2009
     Dim channel As Integer
 
     ' Gas-Base-Info
-    GasBase.LogNo = CLng(-1)                      ' Log-No
+    GasBase.LogNo = -1                            ' Log-No
     GasBase.Names = ""                            ' Name
     GasBase.Dates = Now                           ' Date
     GasBase.Last = Now                            ' Last
@@ -113,9 +113,6 @@ Partial Public Class GX2009
       Try
           Dim i As Short
           Dim channel As Integer
-          Dim response28 As StructureCommandResponse28
-          Dim response27 As StructureCommandResponse27
-          Dim response22 As StructureCommandResponse22
 
           Call ClearHistBuffer()
           ' Tambah ke-index-0,
@@ -132,17 +129,13 @@ Partial Public Class GX2009
 
                   ' Read
                   With GasDataHist(i, 0)
-                      response28 = Name
-                      .GasName = response28.Read.Data(channel)
-                      response27 = FullScale
-                      .FullScale = response27.Read.Data(channel)
+                      .GasName = Name.Read.Data(channel)
+                      .FullScale = FullScale.Read.Data(channel)
                       If channel = 0 Then
                           .Ratio = Ratio.Read.Data(channel)
                       End If
-                      response27 = Digit
-                      .Digit = response27.Read.Data(channel)
-                      response22 = Point
-                      .point = response22.Read.Point(channel)
+                      .Digit = Digit.Read.Data(channel)
+                      .point = Point.Read.Point(channel)
                       .unit = g_ClsOther.CodeUnitStr(Unit.Read.Data(channel))
 
                   End With
@@ -278,7 +271,7 @@ Partial Public Class GX2009
     Dim BarHole, DupHole As Boolean
 
     Dim oID As Object
-    Dim Sng As String
+    Dim sqlStr As String
 
     Dim q1 As Integer
 
@@ -355,7 +348,7 @@ Partial Public Class GX2009
           LogNo = CLng(oID)
         End If
 
-        Sng = _
+        sqlStr = _
         "Insert Into Log_Head(SeqNo,[Names],Dates,[Last],UserID,StationID,SerialNo,Types,Model,RomNum,[Interval],Sampling,FolderID,Dcount,LunchBreak,LEL_lo,LEL_hi,ppm_lo,ppm_hi,vol_lo,vol_hi," & _
         "Gas1Name,Gas1Full,Gas1DESIT,Gas1Enable,Gas1Point,Gas1Unit," & _
         "Gas1Max,Gas1Avr,Gas1Min,Gas1MaxDate,Gas1MinDate,Gas1Warning,Gas1Alarm,Gas1Stel,Gas1Twa,Gas1Ratio," & _
@@ -372,61 +365,61 @@ Partial Public Class GX2009
         ") Values ("
 
 
-        Sng += LogNo & ","
-        Sng += "'" & IIf(Len(GasBase.Names) > 0, Replace(GasBase.Names, "'", "''"), " ") & "',"
-        Sng += "#" & Format(GasBase.Dates, LocaleDateFormat) & "#,"
-        Sng += "#" & Format(GasBase.Last, LocaleDateFormat) & "#,"
-        Sng += "'" & g_ClsOther.ChkNullsQuotes((GasBase.UserID), 16) & "',"
-        Sng += "'" & g_ClsOther.ChkNullsQuotes((GasBase.StationID), 16) & "',"
-        Sng += "'" & (g_ClsOther.ChkNullsQuotes(GasBase.SerialNo, 20)) & "',"
+        sqlStr += LogNo & ","
+        sqlStr += "'" & IIf(Len(GasBase.Names) > 0, Replace(GasBase.Names, "'", "''"), " ") & "',"
+        sqlStr += "#" & Format(GasBase.Dates, LocaleDateFormat) & "#,"
+        sqlStr += "#" & Format(GasBase.Last, LocaleDateFormat) & "#,"
+        sqlStr += "'" & g_ClsOther.ChkNullsQuotes((GasBase.UserID), SQLNull.chkString16) & "',"
+        sqlStr += "'" & g_ClsOther.ChkNullsQuotes((GasBase.StationID), SQLNull.chkString16) & "',"
+        sqlStr += "'" & (g_ClsOther.ChkNullsQuotes(GasBase.SerialNo, SQLNull.chkString20)) & "',"
         'logHead.Types
         If GasBase.Sampling = 0 Then ' 0=Diffusion
-          Sng += 1 & ","
+          sqlStr += CStr(HeaderTypeEnums.enumHeadInterval) & ","
         Else
-          Sng += 9 & ","                     ' gx-2009
+          sqlStr += CStr(HeaderTypeEnums.enumHeadBarhole) & ","                     ' gx-2009
         End If
 
-        Sng += "'" & Model & "',"             'logHead.Model
+        sqlStr += "'" & Model & "',"             'logHead.Model
 
-        Sng += RomNumber.Read & ","           'logHead.RomNum
-        Sng += GasBase.Interval & ","
-        Sng += GasBase.Sampling & ","
-        Sng += "'" & IIf(Len(GasBase.FolderID) > 0, Replace(GasBase.FolderID, "'", "''"), " ") & "',"
-        Sng += GasBase.Dcount & ","
-        Sng += GasBase.LunchBreak & ","         'logHead.LunchBreak
-        Sng += GasBase.LEL_lo & ","
-        Sng += GasBase.LEL_hi & ","
-        Sng += GasBase.ppm_lo & ","
-        Sng += GasBase.ppm_hi & ","
-        Sng += GasBase.vol_lo & ","
-        Sng += GasBase.vol_hi & ","
+        sqlStr += RomNumber.Read & ","           'logHead.RomNum
+        sqlStr += GasBase.Interval & ","
+        sqlStr += GasBase.Sampling & ","
+        sqlStr += "'" & IIf(Len(GasBase.FolderID) > 0, Replace(GasBase.FolderID, "'", "''"), " ") & "',"
+        sqlStr += GasBase.Dcount & ","
+        sqlStr += GasBase.LunchBreak & ","         'logHead.LunchBreak
+        sqlStr += GasBase.LEL_lo & ","
+        sqlStr += GasBase.LEL_hi & ","
+        sqlStr += GasBase.ppm_lo & ","
+        sqlStr += GasBase.ppm_hi & ","
+        sqlStr += GasBase.vol_lo & ","
+        sqlStr += GasBase.vol_hi & ","
 
         For q1 = 0 To SensorCount - 1
-          Sng += "'" & IIf(Len(GasLists(q1).Names) > 0, Replace(GasLists(q1).Names, "'", "''"), " ") & "','"
-          Sng += GasLists(q1).FullScale & "','"
-          Sng += GasLists(q1).Digit & "',"
-          Sng += IIf(GasLists(q1).Enabled, CStr(True), CStr(False)) & ","
-          Sng += GasLists(q1).Points & ",'"
-          Sng += IIf(Len(GasLists(q1).Units) > 0, Replace(GasLists(q1).Units, "'", "''"), " ") & "','"
-          Sng += GasLists(q1).Max & "','"
-          Sng += GasLists(q1).Avr & "','"
-          Sng += GasLists(q1).Min & "',"
-          Sng += "#" & Format(GasLists(q1).MaxDate, LocaleDateFormat) & "#,"
-          Sng += "#" & Format(GasLists(q1).MinDate, LocaleDateFormat) & "#,'"
-          Sng += GasLists(q1).Warning & "','"
-          Sng += GasLists(q1).Alarm & "','"
-          Sng += GasLists(q1).Stel & "','"
-          Sng += GasLists(q1).Twa & "',"
-          Sng += GasLists(q1).Ratio & "," 'lists.Ratio
+          sqlStr += "'" & IIf(Len(GasLists(q1).Names) > 0, Replace(GasLists(q1).Names, "'", "''"), " ") & "','"
+          sqlStr += GasLists(q1).FullScale & "','"
+          sqlStr += GasLists(q1).Digit & "',"
+          sqlStr += IIf(GasLists(q1).Enabled, CStr(True), CStr(False)) & ","
+          sqlStr += GasLists(q1).Points & ",'"
+          sqlStr += IIf(Len(GasLists(q1).Units) > 0, Replace(GasLists(q1).Units, "'", "''"), " ") & "','"
+          sqlStr += GasLists(q1).Max & "','"
+          sqlStr += GasLists(q1).Avr & "','"
+          sqlStr += GasLists(q1).Min & "',"
+          sqlStr += "#" & Format(GasLists(q1).MaxDate, LocaleDateFormat) & "#,"
+          sqlStr += "#" & Format(GasLists(q1).MinDate, LocaleDateFormat) & "#,'"
+          sqlStr += GasLists(q1).Warning & "','"
+          sqlStr += GasLists(q1).Alarm & "','"
+          sqlStr += GasLists(q1).Stel & "','"
+          sqlStr += GasLists(q1).Twa & "',"
+          sqlStr += GasLists(q1).Ratio & "," 'lists.Ratio
 
-          Sng += GasLists(q1).IR_Hi_FullScale & "," ' logList.IR_Hi_FullScale
-          Sng += GasLists(q1).IR_Hi_Chg & "," ' logList.IR_Hi_Charge
-          Sng += GasLists(q1).IR_Hi_Point & ",'" ' logList.IR_Hi_Point
-          Sng += Replace(GasLists(q1).IR_Hi_Unit, "'", "''") & "'" ' logList.IR_Hi_Unit
+          sqlStr += GasLists(q1).IR_Hi_FullScale & "," ' logList.IR_Hi_FullScale
+          sqlStr += GasLists(q1).IR_Hi_Chg & "," ' logList.IR_Hi_Charge
+          sqlStr += GasLists(q1).IR_Hi_Point & ",'" ' logList.IR_Hi_Point
+          sqlStr += Replace(GasLists(q1).IR_Hi_Unit, "'", "''") & "'" ' logList.IR_Hi_Unit
 
-          Sng &= IIf(q1 = SensorCount - 1, ");", ",")
+          sqlStr &= IIf(q1 = SensorCount - 1, ");", ",")
         Next q1
-        logOleDB.ExecuteSql(Sng)
+        logOleDB.ExecuteSql(sqlStr)
 
         '
         ' End-insert:Log_Head
@@ -446,20 +439,20 @@ Partial Public Class GX2009
 
         For q1 = 0 To mEventCount - 1
 
-          Sng = "Insert Into Interval_Event(SeqNo,RelNo,Datetimes,BaseDate,"
-          Sng += "Gas1Event,Gas2Event,Gas3Event,Gas4Event,Gas5Event,Gas6Event,COMMONDATA) Values ("
-          Sng += LogEve & ","
-          Sng += LogNo & ","
-          Sng += "#" & Format(GasEvents(q1).Dates, LocaleDateFormat) & "#,"
-          Sng += "#" & Format(GasEvents(q1).BaseDate, LocaleDateFormat) & "#,"
-          Sng += GasEvents(q1).Gas1Event & ","
-          Sng += GasEvents(q1).Gas2Event & ","
-          Sng += GasEvents(q1).Gas3Event & ","
-          Sng += GasEvents(q1).Gas4Event & ","
-          Sng += GasEvents(q1).Gas5Event & ","
-          Sng += GasEvents(q1).Gas6Event & ","
-          Sng += "'" & Replace(GasEvents(q1).CommonData, "'", "''") & "');"
-          logOleDB.ExecuteSql(Sng)
+          sqlStr = "Insert Into Interval_Event(SeqNo,RelNo,Datetimes,BaseDate,"
+          sqlStr += "Gas1Event,Gas2Event,Gas3Event,Gas4Event,Gas5Event,Gas6Event,COMMONDATA) Values ("
+          sqlStr += LogEve & ","
+          sqlStr += LogNo & ","
+          sqlStr += "#" & Format(GasEvents(q1).Dates, LocaleDateFormat) & "#,"
+          sqlStr += "#" & Format(GasEvents(q1).BaseDate, LocaleDateFormat) & "#,"
+          sqlStr += GasEvents(q1).Gas1Event & ","
+          sqlStr += GasEvents(q1).Gas2Event & ","
+          sqlStr += GasEvents(q1).Gas3Event & ","
+          sqlStr += GasEvents(q1).Gas4Event & ","
+          sqlStr += GasEvents(q1).Gas5Event & ","
+          sqlStr += GasEvents(q1).Gas6Event & ","
+          sqlStr += "'" & Replace(GasEvents(q1).CommonData, "'", "''") & "');"
+          logOleDB.ExecuteSql(sqlStr)
           LogEve += 1
         Next q1
       End If

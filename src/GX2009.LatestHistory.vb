@@ -5,19 +5,19 @@ Partial Public Class GX2009
         Dim strSql As String
 
         strSql = "Delete From cLatestHist Where "
-        strSql += " SerialNo='" & g_ClsOther.ChkNullsQuotes(SerialNo, 20) & "'"
-        strSql += " And UserID='" & g_ClsOther.ChkNullsQuotes(User, 16) & "'"
-        strSql += " And StationID ='" & g_ClsOther.ChkNullsQuotes(Station, 16) & "'"
+        strSql += " SerialNo='" & g_ClsOther.ChkNullsQuotes(SerialNo, SQLNull.chkString20) & "'"
+        strSql += " And UserID='" & g_ClsOther.ChkNullsQuotes(User, SQLNull.chkString16) & "'"
+        strSql += " And StationID ='" & g_ClsOther.ChkNullsQuotes(Station, SQLNull.chkString16) & "'"
         logOleDB.ExecuteSql(strSql)
 
         strSql = "SELECT MAX(SEQNO)+1"
         strSql += " FROM cLatestHist"
         Dim SeqNo As Object = logOleDB.SelectSqlScalar(strSql)
-        Dim blnSeqNo As Long
+        Dim nextSeqNo As Long
         If SeqNo Is DBNull.Value Then
-            blnSeqNo = 1
+            nextSeqNo = 1
         Else
-            blnSeqNo = CLng(SeqNo)
+            nextSeqNo = CLng(SeqNo)
         End If
 
         strSql = "Insert Into cLatestHist (SeqNo,UserID,SerialNo,StationID,WriteDates,CalLimit,"
@@ -31,7 +31,7 @@ Partial Public Class GX2009
         strSql += "Gas4_IRHiFs, Gas4_IRHiChg, Gas4_IRHiPnt, Gas4_IRHiUnit"
         strSql += ") Values ("
 
-        strSql += blnSeqNo & ",'" & g_ClsOther.ChkNullsQuotes(User, 16) & "','" & g_ClsOther.ChkNullsQuotes(SerialNo, 20) & "','" & g_ClsOther.ChkNullsQuotes(Station, 16) & "',"
+        strSql += nextSeqNo & ",'" & g_ClsOther.ChkNullsQuotes(User, SQLNull.chkString16) & "','" & g_ClsOther.ChkNullsQuotes(SerialNo, SQLNull.chkString20) & "','" & g_ClsOther.ChkNullsQuotes(Station, SQLNull.chkString16) & "',"
         strSql += "#" & Format(Now, LocaleDateFormat) & "#," & CalibrationPeriodCheckMethod.Read & ","
         Dim I As Integer
 

@@ -32,7 +32,7 @@ Partial Public Class GX2009
             RspStr = ""
             i = 1
             Do While True
-                ret = MakeCmdStrAndSendCmdStr(CmdKind, toBeWrite, toBeCompared, Chr(4), RspStr, 10, "02")
+                ret = MakeCmdStrAndSendCmdStr(CmdKind, toBeWrite, toBeCompared, EOT, RspStr, 10, "02")
                 If ret <> 0 Then
                     BumpIntervalWrite = ret
                     Exit Function
@@ -72,10 +72,10 @@ Partial Public Class GX2009
     Public Function BumpPeriodCheckMethodRead() As Integer
 
         Dim CmdKind As String
-        Dim RspStr As String
-        Dim ret As Integer
         Dim toBeCompared As String
-        Dim sendCmdStr As String
+        Dim ret As Integer
+        Dim toBeRead As String
+        Dim RspStr As String
 
         Try
             m_BumpPeriodCheckMethod.Read = 0
@@ -83,24 +83,22 @@ Partial Public Class GX2009
             m_CommTimeOut = g_Setting.TimeOutA
 
             CmdKind = "BL"
-            toBeCompared = "R"
+            toBeRead = "R"
 
+            toBeCompared = ""
             RspStr = ""
-            sendCmdStr = ""
 
-            ' Here sendCmdStr is in the position the other methods use for the response, so it
-            ' holds the reply.
-            ret = MakeCmdStrAndSendCmdStr(CmdKind, toBeCompared, RspStr, Chr(4), sendCmdStr, 10, "02")
+            ret = MakeCmdStrAndSendCmdStr(CmdKind, toBeRead, toBeCompared, EOT, RspStr, 10, "02")
             If ret <> 0 Then
                 BumpPeriodCheckMethodRead = ret
                 Exit Function
             End If
 
-            ' If the data character is ACK (Chr(6)), the value stays at the 0 set above.
-            If sendCmdStr.Substring(10, 1) = Chr(6) Then
+            ' If the data character is ACK, the value stays at the 0 set above.
+            If RspStr.Substring(10, 1) = ACK Then
                 ' ひとまずスルー
             Else
-                m_BumpPeriodCheckMethod.Read = CInt(sendCmdStr.Substring(10, 1).Trim)
+                m_BumpPeriodCheckMethod.Read = CInt(RspStr.Substring(10, 1).Trim)
             End If
 
             BumpPeriodCheckMethodRead = 0
@@ -133,7 +131,7 @@ Partial Public Class GX2009
             RspStr = ""
             i = 1
             Do While True
-                ret = MakeCmdStrAndSendCmdStr(CmdKind, toBeWrite, toBeCompared, Chr(4), RspStr, 10, "02")
+                ret = MakeCmdStrAndSendCmdStr(CmdKind, toBeWrite, toBeCompared, EOT, RspStr, 10, "02")
                 If ret <> 0 Then
                     BumpPeriodCheckMethodWrite = ret
                     Exit Function
@@ -177,7 +175,7 @@ Partial Public Class GX2009
             toBeCompared = ""
 
             RspStr = ""
-            ret = MakeCmdStrAndSendCmdStr(CmdKind, toBeRead, toBeCompared, Chr(4), RspStr, 10, "02")
+            ret = MakeCmdStrAndSendCmdStr(CmdKind, toBeRead, toBeCompared, EOT, RspStr, 10, "02")
             If ret <> 0 Then
 
                 ' If the BO read fails, the last bump values are copied from the last calibration
@@ -234,7 +232,7 @@ Partial Public Class GX2009
 
             toBeCompared = ""
             RspStr = ""
-            ret = MakeCmdStrAndSendCmdStr(CmdKind, toBeRead, toBeCompared, Chr(4), RspStr, 10, "02")
+            ret = MakeCmdStrAndSendCmdStr(CmdKind, toBeRead, toBeCompared, EOT, RspStr, 10, "02")
             If ret <> 0 Then
                 BumpFuncRead = ret
                 Exit Function
@@ -272,7 +270,7 @@ Partial Public Class GX2009
             ' below.
             toBeCompared = Hex(dat)
             RspStr = ""
-            ret = MakeCmdStrAndSendCmdStr(CmdKind, toBeWrite, toBeCompared, Chr(4), RspStr, 10, "02")
+            ret = MakeCmdStrAndSendCmdStr(CmdKind, toBeWrite, toBeCompared, EOT, RspStr, 10, "02")
             If ret <> 0 Then
                 BumpFuncWrite = ret
                 Exit Function
@@ -305,7 +303,7 @@ Partial Public Class GX2009
             toBeCompared = ""
 
             RspStr = ""
-            ret = MakeCmdStrAndSendCmdStr(CmdKind, toBeWrite, toBeCompared, Chr(4), RspStr, 10, "02")
+            ret = MakeCmdStrAndSendCmdStr(CmdKind, toBeWrite, toBeCompared, EOT, RspStr, 10, "02")
             If ret <> 0 Then
                 BumpExec = ret
                 Exit Function
@@ -350,14 +348,14 @@ Partial Public Class GX2009
             RspStr = ""
             i = 1
             Do While True
-                ret = MakeCmdStrAndSendCmdStr(CmdKind, toBeWrite, toBeCompared, Chr(4), RspStr, 10, "02")
+                ret = MakeCmdStrAndSendCmdStr(CmdKind, toBeWrite, toBeCompared, EOT, RspStr, 10, "02")
                 If ret <> 0 Then
                     RefreshDisplay = ret
                     Exit Function
                 End If
 
                 ' The refresh counts as accepted only when the first data character is ACK.
-                If Chr(6) = RspStr.Substring(10, 1) Then
+                If ACK = RspStr.Substring(10, 1) Then
                     Exit Do
                 End If
 
@@ -389,16 +387,16 @@ Partial Public Class GX2009
             m_CommTimeOut = g_Setting.TimeOutA
 
             Dim ret As Integer
-            Dim toBeCompared, CmdKind As String
+            Dim toBeCompared, toBeChecked As String
             Dim RspStr As String
 
-            CmdKind = "C"
+            toBeChecked = "C"
             toBeCompared = ""
 
             RspStr = ""
             ' The given command is sent as the kind, with "C" in the mode position. Complete is
             ' True only when the exchange returns 0.
-            ret = MakeCmdStrAndSendCmdStr(cmd, CmdKind, toBeCompared, Chr(4), RspStr, 10, "02")
+            ret = MakeCmdStrAndSendCmdStr(cmd, toBeChecked, toBeCompared, EOT, RspStr, 10, "02")
             m_Complete.Ret = ret
             If ret = 0 Then
                 m_Complete.Complete = True
@@ -553,7 +551,6 @@ Partial Public Class GX2009
     Friend Overrides Function FlashMemoryPartRead(ByVal FilePath As String, ByVal cradle As String, ByVal calDatePc As DateTime) As Integer
 
         Dim cls As OleDbCon = Nothing
-        Dim ret As Integer
 
         mBinDumpPath = FilePath
         InitializeBinary(FilePath, FLASH_SIZE)
@@ -581,8 +578,7 @@ Partial Public Class GX2009
             cls = New OleDbCon(g_Setting.DataLocation, "<LOG_DB_PASSWORD>", 1000, 10)
 
             Dim overwrite As Boolean = False
-            ret = CalibrationHistoryFileRead(cradle, calDatePc, cls, FilePath, overwrite)
-            FlashMemoryPartRead = ret
+            FlashMemoryPartRead = CalibrationHistoryFileRead(cradle, calDatePc, cls, FilePath, overwrite)
 
         Catch ex As Exception
             FlashMemoryPartRead = -9

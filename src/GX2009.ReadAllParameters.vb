@@ -18,14 +18,14 @@ Partial Public Class GX2009
     ''' </summary>
     Friend Overrides Function getAllParameter() As Integer
         Dim result As Integer = -9
-        Dim boolFlag As Boolean = False
+        Dim readFailed As Boolean = False
         Dim iResult As Integer = 0
         Dim message As String
         Dim dateDownload As Date
         Try
             iResult = StationIDRead()
             If iResult <> 0 Then
-                boolFlag = True
+                readFailed = True
                 'Check the response, if cradle error then abort this function
                 iResult = Cradle.DeviceConnectionConfirmRead
                 ' Exit Try here leaves result at its initial failure value. It also skips the
@@ -35,7 +35,7 @@ Partial Public Class GX2009
 
             iResult = UserIDRead()
             If iResult <> 0 Then
-                boolFlag = True
+                readFailed = True
 
                 iResult = Cradle.DeviceConnectionConfirmRead
                 If iResult <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then Exit Try
@@ -43,7 +43,7 @@ Partial Public Class GX2009
 
             iResult = AllGasDataRead()
             If iResult <> 0 Then
-                boolFlag = True
+                readFailed = True
 
                 iResult = Cradle.DeviceConnectionConfirmRead
                 If iResult <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then Exit Try
@@ -62,7 +62,7 @@ Partial Public Class GX2009
             'RomNumber
             iResult = RomNumberRead()
             If iResult <> 0 Then
-                boolFlag = True
+                readFailed = True
 
                 iResult = Cradle.DeviceConnectionConfirmRead
                 If iResult <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then Exit Try
@@ -71,7 +71,7 @@ Partial Public Class GX2009
             'SUMValue
             iResult = SUMValueRead()
             If iResult <> 0 Then
-                boolFlag = True
+                readFailed = True
 
                 iResult = Cradle.DeviceConnectionConfirmRead
                 If iResult <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then Exit Try
@@ -80,7 +80,7 @@ Partial Public Class GX2009
             'ADValue
             iResult = ADValueRead()
             If iResult <> 0 Then
-                boolFlag = True
+                readFailed = True
 
                 iResult = Cradle.DeviceConnectionConfirmRead
                 If iResult <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then Exit Try
@@ -91,7 +91,7 @@ Partial Public Class GX2009
 
             iResult = AlarmPatternRead()
             If iResult <> 0 Then
-                boolFlag = True
+                readFailed = True
 
                 iResult = Cradle.DeviceConnectionConfirmRead
                 If iResult <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then Exit Try
@@ -99,7 +99,7 @@ Partial Public Class GX2009
 
             iResult = CalibrationIntervalRead()
             If iResult <> 0 Then
-                boolFlag = True
+                readFailed = True
 
                 iResult = Cradle.DeviceConnectionConfirmRead
                 If iResult <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then Exit Try
@@ -107,7 +107,7 @@ Partial Public Class GX2009
 
             iResult = CalibrationReminderRead()
             If iResult <> 0 Then
-                boolFlag = True
+                readFailed = True
 
                 iResult = Cradle.DeviceConnectionConfirmRead
                 If iResult <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then Exit Try
@@ -115,7 +115,7 @@ Partial Public Class GX2009
 
             iResult = CalibrationPeriodCheckMethodRead()
             If iResult <> 0 Then
-                boolFlag = True
+                readFailed = True
 
                 iResult = Cradle.DeviceConnectionConfirmRead
                 If iResult <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then Exit Try
@@ -123,7 +123,7 @@ Partial Public Class GX2009
 
             iResult = IntervalTrendCycleRead()
             If iResult <> 0 Then
-                boolFlag = True
+                readFailed = True
 
                 iResult = Cradle.DeviceConnectionConfirmRead
                 If iResult <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then Exit Try
@@ -131,7 +131,7 @@ Partial Public Class GX2009
 
             iResult = DataLogOverwriteOnOffRead()
             If iResult <> 0 Then
-                boolFlag = True
+                readFailed = True
 
                 iResult = Cradle.DeviceConnectionConfirmRead
                 If iResult <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then Exit Try
@@ -139,7 +139,7 @@ Partial Public Class GX2009
 
             iResult = LCDBacklightTimeRead()
             If iResult <> 0 Then
-                boolFlag = True
+                readFailed = True
 
                 iResult = Cradle.DeviceConnectionConfirmRead
                 If iResult <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then Exit Try
@@ -147,7 +147,7 @@ Partial Public Class GX2009
 
             iResult = OxyAlarmTypeRead()
             If iResult <> 0 Then
-                boolFlag = True
+                readFailed = True
 
                 iResult = Cradle.DeviceConnectionConfirmRead
                 If iResult <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then Exit Try
@@ -155,7 +155,7 @@ Partial Public Class GX2009
 
             iResult = DemandZeroSpanFCDispRead()
             If iResult <> 0 Then
-                boolFlag = True
+                readFailed = True
 
                 iResult = Cradle.DeviceConnectionConfirmRead
                 If iResult <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then Exit Try
@@ -163,7 +163,7 @@ Partial Public Class GX2009
 
             iResult = PasswordSetRead()
             If iResult <> 0 Then
-                boolFlag = True
+                readFailed = True
 
                 iResult = Cradle.DeviceConnectionConfirmRead
                 If iResult <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then Exit Try
@@ -171,7 +171,7 @@ Partial Public Class GX2009
 
             iResult = AutoZeroRead()
             If iResult <> 0 Then
-                boolFlag = True
+                readFailed = True
 
                 iResult = Cradle.DeviceConnectionConfirmRead
                 If iResult <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then Exit Try
@@ -179,19 +179,19 @@ Partial Public Class GX2009
 
             iResult = LanguageRead()
             If iResult <> 0 Then
-                boolFlag = True
+                readFailed = True
 
                 iResult = Cradle.DeviceConnectionConfirmRead
                 If iResult <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then Exit Try
             End If
 
             ' The bump settings are read only when BumpFuncRead succeeds. A BumpFuncRead failure
-            ' neither sets boolFlag nor checks the cradle.
+            ' neither sets readFailed nor checks the cradle.
             iResult = BumpFuncRead()
             If iResult = 0 Then
                 iResult = BumpCondRead()
                 If iResult <> 0 Then
-                    boolFlag = True
+                    readFailed = True
 
                     iResult = Cradle.DeviceConnectionConfirmRead
                     If iResult <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then Exit Try
@@ -199,7 +199,7 @@ Partial Public Class GX2009
 
                 iResult = BumpReminderRead()
                 If iResult <> 0 Then
-                    boolFlag = True
+                    readFailed = True
 
                     iResult = Cradle.DeviceConnectionConfirmRead
                     If iResult <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then Exit Try
@@ -207,7 +207,7 @@ Partial Public Class GX2009
 
                 iResult = BumpIntervalRead()
                 If iResult <> 0 Then
-                    boolFlag = True
+                    readFailed = True
 
                     iResult = Cradle.DeviceConnectionConfirmRead
                     If iResult <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then Exit Try
@@ -215,7 +215,7 @@ Partial Public Class GX2009
 
                 iResult = BumpPeriodCheckMethodRead()
                 If iResult <> 0 Then
-                    boolFlag = True
+                    readFailed = True
 
                     iResult = Cradle.DeviceConnectionConfirmRead
                     If iResult <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then Exit Try
@@ -224,7 +224,7 @@ Partial Public Class GX2009
 
             iResult = DateTimeRead()
             If iResult <> 0 Then
-                boolFlag = True
+                readFailed = True
                 iResult = Cradle.DeviceConnectionConfirmRead
                 If iResult <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then Exit Try
             End If
@@ -234,7 +234,7 @@ Partial Public Class GX2009
 
             iResult = FirstAlarmRead()
             If iResult <> 0 Then
-                boolFlag = True
+                readFailed = True
 
                 iResult = Cradle.DeviceConnectionConfirmRead
                 If iResult <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then Exit Try
@@ -242,7 +242,7 @@ Partial Public Class GX2009
 
             iResult = SecondAlarmRead()
             If iResult <> 0 Then
-                boolFlag = True
+                readFailed = True
 
                 iResult = Cradle.DeviceConnectionConfirmRead
                 If iResult <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then Exit Try
@@ -250,7 +250,7 @@ Partial Public Class GX2009
 
             iResult = STELAlarmRead()
             If iResult <> 0 Then
-                boolFlag = True
+                readFailed = True
 
                 iResult = Cradle.DeviceConnectionConfirmRead
                 If iResult <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then Exit Try
@@ -258,7 +258,7 @@ Partial Public Class GX2009
 
             iResult = TWAAlarmRead()
             If iResult <> 0 Then
-                boolFlag = True
+                readFailed = True
 
                 iResult = Cradle.DeviceConnectionConfirmRead
                 If iResult <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then Exit Try
@@ -266,14 +266,14 @@ Partial Public Class GX2009
 
             iResult = AutoCALDensityRead()
             If iResult <> 0 Then
-                boolFlag = True
+                readFailed = True
                 iResult = Cradle.DeviceConnectionConfirmRead
                 If iResult <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then Exit Try
             End If
 
             iResult = LastCalibrationRead()
             If iResult <> 0 Then
-                boolFlag = True
+                readFailed = True
                 iResult = Cradle.DeviceConnectionConfirmRead
                 If iResult <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then Exit Try
             End If
@@ -284,7 +284,7 @@ Partial Public Class GX2009
 
             iResult = SerialNumberRead()
             If iResult <> 0 Then
-                boolFlag = True
+                readFailed = True
 
                 iResult = Cradle.DeviceConnectionConfirmRead
                 If iResult <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then Exit Try
@@ -293,15 +293,14 @@ Partial Public Class GX2009
             ' A serial number that differs from the one seen at docking marks the download as
             ' failed, but the reads and database update still go ahead.
             If Me.SerialNo <> Me.SerialNumber.Read Then
-                boolFlag = True
+                readFailed = True
             End If
 
-            Dim dateTmp As Date = Now
             ' The instrument clock is set to the PC's local time only after all reads, so the
             ' values read above reflect the instrument's own clock.
-            iResult = DateTimeWrite(dateTmp)
+            iResult = DateTimeWrite(Now)
             If iResult <> 0 Then
-                boolFlag = True
+                readFailed = True
                 iResult = Cradle.DeviceConnectionConfirmRead
                 If iResult <> 0 OrElse Cradle.DeviceConnectionConfirm.Read = "NOTUSED" Then Exit Try
             End If
@@ -335,7 +334,7 @@ Partial Public Class GX2009
 
                     ' A failed read still commits the download. It only sets the cradle to failure
                     ' and adds the failure line before the normal completion message.
-                    If boolFlag = True Then
+                    If readFailed = True Then
                         Cradle.CradleStatus = BaseCradle.EnumStatus.STS_FAILURE
                         message = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message598"), Trim(Me.SerialNo), "", "")
                         g_MainForm.WriteLogList(1, message)

@@ -23,11 +23,11 @@ Partial Public Class GX2009
     Function SetHeader(ByVal vData() As Byte, ByRef st As Integer, ByVal logOleDB As OleDbCon, ByVal typ As Integer) As Boolean
 
         Dim I As Integer
-        Dim logStations As Integer
+        Dim logUnit As Integer
         Dim logPoint As Integer
-        Dim logDigit As Single
-        Dim tDate As String
-        Dim tTime As String
+        Dim hasRatio As Single
+        Dim strMonth As String
+        Dim strYear As String
 
         ' These are big-endian 2-byte fields; blank text fields are replaced by dashes of the
         ' field width.
@@ -64,8 +64,8 @@ Partial Public Class GX2009
             ' Example: &H21 gives Points 1 and unit code 2, "ppm".
             GasLists(I).Points = (logPoint And 1) + (logPoint And 2) + (logPoint And 4) + (logPoint And 8)
 
-            logStations = IIf((logPoint And 16) = 16, 1, 0) + IIf((logPoint And 32) = 32, 2, 0) + IIf((logPoint And 64) = 64, 4, 0) + IIf((logPoint And 128) = 128, 8, 0)
-            Select Case logStations
+            logUnit = IIf((logPoint And 16) = 16, 1, 0) + IIf((logPoint And 32) = 32, 2, 0) + IIf((logPoint And 64) = 64, 4, 0) + IIf((logPoint And 128) = 128, 8, 0)
+            Select Case logUnit
                 Case 0
                     GasLists(I).Units = "vol%"
                 Case 1
@@ -84,41 +84,41 @@ Partial Public Class GX2009
 
             ' The pairs DD DD, FE FE and FF FF are stored as fixed codes instead of being scaled.
             If vData(st + 16) = &HDD And vData(st + 17) = &HDD Then
-                GasLists(I).Warning = -121
+                GasLists(I).Warning = enumGasEventNODATA
             ElseIf vData(st + 16) = &HFE And vData(st + 17) = &HFE Then
-                GasLists(I).Warning = &HFFFFFF8A
+                GasLists(I).Warning = enumGasEventIMPOSSIBLE
             ElseIf vData(st + 16) = &HFF And vData(st + 17) = &HFF Then
-                GasLists(I).Warning = &HFFFFFF9B
+                GasLists(I).Warning = enumGasEventNONE
             Else
                 GasLists(I).Warning = (vData(st + 16) * 256 + vData(st + 17)) / 10 ^ GasLists(I).Points
             End If
 
             If vData(st + 18) = &HDD And vData(st + 19) = &HDD Then
-                GasLists(I).Alarm = -121
+                GasLists(I).Alarm = enumGasEventNODATA
             ElseIf vData(st + 18) = &HFE And vData(st + 19) = &HFE Then
-                GasLists(I).Alarm = &HFFFFFF8A
+                GasLists(I).Alarm = enumGasEventIMPOSSIBLE
             ElseIf vData(st + 18) = &HFF And vData(st + 19) = &HFF Then
-                GasLists(I).Alarm = &HFFFFFF9B
+                GasLists(I).Alarm = enumGasEventNONE
             Else
                 GasLists(I).Alarm = (vData(st + 18) * 256 + vData(st + 19)) / 10 ^ GasLists(I).Points
             End If
 
             If vData(st + 20) = &HDD And vData(st + 21) = &HDD Then
-                GasLists(I).Stel = -121
+                GasLists(I).Stel = enumGasEventNODATA
             ElseIf vData(st + 20) = &HFE And vData(st + 21) = &HFE Then
-                GasLists(I).Stel = &HFFFFFF8A
+                GasLists(I).Stel = enumGasEventIMPOSSIBLE
             ElseIf vData(st + 20) = &HFF And vData(st + 21) = &HFF Then
-                GasLists(I).Stel = &HFFFFFF9B
+                GasLists(I).Stel = enumGasEventNONE
             Else
                 GasLists(I).Stel = (vData(st + 20) * 256 + vData(st + 21)) / 10 ^ GasLists(I).Points
             End If
 
             If vData(st + 22) = &HDD And vData(st + 23) = &HDD Then
-                GasLists(I).Twa = -121
+                GasLists(I).Twa = enumGasEventNODATA
             ElseIf vData(st + 22) = &HFE And vData(st + 23) = &HFE Then
-                GasLists(I).Twa = &HFFFFFF8A
+                GasLists(I).Twa = enumGasEventIMPOSSIBLE
             ElseIf vData(st + 22) = &HFF And vData(st + 23) = &HFF Then
-                GasLists(I).Twa = &HFFFFFF9B
+                GasLists(I).Twa = enumGasEventNONE
             Else
                 GasLists(I).Twa = (vData(st + 22) * 256 + vData(st + 23)) / 10 ^ GasLists(I).Points
             End If
@@ -127,16 +127,16 @@ Partial Public Class GX2009
             ' Ratio needs Units from this same pass, so the unit decode has to stay above it; only
             ' %LEL sensors get a ratio.
             If vData(st + 24) = &HDD And vData(st + 25) = &HDD OrElse GasLists(I).Units <> "%LEL" Then
-                logDigit = 0
+                hasRatio = 0
             Else
-                logDigit = 1
+                hasRatio = 1
             End If
-            If logDigit Then
+            If hasRatio Then
                 Dim intVal As Integer
                 intVal = g_ClsOther.code2ppm(vData(st + 24) * 256 + vData(st + 25))
                 GasLists(I).Ratio = (intVal / 10 ^ GasLists(I).Points)
             Else
-                GasLists(I).Ratio = -121 '-121.0
+                GasLists(I).Ratio = enumGasEventNODATA '-121.0
             End If
             GasLists(I).Enabled = True
             st = st + 26
@@ -146,42 +146,42 @@ Partial Public Class GX2009
         If vData(st) = &H8 Or vData(st) = &H28 Or vData(st) = &H48 Then
             st = st + 1
             If vData(st) = &HDD And vData(st + 1) = &HDD Then
-                GasBase.LEL_lo = -121
+                GasBase.LEL_lo = enumGasEventNODATA
             Else
                 GasBase.LEL_lo = (vData(st) * 256 + (vData(st + 1)))
             End If
 
             st = st + 2
             If vData(st) = &HDD And vData(st + 1) = &HDD Then
-                GasBase.LEL_hi = -121
+                GasBase.LEL_hi = enumGasEventNODATA
             Else
                 GasBase.LEL_hi = (vData(st) * 256 + (vData(st + 1)))
             End If
 
             st = st + 2
             If vData(st) = &HDD And vData(st + 1) = &HDD Then
-                GasBase.ppm_lo = -121
+                GasBase.ppm_lo = enumGasEventNODATA
             Else
                 GasBase.ppm_lo = (vData(st) * 256 + (vData(st + 1)))
             End If
 
             st = st + 2
             If vData(st) = &HDD And vData(st + 1) = &HDD Then
-                GasBase.ppm_hi = -121
+                GasBase.ppm_hi = enumGasEventNODATA
             Else
                 GasBase.ppm_hi = (vData(st) * 256 + (vData(st + 1)))
             End If
 
             st = st + 2
             If vData(st) = &HDD And vData(st + 1) = &HDD Then
-                GasBase.vol_lo = -121
+                GasBase.vol_lo = enumGasEventNODATA
             Else
                 GasBase.vol_lo = (vData(st) * 256 + (vData(st + 1)))
             End If
 
             st = st + 2
             If vData(st) = &HDD And vData(st + 1) = &HDD Then
-                GasBase.vol_hi = -121
+                GasBase.vol_hi = enumGasEventNODATA
             Else
                 GasBase.vol_hi = (vData(st) * 256 + (vData(st + 1)))
             End If
@@ -192,8 +192,8 @@ Partial Public Class GX2009
 
         GasBase.Dates = logDate(vData, st)
         ' Each byte is padded to two digits; values above 99 keep only the last two.
-        tTime = Right("0" & vData(st), 2)
-        tDate = Right("0" & vData(st + 1), 2)
+        strYear = Right("0" & vData(st), 2)
+        strMonth = Right("0" & vData(st + 1), 2)
 
         st = st + 6
 
@@ -210,8 +210,8 @@ Partial Public Class GX2009
                         logPoint = vData(st + 5)
                         .IR_Hi_Point = (logPoint And 1) + (logPoint And 2) + (logPoint And 4) + (logPoint And 8)
 
-                        logStations = IIf((logPoint And 16) = 16, 1, 0) + IIf((logPoint And 32) = 32, 2, 0) + IIf((logPoint And 64) = 64, 4, 0) + IIf((logPoint And 128) = 128, 8, 0)
-                        Select Case logStations
+                        logUnit = IIf((logPoint And 16) = 16, 1, 0) + IIf((logPoint And 32) = 32, 2, 0) + IIf((logPoint And 64) = 64, 4, 0) + IIf((logPoint And 128) = 128, 8, 0)
+                        Select Case logUnit
                             Case 0
                                 .IR_Hi_Unit = "vol%"
                             Case 1
@@ -245,14 +245,14 @@ Partial Public Class GX2009
             GasBase.Names = "iv" & Format$(GasBase.Dates, "ddHHmmss") & "_" & ValideName(Trim$(GasBase.SerialNo))
         ElseIf typ = 3 Then
             GasBase.Names = "ss" & Format$(GasBase.Dates, "ddHHmmss") & "_" & ValideName(Trim$(GasBase.SerialNo))
-            GasBase.FolderID = tDate & "/" & tTime
+            GasBase.FolderID = strMonth & "/" & strYear
         Else
 
         End If
 
         ' Only types 0 and 1 create the trend folder; type 3 sets FolderID but creates nothing.
         If typ = 0 Or typ = 1 Then
-            GasBase.FolderID = tDate & "/" & tTime
+            GasBase.FolderID = strMonth & "/" & strYear
             If Not System.IO.Directory.Exists(g_ClsStringHandler.GetMainFileName(g_Setting.DataLocation) & "_Trend\" & ValideName(Trim$(GasBase.SerialNo)) & "\" & g_ClsOther.SwitchRL(GasBase.FolderID)) Then
                 System.IO.Directory.CreateDirectory(g_ClsStringHandler.GetMainFileName(g_Setting.DataLocation) & "_Trend\" & ValideName(Trim$(GasBase.SerialNo)) & "\" & g_ClsOther.SwitchRL(GasBase.FolderID))
             End If
@@ -281,7 +281,7 @@ Partial Public Class GX2009
         Dim logDate As Date
         Dim logStr As String
         Dim slen As Integer
-        Dim logGasNO As Integer
+        Dim logEventNo As Integer
         Dim errFlg As Boolean = False
         On Error GoTo NoData
 
@@ -306,7 +306,7 @@ Partial Public Class GX2009
                 PutData(TimeCount(TGasNO), Tfno, TGasNO + 1, vCon, logDate)
             Next i1
         Else
-            logGasNO = g_ClsOther.CheckToEventValue(vData(st + 3))
+            logEventNo = g_ClsOther.CheckToEventValue(vData(st + 3))
             ' Index 15 spreads the event over every sensor up to m_SensorCmdCount; sensors without
             ' a name are skipped.
             If TGasNO = 15 Then
@@ -323,14 +323,14 @@ Partial Public Class GX2009
                     ' Example: Interval 60, TimeCount 10 and L 25 give Dates plus 625 seconds.
                     logDate = DateAdd("s", (L + TimeCount(I1) * GasBase.Interval), GasBase.Dates)
                     logStr = ""
-                    If logGasNO = -182 Then
+                    If logEventNo = enumGasEventOpeSTATION Then
                         For slen = 1 To 16
                             logStr = logStr + Chr(vData(st + 3 + slen))
                         Next
                     Else
                         logStr = ""
                     End If
-                    AddEvents(I1, logDate, logGasNO, GasBase.Dates, logStr)
+                    AddEvents(I1, logDate, logEventNo, GasBase.Dates, logStr)
                     ' Overflow of the event table ends the record early with False.
                     If mEventCount > UBound(GasEvents) Then
                         GoTo NoData
@@ -340,7 +340,7 @@ Partial Public Class GX2009
             Next I1
             ' The 16 text bytes follow the record once, even when the event is copied to every
             ' sensor, so st moves by 16 only once.
-            If logGasNO = -182 Then st = st + 16
+            If logEventNo = enumGasEventOpeSTATION Then st = st + 16
         End If
         errFlg = True
 ' Reached on success, on any runtime error and on event overflow; st always moves past the 4-byte
@@ -374,21 +374,21 @@ NoData:
                     Exit Do
             End Select
             If vData(st + 1) = &HDD And vData(st + 2) = &HDD Then
-                GasLists(I).Avr = -121
+                GasLists(I).Avr = enumGasEventNODATA
             ElseIf vData(st + 1) = &HFE And vData(st + 2) = &HFE Then
-                GasLists(I).Avr = &HFFFFFF8A
+                GasLists(I).Avr = enumGasEventIMPOSSIBLE
             ElseIf vData(st + 1) = &HFF And vData(st + 2) = &HFF Then
-                GasLists(I).Avr = &HFFFFFF9B
+                GasLists(I).Avr = enumGasEventNONE
             Else
                 GasLists(I).Avr = (vData(st + 1) * 256 + vData(st + 2)) / 10 ^ GasLists(I).Points
             End If
 
             If vData(st + 3) = &HDD And vData(st + 4) = &HDD Then
-                GasLists(I).Max = -121
+                GasLists(I).Max = enumGasEventNODATA
             ElseIf vData(st + 3) = &HFE And vData(st + 4) = &HFE Then
-                GasLists(I).Max = &HFFFFFF8A
+                GasLists(I).Max = enumGasEventIMPOSSIBLE
             ElseIf vData(st + 3) = &HFF And vData(st + 4) = &HFF Then
-                GasLists(I).Max = &HFFFFFF9B
+                GasLists(I).Max = enumGasEventNONE
             Else
                 GasLists(I).Max = (vData(st + 3) * 256 + vData(st + 4)) / 10 ^ GasLists(I).Points
             End If
@@ -402,11 +402,11 @@ NoData:
             End If
 
             If vData(st + 11) = &HDD And vData(st + 12) = &HDD Then
-                GasLists(I).Min = -121
+                GasLists(I).Min = enumGasEventNODATA
             ElseIf vData(st + 11) = &HFE And vData(st + 12) = &HFE Then
-                GasLists(I).Min = &HFFFFFF8A
+                GasLists(I).Min = enumGasEventIMPOSSIBLE
             ElseIf vData(st + 11) = &HFF And vData(st + 12) = &HFF Then
-                GasLists(I).Min = &HFFFFFF9B
+                GasLists(I).Min = enumGasEventNONE
             Else
                 GasLists(I).Min = (vData(st + 11) * 256 + vData(st + 12)) / 10 ^ GasLists(I).Points
             End If
@@ -530,9 +530,9 @@ NoData:
         GasBase.Names = ""
         GasBase.Dates = #1/1/1900#
         GasBase.Last = #1/1/1900#
-        GasBase.SerialNo = g_ClsOther.ChkNulls(" ", 20)
-        GasBase.StationID = g_ClsOther.ChkNulls(" ", 16)
-        GasBase.UserID = g_ClsOther.ChkNulls(" ", 16)
+        GasBase.SerialNo = g_ClsOther.ChkNulls(" ", SQLNull.chkString20)
+        GasBase.StationID = g_ClsOther.ChkNulls(" ", SQLNull.chkString16)
+        GasBase.UserID = g_ClsOther.ChkNulls(" ", SQLNull.chkString16)
         GasBase.FolderID = ""
         GasBase.Interval = Nothing
         GasBase.Sampling = Nothing

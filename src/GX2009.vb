@@ -253,7 +253,7 @@ Partial Public Class GX2009
 
                 ' A Chr(26) status is returned as -5 at once, with no retry, so callers see it
                 ' as an ordinary non-zero result.
-                If retStr.Substring(chkPos, 1) = Chr(26) Then
+                If retStr.Substring(chkPos, 1) = SUBS Then
                     res = -5
                 End If
             End If
@@ -342,7 +342,7 @@ Partial Public Class GX2009
             End If
 
 
-            If tryCnt > 1 Or res <> 0 Then
+            If tryCnt > 1 Or res <> GLOBALS.baser_SUCCESS Then
                 g_MainForm.WriteLogList(2, "#" & Cradle.CommPort & " [ " & cmd & " " & subcmd & " (" & tryCnt & ") -> " & res & " ]")
             End If
 
@@ -410,7 +410,7 @@ Partial Public Class GX2009
             retData = ""
             res = MakeCmdStrAndSendCmdStr(cmd, subCmd, data, EOT, retData)
 
-            If res <> 0 Then
+            If res <> GLOBALS.baser_SUCCESS Then
                 Return res
             End If
 
@@ -453,7 +453,7 @@ Partial Public Class GX2009
             retData = ""
             res = MakeCmdStrAndSendCmdStr(cmd, subCmd, data, EOT, retData)
 
-            If res <> 0 Then
+            If res <> GLOBALS.baser_SUCCESS Then
                 Return res
             End If
 
@@ -482,7 +482,7 @@ Partial Public Class GX2009
             retData = ""
             res = MakeCmdStrAndSendCmdStr(cmd, subCmd, data, EOT, retData)
 
-            If res <> 0 Then
+            If res <> GLOBALS.baser_SUCCESS Then
                 Return res
             End If
 
@@ -528,7 +528,7 @@ Partial Public Class GX2009
             retData = ""
             res = MakeCmdStrAndSendCmdStr(cmd, subCmd, data, EOT, retData)
 
-            If res <> 0 Then
+            If res <> GLOBALS.baser_SUCCESS Then
                 Return res
             End If
 
@@ -586,7 +586,7 @@ Partial Public Class GX2009
 
             res = MakeCmdStrAndSendCmdStr(cmd, subCmd, data, EOT, retData)
 
-            If res <> 0 Then
+            If res <> GLOBALS.baser_SUCCESS Then
                 Return res
             End If
 
@@ -633,7 +633,7 @@ Partial Public Class GX2009
             retData = ""
             res = MakeCmdStrAndSendCmdStr(cmd, subCmd, data, EOT, retData)
 
-            If res <> 0 Then
+            If res <> GLOBALS.baser_SUCCESS Then
                 Return res
             End If
 
@@ -678,7 +678,7 @@ Partial Public Class GX2009
             Do
                 res = MakeCmdStrAndSendCmdStr(cmd, subCmd, data, EOT, retData)
 
-                If res <> 0 Then
+                If res <> GLOBALS.baser_SUCCESS Then
                     Return res
                 End If
 
@@ -721,7 +721,7 @@ Partial Public Class GX2009
             retData = ""
             res = MakeCmdStrAndSendCmdStr(cmd, subCmd, data, EOT, retData)
 
-            If res <> 0 Then
+            If res <> GLOBALS.baser_SUCCESS Then
                 Return res
             End If
 
@@ -758,7 +758,7 @@ Partial Public Class GX2009
             Do
                 res = MakeCmdStrAndSendCmdStr(cmd, subCmd, data, EOT, retData)
 
-                If res <> 0 Then
+                If res <> GLOBALS.baser_SUCCESS Then
                     Return res
                 End If
 
@@ -802,7 +802,7 @@ Partial Public Class GX2009
             retData = ""
             res = MakeCmdStrAndSendCmdStr(cmd, subCmd, data, EOT, retData)
 
-            If res <> 0 Then
+            If res <> GLOBALS.baser_SUCCESS Then
                 Return res
             End If
             ' The station ID is a fixed 16-character field and is stored with its padding.
@@ -843,7 +843,7 @@ Partial Public Class GX2009
             retData = ""
             res = MakeCmdStrAndSendCmdStr(cmd, subCmd, data, EOT, retData)
 
-            If res <> 0 Then
+            If res <> GLOBALS.baser_SUCCESS Then
                 Return res
             End If
 
@@ -875,7 +875,7 @@ Partial Public Class GX2009
             retData = ""
             res = MakeCmdStrAndSendCmdStr(cmd, subCmd, data, EOT, retData)
 
-            If res <> 0 Then
+            If res <> GLOBALS.baser_SUCCESS Then
                 Return res
             End If
 
