@@ -9,7 +9,6 @@ Partial Public Class frmDevice2009
     Inherits System.Windows.Forms.Form
 
     '===================================================================================================
-    '= ID: T.2.7.1
     '= NAME: SettingDeviceAndInsertDeviceLog()
     '= 
     '= 機能	: デバイスの設定を行う関数
@@ -22,7 +21,6 @@ Partial Public Class frmDevice2009
         ' and the log insert succeed, -1 when a device write fails, and -2 when the serial number
         ' check fails.
         Dim rc As Integer
-        Dim tmpInt As Integer
         Dim oleCon As General.OleDbCon = Nothing
         Dim tmpAlarmValue() As Single
         Dim bAll1stAlarmOK As Boolean
@@ -31,7 +29,6 @@ Partial Public Class frmDevice2009
         Dim bAllTWAAlarmOK As Boolean
         Dim bAllCALOK As Boolean
         Dim tmpCradle As CradleGX2009
-        Dim strUserPasswd As String = ""
 
         ' One slot per sensor, sized to SensorCmdCount.
         ReDim tmpAlarmValue(dev.SensorCmdCount - 1)
@@ -48,8 +45,6 @@ Partial Public Class frmDevice2009
         If dev.SerialNo <> dev.SerialNumber.Read Then
             Return -2
         End If
-
-        Dim deviceLogValue As Integer
 
         Try
 
@@ -75,7 +70,7 @@ Partial Public Class frmDevice2009
             '----------------------------------------------------------------------------------------------
             ' Alarm type
             '----------------------------------------------------------------------------------------------
-            rc = dev.AlarmPatternWrite(CheckFactoryValue(1))
+            rc = dev.AlarmPatternWrite(CheckFactoryValue(FactoryEnums.enumAlarmPattern))
             If rc <> 0 Then
                 Return -1
             End If
@@ -89,39 +84,35 @@ Partial Public Class frmDevice2009
             '----------------------------------------------------------------------------------------------
             ' Calibration reminder
             '----------------------------------------------------------------------------------------------
-            rc = dev.CalibrationReminderWrite(CheckSetupValue(10))
+            rc = dev.CalibrationReminderWrite(CheckSetupValue(SetupEnums.enumCalLimDisp))
             If rc <> 0 Then
                 Return -1
             End If
             '----------------------------------------------------------------------------------------------
             ' Periodic calibration
             '----------------------------------------------------------------------------------------------
-            deviceLogValue = CheckSetupValue(11)
-            rc = dev.CalibrationPeriodCheckMethodWrite(deviceLogValue)
+            rc = dev.CalibrationPeriodCheckMethodWrite(CheckSetupValue(SetupEnums.enumCalLimCheck))
             If rc <> 0 Then
                 Return -1
             End If
             '----------------------------------------------------------------------------------------------
             ' Calibration interval
             '----------------------------------------------------------------------------------------------
-            deviceLogValue = nudCalInterval.Value
-            rc = dev.CalibrationIntervalWrite(deviceLogValue)
+            rc = dev.CalibrationIntervalWrite(nudCalInterval.Value)
             If rc <> 0 Then
                 Return -1
             End If
             '----------------------------------------------------------------------------------------------
             ' Data log overwrite
             '----------------------------------------------------------------------------------------------
-            deviceLogValue = CheckSetupValue(8)
-            rc = dev.DataLogOverwriteOnOffWrite(deviceLogValue)
+            rc = dev.DataLogOverwriteOnOffWrite(CheckSetupValue(SetupEnums.enumLogOverWrite))
             If rc <> 0 Then
                 Return -1
             End If
             '----------------------------------------------------------------------------------------------
             ' Banded Alarm type
             '----------------------------------------------------------------------------------------------
-            deviceLogValue = CheckOtherValue(5)
-            rc = dev.OxyAlarmTypeWrite(deviceLogValue)
+            rc = dev.OxyAlarmTypeWrite(CheckOtherValue(OtherEnums.enumOXYPattern))
             If rc <> 0 Then
                 Return -1
             End If
@@ -192,7 +183,7 @@ Partial Public Class frmDevice2009
                         Else
                             ' A cell that is not numeric, such as an empty one, is sent as -121 in
                             ' that sensor's slot.
-                            tmpAlarmValue(idx) = -121
+                            tmpAlarmValue(idx) = enumGasEventNODATA
                         End If
                     Next
 
@@ -208,7 +199,7 @@ Partial Public Class frmDevice2009
                         If IsNumeric(dgvSensor.Item("Alarm", idx).Value()) Then
                             tmpAlarmValue(idx) = dgvSensor.Item("Alarm", idx).Value()
                         Else
-                            tmpAlarmValue(idx) = -121
+                            tmpAlarmValue(idx) = enumGasEventNODATA
                         End If
                     Next
                     rc = dev.SecondAlarmWrite(tmpAlarmValue)
@@ -222,7 +213,7 @@ Partial Public Class frmDevice2009
                         If IsNumeric(dgvSensor.Item("STEL", idx).Value()) Then
                             tmpAlarmValue(idx) = dgvSensor.Item("STEL", idx).Value()
                         Else
-                            tmpAlarmValue(idx) = -121
+                            tmpAlarmValue(idx) = enumGasEventNODATA
                         End If
                     Next
                     rc = dev.STELAlarmWrite(tmpAlarmValue)
@@ -236,7 +227,7 @@ Partial Public Class frmDevice2009
                         If IsNumeric(dgvSensor.Item("TWA", idx).Value()) Then
                             tmpAlarmValue(idx) = dgvSensor.Item("TWA", idx).Value()
                         Else
-                            tmpAlarmValue(idx) = -121
+                            tmpAlarmValue(idx) = enumGasEventNODATA
                         End If
                     Next
                     rc = dev.TWAAlarmWrite(tmpAlarmValue)
@@ -250,7 +241,7 @@ Partial Public Class frmDevice2009
                         If IsNumeric(dgvSensor.Item("AUTO_CAL", idx).Value()) Then
                             tmpAlarmValue(idx) = dgvSensor.Item("AUTO_CAL", idx).Value()
                         Else
-                            tmpAlarmValue(idx) = -121
+                            tmpAlarmValue(idx) = enumGasEventNODATA
                         End If
                     Next
                     rc = dev.AutoCALDensityWrite(tmpAlarmValue)
@@ -272,14 +263,14 @@ Partial Public Class frmDevice2009
             '----------------------------------------------------------------------------------------------
             ' Auto Zero
             '----------------------------------------------------------------------------------------------
-            rc = dev.AutoZeroWrite(CheckSetupValue(14))
+            rc = dev.AutoZeroWrite(CheckSetupValue(SetupEnums.enumAutoZero))
             If rc <> 0 Then
                 Return -1
             End If
             '----------------------------------------------------------------------------------------------
             ' User passwd
             '----------------------------------------------------------------------------------------------
-            rc = dev.PasswordSetWrite(CheckSetupValue(16), txtUserPasswd.Text)
+            rc = dev.PasswordSetWrite(CheckSetupValue(SetupEnums.enumUseUserPassword), txtUserPasswd.Text)
             If rc <> 0 Then
                 Return -1
             End If
@@ -287,9 +278,7 @@ Partial Public Class frmDevice2009
             ' Password
             '----------------------------------------------------------------------------------------------
 
-            strUserPasswd = txtUserPasswd.Text
-
-            rc = dev.PasswordWrite(strUserPasswd)
+            rc = dev.PasswordWrite(txtUserPasswd.Text)
             If rc <> 0 Then
                 Return -1
             End If
@@ -298,16 +287,13 @@ Partial Public Class frmDevice2009
             ' Demand Zero
             '----------------------------------------------------------------------------------------------
 
-            deviceLogValue = CheckSetupValue(15)
-            ' False converts to 0, so the second argument starts as 0.
-            tmpInt = False
-            rc = dev.DemandZeroSpanFCDispWrite(deviceLogValue, tmpInt)
+            rc = dev.DemandZeroSpanFCDispWrite(CheckSetupValue(SetupEnums.enumDemandZero), 0)
 
             If rc <> 0 Then
                 Return -1
             End If
 
-            rc = dev.LanguageWrite(CheckOtherValue(8))    '20081126 追加
+            rc = dev.LanguageWrite(CheckOtherValue(OtherEnums.enumSpecType))
             If rc <> 0 Then
                 Return -1
             End If
@@ -318,14 +304,14 @@ Partial Public Class frmDevice2009
                 '----------------------------------------------------------------------------------------------
                 ' Bump function
                 '----------------------------------------------------------------------------------------------
-                rc = dev.BumpFuncWrite(CheckOtherValue(4))
+                rc = dev.BumpFuncWrite(CheckOtherValue(OtherEnums.enumBumpFunction))
                 If rc <> 0 Then
                     Return -1
                 End If
                 '----------------------------------------------------------------------------------------------
                 ' Bump reminder
                 '----------------------------------------------------------------------------------------------
-                rc = dev.BumpReminderWrite(CheckSetupValue(1))
+                rc = dev.BumpReminderWrite(CheckSetupValue(SetupEnums.enumBumpLimDisp))
                 If rc <> 0 Then
                     Return -1
                 End If
@@ -339,8 +325,7 @@ Partial Public Class frmDevice2009
                 '----------------------------------------------------------------------------------------------
                 ' Periodic Bump
                 '----------------------------------------------------------------------------------------------
-                deviceLogValue = CheckSetupValue(2)
-                rc = dev.BumpPeriodCheckMethodWrite(deviceLogValue)
+                rc = dev.BumpPeriodCheckMethodWrite(CheckSetupValue(SetupEnums.enumBumpLimCheck))
                 If rc <> 0 Then
                     Return -1
                 End If
@@ -370,7 +355,7 @@ Partial Public Class frmDevice2009
             '----------------------------------------------------------------------------------------------
             ' 設定値の変更をログに反映する
             '----------------------------------------------------------------------------------------------
-            oleCon = New General.OleDbCon(g_Setting.DataLocation, "<db-password>", 1000, 10) '2008/09/06
+            oleCon = New General.OleDbCon(g_Setting.DataLocation, "<db-password>", 1000, 10)
 
             '----------------------------------------------------------------------------------------------
             ' インスタンスログ挿入
@@ -431,8 +416,8 @@ Partial Public Class frmDevice2009
 
                 oleCon.CommitTrans()
 
-                Dim tmpCradle As BaseDevice
-                tmpCradle = g_Cradles.DeviceBySerialNo(txtHeaderSerialNo.Text)
+                Dim tmpDevice As BaseDevice
+                tmpDevice = g_Cradles.DeviceBySerialNo(txtHeaderSerialNo.Text)
 
                 Return 0
 
@@ -595,7 +580,6 @@ Partial Public Class frmDevice2009
     End Sub
 
     ''' <summary>
-    ''' mod_20081217_GX09-P2_004
     ''' </summary>
     ''' <param name="sender"></param>
     ''' <param name="e"></param>

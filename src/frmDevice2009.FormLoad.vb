@@ -176,31 +176,31 @@ Partial Public Class frmDevice2009
 					data(0) = OleDbReader.GetValue(i * NUM_COLS) & "(" _
 						   & g_ClsOther.GasValueAtFormat( _
 							CSng(OleDbReader.GetValue(i * NUM_COLS + 1)), CInt(OleDbReader.GetValue(i * NUM_COLS + 2)), _
-							-101, -101, -101, -101, "", False) & g_ClsOther.CodeUnitStr( _
+							enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False) & g_ClsOther.CodeUnitStr( _
 							CInt(OleDbReader.GetValue(i * NUM_COLS + 4))) & ")"
 				End If
 
 
 				data(1) = g_ClsOther.GasValueAtFormat _
-						(CSng(OleDbReader.GetValue(i * NUM_COLS + 5)), CInt(OleDbReader.GetValue(i * NUM_COLS + 2)), -101, -101, -101, -101, "", False)
+						(CSng(OleDbReader.GetValue(i * NUM_COLS + 5)), CInt(OleDbReader.GetValue(i * NUM_COLS + 2)), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
 
 				data(2) = g_ClsOther.GasValueAtFormat _
-						(CSng(OleDbReader.GetValue(i * NUM_COLS + 6)), CInt(OleDbReader.GetValue(i * NUM_COLS + 2)), -101, -101, -101, -101, "", False)
+						(CSng(OleDbReader.GetValue(i * NUM_COLS + 6)), CInt(OleDbReader.GetValue(i * NUM_COLS + 2)), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
 
 				data(3) = g_ClsOther.GasValueAtFormat _
-						(CSng(OleDbReader.GetValue(i * NUM_COLS + 7)), CInt(OleDbReader.GetValue(i * NUM_COLS + 2)), -101, -101, -101, -101, "", False)
+						(CSng(OleDbReader.GetValue(i * NUM_COLS + 7)), CInt(OleDbReader.GetValue(i * NUM_COLS + 2)), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
 
 				data(4) = g_ClsOther.GasValueAtFormat _
-						(CSng(OleDbReader.GetValue(i * NUM_COLS + 8)), CInt(OleDbReader.GetValue(i * NUM_COLS + 2)), -101, -101, -101, -101, "", False)
+						(CSng(OleDbReader.GetValue(i * NUM_COLS + 8)), CInt(OleDbReader.GetValue(i * NUM_COLS + 2)), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
 
 				If OleDbReader.GetValue(i * NUM_COLS) = "---" Then
 					data(5) = g_ClsOther.GasValueAtFormat _
-							(-121, CInt(OleDbReader.GetValue(i * NUM_COLS + 2)), -101, -101, -101, -101, "", False)
+							(enumGasEventNODATA, CInt(OleDbReader.GetValue(i * NUM_COLS + 2)), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
 					data(6) = g_ClsOther.GasValueAtFormat _
-							(-121, CInt(OleDbReader.GetValue(i * NUM_COLS + 2)), -101, -101, -101, -101, "", False)
+							(enumGasEventNODATA, CInt(OleDbReader.GetValue(i * NUM_COLS + 2)), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
 				Else
 					data(5) = g_ClsOther.GasValueAtFormat _
-							(CSng(OleDbReader.GetValue(i * NUM_COLS + 9)), CInt(OleDbReader.GetValue(i * NUM_COLS + 2)), -101, -101, -101, -101, "", False)
+							(CSng(OleDbReader.GetValue(i * NUM_COLS + 9)), CInt(OleDbReader.GetValue(i * NUM_COLS + 2)), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
 					data(6) = Format(OleDbReader.GetValue(i * NUM_COLS + 10), "G")
 				End If
 
@@ -217,7 +217,7 @@ Partial Public Class frmDevice2009
 					data(13) = Format(OleDbReader.GetValue(i * NUM_COLS + 12), "G")
 				Else
 					data(13) = g_ClsOther.GasValueAtFormat _
-							(-121, CInt(OleDbReader.GetValue(i * NUM_COLS + 2)), -101, -101, -101, -101, "", False)
+							(enumGasEventNODATA, CInt(OleDbReader.GetValue(i * NUM_COLS + 2)), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
 				End If
 
 				dgvSensor.Rows.Add(data) ' 例外発生の可能性大
@@ -355,8 +355,6 @@ Partial Public Class frmDevice2009
 		Dim OleDbReader As OleDb.OleDbDataReader
 		Dim connect As OleDbCon = Nothing
 		Dim strSql, oldSerialNo, oldSNO As String
-		Dim sender As Object
-		Dim e As EventArgs
 
 		' There is no Catch here, so a failure reaches the caller. The modify flags below are then
 		' not reset.
@@ -467,11 +465,9 @@ Partial Public Class frmDevice2009
 				chkBumpFunction.Checked = IIf(OleDbReader.GetValue(45) <> 0, True, False)
 				nudBumpInterval.Value = g_ClsStringHandler.DBNull2Zero(OleDbReader.GetValue(46))
 				chkBumpRemainder.Checked = IIf(OleDbReader.GetValue(47) <> 0, True, False)
-				sender = Nothing
-				e = Nothing
 				' Called directly because assigning Checked its current value raises no
 				' CheckedChanged. The handler must accept Nothing for both arguments.
-				chkBumpFunction_CheckedChanged(sender, e)
+				chkBumpFunction_CheckedChanged(Nothing, Nothing)
 				Select Case CType(OleDbReader.GetValue(48), Integer)
 					Case 0 : rdoBumpLimitTypeEnable.Checked = True
 					Case 1 : rdoBumpLimitTypeDisable.Checked = True

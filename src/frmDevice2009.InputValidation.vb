@@ -254,7 +254,7 @@ Partial Public Class frmDevice2009
                                 If Not CheckMaxMin(workRow, workValue, workCol) Then
                                     e.Cancel = True
                                 Else
-                                    sender.text = g_ClsOther.GasValueAtFormat(workValue, CInt(dgvSensor("POINT", workRow).Value), -101, -101, -101, -101, "", False)
+                                    sender.text = g_ClsOther.GasValueAtFormat(workValue, CInt(dgvSensor("POINT", workRow).Value), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
                                 End If
                             Else
                                 e.Cancel = True
@@ -266,7 +266,7 @@ Partial Public Class frmDevice2009
                                 If Not CheckMaxMin(workRow, workValue, workCol) Then
                                     e.Cancel = True
                                 Else
-                                    sender.text = g_ClsOther.GasValueAtFormat(workValue, CInt(dgvSensor("POINT", workRow).Value), -101, -101, -101, -101, "", False)
+                                    sender.text = g_ClsOther.GasValueAtFormat(workValue, CInt(dgvSensor("POINT", workRow).Value), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
                                 End If
                             Else
                                 e.Cancel = True
@@ -275,7 +275,7 @@ Partial Public Class frmDevice2009
                         Case 3
                             workValue = g_ClsOther.CreateDenstSend(CSng(workText), CSng(dgvSensor("DIGIT", workRow).Value))
                             If CheckMaxMin(workRow, workValue, workCol) Then
-                                sender.text = g_ClsOther.GasValueAtFormat(workValue, CInt(dgvSensor("POINT", workRow).Value), -101, -101, -101, -101, "", False)
+                                sender.text = g_ClsOther.GasValueAtFormat(workValue, CInt(dgvSensor("POINT", workRow).Value), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
                             Else
                                 e.Cancel = True
                             End If
@@ -283,7 +283,7 @@ Partial Public Class frmDevice2009
                         Case 4
                             workValue = g_ClsOther.CreateDenstSend(CSng(workText), CSng(dgvSensor("DIGIT", workRow).Value))
                             If CheckMaxMin(workRow, workValue, workCol) Then
-                                sender.text = g_ClsOther.GasValueAtFormat(workValue, CInt(dgvSensor("POINT", workRow).Value), -101, -101, -101, -101, "", False)
+                                sender.text = g_ClsOther.GasValueAtFormat(workValue, CInt(dgvSensor("POINT", workRow).Value), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
                             Else
                                 e.Cancel = True
                             End If
@@ -294,7 +294,7 @@ Partial Public Class frmDevice2009
                                 ' columns 1-4 check the value after CreateDenstSend.
                                 If CheckAutoCalRange(workRow, CSng(workText)) Then
                                     workValue = g_ClsOther.CreateDenstSend(CSng(workText), CSng(dgvSensor("DIGIT", workRow).Value))
-                                    sender.text = g_ClsOther.GasValueAtFormat(workValue, CInt(dgvSensor("POINT", workRow).Value), -101, -101, -101, -101, "", False)
+                                    sender.text = g_ClsOther.GasValueAtFormat(workValue, CInt(dgvSensor("POINT", workRow).Value), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
                                 Else
                                     e.Cancel = True
                                 End If

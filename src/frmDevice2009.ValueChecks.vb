@@ -478,9 +478,9 @@ Partial Public Class frmDevice2009
                             dgvSensor.Item("POINT", mRow).Value = 0
                             ' The second argument equals the POINT just written for this sensor (0
                             ' here, 2 for CH4 5.00vol%).
-                            dgvSensor.Item(1, mRow).Value = g_ClsOther.GasValueAtFormat(10, 0, -101, -101, -101, -101, "", False)
-                            dgvSensor.Item(2, mRow).Value = g_ClsOther.GasValueAtFormat(50, 0, -101, -101, -101, -101, "", False)
-                            dgvSensor.Item(5, mRow).Value = g_ClsOther.GasValueAtFormat(50, 0, -101, -101, -101, -101, "", False)
+                            dgvSensor.Item(1, mRow).Value = g_ClsOther.GasValueAtFormat(10, 0, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
+                            dgvSensor.Item(2, mRow).Value = g_ClsOther.GasValueAtFormat(50, 0, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
+                            dgvSensor.Item(5, mRow).Value = g_ClsOther.GasValueAtFormat(50, 0, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
                         ElseIf cmbSensor.Text = "HC(100%LEL)" Then
                             ' Gas names are three characters long, so "HC" and "CO" carry a
                             ' trailing space.
@@ -489,18 +489,18 @@ Partial Public Class frmDevice2009
                             dgvSensor.Item("FULL_SCALE", mRow).Value = 100
                             dgvSensor.Item("DIGIT", mRow).Value = 1
                             dgvSensor.Item("POINT", mRow).Value = 0
-                            dgvSensor.Item(1, mRow).Value = g_ClsOther.GasValueAtFormat(10, 0, -101, -101, -101, -101, "", False)
-                            dgvSensor.Item(2, mRow).Value = g_ClsOther.GasValueAtFormat(50, 0, -101, -101, -101, -101, "", False)
-                            dgvSensor.Item(5, mRow).Value = g_ClsOther.GasValueAtFormat(50, 0, -101, -101, -101, -101, "", False)
+                            dgvSensor.Item(1, mRow).Value = g_ClsOther.GasValueAtFormat(10, 0, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
+                            dgvSensor.Item(2, mRow).Value = g_ClsOther.GasValueAtFormat(50, 0, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
+                            dgvSensor.Item(5, mRow).Value = g_ClsOther.GasValueAtFormat(50, 0, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
                         ElseIf cmbSensor.Text = "CH4(5.00vol%)" Then
                             dgvSensor.Item("GASNAME", mRow).Value = "CH4"
                             dgvSensor.Item("UNIT", mRow).Value = 0
                             dgvSensor.Item("FULL_SCALE", mRow).Value = 5.0
                             dgvSensor.Item("DIGIT", mRow).Value = 0.05
                             dgvSensor.Item("POINT", mRow).Value = 2
-                            dgvSensor.Item(1, mRow).Value = g_ClsOther.GasValueAtFormat(0.5, 2, -101, -101, -101, -101, "", False)
-                            dgvSensor.Item(2, mRow).Value = g_ClsOther.GasValueAtFormat(2.5, 2, -101, -101, -101, -101, "", False)
-                            dgvSensor.Item(5, mRow).Value = g_ClsOther.GasValueAtFormat(2.5, 2, -101, -101, -101, -101, "", False)
+                            dgvSensor.Item(1, mRow).Value = g_ClsOther.GasValueAtFormat(0.5, 2, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
+                            dgvSensor.Item(2, mRow).Value = g_ClsOther.GasValueAtFormat(2.5, 2, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
+                            dgvSensor.Item(5, mRow).Value = g_ClsOther.GasValueAtFormat(2.5, 2, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
                         End If
                     Case 1 'OXY
                         dgvSensor.Item("GASNAME", mRow).Value = "OXY"
@@ -511,11 +511,11 @@ Partial Public Class frmDevice2009
                         dgvSensor.Item("SENSOR_TYPE", mRow).Value = SensorTypeEnum.enumSensorOXY
                         ' These are the L_H pair (19.5 and 23.5), written whatever OXY radio is
                         ' checked.
-                        dgvSensor.Item(1, mRow).Value = g_ClsOther.GasValueAtFormat(19.5, 1, -101, -101, -101, -101, "", False)
-                        dgvSensor.Item(2, mRow).Value = g_ClsOther.GasValueAtFormat(23.5, 1, -101, -101, -101, -101, "", False)
+                        dgvSensor.Item(1, mRow).Value = g_ClsOther.GasValueAtFormat(19.5, 1, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
+                        dgvSensor.Item(2, mRow).Value = g_ClsOther.GasValueAtFormat(23.5, 1, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
                         dgvSensor.Item(3, mRow).Value = "*****"
                         dgvSensor.Item(4, mRow).Value = "*****"
-                        dgvSensor.Item(5, mRow).Value = g_ClsOther.GasValueAtFormat(12, 1, -101, -101, -101, -101, "", False)
+                        dgvSensor.Item(5, mRow).Value = g_ClsOther.GasValueAtFormat(12, 1, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
                     Case 2 'H2S
                         If cmbSensor.Text = "H2S(100.0ppm)" Then
                             dgvSensor.Item("GASNAME", mRow).Value = "H2S"
@@ -528,11 +528,11 @@ Partial Public Class frmDevice2009
                         dgvSensor.Item("DIGIT", mRow).Value = 0.5
                         dgvSensor.Item("POINT", mRow).Value = 1
                         dgvSensor.Item("SENSOR_TYPE", mRow).Value = SensorTypeEnum.enumSensorTOX
-                        dgvSensor.Item(1, mRow).Value = g_ClsOther.GasValueAtFormat(10, 1, -101, -101, -101, -101, "", False)
-                        dgvSensor.Item(2, mRow).Value = g_ClsOther.GasValueAtFormat(30, 1, -101, -101, -101, -101, "", False)
-                        dgvSensor.Item(3, mRow).Value = g_ClsOther.GasValueAtFormat(15, 1, -101, -101, -101, -101, "", False)
-                        dgvSensor.Item(4, mRow).Value = g_ClsOther.GasValueAtFormat(10, 1, -101, -101, -101, -101, "", False)
-                        dgvSensor.Item(5, mRow).Value = g_ClsOther.GasValueAtFormat(25, 1, -101, -101, -101, -101, "", False)
+                        dgvSensor.Item(1, mRow).Value = g_ClsOther.GasValueAtFormat(10, 1, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
+                        dgvSensor.Item(2, mRow).Value = g_ClsOther.GasValueAtFormat(30, 1, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
+                        dgvSensor.Item(3, mRow).Value = g_ClsOther.GasValueAtFormat(15, 1, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
+                        dgvSensor.Item(4, mRow).Value = g_ClsOther.GasValueAtFormat(10, 1, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
+                        dgvSensor.Item(5, mRow).Value = g_ClsOther.GasValueAtFormat(25, 1, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
                     Case 3 'CO
                         If cmbSensor.Text = "CO(500ppm)" Then
                             dgvSensor.Item("GASNAME", mRow).Value = "CO "
@@ -545,11 +545,11 @@ Partial Public Class frmDevice2009
                         dgvSensor.Item("DIGIT", mRow).Value = 1
                         dgvSensor.Item("POINT", mRow).Value = 0
                         dgvSensor.Item("SENSOR_TYPE", mRow).Value = SensorTypeEnum.enumSensorTOX
-                        dgvSensor.Item(1, mRow).Value = g_ClsOther.GasValueAtFormat(25, 0, -101, -101, -101, -101, "", False)
-                        dgvSensor.Item(2, mRow).Value = g_ClsOther.GasValueAtFormat(50, 0, -101, -101, -101, -101, "", False)
-                        dgvSensor.Item(3, mRow).Value = g_ClsOther.GasValueAtFormat(200, 0, -101, -101, -101, -101, "", False)
-                        dgvSensor.Item(4, mRow).Value = g_ClsOther.GasValueAtFormat(25, 0, -101, -101, -101, -101, "", False)
-                        dgvSensor.Item(5, mRow).Value = g_ClsOther.GasValueAtFormat(50, 0, -101, -101, -101, -101, "", False)
+                        dgvSensor.Item(1, mRow).Value = g_ClsOther.GasValueAtFormat(25, 0, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
+                        dgvSensor.Item(2, mRow).Value = g_ClsOther.GasValueAtFormat(50, 0, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
+                        dgvSensor.Item(3, mRow).Value = g_ClsOther.GasValueAtFormat(200, 0, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
+                        dgvSensor.Item(4, mRow).Value = g_ClsOther.GasValueAtFormat(25, 0, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
+                        dgvSensor.Item(5, mRow).Value = g_ClsOther.GasValueAtFormat(50, 0, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
                 End Select
             End If
         End If
@@ -569,13 +569,13 @@ Partial Public Class frmDevice2009
         If rdoL_H.Checked = True Then
             ' Both radios share this handler, so one switch runs it twice. Each run writes values
             ' from the current radio state, so the second run repeats the first.
-            dgvSensor.Item("Warning", GasNo).Value = g_ClsOther.GasValueAtFormat(19.5, dgvSensor.Item("POINT", GasNo).Value, -101, -101, -101, -101, "", False)
-            dgvSensor.Item("Alarm", GasNo).Value = g_ClsOther.GasValueAtFormat(23.5, dgvSensor.Item("POINT", GasNo).Value, -101, -101, -101, -101, "", False)
+            dgvSensor.Item("Warning", GasNo).Value = g_ClsOther.GasValueAtFormat(19.5, dgvSensor.Item("POINT", GasNo).Value, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
+            dgvSensor.Item("Alarm", GasNo).Value = g_ClsOther.GasValueAtFormat(23.5, dgvSensor.Item("POINT", GasNo).Value, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
         ElseIf rdoL_LL.Checked = True Then
-            dgvSensor.Item("Warning", GasNo).Value = g_ClsOther.GasValueAtFormat(19.5, dgvSensor.Item("POINT", GasNo).Value, -101, -101, -101, -101, "", False)
+            dgvSensor.Item("Warning", GasNo).Value = g_ClsOther.GasValueAtFormat(19.5, dgvSensor.Item("POINT", GasNo).Value, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
             ' In L_LL the warning of 19.5 sits above the alarm of 18, which CheckWarnAlarm accepts
             ' only in this mode.
-            dgvSensor.Item("Alarm", GasNo).Value = g_ClsOther.GasValueAtFormat(18, dgvSensor.Item("POINT", GasNo).Value, -101, -101, -101, -101, "", False)
+            dgvSensor.Item("Alarm", GasNo).Value = g_ClsOther.GasValueAtFormat(18, dgvSensor.Item("POINT", GasNo).Value, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
         End If
         m_DoNotExec = False
     End Sub

@@ -367,10 +367,10 @@ Partial Public Class frmDevice2012
     ''' it again.
     ''' </summary>
     Public Sub ToEditMode()
-        Dim cradle As BaseDevice
+        Dim device As BaseDevice
         Dim i As Integer
 
-        cradle = g_Cradles.DeviceBySerialNo(Me.txtHeaderSerialNo.Text)
+        device = g_Cradles.DeviceBySerialNo(Me.txtHeaderSerialNo.Text)
 
         Me.btnStationImport.Enabled = True
         Me.btnUserImport.Enabled = True

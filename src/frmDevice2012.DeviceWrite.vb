@@ -7,15 +7,13 @@ Partial Public Class frmDevice2012
         ' Sends every setting on the form to the device, waits for the write to finish, then
         ' inserts a device log row. Returns 0 on success, -2 when the device serial number does
         ' not match, and -1 on any other failure.
-        Dim mDigit() As Single
+        Dim mAlarmValue() As Single
         Dim mConnection As General.OleDbCon
-        Dim mCmd As String
+        Dim mMessage As String
         Dim mResult As Integer
-        Dim strRespond As String
         Dim mTimeOver As Date
 
-        Dim mCalibrationInterval As Integer
-        Dim mUserData() As String
+        Dim mIdList() As String
         Dim mDataLogID As Long
 
         Dim mNamePtr() As String
@@ -24,11 +22,9 @@ Partial Public Class frmDevice2012
         Dim mDigitPtr() As String
 
 
-        strRespond = ""
-
         ' Reused as the per-sensor value buffer for the warning, alarm, STEL, TWA and
         ' auto-calibration writes; each loop overwrites every slot.
-        ReDim mDigit(dev.SensorCmdCount - 1)
+        ReDim mAlarmValue(dev.SensorCmdCount - 1)
 
         mConnection = Nothing
         mResult = dev.SerialNumberRead
@@ -64,13 +60,13 @@ Partial Public Class frmDevice2012
 
             ' Column 1 of each grid row is sent as the ID list. The array is sized to the row
             ' count, so an empty grid sends a zero-length array.
-            ReDim mUserData(Me.dgvUser.Rows.Count - 1)
+            ReDim mIdList(Me.dgvUser.Rows.Count - 1)
 
             For mloop As Integer = 0 To Me.dgvUser.Rows.Count - 1
-                mUserData(mloop) = CStr(Me.dgvUser.Item(1, mloop).Value)
+                mIdList(mloop) = CStr(Me.dgvUser.Item(1, mloop).Value)
             Next
 
-            mResult = dev.UserIDWrite(mUserData)
+            mResult = dev.UserIDWrite(mIdList)
             If (mResult <> 0) Then
                 Return -1
             End If
@@ -80,19 +76,19 @@ Partial Public Class frmDevice2012
                 Return -1
             End If
 
-            ReDim mUserData(Me.dgvStation.Rows.Count - 1)
+            ReDim mIdList(Me.dgvStation.Rows.Count - 1)
 
             For mloop As Integer = 0 To Me.dgvStation.Rows.Count - 1
-                mUserData(mloop) = CStr(Me.dgvStation.Item(1, mloop).Value)
+                mIdList(mloop) = CStr(Me.dgvStation.Item(1, mloop).Value)
             Next
 
-            mResult = dev.StationIDWrite(mUserData)
+            mResult = dev.StationIDWrite(mIdList)
             If (mResult <> 0) Then
                 Return -1
             End If
 
 
-            mResult = dev.AlarmPatternWrite(Me.CheckFactoryValue(1))
+            mResult = dev.AlarmPatternWrite(Me.CheckFactoryValue(FactoryEnums.enumAlarmPattern))
             If (mResult <> 0) Then
                 Return -1
             End If
@@ -104,19 +100,18 @@ Partial Public Class frmDevice2012
             End If
 
             'UserLevelID ID Visible On/Off
-            mResult = dev.IDVisibleOnOffWrite(Me.CheckSetupValue(14))
+            mResult = dev.IDVisibleOnOffWrite(Me.CheckSetupValue(SetupEnums.enumIdDisplay))
             If (mResult <> 0) Then
                 Return -1
             End If
 
             'CalReminder
-            mResult = dev.CalibrationReminderWrite(Me.CheckSetupValue(11))
+            mResult = dev.CalibrationReminderWrite(Me.CheckSetupValue(SetupEnums.enumCalLimDisp))
             If (mResult <> 0) Then
                 Return -1
             End If
 
-            mCalibrationInterval = Me.CheckSetupValue(12)
-            mResult = dev.CalibrationPeriodCheckMethodWrite(mCalibrationInterval)
+            mResult = dev.CalibrationPeriodCheckMethodWrite(Me.CheckSetupValue(SetupEnums.enumCalLimCheck))
             If (mResult <> 0) Then
                 Return -1
             End If
@@ -125,36 +120,33 @@ Partial Public Class frmDevice2012
             ' Only sent when the device does not report -1 for this setting. BumpLimitChekALL and
             ' PumpOffDisplay below follow the same rule.
             If (dev.CalLimitChekALL <> -1) Then
-                mResult = dev.CalLimitChekALLWrite(Me.CheckSetupValue(13))
+                mResult = dev.CalLimitChekALLWrite(Me.CheckSetupValue(SetupEnums.enumCalLimCheckGas))
                 If (mResult <> 0) Then
                     Return -1
                 End If
             End If
 
-            ' The same variable is reused for check methods and the interval, so each write takes
-            ' the value assigned just before it.
-            mCalibrationInterval = nudCalInterval.Value
-            mResult = dev.CalibrationIntervalWrite(mCalibrationInterval)
+            mResult = dev.CalibrationIntervalWrite(nudCalInterval.Value)
             If (mResult <> 0) Then
                 Return -1
             End If
 
-            mResult = dev.LaunchBreakOnOffWrite(Me.CheckFactoryValue(11))
+            mResult = dev.LaunchBreakOnOffWrite(Me.CheckFactoryValue(FactoryEnums.enumLunchBreak))
             If (mResult <> 0) Then
                 Return -1
             End If
 
-            mResult = dev.AlarmSilenceOnOffWrite(Me.CheckFactoryValue(10))
+            mResult = dev.AlarmSilenceOnOffWrite(Me.CheckFactoryValue(FactoryEnums.enumAlarmSilence))
             If (mResult <> 0) Then
                 Return -1
             End If
 
-            mResult = dev.ConfirmationBeepWrite(Me.CheckSetupValue(8))
+            mResult = dev.ConfirmationBeepWrite(Me.CheckSetupValue(SetupEnums.enumConfirmation))
             If (mResult <> 0) Then
                 Return -1
             End If
 
-            mResult = dev.DataLogOverwriteOnOffWrite(Me.CheckSetupValue(9))
+            mResult = dev.DataLogOverwriteOnOffWrite(Me.CheckSetupValue(SetupEnums.enumLogOverWrite))
             If (mResult <> 0) Then
                 Return -1
             End If
@@ -166,7 +158,7 @@ Partial Public Class frmDevice2012
             End If
 
             'Oxy
-            mResult = dev.OxyAlarmTypeWrite(Me.CheckOtherValue(5))
+            mResult = dev.OxyAlarmTypeWrite(Me.CheckOtherValue(OtherEnums.enumOXYPattern))
             If (mResult <> 0) Then
                 Return -1
             End If
@@ -200,24 +192,16 @@ Partial Public Class frmDevice2012
                 Return -1
             End If
 
-            Dim mIsDefault As Integer
-
             ' When sensor slots 0 and 4 both still hold the ten-asterisk filler, the configuration
             ' counts as default and HcTableNoWrite is skipped. Indexing slot 4 needs a
             ' SensorCmdCount of at least 5; with fewer, the lookup throws and the Catch turns it
             ' into -1.
             If mNamePtr(0) = "".PadRight(10, "*") AndAlso mNamePtr(4) = "".PadRight(10, "*") Then
-                mIsDefault = 1
-            Else
-                mIsDefault = 0
-            End If
-
-            If mIsDefault = 1 Then
             Else
 
                 '***********start
                 'Write FJU
-                mResult = dev.HcTableNoWrite(mLs)
+                mResult = dev.HcTableNoWrite(mHcTableNo)
                 If (mResult <> 0) Then
                     Return -1
                 End If
@@ -226,90 +210,80 @@ Partial Public Class frmDevice2012
 
             For mLoop As Integer = 0 To dev.SensorCmdCount - 1
                 If IsNumeric(Me.dgvSensor.Item("Warning", mLoop).Value) Then
-                    mDigit(mLoop) = Me.dgvSensor.Item("Warning", mLoop).Value
+                    mAlarmValue(mLoop) = Me.dgvSensor.Item("Warning", mLoop).Value
                 Else
-                    ' Non-numeric cells are sent as -1.21 * 100, that is -121, so every slot gets
-                    ' a value and the array keeps SensorCmdCount entries.
-                    mDigit(mLoop) = -1.21 * 100
+                    ' Non-numeric cells are sent as -121, so every slot gets a value and the
+                    ' array keeps SensorCmdCount entries.
+                    mAlarmValue(mLoop) = enumGasEventNODATA
                 End If
             Next
 
-            mResult = dev.FirstAlarmWrite(mDigit)
+            mResult = dev.FirstAlarmWrite(mAlarmValue)
             If (mResult <> 0) Then
                 Return -1
             End If
 
             For mLoop As Integer = 0 To dev.SensorCmdCount - 1
                 If IsNumeric(Me.dgvSensor.Item("Alarm", mLoop).Value) Then
-                    mDigit(mLoop) = Me.dgvSensor.Item("Alarm", mLoop).Value
+                    mAlarmValue(mLoop) = Me.dgvSensor.Item("Alarm", mLoop).Value
                 Else
-                    mDigit(mLoop) = -1.21 * 100
+                    mAlarmValue(mLoop) = enumGasEventNODATA
                 End If
             Next
 
-            mResult = dev.SecondAlarmWrite(mDigit)
+            mResult = dev.SecondAlarmWrite(mAlarmValue)
             If (mResult <> 0) Then
                 Return -1
             End If
 
             For mLoop As Integer = 0 To dev.SensorCmdCount - 1
                 If IsNumeric(Me.dgvSensor.Item("STEL", mLoop).Value) Then
-                    mDigit(mLoop) = Me.dgvSensor.Item("STEL", mLoop).Value
+                    mAlarmValue(mLoop) = Me.dgvSensor.Item("STEL", mLoop).Value
                 Else
-                    mDigit(mLoop) = -1.21 * 100
+                    mAlarmValue(mLoop) = enumGasEventNODATA
                 End If
             Next
 
-            mResult = dev.STELAlarmWrite(mDigit)
+            mResult = dev.STELAlarmWrite(mAlarmValue)
             If (mResult <> 0) Then
                 Return -1
             End If
 
             For mLoop As Integer = 0 To dev.SensorCmdCount - 1
                 If IsNumeric(Me.dgvSensor.Item("TWA", mLoop).Value) Then
-                    mDigit(mLoop) = Me.dgvSensor.Item("TWA", mLoop).Value
+                    mAlarmValue(mLoop) = Me.dgvSensor.Item("TWA", mLoop).Value
                 Else
-                    mDigit(mLoop) = -1.21 * 100
+                    mAlarmValue(mLoop) = enumGasEventNODATA
                 End If
             Next
 
-            mResult = dev.TWAAlarmWrite(mDigit)
+            mResult = dev.TWAAlarmWrite(mAlarmValue)
             If (mResult <> 0) Then
                 Return -1
             End If
 
             'FlammabeLow
-            Dim mFlammableScaleType As Integer
-            Dim mFlammableCO2Cal As Integer
-            Dim mLELValue As Integer
-            mFlammableScaleType = Me.CheckFactoryValue(2)
-            mFlammableCO2Cal = CheckFactoryValue(3)
-            mLELValue = CheckFactoryValue(4)
-            mResult = dev.LBModeWrite(mFlammableScaleType, mFlammableCO2Cal, mLELValue)
+            mResult = dev.LBModeWrite(Me.CheckFactoryValue(FactoryEnums.enumLcBhMode), CheckFactoryValue(FactoryEnums.enumBhTime), CheckFactoryValue(FactoryEnums.enumLcBuzzer))
             If (mResult <> 0) Then
                 Return -1
             End If
 
             For mLoop As Integer = 0 To dev.SensorCmdCount - 1
                 If IsNumeric(Me.dgvSensor.Item("AUTO_CAL", mLoop).Value) Then
-                    mDigit(mLoop) = Me.dgvSensor.Item("AUTO_CAL", mLoop).Value
+                    mAlarmValue(mLoop) = Me.dgvSensor.Item("AUTO_CAL", mLoop).Value
                 Else
-                    mDigit(mLoop) = -1.21 * 100
+                    mAlarmValue(mLoop) = enumGasEventNODATA
                 End If
             Next
 
-            mResult = dev.AutoCALDensityWrite(mDigit)
+            mResult = dev.AutoCALDensityWrite(mAlarmValue)
             If (mResult <> 0) Then
                 Return -1
             End If
 
 
-            Dim mFlammablePattern As Integer
-            Dim mSmallLead As Integer
-            mFlammablePattern = Me.CheckFactoryValue(0)
             ' The second argument is always 0 here.
-            mSmallLead = 0
-            mResult = dev.FlammablePatternWrite(mFlammablePattern, mSmallLead)
+            mResult = dev.FlammablePatternWrite(Me.CheckFactoryValue(FactoryEnums.enumHcPattern), 0)
             If (mResult <> 0) Then
                 Return -1
             End If
@@ -322,86 +296,80 @@ Partial Public Class frmDevice2012
             mResult = pCradle.RefreshDisplay("01")
 
             'DataLog Clear
-            mResult = dev.DataLogClearWrite(Me.CheckFactoryValue(12))
+            mResult = dev.DataLogClearWrite(Me.CheckFactoryValue(FactoryEnums.enumLogaClearDisplay))
             If (mResult <> 0) Then
                 Return -1
             End If
 
-            mResult = dev.AutoZeroWrite(Me.CheckSetupValue(17))
+            mResult = dev.AutoZeroWrite(Me.CheckSetupValue(SetupEnums.enumAutoZero))
             If (mResult <> 0) Then
                 Return -1
             End If
 
-            mResult = dev.PasswordSetWrite(Me.CheckSetupValue(19), Me.txtUserPasswd.Text)
+            mResult = dev.PasswordSetWrite(Me.CheckSetupValue(SetupEnums.enumUseUserPassword), Me.txtUserPasswd.Text)
             If (mResult <> 0) Then
                 Return -1
             End If
 
-            strRespond = txtUserPasswd.Text
-            mResult = dev.PasswordWrite(strRespond)
-
-
-            If (mResult <> 0) Then
-                Return -1
-            End If
-
-
-            Dim mDemandAlarm As Integer
-            Dim mDemandFC As Integer
-            mDemandAlarm = CheckSetupValue(18)
-            mDemandFC = 0
-
-            mResult = dev.DemandZeroSpanFCDispWrite(mDemandAlarm, mDemandFC)
+            mResult = dev.PasswordWrite(txtUserPasswd.Text)
 
 
             If (mResult <> 0) Then
                 Return -1
             End If
 
-            mResult = dev.LanguageWrite(CheckOtherValue(8))
+
+            mResult = dev.DemandZeroSpanFCDispWrite(CheckSetupValue(SetupEnums.enumDemandZero), 0)
+
+
+            If (mResult <> 0) Then
+                Return -1
+            End If
+
+            mResult = dev.LanguageWrite(CheckOtherValue(OtherEnums.enumSpecType))
             If (mResult <> 0) Then
                 Return -1
             End If
 
 
-            mResult = dev.DispPeakBarWrite(CheckOtherValue(9))
+            mResult = dev.DispPeakBarWrite(CheckOtherValue(OtherEnums.enumPeakBarDisplay))
             If (mResult <> 0) Then
                 Return -1
             End If
 
 
-            mResult = dev.ppmAutoWrite(CheckFactoryValue(5))
+            mResult = dev.ppmAutoWrite(CheckFactoryValue(FactoryEnums.enumLC_PpmAuto))
             If (mResult <> 0) Then
                 Return -1
             End If
 
             'AlarmFunction
-            mResult = dev.AlarmFunctionWrite(CheckOtherValue(6))
+            mResult = dev.AlarmFunctionWrite(CheckOtherValue(OtherEnums.enumAlarmOnOff))
             If (mResult <> 0) Then
                 Return -1
             End If
 
             'STEL_TWAFunction
-            mResult = dev.STEL_TWAFunctionWrite(CheckOtherValue(7))
+            mResult = dev.STEL_TWAFunctionWrite(CheckOtherValue(OtherEnums.enumStelTwaOnOff))
             If (mResult <> 0) Then
                 Return -1
             End If
 
             'Bump Test
-            mResult = dev.BumpFuncWrite(Me.CheckOtherValue(4))
+            mResult = dev.BumpFuncWrite(Me.CheckOtherValue(OtherEnums.enumBumpFunction))
             If (mResult <> 0) Then
                 Return -1
             End If
 
             'Need Bump Reminder
-            mResult = dev.BumpReminderWrite(CheckSetupValue(1))
+            mResult = dev.BumpReminderWrite(CheckSetupValue(SetupEnums.enumBumpLimDisp))
             If (mResult <> 0) Then
                 Return -1
             End If
 
             'Bump Test Interval Check
             If (dev.BumpLimitChekALL <> -1) Then
-                mResult = dev.BumpLimitChekALLWrite(CheckSetupValue(3))
+                mResult = dev.BumpLimitChekALLWrite(CheckSetupValue(SetupEnums.enumBumpLimCheckGas))
                 If (mResult <> 0) Then
                     Return -1
                 End If
@@ -413,8 +381,7 @@ Partial Public Class frmDevice2012
             End If
 
             'Bump Test Interval Check Method
-            mCalibrationInterval = Me.CheckSetupValue(2)
-            mResult = dev.BumpPeriodCheckMethodWrite(mCalibrationInterval)
+            mResult = dev.BumpPeriodCheckMethodWrite(Me.CheckSetupValue(SetupEnums.enumBumpLimCheck))
             If (mResult <> 0) Then
                 Return -1
             End If
@@ -430,7 +397,7 @@ Partial Public Class frmDevice2012
 
             If (dev.PumpOffDisplay <> -1) Then
 
-                mResult = dev.PumpOffDisplayWrite(CheckSetupValue(15))
+                mResult = dev.PumpOffDisplayWrite(CheckSetupValue(SetupEnums.enumPumpOffDisplay))
                 If (mResult <> 0) Then
                     Return -1
                 End If
@@ -470,8 +437,8 @@ Partial Public Class frmDevice2012
             If (Now > mTimeOver) Then
                 ' Reached only when the minute ran out without completion. It returns -1 before
                 ' the connection is opened or any log row is written.
-                mCmd = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message627"), Trim(Me.txtHeaderSerialNo.Text), "", "")
-                g_MainForm.WriteLogList(1, mCmd)
+                mMessage = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message627"), Trim(Me.txtHeaderSerialNo.Text), "", "")
+                g_MainForm.WriteLogList(1, mMessage)
                 Return -1
             End If
 

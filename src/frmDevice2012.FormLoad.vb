@@ -93,7 +93,7 @@ Partial Public Class frmDevice2012
 
             Dim mUser As String = dbRead.GetValue(0)
             Dim mStation As String = dbRead.GetValue(1)
-            mLs = dbRead.GetValue(2)
+            mHcTableNo = dbRead.GetValue(2)
             Dim mHCList As String = dbRead.GetValue(3)
 
             dbRead.Close()
@@ -101,12 +101,12 @@ Partial Public Class frmDevice2012
             initStationUser(mStation, mUser)
 
             ' A value of 0 or less in HC_NO skips the lookup.
-            If mLs > 0 Then
+            If mHcTableNo > 0 Then
                 ' HC_NO is a 1-based line index into HC_LIST, and the lines are split on CR. When
                 ' HC_NO = 2, line arr(1) is used, and its sixth tab field is appended to the first
                 ' sensor's name. An index out of range falls into the Catch.
                 Dim arr() As String = mHCList.Split(vbCr)
-                Dim hcdata As String = arr(mLs - 1)
+                Dim hcdata As String = arr(mHcTableNo - 1)
                 Dim val() As String = hcdata.Split(vbTab)
                 If dgvSensor.Rows(0).Cells("SensorFullName").Value <> "---(---)" Then
                     dgvSensor.Rows(0).Cells("SensorFullName").Value = dgvSensor.Rows(0).Cells("SensorFullName").Value & " - " & val(5)
@@ -177,30 +177,30 @@ Partial Public Class frmDevice2012
                     ln(0) = dbRead.GetValue(sensorIdx * colCount) & "(" & _
                     g_ClsOther.GasValueAtFormat(CSng(dbRead.GetValue(sensorIdx * colCount + 1)), _
                                                 CInt(dbRead.GetValue(sensorIdx * colCount + 2)), _
-                                                -101.0F, -101.0F, -101, -101.0F, "", False) & _
+                                                enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False) & _
                                                 g_ClsOther.CodeUnitStr(CInt(dbRead.GetValue(sensorIdx * colCount + 4))) & ")"
                 End If
                 ln(1) = g_ClsOther.GasValueAtFormat(CSng(dbRead.GetValue(sensorIdx * colCount + 5)), _
                                                     CInt(dbRead.GetValue(sensorIdx * colCount + 2)), _
-                                                    -101.0F, -101.0F, -101, -101.0F, "", False)
+                                                    enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
                 ln(2) = g_ClsOther.GasValueAtFormat(CSng(dbRead.GetValue(sensorIdx * colCount + 6)), _
                                                     CInt(dbRead.GetValue(sensorIdx * colCount + 2)), _
-                                                    -101.0F, -101.0F, -101, -101.0F, "", False)
+                                                    enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
                 ln(3) = g_ClsOther.GasValueAtFormat(CSng(dbRead.GetValue(sensorIdx * colCount + 7)), _
                                                     CInt(dbRead.GetValue(sensorIdx * colCount + 2)), _
-                                                    -101.0F, -101.0F, -101, -101.0F, "", False)
+                                                    enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
                 ln(4) = g_ClsOther.GasValueAtFormat(CSng(dbRead.GetValue(sensorIdx * colCount + 8)), _
                                                     CInt(dbRead.GetValue(sensorIdx * colCount + 2)), _
-                                                    -101.0F, -101.0F, -101, -101.0F, "", False)
+                                                    enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
                 If dbRead.GetValue(sensorIdx * colCount) = "---" Then
                     ' For an empty slot, auto cal, the calibration date and the bump date are all
                     ' formatted from -121.0F instead of the stored fields.
-                    ln(5) = g_ClsOther.GasValueAtFormat(-121.0F, CInt(dbRead.GetValue(sensorIdx * colCount + 2)), -101.0F, -101.0F, -101, -101.0F, "", False)
-                    ln(6) = g_ClsOther.GasValueAtFormat(-121.0F, CInt(dbRead.GetValue(sensorIdx * colCount + 2)), -101.0F, -101.0F, -101, -101.0F, "", False)
+                    ln(5) = g_ClsOther.GasValueAtFormat(enumGasEventNODATA, CInt(dbRead.GetValue(sensorIdx * colCount + 2)), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
+                    ln(6) = g_ClsOther.GasValueAtFormat(enumGasEventNODATA, CInt(dbRead.GetValue(sensorIdx * colCount + 2)), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
                 Else
                     ln(5) = g_ClsOther.GasValueAtFormat(CSng(dbRead.GetValue(sensorIdx * colCount + 9)), _
                                                         CInt(dbRead.GetValue(sensorIdx * colCount + 2)), _
-                                                        -101.0F, -101.0F, -101, -101.0F, "", False)
+                                                        enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
                     ln(6) = Format(dbRead.GetValue(sensorIdx * colCount + 10), "G")
                 End If
                 ' Columns 7 to 12 keep the raw stored values, hidden, so code can read them back
@@ -212,7 +212,7 @@ Partial Public Class frmDevice2012
                 ln(11) = CStr(dbRead.GetValue(sensorIdx * colCount + 11))
                 ln(12) = CStr(dbRead.GetValue(sensorIdx * colCount + 0))
                 If dbRead.GetValue(sensorIdx * colCount) = "---" Then
-                    ln(13) = g_ClsOther.GasValueAtFormat(-121.0F, CInt(dbRead.GetValue(sensorIdx * colCount + 2)), -101.0F, -101.0F, -101, -101.0F, "", False)
+                    ln(13) = g_ClsOther.GasValueAtFormat(enumGasEventNODATA, CInt(dbRead.GetValue(sensorIdx * colCount + 2)), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
                 Else
                     ln(13) = Format(dbRead.GetValue(sensorIdx * colCount + 12), "G")
                 End If

@@ -253,7 +253,7 @@ Partial Public Class frmDevice2012
             strMsg = g_ClsAppMessage.GetMessage("Message073")
             MessageBox.Show(strMsg, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
             ' Invalid text resets this field to 10, not to Minimum as the other fields do.
-            nudSamInterval.Text = CInt(10)
+            nudSamInterval.Text = 10
             e.Cancel = True
         Else
             iVal = CInt(nudSamInterval.Text)

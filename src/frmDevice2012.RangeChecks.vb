@@ -69,11 +69,11 @@ Partial Public Class frmDevice2012
             ' Warning is not numeric.
             Select Case GasNo
                 Case 0
-                    LimitVal = 10 '2014.10.07
+                    LimitVal = 10
                 Case 1
-                    LimitVal = 19.5F '2014.10.07
+                    LimitVal = 19.5F
                 Case 2
-                    LimitVal = 10 '2014.10.07
+                    LimitVal = 10
                 Case 3
                     LimitVal = 25
             End Select
@@ -81,9 +81,9 @@ Partial Public Class frmDevice2012
                 ' For O2 the auto-zero value must not exceed the limit (H_HH mode) or the warning
                 ' level. For other sensors it must be at least the warning level. LimitVal is used
                 ' only when Warning is not numeric.
-                If dgvSensor("SENSOR_TYPE", GasNo).Value = SensorTypeEnum.enumSensorOXY Then '2014.10.07
-                    If rdoH_HH.Checked = True Then '2014.10.07
-                        If Values <= LimitVal Then '2014.10.07
+                If dgvSensor("SENSOR_TYPE", GasNo).Value = SensorTypeEnum.enumSensorOXY Then
+                    If rdoH_HH.Checked = True Then
+                        If Values <= LimitVal Then
                             '경고발생을 없앻요
                             CheckAutoCalRange = True
                         Else
@@ -97,14 +97,14 @@ Partial Public Class frmDevice2012
                                 CheckAutoCalRange = False
                             End If
                         Else
-                            If Values <= LimitVal Then '2014.10.07
+                            If Values <= LimitVal Then
                                 CheckAutoCalRange = True
                             Else
                                 CheckAutoCalRange = False
                             End If
                         End If
                     End If
-                Else '2014.10.07
+                Else
                     If IsNumeric(dgvSensor("Warning", GasNo).Value) Then
                         If Values >= dgvSensor("Warning", GasNo).Value Then
                             CheckAutoCalRange = True
@@ -118,7 +118,7 @@ Partial Public Class frmDevice2012
                             CheckAutoCalRange = False
                         End If
                     End If
-                End If '2014.10.07
+                End If
             Catch ex As Exception
                 ' An exception leaves the result as it was before the failing step, normally the
                 ' True set at the start.
@@ -142,7 +142,7 @@ Partial Public Class frmDevice2012
                 ' cells are recoloured only when neither has the row-header background, so cells
                 ' painted that way stay as they are.
                 If dgvSensor.Rows(I).Cells(0).Value <> "---(---)" Then
-                    '2015.03.17 VER 1.0.17 get rid of alarm
+                    'get rid of alarm
                     If dgvSensor.Rows(I).Cells(1).Style.BackColor <> dgvSensor.RowHeadersDefaultCellStyle.BackColor And _
                         dgvSensor.Rows(I).Cells(2).Style.BackColor <> dgvSensor.RowHeadersDefaultCellStyle.BackColor Then
 
@@ -187,7 +187,6 @@ Partial Public Class frmDevice2012
                 ' on a falling level, so there Warning must be >= Alarm, e.g. 19.5 and 18 as set
                 ' by rdoOXYCheckedChanged.
                 If dgvSensor("SENSOR_TYPE", GasNo).Value <> SensorTypeEnum.enumSensorOXY Or rdoL_LL.Checked = False Then
-                    '2019.09.06
                     If (CSng(dgvSensor("Warning", GasNo).Value) > CSng(dgvSensor("Alarm", GasNo).Value)) Then
                         Return False
                     Else
@@ -358,7 +357,7 @@ Partial Public Class frmDevice2012
             Else
                 Select Case mRow
                     Case 0   'CH4
-                        mLs = cmbSensor.SelectedIndex
+                        mHcTableNo = cmbSensor.SelectedIndex
                         ' Takes the text before "(", e.g. "CH4(100% LEL)" gives "CH4". The text
                         ' must contain "(". Otherwise the length is -1 and Mid throws.
                         st = Mid(cmbSensor.Text, 1, InStr(cmbSensor.Text, "(") - 1)
@@ -374,7 +373,7 @@ Partial Public Class frmDevice2012
 
                         ' Indexes 1 to 3 set identical values. Index 0 or any other index leaves
                         ' UNIT, FULL_SCALE, DIGIT, POINT and the levels as they were.
-                        If mLs = 1 Then
+                        If mHcTableNo = 1 Then
                             ' "CH4(100% LEL)", "CH4(100% GAS)"
                             dgvSensor("UNIT", mRow).Value = 1
                             dgvSensor("FULL_SCALE", mRow).Value = 100
@@ -384,7 +383,7 @@ Partial Public Class frmDevice2012
                             dgvSensor(1, mRow).Value = g_ClsOther.GasValueAtFormat(10, 0)
                             dgvSensor(2, mRow).Value = g_ClsOther.GasValueAtFormat(50, 0)
                             dgvSensor(5, mRow).Value = g_ClsOther.GasValueAtFormat(50, 0)
-                        ElseIf mLs = 2 Then
+                        ElseIf mHcTableNo = 2 Then
                             ' "CH4(100% LEL)", "CH4(100% GAS)"
                             dgvSensor("UNIT", mRow).Value = 1
                             dgvSensor("FULL_SCALE", mRow).Value = 100
@@ -394,7 +393,7 @@ Partial Public Class frmDevice2012
                             dgvSensor(2, mRow).Value = g_ClsOther.GasValueAtFormat(50, 0)
                             dgvSensor(5, mRow).Value = g_ClsOther.GasValueAtFormat(50, 0)
 
-                        ElseIf mLs = 3 Then
+                        ElseIf mHcTableNo = 3 Then
                             ' "CH4(100% LEL)", "CH4(100% GAS)"
                             dgvSensor("UNIT", mRow).Value = 1
                             dgvSensor("FULL_SCALE", mRow).Value = 100
@@ -404,7 +403,7 @@ Partial Public Class frmDevice2012
                             dgvSensor(2, mRow).Value = g_ClsOther.GasValueAtFormat(50, 0)
                             dgvSensor(5, mRow).Value = g_ClsOther.GasValueAtFormat(50, 0)
 
-                        ElseIf mLs = 4 Then
+                        ElseIf mHcTableNo = 4 Then
                             ' "CH4(5% VOL)"
                             dgvSensor("UNIT", mRow).Value = 0
                             ' The 5% VOL range uses step 0.05 and 2 decimals, so 10% and 50% of

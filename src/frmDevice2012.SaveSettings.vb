@@ -12,7 +12,6 @@ Partial Public Class frmDevice2012
     ''' can appear first. A comment-only change is saved here at once, without the device.
     ''' </summary>
     Private Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click
-        ' 20140130 ADD FOR FACT-358 -S-
         '--------------------------------
         'Initialize
         '--------------------------------
@@ -20,13 +19,9 @@ Partial Public Class frmDevice2012
         ' This can be Nothing if the detector has left the cradle. It is checked only after the
         ' comment-only branch, so a comment can still be saved with no device attached.
         Dim device As BaseDevice = g_Cradles.DeviceBySerialNo(txtHeaderSerialNo.Text)
-        ' 20140130 ADD FOR FACT-358 -E-
 
         Try
 
-            '=================================================================================
-            'MODIFY 2010.07.21 START
-            '=================================================================================
             'ıB@ͭƐB΂݂ݒnX
             If m_IsModifyComment = True Then
                 ' Editing the memo and then restoring its original text counts as no comment
@@ -35,9 +30,6 @@ Partial Public Class frmDevice2012
                     m_IsModifyComment = False
                 End If
             End If
-            '=================================================================================
-            'MODIFY 2010.07.21 END
-            '=================================================================================
 
 
             If m_IsModify = False And m_IsModifyComment = False Then
@@ -48,14 +40,13 @@ Partial Public Class frmDevice2012
 
             '=================================================================================
             'u {݂̃̃R[ĝGRXLwG׸ں°bZ[Wo͂OKNŉBvs΍
-            '   MODIFY START 20100714
             '=================================================================================
             If m_IsModify = False And m_IsModifyComment = True Then
 
                 ' Only the comment changed. Yes logs it, No discards every edit and closes, and
                 ' Cancel keeps the form open.
-                Dim Defcme As String = g_ClsAppMessage.GetMessage("Message005")
-                Dim result As DialogResult = MessageBox.Show(Defcme, Application.ProductName, MessageBoxButtons.YesNoCancel, MessageBoxIcon.Question)
+                Dim strMsg As String = g_ClsAppMessage.GetMessage("Message005")
+                Dim result As DialogResult = MessageBox.Show(strMsg, Application.ProductName, MessageBoxButtons.YesNoCancel, MessageBoxIcon.Question)
 
                 If result = DialogResult.Cancel Then
                     Exit Sub
@@ -70,8 +61,8 @@ Partial Public Class frmDevice2012
                 If Me.InsertCommentLog() <> 0 Then
                     ' If the comment log fails, the form stays open with both flags still set, so
                     ' OK can be pressed again.
-                    Defcme = g_ClsAppMessage.GetMessage("Message567")
-                    MessageBox.Show(Defcme, Application.ProductName, _
+                    strMsg = g_ClsAppMessage.GetMessage("Message567")
+                    MessageBox.Show(strMsg, Application.ProductName, _
                     MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Else
                     m_IsModify = False
@@ -80,11 +71,7 @@ Partial Public Class frmDevice2012
                 End If
                 Exit Sub
             End If
-            '=================================================================================
-            'MODIFY END 20100714
-            '=================================================================================
 
-            ' 20140130 ADD FOR FACT-358 -S-
             '--------------------------------
             'GX2012̐ؒf͂̂Ɉڍs
             '--------------------------------
@@ -93,29 +80,28 @@ Partial Public Class frmDevice2012
                 Me.CloseByDeviceEject()
                 Exit Sub
             End If
-            ' 20140130 ADD FOR FACT-358 -E-
 
             'սID`FbN
             If txtSerialNo.Text = "" Then
                 ' Serial number, station and user must not be empty. The first empty field found
                 ' stops the save.
-                Dim Defcme As String = g_ClsAppMessage.GetMessage("Message026")
-                MessageBox.Show(Defcme, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Dim strMsg As String = g_ClsAppMessage.GetMessage("Message026")
+                MessageBox.Show(strMsg, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Exit Sub
             End If
 
             'ԏID`FbN
             If cmbStationID.Text = "" Then
-                Dim Defcme As String = g_ClsAppMessage.GetMessage("Message027")
-                MessageBox.Show(Defcme, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Dim strMsg As String = g_ClsAppMessage.GetMessage("Message027")
+                MessageBox.Show(strMsg, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Exit Sub
             End If
 
 
             'U[ID`FbN
             If cmbUserID.Text = "" Then
-                Dim Defcme As String = g_ClsAppMessage.GetMessage("Message028")
-                MessageBox.Show(Defcme, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Dim strMsg As String = g_ClsAppMessage.GetMessage("Message028")
+                MessageBox.Show(strMsg, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Exit Sub
             End If
 
@@ -130,8 +116,8 @@ Partial Public Class frmDevice2012
                 End If
             Next
             If sensorValidCount = 0 Then
-                Dim Defcme As String = g_ClsAppMessage.GetMessage("Message098")
-                MessageBox.Show(Defcme, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Dim strMsg As String = g_ClsAppMessage.GetMessage("Message098")
+                MessageBox.Show(strMsg, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Exit Sub
             End If
 
@@ -162,8 +148,8 @@ Partial Public Class frmDevice2012
 
             If isSameUnitGas = True Then
 
-                Dim Defcme As String = g_ClsAppMessage.GetMessage("Message117")
-                MessageBox.Show(Defcme, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Dim strMsg As String = g_ClsAppMessage.GetMessage("Message117")
+                MessageBox.Show(strMsg, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Exit Sub
             End If
 
@@ -185,26 +171,26 @@ Partial Public Class frmDevice2012
                                 ' Cell text that is not numeric makes CType throw. The outer Catch
                                 ' then shows Message000 and nothing is written.
                                 If CType(row.Cells("Warning").Value, Single) < CType(row.Cells("Alarm").Value, Single) Then
-                                    Dim Defcme As String = ""
-                                    Defcme = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message596"), row.Cells("SensorFullName").Value, "", "")
-                                    MessageBox.Show(Defcme, Application.ProductName, _
+                                    Dim strMsg As String = ""
+                                    strMsg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message596"), row.Cells("SensorFullName").Value, "", "")
+                                    MessageBox.Show(strMsg, Application.ProductName, _
                                     MessageBoxButtons.OK, MessageBoxIcon.Error)
                                     Exit Sub
                                 End If
                             Else
                                 If CType(row.Cells("Warning").Value, Single) > CType(row.Cells("Alarm").Value, Single) Then
-                                    Dim Defcme As String = ""
-                                    Defcme = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message621"), row.Cells("SensorFullName").Value, "", "")
-                                    MessageBox.Show(Defcme, Application.ProductName, _
+                                    Dim strMsg As String = ""
+                                    strMsg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message621"), row.Cells("SensorFullName").Value, "", "")
+                                    MessageBox.Show(strMsg, Application.ProductName, _
                                     MessageBoxButtons.OK, MessageBoxIcon.Error)
                                     Exit Sub
                                 End If
                             End If
                         Else
                             If CType(row.Cells("Warning").Value, Single) > CType(row.Cells("Alarm").Value, Single) Then
-                                Dim Defcme As String = ""
-                                Defcme = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message621"), row.Cells("SensorFullName").Value, "", "")
-                                MessageBox.Show(Defcme, Application.ProductName, _
+                                Dim strMsg As String = ""
+                                strMsg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message621"), row.Cells("SensorFullName").Value, "", "")
+                                MessageBox.Show(strMsg, Application.ProductName, _
                                 MessageBoxButtons.OK, MessageBoxIcon.Error)
                                 Exit Sub
                             End If
@@ -213,8 +199,8 @@ Partial Public Class frmDevice2012
 
                     'P.L < *m <= *m l`FbN
                     If row.Cells("SENSOR_TYPE").Value = SensorTypeEnum.enumSensorOXY Then
-                        If row.Cells("Warning").Value <> "*****" Then '990 ADD FOR FACT-390.
-                            If row.Cells("AUTO_CAL").Value <> "*****" Then '990 ADD FOR FACT-390.
+                        If row.Cells("Warning").Value <> "*****" Then
+                            If row.Cells("AUTO_CAL").Value <> "*****" Then
                                 If Me.rdoH_HH.Checked = True Then
                                     ' For O2 with H_HH selected, AUTO_CAL has a fixed ceiling of
                                     ' 19.5. Otherwise it must not exceed Warning, so Warning 18.0
@@ -242,8 +228,8 @@ Partial Public Class frmDevice2012
                     ElseIf row.Cells("SENSOR_TYPE").Value = SensorTypeEnum.enumSensorTC Then
                         'ʂȂ
                     Else
-                        If row.Cells("Warning").Value <> "*****" Then '990 ADD FOR FACT-390.
-                            If row.Cells("AUTO_CAL").Value <> "*****" Then '990 ADD FOR FACT-390.
+                        If row.Cells("Warning").Value <> "*****" Then
+                            If row.Cells("AUTO_CAL").Value <> "*****" Then
                                 ' For sensors other than O2 and TC, AUTO_CAL must be at least
                                 ' Warning, for example Warning 50 with AUTO_CAL 100. TC sensors
                                 ' skip this check.
@@ -261,11 +247,10 @@ Partial Public Class frmDevice2012
             Next
 
 
-            'm #5 2008.10.09
-            Dim Defcm As String = g_ClsAppMessage.GetMessage("Message005")
+            Dim confirmMsg As String = g_ClsAppMessage.GetMessage("Message005")
             ' This is the final confirmation before writing. No throws away all edits and closes
             ' the form.
-            Dim resu As DialogResult = MessageBox.Show(Defcm, Application.ProductName, MessageBoxButtons.YesNoCancel, MessageBoxIcon.Question)
+            Dim resu As DialogResult = MessageBox.Show(confirmMsg, Application.ProductName, MessageBoxButtons.YesNoCancel, MessageBoxIcon.Question)
 
             If resu = DialogResult.Cancel Then
                 Exit Sub
@@ -285,18 +270,12 @@ Partial Public Class frmDevice2012
             '-------------------------------------
             device.Cradle.EnablePolling = False
 
-            '=================================================================================
-            'MODIFY 2010.07.21 START
-            '=================================================================================
             'oR[g̏Ƀo쐬
             If Me.InsertCommentLog() <> 0 Then
                 device.Cradle.EnablePolling = True
                 MessageBox.Show(g_ClsAppMessage.GetMessage("Message567"), Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Exit Sub
             End If
-            '=================================================================================
-            'MODIFY 2010.07.21 END
-            '=================================================================================
 
             '-------------------------------------------------
             'ڐGoS֊sҋ@
@@ -322,7 +301,7 @@ Partial Public Class frmDevice2012
     ''' Performs the deferred write that btnOK_Click set up, reports the result and closes the form.
     ''' </summary>
     Private Sub tmrSave_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tmrSave.Tick
-        Dim Defcme As String
+        Dim msg As String
         Dim device As BaseDevice
         Dim returned As Integer
 
@@ -333,8 +312,8 @@ Partial Public Class frmDevice2012
             ' Looked up again because the detector may have been removed since OK was pressed.
             device = g_Cradles.DeviceBySerialNo(txtHeaderSerialNo.Text)
 
-            Defcme = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message082"), Trim(txtHeaderSerialNo.Text), "", "")
-            g_MainForm.WriteLogList(1, Defcme)
+            msg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message082"), Trim(txtHeaderSerialNo.Text), "", "")
+            g_MainForm.WriteLogList(1, msg)
 
             ' 0 means success. -1, -2 and -3 each map to their own error message below.
             returned = SettingDeviceAndInsertDeviceLog(device)
@@ -346,19 +325,17 @@ Partial Public Class frmDevice2012
             If returned <> 0 Then
 
                 Select Case returned
-                    ' ADD 2013.02.06 FOR Fact#1233 -S-
                     Case -1
-                        Defcme = g_ClsAppMessage.GetMessage("Message061")
-                        ' ADD 2013.02.06 FOR Fact#1233 -E-
+                        msg = g_ClsAppMessage.GetMessage("Message061")
 
                     Case -2
-                        Defcme = g_ClsAppMessage.GetMessage("Message059")
+                        msg = g_ClsAppMessage.GetMessage("Message059")
 
-                    Case -3   ' ADD VER.121123_1.3.0.16
-                        Defcme = g_ClsAppMessage.GetMessage("Message025")
+                    Case -3
+                        msg = g_ClsAppMessage.GetMessage("Message025")
 
                 End Select
-                MessageBox.Show(Defcme, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                MessageBox.Show(msg, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
 
             Else
 
@@ -366,19 +343,19 @@ Partial Public Class frmDevice2012
                 ' serial numbers are logged.
                 If device Is Nothing Then
                     'f@ՂɂADC e
-                    Defcme = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message072"), Trim(txtHeaderSerialNo.Text), Trim(txtSerialNo.Text), "")
-                    g_MainForm.WriteLogList(1, Defcme)
+                    msg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message072"), Trim(txtHeaderSerialNo.Text), Trim(txtSerialNo.Text), "")
+                    g_MainForm.WriteLogList(1, msg)
 
                 Else
 
                     '-------------------------------------------------
                     'auw
                     '-------------------------------------------------
-                    Defcme = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message083"), Trim(txtHeaderSerialNo.Text), "", "")
+                    msg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message083"), Trim(txtHeaderSerialNo.Text), "", "")
                     ' After logging, the device gets a new auto power-off deadline of now plus
                     ' WaitingTimeForAutoPowerOff seconds. A setting of 60 gives one minute from
                     ' now.
-                    g_MainForm.WriteLogList(1, Defcme)
+                    g_MainForm.WriteLogList(1, msg)
 
                     '-------------------------------------------------
                     'f@ւ͍̊pbmsg100
@@ -399,7 +376,7 @@ Partial Public Class frmDevice2012
             'Responseݒs
             If device IsNot Nothing Then
                 ' Polling is restored only when the device is still present.
-                device.Cradle.EnablePolling = True 'VER.121213_1.3.0.16 OP-111
+                device.Cradle.EnablePolling = True
             End If
 
             'ʂĂ
@@ -413,8 +390,8 @@ Partial Public Class frmDevice2012
             If device IsNot Nothing Then
                 device.Cradle.EnablePolling = True
             End If
-            Defcme = g_ClsAppMessage.GetMessage("Message000")
-            MessageBox.Show(Defcme, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+            msg = g_ClsAppMessage.GetMessage("Message000")
+            MessageBox.Show(msg, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
 
         End Try
     End Sub

@@ -117,9 +117,9 @@ Partial Public Class frmDevice2012
                     Case 0
                         ' The first two value columns must lie between 0 and the row's FULL_SCALE
                         ' before CheckMaxMin sees the converted value.
-                        flg = CBool(CSng(CurrentContent) >= 0 And CSng(CurrentContent) <= dgvSensor.Item("FULL_SCALE", Row).Value)
+                        flg = CSng(CurrentContent) >= 0 And CSng(CurrentContent) <= dgvSensor.Item("FULL_SCALE", Row).Value
                         If flg = True Then
-                            Den = CSng(g_ClsOther.CreateDenstSend(CSng(CurrentContent), CSng(dgvSensor.Item("DIGIT", Row).Value)))
+                            Den = g_ClsOther.CreateDenstSend(CSng(CurrentContent), CSng(dgvSensor.Item("DIGIT", Row).Value))
                             flg = CheckMaxMin(Row, Den, Col)
                             If flg = False Then
                                 e.Cancel = True
@@ -133,9 +133,9 @@ Partial Public Class frmDevice2012
                             e.Cancel = True
                         End If
                     Case 1
-                        flg = CBool(CSng(CurrentContent) >= 0 And CSng(CurrentContent) <= dgvSensor.Item("FULL_SCALE", Row).Value)
+                        flg = CSng(CurrentContent) >= 0 And CSng(CurrentContent) <= dgvSensor.Item("FULL_SCALE", Row).Value
                         If flg = True Then
-                            Den = CSng(g_ClsOther.CreateDenstSend(CSng(CurrentContent), CSng(dgvSensor.Item("DIGIT", Row).Value)))
+                            Den = g_ClsOther.CreateDenstSend(CSng(CurrentContent), CSng(dgvSensor.Item("DIGIT", Row).Value))
                             flg = CheckMaxMin(Row, Den, Col)
                             If flg = False Then
                                 e.Cancel = True
@@ -148,7 +148,7 @@ Partial Public Class frmDevice2012
                     Case 2
                         ' These two columns skip the FULL_SCALE test and rely on CheckMaxMin
                         ' alone.
-                        Den = CSng(g_ClsOther.CreateDenstSend(CSng(CurrentContent), CSng(dgvSensor.Item("DIGIT", Row).Value)))
+                        Den = g_ClsOther.CreateDenstSend(CSng(CurrentContent), CSng(dgvSensor.Item("DIGIT", Row).Value))
                         flg = CheckMaxMin(Row, Den, Col)
                         If flg = True Then
                             sender.text = g_ClsOther.GasValueAtFormat(Den, CInt(dgvSensor.Item("POINT", Row).Value))
@@ -156,7 +156,7 @@ Partial Public Class frmDevice2012
                             e.Cancel = True
                         End If
                     Case 3
-                        Den = CSng(g_ClsOther.CreateDenstSend(CSng(CurrentContent), CSng(dgvSensor.Item("DIGIT", Row).Value)))
+                        Den = g_ClsOther.CreateDenstSend(CSng(CurrentContent), CSng(dgvSensor.Item("DIGIT", Row).Value))
                         flg = CheckMaxMin(Row, Den, Col)
                         If flg = True Then
                             sender.text = g_ClsOther.GasValueAtFormat(Den, CInt(dgvSensor.Item("POINT", Row).Value))
@@ -164,13 +164,13 @@ Partial Public Class frmDevice2012
                             e.Cancel = True
                         End If
                     Case 4
-                        flg = CBool(CSng(CurrentContent) >= 0 And CSng(CurrentContent) <= dgvSensor.Item("FULL_SCALE", Row).Value)
+                        flg = CSng(CurrentContent) >= 0 And CSng(CurrentContent) <= dgvSensor.Item("FULL_SCALE", Row).Value
                         If flg = True Then
                             ' This column passes the typed value to CheckAutoCalRange, not the
                             ' converted Den used by the other columns.
                             flg = CheckAutoCalRange(Row, CSng(CurrentContent))
                             If flg = True Then
-                                Den = CSng(g_ClsOther.CreateDenstSend(CSng(CurrentContent), CSng(dgvSensor.Item("DIGIT", Row).Value)))
+                                Den = g_ClsOther.CreateDenstSend(CSng(CurrentContent), CSng(dgvSensor.Item("DIGIT", Row).Value))
                                 sender.text = g_ClsOther.GasValueAtFormat(Den, CInt(dgvSensor.Item("POINT", Row).Value))
                             Else
                                 e.Cancel = True
@@ -182,7 +182,7 @@ Partial Public Class frmDevice2012
             Else
                 ' Non-numeric text is accepted only if it contains "*****" (case-sensitive), and
                 ' it is then reduced to exactly "*****".
-                flg = CBool(InStr(CurrentContent, "*****", vbBinaryCompare) <> 0)
+                flg = InStr(CurrentContent, "*****", vbBinaryCompare) <> 0
                 If flg = True Then
                     sender.text = "*****"
                 Else
@@ -235,7 +235,7 @@ Partial Public Class frmDevice2012
     End Sub
 
     Private Sub dgvSensor_CellEndEdit(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles dgvSensor.CellEndEdit
-        AlarmCheck() '1.3.0.13
+        AlarmCheck()
         m_IsModify = True
     End Sub
 
@@ -342,7 +342,7 @@ Partial Public Class frmDevice2012
         ' Maps each setup control to the index stored for that row. A control value outside the
         ' listed ones leaves 0, and an unknown row logs and returns -1.
         Select Case Row
-            Case 4
+            Case SetupEnums.enumBumpTime
                 tmp = CInt(nudBumpTime.Value)
                 ' 30/45/60 map to 0/1/2.
                 If tmp = 30 Then
@@ -352,7 +352,7 @@ Partial Public Class frmDevice2012
                 ElseIf tmp = 60 Then
                     ret = 2
                 End If
-            Case 5
+            Case SetupEnums.enumBumpThreshold
                 tmpD = nudBumpThreshold.Value
                 ' 10 to 50 in steps of 10 map to 0 to 4.
                 If tmpD = 10 Then
@@ -366,18 +366,18 @@ Partial Public Class frmDevice2012
                 ElseIf tmpD = 50 Then
                     ret = 4
                 End If
-            Case 7
+            Case SetupEnums.enumBumpFailAfter
                 ret = CInt(IIf(chkCalAfterBump.Checked, 1, 0))
-            Case 6
+            Case SetupEnums.enumBumpFailCalTime
                 tmpD = nudCalAfterBump.Value
                 If tmpD = 90 Then
                     ret = 0
                 ElseIf tmpD = 120 Then
                     ret = 1
                 End If
-            Case 1
+            Case SetupEnums.enumBumpLimDisp
                 ret = CInt(IIf(chkBumpRemainder.Checked, 1, 0))
-            Case 2
+            Case SetupEnums.enumBumpLimCheck
                 ' If no radio button is checked, 0 is returned, which is the same as Enable.
                 If rdoBumpLimitTypeEnable.Checked Then
                     ret = 0
@@ -386,17 +386,17 @@ Partial Public Class frmDevice2012
                 ElseIf rdoBumpLimitTypeNone.Checked Then
                     ret = 2
                 End If
-            Case 3
+            Case SetupEnums.enumBumpLimCheckGas
                 ' SelectedIndex is -1 when nothing is selected, and that is passed on unchanged.
                 ret = cmbBmpChk.SelectedIndex
-            Case 8
+            Case SetupEnums.enumConfirmation
                 ret = CInt(IIf(chkBeep.Checked, 1, 0))
-            Case 9
+            Case SetupEnums.enumLogOverWrite
                 ret = CInt(IIf(chkLogOverwirte.Checked, 1, 0))
-            Case 11
+            Case SetupEnums.enumCalLimDisp
                 ret = CInt(IIf(chkCalLimitDisp.Checked, 1, 0))
 
-            Case 12
+            Case SetupEnums.enumCalLimCheck
                 If rdoCalLimitTypeEnable.Checked Then
                     ret = 0
                 ElseIf rdoCalLimitTypeDisable.Checked Then
@@ -404,17 +404,17 @@ Partial Public Class frmDevice2012
                 ElseIf rdoCalLimitTypeNone.Checked Then
                     ret = 2
                 End If
-            Case 13
+            Case SetupEnums.enumCalLimCheckGas
                 ret = cmbCalChk.SelectedIndex
-            Case 14
+            Case SetupEnums.enumIdDisplay
                 ret = CInt(IIf(chkIDDisp.Checked, 1, 0))
-            Case 15
+            Case SetupEnums.enumPumpOffDisplay
                 ret = CInt(IIf(chkPumpDisp.Checked, 1, 0))
-            Case 17
+            Case SetupEnums.enumAutoZero
                 ret = CInt(IIf(chkAutoZero.Checked, 1, 0))
-            Case 18
+            Case SetupEnums.enumDemandZero
                 ret = CInt(IIf(chkDemanZero.Checked, 1, 0))
-            Case 19
+            Case SetupEnums.enumUseUserPassword
                 ret = CInt(IIf(chkEnablePasswd.Checked, 1, 0))
             Case Else
                 g_AppLog.WriteLine(General.AppLog.EnumLogMode.DEBUG, "CheckSetupValue not found " & Row)
@@ -433,13 +433,13 @@ Partial Public Class frmDevice2012
         Dim tmp As Integer
         ' Same scheme for factory settings; rows 6 to 9 and any other row not listed return -1.
         Select Case Row
-            Case 0
+            Case FactoryEnums.enumHcPattern
                 ret = cmbHcPattern.SelectedIndex
-            Case 1
+            Case FactoryEnums.enumAlarmPattern
                 ret = CInt(IIf(chkAlarmLatching.Checked, 1, 0))
-            Case 2
+            Case FactoryEnums.enumLcBhMode
                 ret = cmbLBmode.SelectedIndex
-            Case 3
+            Case FactoryEnums.enumBhTime
                 tmp = CInt(nudBhTime.Value)
                 ' 30/45/60 map to 0/1/2, as for the bump time.
                 If tmp = 30 Then
@@ -449,15 +449,15 @@ Partial Public Class frmDevice2012
                 ElseIf tmp = 60 Then
                     ret = 2
                 End If
-            Case 4
+            Case FactoryEnums.enumLcBuzzer
                 ret = CInt(IIf(chkLeakBuzzer.Checked, 1, 0))
-            Case 5
+            Case FactoryEnums.enumLC_PpmAuto
                 ret = CInt(IIf(chkAutoPpm.Checked, 1, 0))
-            Case 10
+            Case FactoryEnums.enumAlarmSilence
                 ret = CInt(IIf(chkAlarmSilence.Checked, 1, 0))
-            Case 11
+            Case FactoryEnums.enumLunchBreak
                 ret = CInt(IIf(chkLunchBreak.Checked, 1, 0))
-            Case 12
+            Case FactoryEnums.enumLogaClearDisplay
                 ret = CInt(IIf(chkLogaClear.Checked, 1, 0))
             Case Else
                 g_AppLog.WriteLine(General.AppLog.EnumLogMode.DEBUG, "CheckFactoryValue not found " & Row)
@@ -475,11 +475,11 @@ Partial Public Class frmDevice2012
         Dim ret As Integer
         ' Same scheme for other settings; rows below 3 return -1.
         Select Case Row
-            Case 3
+            Case OtherEnums.enumBattery
                 ret = cmbBattery.SelectedIndex
-            Case 4
+            Case OtherEnums.enumBumpFunction
                 ret = CInt(IIf(chkBumpFunction.Checked, 1, 0))
-            Case 5
+            Case OtherEnums.enumOXYPattern
                 ' If none of the three buttons is checked, 0 is returned, the same as rdoL_H.
                 If rdoL_H.Checked = True Then
                     ret = 0
@@ -488,13 +488,13 @@ Partial Public Class frmDevice2012
                 ElseIf rdoH_HH.Checked = True Then
                     ret = 2
                 End If
-            Case 6
+            Case OtherEnums.enumAlarmOnOff
                 ret = CInt(IIf(chkAlarm.Checked, 1, 0))
-            Case 7
+            Case OtherEnums.enumStelTwaOnOff
                 ret = CInt(IIf(chkStelTwa.Checked, 1, 0))
-            Case 8
+            Case OtherEnums.enumSpecType
                 ret = cmbDestination.SelectedIndex
-            Case 9
+            Case OtherEnums.enumPeakBarDisplay
                 ret = CInt(IIf(chkPeakBar.Checked, 1, 0))
 
             Case Else
@@ -504,7 +504,7 @@ Partial Public Class frmDevice2012
         Return ret
     End Function
 
-    ' 1.3.0.11　4桁
+    ' 4桁
     Private Sub txtUserPasswd_Validating1(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles txtUserPasswd.Validating
         Dim lenPass As Integer
         lenPass = txtUserPasswd.TextLength

@@ -126,7 +126,7 @@ Partial Public Class frmDevice2012
     ''' string or a collection.
     ''' </summary>
     Private m_dgvSensorOrgStr As Object
-    Private mLs As Integer
+    Private mHcTableNo As Integer
     Private mCol As Integer
     Private mRow As Integer
 

@@ -386,9 +386,7 @@ Partial Public Class frmDeviceCX2
         Dim iRslt As Integer
         Dim clsDB As OleDbCon = Nothing
 
-        Dim nBacklight As Integer
-
-        Dim UnitIsDownScale As Boolean
+        Dim SerialNumberChanged As Boolean
 
         Dim Density() As Single
         Dim Status() As Integer
@@ -410,17 +408,17 @@ Partial Public Class frmDeviceCX2
             Return -2
         End If
 
-        UnitIsDownScale = False
+        SerialNumberChanged = False
 
         If txtSerialNo.Text <> dev.SerialNo Then
-            UnitIsDownScale = True
+            SerialNumberChanged = True
         End If
 
         Try
 
             g_MainForm.WriteLogList(2, "Write to " & Trim(txtSerialNo.Text) & " start")
 
-            iRslt = dev.LanguageWrite(CheckOtherValue(3))
+            iRslt = dev.LanguageWrite(CheckOtherValue(OtherEnums.enumSpecType))
             If iRslt <> 0 Then
                 Return -1
             End If
@@ -435,18 +433,17 @@ Partial Public Class frmDeviceCX2
                 Return -1
             End If
 
-            nBacklight = nudBacklight.Value
-            iRslt = dev.LCDBacklightTimeWrite(nBacklight)
+            iRslt = dev.LCDBacklightTimeWrite(nudBacklight.Value)
             If iRslt <> 0 Then
                 Return -1
             End If
 
-            iRslt = dev.AlarmPatternWrite(CheckFactoryValue(1))
+            iRslt = dev.AlarmPatternWrite(CheckFactoryValue(FactoryEnums.enumAlarmPattern))
             If iRslt <> 0 Then
                 Return -1
             End If
 
-            iRslt = dev.AlarmPattern2ndWrite(CheckFactoryValue(2))
+            iRslt = dev.AlarmPattern2ndWrite(CheckFactoryValue(FactoryEnums.enumAlarm2ndPattern))
             If iRslt <> 0 Then
                 Return -1
             End If
@@ -484,8 +481,7 @@ Partial Public Class frmDeviceCX2
 
             ' OxyAlarmTypeWrite is called only when grid row 1 holds a sensor.
             If dgvSensor.Item("SensorFullName", 1).Value <> "---(---)" Then
-                nBacklight = CheckOtherValue(2)
-                iRslt = dev.OxyAlarmTypeWrite(nBacklight)
+                iRslt = dev.OxyAlarmTypeWrite(CheckOtherValue(OtherEnums.enumOXYPattern))
                 If iRslt <> 0 Then
                     Return -1
                 End If
@@ -500,7 +496,7 @@ Partial Public Class frmDeviceCX2
             ' Each of the five threshold writes gets up to three attempts. A write that has
             ' succeeded is skipped on later passes, and any write still failing after the third
             ' pass makes the whole save return -1.
-            For inttemp As Integer = 1 To 3
+            For retry As Integer = 1 To 3
 
                 '------------------------------------------------------
                 'Alarm Density setting Write
@@ -616,27 +612,27 @@ Partial Public Class frmDeviceCX2
 
             iRslt = CradleCX.RefreshDisplay("01")
 
-            iRslt = dev.PasswordOnOffWrite(CheckSetupValue(1))
+            iRslt = dev.PasswordOnOffWrite(CheckSetupValue(SetupEnums.enumUseUserPassword))
             If iRslt <> 0 Then
                 Return -1
             End If
 
-            iRslt = dev.ColdTypeWrite(CheckOtherValue(4))
+            iRslt = dev.ColdTypeWrite(CheckOtherValue(OtherEnums.enumColdDistricts))
             If iRslt <> 0 Then
                 Return -1
             End If
 
-            iRslt = dev.DispWarmUpTimeWrite(CheckOtherValue(5))
+            iRslt = dev.DispWarmUpTimeWrite(CheckOtherValue(OtherEnums.enumDispWarmupTime))
             If iRslt <> 0 Then
                 Return -1
             End If
 
-            iRslt = dev.WarmUpTimeWrite(CheckOtherValue(6))
+            iRslt = dev.WarmUpTimeWrite(CheckOtherValue(OtherEnums.enumWarmupTime))
             If iRslt <> 0 Then
                 Return -1
             End If
 
-            iRslt = dev.VibrationWrite(CheckOtherValue(7))
+            iRslt = dev.VibrationWrite(CheckOtherValue(OtherEnums.enumVibration))
             If iRslt <> 0 Then
                 Return -1
             End If

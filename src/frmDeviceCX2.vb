@@ -83,7 +83,7 @@ Partial Public Class frmDeviceCX2
         Dim msg As String
 
         ' This is the number of sensors. Each sensor adds 13 columns to the query, 26 in all.
-        Const startPos As Integer = 2
+        Const sensorCount As Integer = 2
         Try
             Dim pos As Integer
             Dim i As Integer
@@ -93,7 +93,7 @@ Partial Public Class frmDeviceCX2
                                     , 10)
 
             sql = "SELECT "
-            For i = 1 To startPos
+            For i = 1 To sensorCount
                 sql = sql & "GASNAME" & i & ","
                 sql = sql & "FULL_SCALE" & i & ","
                 sql = sql & "POINT" & i & ","
@@ -106,9 +106,9 @@ Partial Public Class frmDeviceCX2
                 sql = sql & "AUTO_CAL" & i & ","
                 sql = sql & "CAL_DATE" & i & ","
                 sql = sql & "SENSOR_TYPE" & i & ","
-                ' Only the last sensor's BUMP_DATE has no trailing comma. With startPos = 2 the
+                ' Only the last sensor's BUMP_DATE has no trailing comma. With sensorCount = 2 the
                 ' list ends "...BUMP_DATE2 FROM PORT".
-                sql = sql & "BUMP_DATE" & i & IIf(i = startPos, "", ",")
+                sql = sql & "BUMP_DATE" & i & IIf(i = sensorCount, "", ",")
             Next i
             sql = sql & " FROM PORT"
             sql = sql & "  WHERE ID = " & m_ID
@@ -129,26 +129,26 @@ Partial Public Class frmDeviceCX2
             ' Must equal the columns per sensor in the query. For the second sensor (i = 1),
             ' GASNAME2 is at 13, POINT2 at 15, UNIT2 at 17 and CAL_DATE2 at 23.
             itemCount = 13
-            For i = 0 To (startPos - 1) Step 1
+            For i = 0 To (sensorCount - 1) Step 1
                 If rd.GetValue(i * itemCount) = "---" Then
                     item(0) = "---(---)"
                 Else
                     item(0) = rd.GetValue(i * itemCount) & "(" _
-                        & g_ClsOther.GasValueAtFormat(rd.GetValue(i * itemCount + 1), rd.GetValue(i * itemCount + 2), -101, -101, -101, -101, "", False) _
+                        & g_ClsOther.GasValueAtFormat(rd.GetValue(i * itemCount + 1), rd.GetValue(i * itemCount + 2), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False) _
                         & g_ClsOther.CodeUnitStr(rd.GetValue(i * itemCount + 4)) _
                         & ")"
                 End If
-                item(1) = g_ClsOther.GasValueAtFormat(rd.GetValue(i * itemCount + 5), rd.GetValue(i * itemCount + 2), -101, -101, -101, -101, "", False)
-                item(2) = g_ClsOther.GasValueAtFormat(rd.GetValue(i * itemCount + 6), rd.GetValue(i * itemCount + 2), -101, -101, -101, -101, "", False)
-                item(3) = g_ClsOther.GasValueAtFormat(rd.GetValue(i * itemCount + 7), rd.GetValue(i * itemCount + 2), -101, -101, -101, -101, "", False)
-                item(4) = g_ClsOther.GasValueAtFormat(rd.GetValue(i * itemCount + 8), rd.GetValue(i * itemCount + 2), -101, -101, -101, -101, "", False)
+                item(1) = g_ClsOther.GasValueAtFormat(rd.GetValue(i * itemCount + 5), rd.GetValue(i * itemCount + 2), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
+                item(2) = g_ClsOther.GasValueAtFormat(rd.GetValue(i * itemCount + 6), rd.GetValue(i * itemCount + 2), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
+                item(3) = g_ClsOther.GasValueAtFormat(rd.GetValue(i * itemCount + 7), rd.GetValue(i * itemCount + 2), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
+                item(4) = g_ClsOther.GasValueAtFormat(rd.GetValue(i * itemCount + 8), rd.GetValue(i * itemCount + 2), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
                 ' A gas name of "---" marks an empty slot. Its auto-cal and calibration-date cells
                 ' get the same placeholder text instead of database values.
                 If rd.GetValue(i * itemCount) = "---" Then
-                    item(5) = g_ClsOther.GasValueAtFormat(-121, rd.GetValue(i * itemCount + 2), -101, -101, -101, -101, "", False)
-                    item(6) = g_ClsOther.GasValueAtFormat(-121, rd.GetValue(i * itemCount + 2), -101, -101, -101, -101, "", False)
+                    item(5) = g_ClsOther.GasValueAtFormat(enumGasEventNODATA, rd.GetValue(i * itemCount + 2), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
+                    item(6) = g_ClsOther.GasValueAtFormat(enumGasEventNODATA, rd.GetValue(i * itemCount + 2), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
                 Else
-                    item(5) = g_ClsOther.GasValueAtFormat(rd.GetValue(i * itemCount + 9), rd.GetValue(i * itemCount + 2), -101, -101, -101, -101, "", False)
+                    item(5) = g_ClsOther.GasValueAtFormat(rd.GetValue(i * itemCount + 9), rd.GetValue(i * itemCount + 2), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
                     item(6) = Format(rd.GetValue(i * itemCount + 10), "G")
                 End If
                 ' Columns 7 to 12 are hidden and hold the raw database values next to the
