@@ -24,7 +24,7 @@ Partial Public Class frmDevice
                 Case "GAS MONITOR" : CheckFactoryValue = 0
                 Case "FAULT SNIFFER" : CheckFactoryValue = 2
                 Case "CABLE SNIFFER" : CheckFactoryValue = 3
-                Case UCase(Trim(Trim(dgvFactory.Item(1, 2).Value))) : CheckFactoryValue = 4
+                Case UCase(Trim(dgvFactory.Item(1, 2).Value)) : CheckFactoryValue = 4
             End Select
             Case 10 : CheckFactoryValue = IIf(UCase(Trim(dgvFactory.Item(1, Row).Value)) = "OFF", 0, 1)
             ' Row 2 has no case, so it is logged and returns -1 like any other unknown row.
@@ -238,10 +238,10 @@ Partial Public Class frmDevice
                 Case 2
                     If dgvChannelOther.Item(e.ColumnIndex, e.RowIndex).Value = True Then
                         dgvSensor("SensorFullName", 2).Value = dgvSensor("GASNAME", 2).Value & "(" & g_ClsOther.GasValueAtFormat(1000, 0) & "ppm)"
-                        dgvSensor("Warning", 2).Value = g_ClsOther.GasValueAtFormat(-121, 1)
-                        dgvSensor("Alarm", 2).Value = g_ClsOther.GasValueAtFormat(-121, 1)
-                        dgvSensor("STEL", 2).Value = g_ClsOther.GasValueAtFormat(-121, 1)
-                        dgvSensor("TWA", 2).Value = g_ClsOther.GasValueAtFormat(-121, 1)
+                        dgvSensor("Warning", 2).Value = g_ClsOther.GasValueAtFormat(enumGasEventNODATA, 1)
+                        dgvSensor("Alarm", 2).Value = g_ClsOther.GasValueAtFormat(enumGasEventNODATA, 1)
+                        dgvSensor("STEL", 2).Value = g_ClsOther.GasValueAtFormat(enumGasEventNODATA, 1)
+                        dgvSensor("TWA", 2).Value = g_ClsOther.GasValueAtFormat(enumGasEventNODATA, 1)
                         dgvSensor("AUTO_CAL", 2).Value = g_ClsOther.GasValueAtFormat(25, 0)
                         dgvSensor("FULL_SCALE", 2).Value = 1000
                         dgvSensor("POINT", 2).Value = 0

@@ -142,7 +142,7 @@ Partial Public Class frmDevice
                     End If
                     ' Fields +1 and +2 after the type flag are CHG_CONCENTRATION and POINT, e.g. i
                     ' = 4 reads 36 and 37.
-                    Me.dgvChannelOther.Item(6, i).Value = g_ClsOther.GasValueAtFormat(rd.GetValue(35 + (i - 4) * 3 + 1), rd.GetValue(35 + (i - 4) * 3 + 2), -101, -101, -101, -101, "", False)
+                    Me.dgvChannelOther.Item(6, i).Value = g_ClsOther.GasValueAtFormat(rd.GetValue(35 + (i - 4) * 3 + 1), rd.GetValue(35 + (i - 4) * 3 + 2), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
                 End If
 
                 Me.dgvChannelOther.Item(0, i).Style.BackColor = Me.dgvChannelOther.RowHeadersDefaultCellStyle.BackColor
@@ -183,7 +183,7 @@ Partial Public Class frmDevice
     ''' Builds the columns of both port grids; rows are added by the caller.
     ''' </summary>
     Private Sub ChannelGasSetup()
-        Dim cell As DataGridViewCheckBoxColumn
+        Dim colChannel As DataGridViewCheckBoxColumn
         Dim i As Integer
         Dim colAlternate, colZeroFollower, colPidHigh, colIrAuto As DataGridViewCheckBoxColumn
         Dim j As Integer
@@ -223,13 +223,13 @@ Partial Public Class frmDevice
             '-- Column --
             For i = 1 To 6
                 'Colmn
-                cell = New DataGridViewCheckBoxColumn
+                colChannel = New DataGridViewCheckBoxColumn
 
                 'ﾍｯﾀﾞｰ
-                cell.HeaderText = Space(7) & "Ch" & i & Space(7)                '文字サイズによってｾﾙｻｲｽﾞが決まるよう、先頭にスペースを入れる
+                colChannel.HeaderText = Space(7) & "Ch" & i & Space(7)                '文字サイズによってｾﾙｻｲｽﾞが決まるよう、先頭にスペースを入れる
 
                 '追加
-                .Columns.Add(cell)
+                .Columns.Add(colChannel)
                 .Columns(i).SortMode = DataGridViewColumnSortMode.NotSortable
             Next
 
@@ -426,7 +426,7 @@ Partial Public Class frmDevice
             strData(2) = rd.GetValue(7)
             bolTC = rd.GetValue(8) = SensorTypeEnum.enumSensorTC
             If bolTC Then
-                strData(3) = g_ClsOther.GasValueAtFormat(rd.GetValue(9), rd.GetValue(10), -101, -101, -101, -101, "", False)
+                strData(3) = g_ClsOther.GasValueAtFormat(rd.GetValue(9), rd.GetValue(10), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
             Else
                 strData(3) = "---"
             End If
@@ -447,7 +447,7 @@ Partial Public Class frmDevice
             strData(2) = rd.GetValue(12)
             bolTC = rd.GetValue(13) = SensorTypeEnum.enumSensorTC
             If bolTC Then
-                strData(3) = g_ClsOther.GasValueAtFormat(rd.GetValue(14), rd.GetValue(15), -101, -101, -101, -101, "", False)
+                strData(3) = g_ClsOther.GasValueAtFormat(rd.GetValue(14), rd.GetValue(15), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
             Else
                 strData(3) = "---"
             End If
@@ -465,7 +465,7 @@ Partial Public Class frmDevice
             strData(2) = rd.GetValue(17)
             bolTC = rd.GetValue(18) = SensorTypeEnum.enumSensorTC
             If bolTC Then
-                strData(3) = g_ClsOther.GasValueAtFormat(rd.GetValue(19), rd.GetValue(20), -101, -101, -101, -101, "", False)
+                strData(3) = g_ClsOther.GasValueAtFormat(rd.GetValue(19), rd.GetValue(20), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
             Else
                 strData(3) = "---"
             End If
@@ -513,7 +513,7 @@ Partial Public Class frmDevice
             strData(2) = rd.GetValue(27)
             ' TC_OTHER_RATIO is stored in tenths, so 25 becomes 2.5; 1 is passed where the OPT
             ' rows pass POINT.
-            strData(3) = g_ClsOther.GasValueAtFormat(rd.GetValue(28) * 0.1, 1, -101, -101, -101, -101, "", False)
+            strData(3) = g_ClsOther.GasValueAtFormat(rd.GetValue(28) * 0.1, 1, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
             strData(4) = ""
             strData(5) = ""
             Me.dgvGasNameOther.Rows.Add(strData)

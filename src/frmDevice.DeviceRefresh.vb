@@ -73,7 +73,7 @@ Partial Public Class frmDevice
 
             ' Parameter Setting-Calibration
             '   Serial No.
-            txtSerialNo.Text = CStr(rs.GetValue(1))   '+++ 20040421
+            txtSerialNo.Text = CStr(rs.GetValue(1))
             '   Station ID
             cmbStationID.Text = CStr(rs.GetValue(3))
             '   User ID
@@ -137,11 +137,11 @@ Partial Public Class frmDevice
             cmbLang.Items.Clear()
             ' Item order is the stored index: 0 is ENGLISH and 4 is GERMAN. A stored index outside
             ' the list makes SelectedIndex throw.
-            cmbLang.Items.Add(CObj("ENGLISH"))
-            cmbLang.Items.Add(CObj("SPANISH"))
-            cmbLang.Items.Add(CObj("FRENCH"))
-            cmbLang.Items.Add(CObj("ITALIAN"))
-            cmbLang.Items.Add(CObj("GERMAN"))
+            cmbLang.Items.Add("ENGLISH")
+            cmbLang.Items.Add("SPANISH")
+            cmbLang.Items.Add("FRENCH")
+            cmbLang.Items.Add("ITALIAN")
+            cmbLang.Items.Add("GERMAN")
             cmbLang.SelectedIndex = CInt(rs.GetValue(28))
             '   Cal. Reminder
             chkCalLimitDisp.Checked = CBool(rs.GetValue(11))
@@ -169,10 +169,10 @@ Partial Public Class frmDevice
             '   Beep
             cmbBeep.Items.Clear()
             ' The stored beep value is the index into this list, so the order must not change.
-            cmbBeep.Items.Add(CObj("OFF"))
-            cmbBeep.Items.Add(CObj("LIGHT ONLY"))
-            cmbBeep.Items.Add(CObj("BEEP ONLY"))
-            cmbBeep.Items.Add(CObj("LIGHT & BEEP"))
+            cmbBeep.Items.Add("OFF")
+            cmbBeep.Items.Add("LIGHT ONLY")
+            cmbBeep.Items.Add("BEEP ONLY")
+            cmbBeep.Items.Add("LIGHT & BEEP")
             cmbBeep.SelectedIndex = CInt(rs.GetValue(36))
             '   Contrast
             nudContrast.Value = CDec(rs.GetValue(37))
@@ -180,16 +180,16 @@ Partial Public Class frmDevice
             cmbDateTime.Items.Clear()
 
             ' Index 0 is MM/DD/YYYY and 1 is DD/MM/YYYY.
-            cmbDateTime.Items.Add(CObj("MM/DD/YYYY"))
-            cmbDateTime.Items.Add(CObj("DD/MM/YYYY"))
+            cmbDateTime.Items.Add("MM/DD/YYYY")
+            cmbDateTime.Items.Add("DD/MM/YYYY")
             cmbDateTime.SelectedIndex = CInt(rs.GetValue(38))
             '   LB Mode
             cmbLBmode.Items.Clear()
             ' The stored LB mode is the index into this list of four entries.
-            cmbLBmode.Items.Add(CObj("OFF"))
-            cmbLBmode.Items.Add(CObj("LEAK CHECK ONLY"))
-            cmbLBmode.Items.Add(CObj("BAR HOLE ONLY"))
-            cmbLBmode.Items.Add(CObj("BH & LC"))
+            cmbLBmode.Items.Add("OFF")
+            cmbLBmode.Items.Add("LEAK CHECK ONLY")
+            cmbLBmode.Items.Add("BAR HOLE ONLY")
+            cmbLBmode.Items.Add("BH & LC")
             cmbLBmode.SelectedIndex = CInt(rs.GetValue(39))
             '   Bar Hole Check Timer
             Select Case rs.GetValue(40)
@@ -216,16 +216,16 @@ Partial Public Class frmDevice
 
             '   Battery
             cmbBattery.Items.Clear()
-            cmbBattery.Items.Add(CObj("ALKALINE"))
-            cmbBattery.Items.Add(CObj("Ni-MH"))
+            cmbBattery.Items.Add("ALKALINE")
+            cmbBattery.Items.Add("Ni-MH")
             cmbBattery.SelectedIndex = CInt(rs.GetValue(41))
             '   Cat. Unit
             cmbCatUnit.Items.Clear()
-            cmbCatUnit.Items.Add(CObj("ppm ONLY"))
-            cmbCatUnit.Items.Add(CObj("%LEL ONLY"))
+            cmbCatUnit.Items.Add("ppm ONLY")
+            cmbCatUnit.Items.Add("%LEL ONLY")
             ' vol% sits before CHANGE OK, so the stored index 3 means CHANGE OK and 2 means vol%.
-            cmbCatUnit.Items.Add(CObj("vol% ONLY"))         '20061107 追加
-            cmbCatUnit.Items.Add(CObj("CHANGE OK"))
+            cmbCatUnit.Items.Add("vol% ONLY")
+            cmbCatUnit.Items.Add("CHANGE OK")
             cmbCatUnit.SelectedIndex = CInt(rs.GetValue(42))
 
             ' The same device lookup is reused. invalidLP locks the catalytic unit choice.
@@ -244,7 +244,7 @@ Partial Public Class frmDevice
             ' This order (%LEL, vol%, ppm) differs from cmbCatUnit (ppm, %LEL, vol%, CHANGE OK),
             ' so the same stored number means a different unit in each combo.
             cmbCatDispUnit.Items.Add("%LEL")
-            cmbCatDispUnit.Items.Add("vol%")        'Add 2006/07/03 (EAGLE2)
+            cmbCatDispUnit.Items.Add("vol%")
             cmbCatDispUnit.Items.Add("ppm")
             cmbCatDispUnit.SelectedIndex = CInt(rs.GetValue(44))
 
@@ -291,11 +291,9 @@ Partial Public Class frmDevice
             ' actually sees.
             m_OrgMemo = txtMemo.Text
 
-            '+++ 20041221 追加 Start 060906 ----------------------------------------------
             'serial No "16文字以上はFF表示"
             txtSerialNo.MaxLength = 20
 
-            '+++ 20041221 追加 End 060906 ------------------------------------------------
 
             rs.Close()
 
@@ -758,7 +756,7 @@ Partial Public Class frmDevice
             pnlROM.Visible = True
         End If
 
-        ' 編集中はOKボタン使用可能に 061018
+        ' 編集中はOKボタン使用可能に
         btnOK.Enabled = True
 
     End Sub

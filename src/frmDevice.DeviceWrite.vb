@@ -59,75 +59,75 @@ Partial Public Class frmDevice
             If mResult <> 0 Then Return -1
 
             '---- Parameter setting
-            mResult = dev.AlarmPatternWrite(CheckSetupValue(5))
+            mResult = dev.AlarmPatternWrite(CheckSetupValue(SetupEnums.enumAlarmPattern))
             If mResult <> 0 Then Return -1
             mResult = dev.IntervalTrendCycleWrite(CInt(nudSamInterval.Value))
             If mResult <> 0 Then Return -1
-            mResult = dev.IDVisibleOnOffWrite(CheckSetupValue(7))
+            mResult = dev.IDVisibleOnOffWrite(CheckSetupValue(SetupEnums.enumIdDisplay))
             If mResult <> 0 Then Return -1
-            mResult = dev.CalibrationReminderWrite(CheckSetupValue(13))
+            mResult = dev.CalibrationReminderWrite(CheckSetupValue(SetupEnums.enumCalLimDisp))
             If mResult <> 0 Then Return -1
-            mResult = dev.CalibrationPeriodCheckMethodWrite(CheckSetupValue(14))
+            mResult = dev.CalibrationPeriodCheckMethodWrite(CheckSetupValue(SetupEnums.enumCalLimCheck))
             If mResult <> 0 Then Return -1
             mResult = dev.CalibrationIntervalWrite(CInt(nudCalInterval.Value))
             If mResult <> 0 Then Return -1
-            mResult = dev.LaunchBreakOnOffWrite(CheckSetupValue(21))
+            mResult = dev.LaunchBreakOnOffWrite(CheckSetupValue(SetupEnums.enumLunchBreak))
             If mResult <> 0 Then Return -1
-            mResult = dev.AlarmSilenceOnOffWrite(CheckSetupValue(6))
+            mResult = dev.AlarmSilenceOnOffWrite(CheckSetupValue(SetupEnums.enumAlarmSilence))
             If mResult <> 0 Then Return -1
-            mResult = dev.ConfirmationBeepWrite(CheckSetupValue(18))
+            mResult = dev.ConfirmationBeepWrite(CheckSetupValue(SetupEnums.enumConfermation))
             If mResult <> 0 Then Return -1
-            mResult = dev.DataLogOverwriteOnOffWrite(CheckSetupValue(10))
+            mResult = dev.DataLogOverwriteOnOffWrite(CheckSetupValue(SetupEnums.enumLogOverWrite))
             If mResult <> 0 Then Return -1
             mResult = dev.LCDBacklightTimeWrite(CInt(nudBacklight.Value))
             If mResult <> 0 Then Return -1
             mResult = dev.LCDContrastWrite(CInt(nudContrast.Value))
             If mResult <> 0 Then Return -1
-            mResult = dev.OxyAlarmTypeWrite(CheckSetupValue(4))
+            mResult = dev.OxyAlarmTypeWrite(CheckSetupValue(SetupEnums.enumOXYPattern))
             If mResult <> 0 Then Return -1
 
             '---- Option
-            mResult = dev.LanguageWrite(CheckSetupValue(23))
+            mResult = dev.LanguageWrite(CheckSetupValue(SetupEnums.enumSpecType))
             If mResult <> 0 Then Return -1
-            mResult = dev.AutoZeroWrite(CheckSetupValue(9))
+            mResult = dev.AutoZeroWrite(CheckSetupValue(SetupEnums.enumAutoZero))
             If mResult <> 0 Then Return -1
             ' Demand zero is factory row 4; the span factor display is the option check box.
-            mResult = dev.DemandZeroSpanFCDispWrite(CheckFactoryValue(3), CheckSetupValue(22))
+            mResult = dev.DemandZeroSpanFCDispWrite(CheckFactoryValue(FactoryEnums.enumDemandZero), CheckSetupValue(SetupEnums.enumDispSpanFcSetup))
             If mResult <> 0 Then Return -1
-            mResult = dev.PasswordOnOffWrite(CheckSetupValue(19))
+            mResult = dev.PasswordOnOffWrite(CheckSetupValue(SetupEnums.enumUsePasswd))
             If mResult <> 0 Then Return -1
             mResult = dev.PasswordWrite(txtUserPasswd.Text)
             If mResult <> 0 Then Return -1
-            mResult = dev.ConversionOnOffWrite(CheckSetupValue(3))
+            mResult = dev.ConversionOnOffWrite(CheckSetupValue(SetupEnums.enumConvFc))
             If mResult <> 0 Then Return -1
-            mResult = dev.DataLogClearWrite(CheckSetupValue(11))
+            mResult = dev.DataLogClearWrite(CheckSetupValue(SetupEnums.enumLogClear))
             If mResult <> 0 Then Return -1
-            mResult = dev.DateTimeDispWrite(CheckSetupValue(0))
+            mResult = dev.DateTimeDispWrite(CheckSetupValue(SetupEnums.enumUWdateDisp))
             If mResult <> 0 Then Return -1
             ' LB mode, bar hole timer and leak buzzer go in one command (skipped by the detector
             ' class when it has no WB).
-            mResult = dev.LBModeWrite(CheckSetupValue(16), CheckSetupValue(17), CheckOtherValue(2))
+            mResult = dev.LBModeWrite(CheckSetupValue(SetupEnums.enumLBMode), CheckSetupValue(SetupEnums.enumBarHoleTime), CheckOtherValue(OtherEnums.enumLeakBeep))
             If mResult <> 0 Then Return -1
-            mResult = dev.BatteryWrite(CheckSetupValue(1))
+            mResult = dev.BatteryWrite(CheckSetupValue(SetupEnums.enumBattery))
             If mResult <> 0 Then Return -1
             ' HC mode (the catalytic unit choice) and the displayed catalytic unit.
-            mResult = dev.FlammablePatternWrite(CheckSetupValue(2), CheckOtherValue(1))
+            mResult = dev.FlammablePatternWrite(CheckSetupValue(SetupEnums.enumHcPattern), CheckOtherValue(OtherEnums.enumCATunit))
             If mResult <> 0 Then Return -1
-            mResult = dev.OtherEVWrite(CheckOtherValue(3))
+            mResult = dev.OtherEVWrite(CheckOtherValue(OtherEnums.enumME))
             If mResult <> 0 Then Return -1
 
             '---- Factory
-            mResult = dev.LogoDispWrite(CheckFactoryValue(1))
+            mResult = dev.LogoDispWrite(CheckFactoryValue(FactoryEnums.enumLogoDisplay))
             If mResult <> 0 Then Return -1
             mResult = dev.UserLogoWrite(CStr(dgvFactory.Item(1, 2).Value))
             If mResult <> 0 Then Return -1
-            mResult = dev.MEDispAliveDispWrite(CheckFactoryValue(5), CheckFactoryValue(6))
+            mResult = dev.MEDispAliveDispWrite(CheckFactoryValue(FactoryEnums.enumMEDisplay), CheckFactoryValue(FactoryEnums.enumAliveDisplay))
             If mResult <> 0 Then Return -1
-            mResult = dev.LogaRemainDispWrite(CheckFactoryValue(7))
+            mResult = dev.LogaRemainDispWrite(CheckFactoryValue(FactoryEnums.enumRemainTimeDisp))
             If mResult <> 0 Then Return -1
-            mResult = dev.GasNameDispWrite(CheckFactoryValue(8))
+            mResult = dev.GasNameDispWrite(CheckFactoryValue(FactoryEnums.enumUIgasDisp))
             If mResult <> 0 Then Return -1
-            mResult = dev.AlarmPointDispWrite(CheckFactoryValue(9))
+            mResult = dev.AlarmPointDispWrite(CheckFactoryValue(FactoryEnums.enumAFapDisp))
             If mResult <> 0 Then Return -1
 
             '---- EV values (rows EV VALUE and EV D/A of the ME grid)
@@ -196,7 +196,7 @@ Partial Public Class frmDevice
 
             ' Oxygen in inert gas: the switch is factory row 11; its levels are row 9 of the grid,
             ' which exists only while the switch is on.
-            mResult = dev.InertOnOffWrite(CShort(CheckFactoryValue(10)))
+            mResult = dev.InertOnOffWrite(CShort(CheckFactoryValue(FactoryEnums.enumInertOnOff)))
             If mResult <> 0 Then Return -1
             If dgvSensor.Rows.Count > 9 Then
                 mResult = dev.Inert1stWrite(CellValue(dgvSensor.Item("Warning", 9).Value))
@@ -347,7 +347,7 @@ Partial Public Class frmDevice
         If IsNumeric(v) Then
             Return CSng(v)
         End If
-        Return -121.0F
+        Return enumGasEventNODATA
     End Function
 
     ''' <summary>

@@ -82,7 +82,7 @@ Partial Public Class frmDevice
 		If txtHeaderModel.Text = "EAGLE2" Then
 			Me.Icon = New Icon(Application.StartupPath & "\bmp\EAGLE2.ico")
 		End If
-		Me.Text = CStr(txtHeaderSerialNo.Text)
+		Me.Text = txtHeaderSerialNo.Text
 
 		Cursor.Current = Cursors.Default
 		m_DoneFormLoad = True
@@ -104,7 +104,7 @@ Partial Public Class frmDevice
 				e.Cancel = True
 			Else
 				'enable polling
-				Dim d As BaseDevice = g_Cradles.DeviceBySerialNo(CStr(txtHeaderSerialNo.Text))
+				Dim d As BaseDevice = g_Cradles.DeviceBySerialNo(txtHeaderSerialNo.Text)
 				If Not d Is Nothing Then
 					d.Cradle.EnablePolling = True
 				End If
@@ -141,8 +141,8 @@ Partial Public Class frmDevice
 			' column order.
 			dr.Read()
 
-			Dim cat_user As String = CStr(dr.GetValue(0))
-			Dim stationNumber As String = CStr(dr.GetValue(1))
+			Dim userTsv As String = CStr(dr.GetValue(0))
+			Dim stationTsv As String = CStr(dr.GetValue(1))
 			Dim CONVERSION_COUNT As Integer = CInt(dr.GetValue(2))
 			Dim CAT_CONVERSION As String = CStr(dr.GetValue(3))
 			Dim PID_LOW_RANGE As String = CStr(dr.GetValue(4))
@@ -151,7 +151,7 @@ Partial Public Class frmDevice
 			dr.Close()
 
 			'station user setup
-			Me.initStationUser(stationNumber, cat_user)
+			Me.initStationUser(stationTsv, userTsv)
 
 			'conversion table setup
 			Me.initConversion(CAT_CONVERSION, CONVERSION_COUNT)
@@ -263,19 +263,19 @@ Partial Public Class frmDevice
 					Str(0) = "---(---)"
 				Else
 					Str(0) = dr.GetValue(i * ColPerChl) & "(" & _
-					g_ClsOther.GasValueAtFormat(CSng(dr.GetValue(i * ColPerChl + 1)), CInt(dr.GetValue(i * ColPerChl + 2)), -101.0F, -101.0F, -101, -101.0F, "", False) & _
+					g_ClsOther.GasValueAtFormat(CSng(dr.GetValue(i * ColPerChl + 1)), CInt(dr.GetValue(i * ColPerChl + 2)), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False) & _
 					g_ClsOther.CodeUnitStr(CInt(dr.GetValue(i * ColPerChl + 4))) & ")"
 				End If
-				Str(1) = g_ClsOther.GasValueAtFormat(CSng(dr.GetValue(i * ColPerChl + 5)), CInt(dr.GetValue(i * ColPerChl + 2)), -101.0F, -101.0F, -101, -101.0F, "", False)
-				Str(2) = g_ClsOther.GasValueAtFormat(CSng(dr.GetValue(i * ColPerChl + 6)), CInt(dr.GetValue(i * ColPerChl + 2)), -101.0F, -101.0F, -101, -101.0F, "", False)
-				Str(3) = g_ClsOther.GasValueAtFormat(CSng(dr.GetValue(i * ColPerChl + 7)), CInt(dr.GetValue(i * ColPerChl + 2)), -101.0F, -101.0F, -101, -101.0F, "", False)
-				Str(4) = g_ClsOther.GasValueAtFormat(CSng(dr.GetValue(i * ColPerChl + 8)), CInt(dr.GetValue(i * ColPerChl + 2)), -101.0F, -101.0F, -101, -101.0F, "", False)
+				Str(1) = g_ClsOther.GasValueAtFormat(CSng(dr.GetValue(i * ColPerChl + 5)), CInt(dr.GetValue(i * ColPerChl + 2)), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
+				Str(2) = g_ClsOther.GasValueAtFormat(CSng(dr.GetValue(i * ColPerChl + 6)), CInt(dr.GetValue(i * ColPerChl + 2)), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
+				Str(3) = g_ClsOther.GasValueAtFormat(CSng(dr.GetValue(i * ColPerChl + 7)), CInt(dr.GetValue(i * ColPerChl + 2)), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
+				Str(4) = g_ClsOther.GasValueAtFormat(CSng(dr.GetValue(i * ColPerChl + 8)), CInt(dr.GetValue(i * ColPerChl + 2)), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
 
 				If dr.GetValue(i * ColPerChl) = "---" Then
-					Str(5) = g_ClsOther.GasValueAtFormat(-121.0F, CInt(dr.GetValue(i * ColPerChl + 2)), -101.0F, -101.0F, -101, -101.0F, "", False)
-					Str(6) = g_ClsOther.GasValueAtFormat(-121.0F, CInt(dr.GetValue(i * ColPerChl + 2)), -101.0F, -101.0F, -101, -101.0F, "", False)
+					Str(5) = g_ClsOther.GasValueAtFormat(enumGasEventNODATA, CInt(dr.GetValue(i * ColPerChl + 2)), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
+					Str(6) = g_ClsOther.GasValueAtFormat(enumGasEventNODATA, CInt(dr.GetValue(i * ColPerChl + 2)), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
 				Else
-					Str(5) = g_ClsOther.GasValueAtFormat(CSng(dr.GetValue(i * ColPerChl + 9)), CInt(dr.GetValue(i * ColPerChl + 2)), -101.0F, -101.0F, -101, -101.0F, "", False)
+					Str(5) = g_ClsOther.GasValueAtFormat(CSng(dr.GetValue(i * ColPerChl + 9)), CInt(dr.GetValue(i * ColPerChl + 2)), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
 					Str(6) = Format(dr.GetValue(i * ColPerChl + 10), "G")
 				End If
 
@@ -314,14 +314,14 @@ Partial Public Class frmDevice
 
 			'setting COM
 			Str(0) = dgvSensor.Item("GASNAME", 0).Value & "(" & _
-			g_ClsOther.GasValueAtFormat(CSng(dr.GetValue(0)), 0, -101.0F, -101.0F, -101, -101.0F, "", False) & _
+			g_ClsOther.GasValueAtFormat(CSng(dr.GetValue(0)), 0, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False) & _
 			"ppm)"
-			Str(1) = g_ClsOther.GasValueAtFormat(CSng(dr.GetValue(1)), 0, -101.0F, -101.0F, -101, -101.0F, "", False)
-			Str(2) = g_ClsOther.GasValueAtFormat(CSng(dr.GetValue(2)), 0, -101.0F, -101.0F, -101, -101.0F, "", False)
-			Str(3) = g_ClsOther.GasValueAtFormat(-121.0F, 0, -101.0F, -101.0F, -101, -101.0F, "", False)
-			Str(4) = g_ClsOther.GasValueAtFormat(-121.0F, 0, -101.0F, -101.0F, -101, -101.0F, "", False)
-			Str(5) = g_ClsOther.GasValueAtFormat(-121.0F, 0, -101.0F, -101.0F, -101, -101.0F, "", False)
-			Str(6) = g_ClsOther.GasValueAtFormat(-121.0F, 0, -101.0F, -101.0F, -101, -101.0F, "", False)
+			Str(1) = g_ClsOther.GasValueAtFormat(CSng(dr.GetValue(1)), 0, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
+			Str(2) = g_ClsOther.GasValueAtFormat(CSng(dr.GetValue(2)), 0, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
+			Str(3) = g_ClsOther.GasValueAtFormat(enumGasEventNODATA, 0, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
+			Str(4) = g_ClsOther.GasValueAtFormat(enumGasEventNODATA, 0, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
+			Str(5) = g_ClsOther.GasValueAtFormat(enumGasEventNODATA, 0, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
+			Str(6) = g_ClsOther.GasValueAtFormat(enumGasEventNODATA, 0, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
 			Str(7) = CStr(dr.GetValue(0))
 			Str(8) = CStr(0)
 			Dim sngStep As Single
@@ -339,14 +339,14 @@ Partial Public Class frmDevice
 
 			'setting VOL
 			Str(0) = dgvSensor.Item("GASNAME", 0).Value & "(" & _
-			g_ClsOther.GasValueAtFormat(CSng(dr.GetValue(0) / 1000000 * 100), 2, -101.0F, -101.0F, -101, -101.0F, "", False) & _
+			g_ClsOther.GasValueAtFormat(CSng(dr.GetValue(0) / 1000000 * 100), 2, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False) & _
 			"vol%)"
-			Str(1) = g_ClsOther.GasValueAtFormat(CSng(dr.GetValue(3)), 2, -101.0F, -101.0F, -101, -101.0F, "", False)
-			Str(2) = g_ClsOther.GasValueAtFormat(CSng(dr.GetValue(4)), 2, -101.0F, -101.0F, -101, -101.0F, "", False)
-			Str(3) = g_ClsOther.GasValueAtFormat(-121.0F, 2, -101.0F, -101.0F, -101, -101.0F, "", False)
-			Str(4) = g_ClsOther.GasValueAtFormat(-121.0F, 2, -101.0F, -101.0F, -101, -101.0F, "", False)
-			Str(5) = g_ClsOther.GasValueAtFormat(-121.0F, 2, -101.0F, -101.0F, -101, -101.0F, "", False)
-			Str(6) = g_ClsOther.GasValueAtFormat(-121.0F, 2, -101.0F, -101.0F, -101, -101.0F, "", False)
+			Str(1) = g_ClsOther.GasValueAtFormat(CSng(dr.GetValue(3)), 2, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
+			Str(2) = g_ClsOther.GasValueAtFormat(CSng(dr.GetValue(4)), 2, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
+			Str(3) = g_ClsOther.GasValueAtFormat(enumGasEventNODATA, 2, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
+			Str(4) = g_ClsOther.GasValueAtFormat(enumGasEventNODATA, 2, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
+			Str(5) = g_ClsOther.GasValueAtFormat(enumGasEventNODATA, 2, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
+			Str(6) = g_ClsOther.GasValueAtFormat(enumGasEventNODATA, 2, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
 			Str(7) = CStr(dr.GetValue(0) / 1000000 * 100)
 			Str(8) = CStr(2)
 			' Uses the same 25000 ppm threshold as the ppm row: the step is 0.05 above it,
@@ -369,12 +369,12 @@ Partial Public Class frmDevice
 				' Row 1 is taken as the oxygen channel. Its hidden FULL_SCALE, POINT, DIGIT, UNIT
 				' and GASNAME values are copied into the new row.
 				Str(0) = dgvSensor.Item("SensorFullName", 1).Value
-				Str(1) = g_ClsOther.GasValueAtFormat(CSng(g_ClsStringHandler.DBNull2NullStr(dr.GetValue(6))), CInt(dgvSensor.Item("POINT", 1).Value), -101.0F, -101.0F, -101, -101.0F, "", False)
-				Str(2) = g_ClsOther.GasValueAtFormat(CSng(g_ClsStringHandler.DBNull2NullStr(dr.GetValue(7))), CInt(dgvSensor.Item("POINT", 1).Value), -101.0F, -101.0F, -101, -101.0F, "", False)
-				Str(3) = g_ClsOther.GasValueAtFormat(-121.0F, 2, -101.0F, -101.0F, -101, -101.0F, "", False)
-				Str(4) = g_ClsOther.GasValueAtFormat(-121.0F, 2, -101.0F, -101.0F, -101, -101.0F, "", False)
-				Str(5) = g_ClsOther.GasValueAtFormat(-121.0F, 2, -101.0F, -101.0F, -101, -101.0F, "", False)
-				Str(6) = g_ClsOther.GasValueAtFormat(-121.0F, 2, -101.0F, -101.0F, -101, -101.0F, "", False)
+				Str(1) = g_ClsOther.GasValueAtFormat(CSng(g_ClsStringHandler.DBNull2NullStr(dr.GetValue(6))), CInt(dgvSensor.Item("POINT", 1).Value), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
+				Str(2) = g_ClsOther.GasValueAtFormat(CSng(g_ClsStringHandler.DBNull2NullStr(dr.GetValue(7))), CInt(dgvSensor.Item("POINT", 1).Value), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
+				Str(3) = g_ClsOther.GasValueAtFormat(enumGasEventNODATA, 2, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
+				Str(4) = g_ClsOther.GasValueAtFormat(enumGasEventNODATA, 2, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
+				Str(5) = g_ClsOther.GasValueAtFormat(enumGasEventNODATA, 2, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
+				Str(6) = g_ClsOther.GasValueAtFormat(enumGasEventNODATA, 2, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
 				Str(7) = CStr(dgvSensor.Item("FULL_SCALE", 1).Value)
 				Str(8) = CStr(dgvSensor.Item("POINT", 1).Value)
 				Str(9) = CStr(dgvSensor.Item("DIGIT", 1).Value)

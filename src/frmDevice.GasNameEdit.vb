@@ -178,11 +178,11 @@ Partial Public Class frmDevice
                             .Items.Add("H2 (10.0vol%)")
                             ' The fourth PID choice is the user-defined gas from dgvGasNameOther
                             ' row 1, shown with its full scale at one decimal.
-                            .Items.Add(Me.dgvGasNameOther.Item(1, 1).Value & "(" & g_ClsOther.GasValueAtFormat(Me.dgvGasNameOther.Item("CAT Ratio/TC Full Scale", 1).Value, 1, -101.0F, -101.0F, -101, -101.0F, "", False) & "vol%)")
+                            .Items.Add(Me.dgvGasNameOther.Item(1, 1).Value & "(" & g_ClsOther.GasValueAtFormat(Me.dgvGasNameOther.Item("CAT Ratio/TC Full Scale", 1).Value, 1, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False) & "vol%)")
 
                             ' The text is rebuilt in the same "Name(x.xvol%)" format as the items,
                             ' so it must match one of them exactly to be selected.
-                            .SelectedItem = Me.dgvGasName.Item("Name", mRow).Value & "(" & g_ClsOther.GasValueAtFormat(Me.dgvGasName.Item("CAT Ratio/TC Full Scale", mRow).Value, 1, -101.0F, -101.0F, -101, -101.0F, "", False) & "vol%)"
+                            .SelectedItem = Me.dgvGasName.Item("Name", mRow).Value & "(" & g_ClsOther.GasValueAtFormat(Me.dgvGasName.Item("CAT Ratio/TC Full Scale", mRow).Value, 1, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False) & "vol%)"
 
                             .BringToFront()
                             .Visible = True
@@ -251,7 +251,7 @@ Partial Public Class frmDevice
             ' ahead of that assignment. Leaving HEX sets auto-cal 50 and disables ME. Choosing HEX
             ' sets 15 and re-enables ME.
             If dgvSensor.Item("GASNAME", 0).Value = "HEX" Then
-                Me.dgvSensor.Item("AUTO_CAL", 0).Value = g_ClsOther.GasValueAtFormat(50, dgvSensor.Item("POINT", 0).Value, -101.0F, -101.0F, -101, -101.0F, "", False)
+                Me.dgvSensor.Item("AUTO_CAL", 0).Value = g_ClsOther.GasValueAtFormat(50, dgvSensor.Item("POINT", 0).Value, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
                 If Me.cmbGasName.Text <> "HEX" Then
                     Me.chkME.Checked = False
                     Me.chkME.Enabled = False
@@ -259,18 +259,18 @@ Partial Public Class frmDevice
             End If
 
             If Me.cmbGasName.Text = "HEX" Then
-                Me.dgvSensor.Item("AUTO_CAL", 0).Value = g_ClsOther.GasValueAtFormat(15, dgvSensor.Item("POINT", 0).Value, -101.0F, -101.0F, -101, -101.0F, "", False)
+                Me.dgvSensor.Item("AUTO_CAL", 0).Value = g_ClsOther.GasValueAtFormat(15, dgvSensor.Item("POINT", 0).Value, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
                 Me.chkME.Enabled = True
             End If
 
             Me.dgvSensor.Item("GASNAME", 0).Value = Me.cmbGasName.Text
-            Me.dgvSensor.Item("SensorFullName", 0).Value = Me.cmbGasName.Text & "(" & g_ClsOther.GasValueAtFormat(Me.dgvSensor.Item("FULL_SCALE", 0).Value, dgvSensor.Item("POINT", 0).Value, -101.0F, -101.0F, -101, -101.0F, "", False) & "%LEL)"
+            Me.dgvSensor.Item("SensorFullName", 0).Value = Me.cmbGasName.Text & "(" & g_ClsOther.GasValueAtFormat(Me.dgvSensor.Item("FULL_SCALE", 0).Value, dgvSensor.Item("POINT", 0).Value, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False) & "%LEL)"
 
 
             Me.dgvSensor.Item("GASNAME", 7).Value = Me.cmbGasName.Text
             ' Sensor row 7 shows the same gas in ppm. Its full scale is the ratio from dgvGasName
             ' with no decimals.
-            Me.dgvSensor.Item("SensorFullName", 7).Value = Me.cmbGasName.Text & "(" & g_ClsOther.GasValueAtFormat(Me.dgvGasName.Item("CAT Ratio/TC Full Scale", mRow).Value, 0, -101.0F, -101.0F, -101, -101.0F, "", False) & "ppm)"
+            Me.dgvSensor.Item("SensorFullName", 7).Value = Me.cmbGasName.Text & "(" & g_ClsOther.GasValueAtFormat(Me.dgvGasName.Item("CAT Ratio/TC Full Scale", mRow).Value, 0, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False) & "ppm)"
 
             ' Cells showing "*****" are left as they are and not recalculated.
             If Me.dgvSensor.Item("Warning", 0).Value <> "*****" AndAlso Me.dgvSensor.Item("Warning", 7).Value <> "*****" Then
@@ -279,38 +279,38 @@ Partial Public Class frmDevice
                 Dim warningValue As Integer = Me.dgvSensor.Item("Warning", 0).Value * Me.dgvGasName.Item("CAT Ratio/TC Full Scale", mRow).Value / 100
                 If warningValue > Me.dgvGasName.Item("CAT Ratio/TC Full Scale", mRow).Value Then warningValue = Me.dgvGasName.Item("CAT Ratio/TC Full Scale", mRow).Value
                 If warningValue > 50000 Then warningValue = 50000
-                Me.dgvSensor.Item("Warning", 7).Value = g_ClsOther.GasValueAtFormat(warningValue, 0, -101.0F, -101.0F, -101, -101.0F, "", False)
+                Me.dgvSensor.Item("Warning", 7).Value = g_ClsOther.GasValueAtFormat(warningValue, 0, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
             End If
 
             If Me.dgvSensor.Item("Alarm", 0).Value <> "*****" AndAlso Me.dgvSensor.Item("Alarm", 7).Value <> "*****" Then
                 Dim alarmValue As Integer = Me.dgvSensor.Item("Alarm", 0).Value * Me.dgvGasName.Item("CAT Ratio/TC Full Scale", mRow).Value / 100
                 If alarmValue > Me.dgvGasName.Item("CAT Ratio/TC Full Scale", mRow).Value Then alarmValue = Me.dgvGasName.Item("CAT Ratio/TC Full Scale", mRow).Value
                 If alarmValue > 50000 Then alarmValue = 50000
-                Me.dgvSensor.Item("Alarm", 7).Value = g_ClsOther.GasValueAtFormat(alarmValue, 0, -101.0F, -101.0F, -101, -101.0F, "", False)
+                Me.dgvSensor.Item("Alarm", 7).Value = g_ClsOther.GasValueAtFormat(alarmValue, 0, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
             End If
 
             Me.dgvSensor.Item("GASNAME", 8).Value = Me.cmbGasName.Text
             ' Sensor row 8 shows vol%. For example, ratio 50000 gives 50000 / 1000000 * 100 = 5.00
             ' vol%.
-            Me.dgvSensor.Item("SensorFullName", 8).Value = Me.cmbGasName.Text & "(" & g_ClsOther.GasValueAtFormat((Me.dgvGasName.Item("CAT Ratio/TC Full Scale", mRow).Value / 1000000) * 100, 2, -101.0F, -101.0F, -101, -101.0F, "", False) & "vol%)"
+            Me.dgvSensor.Item("SensorFullName", 8).Value = Me.cmbGasName.Text & "(" & g_ClsOther.GasValueAtFormat((Me.dgvGasName.Item("CAT Ratio/TC Full Scale", mRow).Value / 1000000) * 100, 2, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False) & "vol%)"
             If Me.dgvSensor.Item("Warning", 0).Value <> "*****" AndAlso Me.dgvSensor.Item("Warning", 8).Value <> "*****" Then
                 ' The result is in hundredths of vol%. Above a ratio of 25000 it is rounded to
                 ' steps of 0.05 vol%, otherwise to 0.01. For example, warning 10 with ratio 50000
                 ' gives 50, which becomes 0.50. With ratio 11000 it gives 11, which becomes 0.11.
                 Dim warningValue As Single = Me.dgvSensor.Item("Warning", 0).Value * Me.dgvGasName.Item("CAT Ratio/TC Full Scale", mRow).Value / 10000
                 If Me.dgvGasName.Item("CAT Ratio/TC Full Scale", mRow).Value > 25000 Then
-                    Me.dgvSensor.Item("Warning", 8).Value = g_ClsOther.GasValueAtFormat((CInt(warningValue / 5) * 5) / 100, 2, -101.0F, -101.0F, -101, -101.0F, "", False)
+                    Me.dgvSensor.Item("Warning", 8).Value = g_ClsOther.GasValueAtFormat((CInt(warningValue / 5) * 5) / 100, 2, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
                 Else
-                    Me.dgvSensor.Item("Warning", 8).Value = g_ClsOther.GasValueAtFormat((CInt(warningValue / 1) * 1) / 100, 2, -101.0F, -101.0F, -101, -101.0F, "", False)
+                    Me.dgvSensor.Item("Warning", 8).Value = g_ClsOther.GasValueAtFormat((CInt(warningValue / 1) * 1) / 100, 2, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
                 End If
             End If
 
             If Me.dgvSensor.Item("Alarm", 0).Value <> "*****" AndAlso Me.dgvSensor.Item("Alarm", 8).Value <> "*****" Then
                 Dim alarmValue As Single = Me.dgvSensor.Item("Alarm", 0).Value * Me.dgvGasName.Item("CAT Ratio/TC Full Scale", mRow).Value / 10000
                 If Me.dgvGasName.Item("CAT Ratio/TC Full Scale", mRow).Value > 25000 Then
-                    Me.dgvSensor.Item("Alarm", 8).Value = g_ClsOther.GasValueAtFormat((CInt(alarmValue / 5) * 5) / 100, 2, -101.0F, -101.0F, -101, -101.0F, "", False)
+                    Me.dgvSensor.Item("Alarm", 8).Value = g_ClsOther.GasValueAtFormat((CInt(alarmValue / 5) * 5) / 100, 2, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
                 Else
-                    Me.dgvSensor.Item("Alarm", 8).Value = g_ClsOther.GasValueAtFormat((CInt(alarmValue / 1) * 1) / 100, 2, -101.0F, -101.0F, -101, -101.0F, "", False)
+                    Me.dgvSensor.Item("Alarm", 8).Value = g_ClsOther.GasValueAtFormat((CInt(alarmValue / 1) * 1) / 100, 2, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
                 End If
             End If
 
@@ -322,10 +322,10 @@ Partial Public Class frmDevice
 
                     ' All four limits are reset first. Case 2 below overrides Warning and Alarm,
                     ' so this reset must come before the Select.
-                    Me.dgvSensor.Item("Warning", mRow).Value = g_ClsOther.GasValueAtFormat(-121.0!, 1, -101.0F, -101.0F, -101, -101.0F, "", False)
-                    Me.dgvSensor.Item("Alarm", mRow).Value = g_ClsOther.GasValueAtFormat(-121.0!, 1, -101.0F, -101.0F, -101, -101.0F, "", False)
-                    Me.dgvSensor.Item("STEL", mRow).Value = g_ClsOther.GasValueAtFormat(-121.0!, 1, -101.0F, -101.0F, -101, -101.0F, "", False)
-                    Me.dgvSensor.Item("TWA", mRow).Value = g_ClsOther.GasValueAtFormat(-121.0!, 1, -101.0F, -101.0F, -101, -101.0F, "", False)
+                    Me.dgvSensor.Item("Warning", mRow).Value = g_ClsOther.GasValueAtFormat(enumGasEventNODATA, 1, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
+                    Me.dgvSensor.Item("Alarm", mRow).Value = g_ClsOther.GasValueAtFormat(enumGasEventNODATA, 1, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
+                    Me.dgvSensor.Item("STEL", mRow).Value = g_ClsOther.GasValueAtFormat(enumGasEventNODATA, 1, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
+                    Me.dgvSensor.Item("TWA", mRow).Value = g_ClsOther.GasValueAtFormat(enumGasEventNODATA, 1, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
 
 
                     Select Case Me.cmbGasName.SelectedIndex
@@ -335,25 +335,25 @@ Partial Public Class frmDevice
                             ' 0 values.
                             Me.dgvGasName.Item("CAT Ratio/TC Full Scale", mRow).Value = "100.0"
                             Me.dgvGasName.Item("DIGIT", mRow).Value = 0.5
-                            Me.dgvSensor.Item("AUTO_CAL", mRow).Value = g_ClsOther.GasValueAtFormat(50.0!, 1, -101.0F, -101.0F, -101, -101.0F, "", False)
+                            Me.dgvSensor.Item("AUTO_CAL", mRow).Value = g_ClsOther.GasValueAtFormat(50.0!, 1, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
                         Case 1
                             Me.dgvGasName.Item("Long Name", mRow).Value = "HYDROGEN"
                             Me.dgvGasName.Item("CAT Ratio/TC Full Scale", mRow).Value = "100.0"
                             Me.dgvGasName.Item("DIGIT", mRow).Value = 0.1
-                            Me.dgvSensor.Item("AUTO_CAL", mRow).Value = g_ClsOther.GasValueAtFormat(100.0!, 1, -101.0F, -101.0F, -101, -101.0F, "", False)
+                            Me.dgvSensor.Item("AUTO_CAL", mRow).Value = g_ClsOther.GasValueAtFormat(100.0!, 1, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
                         Case 2
                             Me.dgvGasName.Item("Long Name", mRow).Value = "HYDROGEN"
                             Me.dgvGasName.Item("CAT Ratio/TC Full Scale", mRow).Value = "10.0"
                             Me.dgvGasName.Item("DIGIT", mRow).Value = 0.5
-                            Me.dgvSensor.Item("Warning", mRow).Value = g_ClsOther.GasValueAtFormat(1.0!, 1, -101.0F, -101.0F, -101, -101.0F, "", False)
-                            Me.dgvSensor.Item("Alarm", mRow).Value = g_ClsOther.GasValueAtFormat(5.0!, 1, -101.0F, -101.0F, -101, -101.0F, "", False)
-                            Me.dgvSensor.Item("AUTO_CAL", mRow).Value = g_ClsOther.GasValueAtFormat(4.0!, 1, -101.0F, -101.0F, -101, -101.0F, "", False)
+                            Me.dgvSensor.Item("Warning", mRow).Value = g_ClsOther.GasValueAtFormat(1.0!, 1, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
+                            Me.dgvSensor.Item("Alarm", mRow).Value = g_ClsOther.GasValueAtFormat(5.0!, 1, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
+                            Me.dgvSensor.Item("AUTO_CAL", mRow).Value = g_ClsOther.GasValueAtFormat(4.0!, 1, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
                         Case 3
                             Me.dgvGasName.Item("Long Name", mRow).Value = Me.dgvGasNameOther.Item("Long Name", 1).Value
                             Me.dgvGasName.Item("CAT Ratio/TC Full Scale", mRow).Value = Me.dgvGasNameOther.Item(3, 1).Value
                             Me.dgvGasName.Item("DIGIT", mRow).Value = 0.5
 
-                            Me.dgvSensor.Item("AUTO_CAL", mRow).Value = g_ClsOther.GasValueAtFormat(Me.dgvGasName.Item("CAT Ratio/TC Full Scale", mRow).Value, 1, -101.0F, -101.0F, -101, -101.0F, "", False)
+                            Me.dgvSensor.Item("AUTO_CAL", mRow).Value = g_ClsOther.GasValueAtFormat(Me.dgvGasName.Item("CAT Ratio/TC Full Scale", mRow).Value, 1, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
 
 
                     End Select
@@ -361,7 +361,7 @@ Partial Public Class frmDevice
                     Me.dgvSensor.Item("FULL_SCALE", mRow).Value = Me.dgvGasName.Item("CAT Ratio/TC Full Scale", mRow).Value
                     ' Uses FULL_SCALE, which was copied on the line above, so the two lines must
                     ' stay in this order.
-                    Me.dgvSensor.Item("SensorFullName", mRow).Value = Me.dgvGasName.Item("Name", mRow).Value & "(" & g_ClsOther.GasValueAtFormat(Me.dgvSensor.Item("FULL_SCALE", mRow).Value, Me.dgvSensor.Item("POINT", mRow).Value, -101.0F, -101.0F, -101, -101.0F, "", False) & "vol%)"
+                    Me.dgvSensor.Item("SensorFullName", mRow).Value = Me.dgvGasName.Item("Name", mRow).Value & "(" & g_ClsOther.GasValueAtFormat(Me.dgvSensor.Item("FULL_SCALE", mRow).Value, Me.dgvSensor.Item("POINT", mRow).Value, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False) & "vol%)"
             End Select
         End If
         Me.cmbGasName.Visible = False
@@ -373,12 +373,11 @@ Partial Public Class frmDevice
     ''' </summary>
     Private Sub dgvGasName_EditingControlShowing(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewEditingControlShowingEventArgs) Handles dgvGasName.EditingControlShowing
         If Not e.Control Is Nothing Then
-            ' y holds the column and x the row, which matches Item(column, row).
-            Dim y = CShort(dgvGasName.CurrentCellAddress.X)
-            Dim x = CShort(dgvGasName.CurrentCellAddress.Y)
+            Dim col = CShort(dgvGasName.CurrentCellAddress.X)
+            Dim row = CShort(dgvGasName.CurrentCellAddress.Y)
 
             ' Keeps the cell value as it was before editing starts.
-            Me.m_dgvGasNameOrgStr = dgvGasName.Item(y, x).Value
+            Me.m_dgvGasNameOrgStr = dgvGasName.Item(col, row).Value
             Dim t As TextBox = CType(e.Control, TextBox)
             RemoveHandler t.Validating, AddressOf dgvGasName_Validating
             RemoveHandler t.TextChanged, AddressOf txt_TextChanged

@@ -143,7 +143,7 @@ Partial Public Class frmDevice
     Private Sub dgvHighRange_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
 
         Dim sngtmp As Single
-        Dim cur_pnt As Integer = 0
+        Dim pid_range As Integer = 0
         Dim cur_col As Integer
         Dim cur_row As Integer
         Dim fcmax, fcmin As Single
@@ -170,9 +170,9 @@ Partial Public Class frmDevice
             trimflag = True
         End If
 
-        ' Any runtime error, such as CLng overflowing on a huge number, jumps to vwes and only
-        ' cancels, without colouring the cell or writing it back.
-        On Error GoTo vwes
+        ' Any runtime error, such as CLng overflowing on a huge number, jumps to
+        ' LocalexceptionError and only cancels, without colouring the cell or writing it back.
+        On Error GoTo LocalexceptionError
 
         If Not stVal = "" Then
 
@@ -217,10 +217,10 @@ Partial Public Class frmDevice
                     sender.Text = CLng(stVal)
 
 
-                    getFcMaxMin(cur_pnt, sender.Text, fcmax, fcmin)
+                    getFcMaxMin(pid_range, sender.Text, fcmin, fcmax)
 
                     InternalFlag = True
-                    dgvHighRange.Item(12, cur_row).Value = Format(fcmax, "0.00")
+                    dgvHighRange.Item(12, cur_row).Value = Format(fcmin, "0.00")
                     InternalFlag = False
 
 
@@ -249,14 +249,14 @@ Partial Public Class frmDevice
                     End If
 
                 Case 12
-                    ' cur_pnt is always 0 here, and the limits come from the column 3 value of
+                    ' pid_range is always 0 here, and the limits come from the column 3 value of
                     ' this row.
-                    getFcMaxMin(cur_pnt, dgvHighRange.Item(3, cur_row).Value, fcmax, fcmin)
+                    getFcMaxMin(pid_range, dgvHighRange.Item(3, cur_row).Value, fcmin, fcmax)
 
                     If IsNumeric(stVal) Then
-                        ' Accepted only when fcmax <= value <= fcmin, and it is then stored with
+                        ' Accepted only when fcmin <= value <= fcmax, and it is then stored with
                         ' two decimals.
-                        If CSng(stVal) >= fcmax And CSng(stVal) <= fcmin Then
+                        If CSng(stVal) >= fcmin And CSng(stVal) <= fcmax Then
                             sender.Text = Format(CSng(stVal), "0.00")
 
                         Else
@@ -277,7 +277,7 @@ Partial Public Class frmDevice
                             sngtmp = g_ClsOther.CreateDenstSend(CSng(stVal), dgvHighRange.Item(6, cur_row).Value)
                             decpoint = Len(Mid(dgvHighRange.Item(4, cur_row).Value, 3)) - 1 '-1 means without"e"
 
-                            sender.Text = g_ClsOther.GasValueAtFormat(sngtmp, decpoint, -101, -101, -101, -101, "", False)
+                            sender.Text = g_ClsOther.GasValueAtFormat(sngtmp, decpoint, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
 
                             'Gas Range check
 
@@ -339,7 +339,7 @@ Partial Public Class frmDevice
 
         Exit Sub
 
-vwes:
+LocalexceptionError:
         e.Cancel = True
     End Sub
 
@@ -373,7 +373,7 @@ vwes:
 
 
         ' The combo box handler makes the same call after writing its selection.
-        vfgPID_AfterEdit(0, e.RowIndex, e.ColumnIndex)
+        PIDTableAfterEdit(0, e.RowIndex, e.ColumnIndex)
 
     End Sub
 
@@ -394,7 +394,7 @@ vwes:
             dgvHighRange.CurrentCell.Value = cmbHighRange.SelectedItem
 
 
-            vfgPID_AfterEdit(0, dgvHighRange.CurrentCell.RowIndex, dgvHighRange.CurrentCell.ColumnIndex)
+            PIDTableAfterEdit(0, dgvHighRange.CurrentCell.RowIndex, dgvHighRange.CurrentCell.ColumnIndex)
 
 
             m_IsModify = True

@@ -4,11 +4,11 @@ Partial Public Class frmDevice
     Inherits System.Windows.Forms.Form
 
     Private Sub dgvLowRange_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
-        Dim strMax As Single
-        Dim strMin As Single
-        Dim Flag As Short = 1
+        Dim fcMin As Single
+        Dim fcMax As Single
+        Dim PidRange As Short = 1
         Dim DigitBase As Integer
-        Dim valStr As Single
+        Dim densityValue As Single
         Dim CurrentColmun As Integer
         CurrentColmun = dgvLowRange.CurrentCell.ColumnIndex
         Dim CurrentRow As Integer = dgvLowRange.CurrentCell.RowIndex
@@ -62,11 +62,11 @@ Partial Public Class frmDevice
                         e.Cancel = True
                     End If
                     sender.Text = CType(CLng(insertStr), String)
-                    getFcMaxMin(Flag, CLng(sender.Text), strMax, strMin)
+                    getFcMaxMin(PidRange, CLng(sender.Text), fcMin, fcMax)
                     InternalFlag = True
-                    ' Column 12 gets the maximum that getFcMaxMin returns for the new POINT,
+                    ' Column 12 gets the minimum that getFcMaxMin returns for the new POINT,
                     ' written with two decimals.
-                    dgvLowRange.Item(12, CurrentRow).Value = Format(strMax, "0.00")
+                    dgvLowRange.Item(12, CurrentRow).Value = Format(fcMin, "0.00")
                     InternalFlag = False
                 Case dgvLowRange.Columns("UNIT").Index
                     If Not IsNumeric(insertStr) Then
@@ -89,9 +89,9 @@ Partial Public Class frmDevice
                 Case dgvLowRange.Columns("LOW_RANGE").Index
                     'ignor value
                 Case dgvLowRange.Columns("HIGH_RANGE").Index
-                    getFcMaxMin(Flag, CLng(dgvLowRange.Item(3, CurrentRow).Value), strMax, strMin)
+                    getFcMaxMin(PidRange, CLng(dgvLowRange.Item(3, CurrentRow).Value), fcMin, fcMax)
                     If IsNumeric(insertStr) Then
-                        If CSng(insertStr) >= strMax And CSng(insertStr) <= strMin Then
+                        If CSng(insertStr) >= fcMin And CSng(insertStr) <= fcMax Then
                             sender.Text = Format(CSng(insertStr), "0.00")
                         Else
                             e.Cancel = True
@@ -104,10 +104,10 @@ Partial Public Class frmDevice
                         ' Alarm values must be between 0 and the column-3 value, which is the same
                         ' value passed to getFcMaxMin.
                         If CSng(insertStr) >= 0 And CSng(insertStr) <= dgvLowRange.Item(3, CurrentRow).Value Then
-                            valStr = g_ClsOther.CreateDenstSend(CSng(insertStr), CSng(dgvLowRange.Item(6, CurrentRow).Value))
+                            densityValue = g_ClsOther.CreateDenstSend(CSng(insertStr), CSng(dgvLowRange.Item(6, CurrentRow).Value))
 
                             DigitBase = Len(Mid(CStr(dgvLowRange.Item(4, CurrentRow).Value), 3)) - 1
-                            sender.Text = g_ClsOther.GasValueAtFormat(valStr, DigitBase, -101.0F, -101.0F, -101, -101.0F,, False)
+                            sender.Text = g_ClsOther.GasValueAtFormat(densityValue, DigitBase, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE,, False)
                             ' The text compared here is the formatted value, not the raw entry.
                             ' ALARM_TYPE1 may not exceed column 8, and ALARM_TYPE2 may not fall
                             ' below column 7. The check is skipped when the other cell is not
@@ -164,7 +164,7 @@ LocalexceptionError:
 
     Private Sub dgvLowRange_CellEndEdit(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles dgvLowRange.CellEndEdit
 
-        vfgPID_AfterEdit(1, e.RowIndex, e.ColumnIndex)
+        PIDTableAfterEdit(1, e.RowIndex, e.ColumnIndex)
     End Sub
 
     Private Sub dgvLowRange_CurrentCellChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles dgvLowRange.CurrentCellChanged
@@ -177,7 +177,7 @@ LocalexceptionError:
             ' copy the selected item to the actual value
             m_DoNotExec = True
             dgvLowRange.CurrentCell.Value = cmbLowRange.SelectedItem
-            vfgPID_AfterEdit(1, dgvLowRange.CurrentCell.RowIndex, dgvLowRange.CurrentCell.ColumnIndex)
+            PIDTableAfterEdit(1, dgvLowRange.CurrentCell.RowIndex, dgvLowRange.CurrentCell.ColumnIndex)
             m_IsModify = True
             m_DoNotExec = False
         Catch ex As Exception
@@ -207,35 +207,35 @@ LocalexceptionError:
         ' Held until the very end of the handler, so every cell write below is done without
         ' re-entering the checks.
         m_DoNotExec = True
-        Dim valStr As Single
+        Dim densityValue As Single
         Dim strSrc As String = CType(sender.text, String)
         If Len(Trim$(strSrc)) > 0 Then
             If IsNumeric(strSrc) Then
                 Select Case Column
                     Case 1
                         If (CType(strSrc, Single) >= 0 And CType(strSrc, Single) <= dgvSensor.Item("FULL_SCALE", Row).Value) Then
-                            valStr = g_ClsOther.CreateDenstSend(CType(strSrc, Single), CType(dgvSensor.Item("DIGIT", Row).Value, Single))
+                            densityValue = g_ClsOther.CreateDenstSend(CType(strSrc, Single), CType(dgvSensor.Item("DIGIT", Row).Value, Single))
 
                             ' With the CSA limit on, row 0 rejects a converted value above 60.
-                            If g_Setting.CSA_Limit And Row = 0 And valStr > 60 Then
+                            If g_Setting.CSA_Limit And Row = 0 And densityValue > 60 Then
                                 e.Cancel = True
                             Else
-                                sender.text = g_ClsOther.GasValueAtFormat(valStr, CType(dgvSensor.Item("POINT", Row).Value, Integer), -101.0F, -101.0F, -101, -101.0F, "", False)
+                                sender.text = g_ClsOther.GasValueAtFormat(densityValue, CType(dgvSensor.Item("POINT", Row).Value, Integer), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
                             End If
 
                             ' Row 7 caps the converted value at 50000. With the CSA limit on, it
                             ' also caps it at 60% of FULL_SCALE, e.g. FULL_SCALE 100 allows at
                             ' most 60.
                             If Row = 7 Then
-                                If valStr <= 50000.0F Then
-                                    If (Not g_Setting.CSA_Limit Or valStr <= dgvSensor.Item("FULL_SCALE", Row).Value * 0.6) Then
+                                If densityValue <= 50000.0F Then
+                                    If (Not g_Setting.CSA_Limit Or densityValue <= dgvSensor.Item("FULL_SCALE", Row).Value * 0.6) Then
                                     Else : e.Cancel = True
                                     End If
                                 Else
                                     e.Cancel = True
                                 End If
                             ElseIf Row = 8 Then
-                                If (Not g_Setting.CSA_Limit Or valStr <= dgvSensor.Item("FULL_SCALE", Row).Value * 0.6) Then
+                                If (Not g_Setting.CSA_Limit Or densityValue <= dgvSensor.Item("FULL_SCALE", Row).Value * 0.6) Then
                                 Else : e.Cancel = True
                                 End If
                             End If
@@ -245,24 +245,24 @@ LocalexceptionError:
                         End If
                     Case 2
                         If (CType(strSrc, Single) >= 0 And CType(strSrc, Single) <= dgvSensor.Item("FULL_SCALE", Row).Value) Then
-                            valStr = g_ClsOther.CreateDenstSend(CType(strSrc, Single), CType(dgvSensor.Item("DIGIT", Row).Value, Single))
+                            densityValue = g_ClsOther.CreateDenstSend(CType(strSrc, Single), CType(dgvSensor.Item("DIGIT", Row).Value, Single))
 
-                            If g_Setting.CSA_Limit And Row = 0 And valStr > 60 Then
+                            If g_Setting.CSA_Limit And Row = 0 And densityValue > 60 Then
                                 e.Cancel = True
                             Else
-                                sender.text = g_ClsOther.GasValueAtFormat(valStr, CType(dgvSensor.Item("POINT", Row).Value, Integer), -101.0F, -101.0F, -101, -101.0F, "", False)
+                                sender.text = g_ClsOther.GasValueAtFormat(densityValue, CType(dgvSensor.Item("POINT", Row).Value, Integer), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
                             End If
 
                             If Row = 7 Then
-                                If valStr <= 50000.0F Then
-                                    If (Not g_Setting.CSA_Limit Or valStr <= dgvSensor.Item("FULL_SCALE", Row).Value * 0.6) Then
+                                If densityValue <= 50000.0F Then
+                                    If (Not g_Setting.CSA_Limit Or densityValue <= dgvSensor.Item("FULL_SCALE", Row).Value * 0.6) Then
                                     Else : e.Cancel = True
                                     End If
                                 Else
                                     e.Cancel = True
                                 End If
                             ElseIf Row = 8 Then
-                                If (Not g_Setting.CSA_Limit Or valStr <= dgvSensor.Item("FULL_SCALE", Row).Value * 0.6) Then
+                                If (Not g_Setting.CSA_Limit Or densityValue <= dgvSensor.Item("FULL_SCALE", Row).Value * 0.6) Then
                                 Else : e.Cancel = True
                                 End If
                             End If
@@ -272,15 +272,15 @@ LocalexceptionError:
                         End If
                     Case 3
                         If (CType(strSrc, Single) >= 0 And CType(strSrc, Single) <= dgvSensor.Item("FULL_SCALE", Row).Value) Then
-                            valStr = g_ClsOther.CreateDenstSend(CType(strSrc, Single), CType(dgvSensor.Item("DIGIT", Row).Value, Single))
-                            sender.text = g_ClsOther.GasValueAtFormat(valStr, CType(dgvSensor.Item("POINT", Row).Value, Integer), -101.0F, -101.0F, -101, -101.0F, "", False)
+                            densityValue = g_ClsOther.CreateDenstSend(CType(strSrc, Single), CType(dgvSensor.Item("DIGIT", Row).Value, Single))
+                            sender.text = g_ClsOther.GasValueAtFormat(densityValue, CType(dgvSensor.Item("POINT", Row).Value, Integer), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
                         Else
                             e.Cancel = True
                         End If
                     Case 4
                         If (CType(strSrc, Single) >= 0 And CType(strSrc, Single) <= dgvSensor.Item("FULL_SCALE", Row).Value) Then
-                            valStr = g_ClsOther.CreateDenstSend(CType(strSrc, Single), CType(dgvSensor.Item("DIGIT", Row).Value, Single))
-                            sender.text = g_ClsOther.GasValueAtFormat(valStr, CType(dgvSensor.Item("POINT", Row).Value, Integer), -101.0F, -101.0F, -101, -101.0F, "", False)
+                            densityValue = g_ClsOther.CreateDenstSend(CType(strSrc, Single), CType(dgvSensor.Item("DIGIT", Row).Value, Single))
+                            sender.text = g_ClsOther.GasValueAtFormat(densityValue, CType(dgvSensor.Item("POINT", Row).Value, Integer), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
                         Else
                             e.Cancel = True
                         End If
@@ -289,8 +289,8 @@ LocalexceptionError:
                             ' Column 5 must also pass CheckAutoCalRange on top of the
                             ' 0..FULL_SCALE range.
                             If CheckAutoCalRange(Row, CType(strSrc, Single)) = True Then
-                                valStr = g_ClsOther.CreateDenstSend(CType(strSrc, Single), CType(dgvSensor.Item("DIGIT", Row).Value, Single))
-                                sender.text = g_ClsOther.GasValueAtFormat(valStr, CType(dgvSensor.Item("POINT", Row).Value, Integer), -101.0F, -101.0F, -101, -101.0F, "", False)
+                                densityValue = g_ClsOther.CreateDenstSend(CType(strSrc, Single), CType(dgvSensor.Item("DIGIT", Row).Value, Single))
+                                sender.text = g_ClsOther.GasValueAtFormat(densityValue, CType(dgvSensor.Item("POINT", Row).Value, Integer), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
                             Else
                                 e.Cancel = True
                             End If
@@ -338,7 +338,7 @@ LocalexceptionError:
             Dim Row As Short = CType(dgvSensor.CurrentCellAddress.Y, Short)
             ' Captured when editing starts so that a rejected entry can be put back in
             ' dgvSensor_Validating.
-            m_dgvSensorOrgStr = dgvSensor.Item(CType(Column, Integer), CType(Row, Integer)).Value
+            m_dgvSensorOrgStr = dgvSensor.Item(Column, Row).Value
             ' Every editable column must use a TextBox editing control; any other control type
             ' makes this cast throw.
             With CType(e.Control, TextBox)

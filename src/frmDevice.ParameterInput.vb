@@ -151,24 +151,24 @@ Partial Public Class frmDevice
         ' arguments are identical in all six calls.
         If rdoL_H.Checked Then
             ' warningの値 : 19.5
-            dgvSensor.Item("Warning", rowIndex).Value = g_ClsOther.GasValueAtFormat(19.5F, CInt(dgvSensor.Item("POINT", rowIndex).Value), -101.0F, -101.0F, -101, -101.0F, "", False)
+            dgvSensor.Item("Warning", rowIndex).Value = g_ClsOther.GasValueAtFormat(19.5F, CInt(dgvSensor.Item("POINT", rowIndex).Value), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
 
             ' alarm値 : 23.5
-            dgvSensor.Item("Alarm", rowIndex).Value = g_ClsOther.GasValueAtFormat(23.5F, CInt(dgvSensor.Item("POINT", rowIndex).Value), -101.0F, -101.0F, -101, -101.0F, "", False)
+            dgvSensor.Item("Alarm", rowIndex).Value = g_ClsOther.GasValueAtFormat(23.5F, CInt(dgvSensor.Item("POINT", rowIndex).Value), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
 
         ElseIf rdoL_LL.Checked Then
             ' warningの値 : 19.5
-            dgvSensor.Item("Warning", rowIndex).Value = g_ClsOther.GasValueAtFormat(19.5F, CInt(dgvSensor.Item("POINT", rowIndex).Value), -101.0F, -101.0F, -101, -101.0F, "", False)
+            dgvSensor.Item("Warning", rowIndex).Value = g_ClsOther.GasValueAtFormat(19.5F, CInt(dgvSensor.Item("POINT", rowIndex).Value), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
 
             ' alarm値 : 18.5
-            dgvSensor.Item("Alarm", rowIndex).Value = g_ClsOther.GasValueAtFormat(18.5F, CInt(dgvSensor.Item("POINT", rowIndex).Value), -101.0F, -101.0F, -101, -101.0F, "", False)
+            dgvSensor.Item("Alarm", rowIndex).Value = g_ClsOther.GasValueAtFormat(18.5F, CInt(dgvSensor.Item("POINT", rowIndex).Value), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
 
         ElseIf rdoH_HH.Checked Then
             ' warningの値 : 23.5
-            dgvSensor.Item("Warning", rowIndex).Value = g_ClsOther.GasValueAtFormat(23.5F, CInt(dgvSensor.Item("POINT", rowIndex).Value), -101.0F, -101.0F, -101, -101.0F, "", False)
+            dgvSensor.Item("Warning", rowIndex).Value = g_ClsOther.GasValueAtFormat(23.5F, CInt(dgvSensor.Item("POINT", rowIndex).Value), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
 
             ' alarm値 : 25.0
-            dgvSensor.Item("Alarm", rowIndex).Value = g_ClsOther.GasValueAtFormat(25.0F, CInt(dgvSensor.Item("POINT", rowIndex).Value), -101.0F, -101.0F, -101, -101.0F, "", False)
+            dgvSensor.Item("Alarm", rowIndex).Value = g_ClsOther.GasValueAtFormat(25.0F, CInt(dgvSensor.Item("POINT", rowIndex).Value), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
         End If
 
         m_DoNotExec = False

@@ -22,8 +22,8 @@ Partial Public Class frmDevice
         Dim bRet As Boolean
         Dim fDenst As Single
         Dim strText As String
-        Dim fUplimit As Single
-        Dim fInterval As Single
+        Dim fMin As Single
+        Dim fMax As Single
 
         If index = 0 Then
             For iRow = 0 To dgvHighRange.Rows.Count - 1
@@ -131,12 +131,12 @@ Partial Public Class frmDevice
                                 End If
 
                             Case 12
-                                If IsNumeric(strText) AndAlso IsNumeric(dgvHighRange.Item(3, iRow).Value) Then getFcMaxMin(index, dgvHighRange.Item(3, iRow).Value, fUplimit, fInterval)
-                                ' getFcMaxMin puts the lower bound in fUplimit and the upper bound
-                                ' in fInterval; vfgPID_AfterEdit makes the same call with szMin
+                                If IsNumeric(strText) AndAlso IsNumeric(dgvHighRange.Item(3, iRow).Value) Then getFcMaxMin(index, dgvHighRange.Item(3, iRow).Value, fMin, fMax)
+                                ' getFcMaxMin puts the lower bound in fMin and the upper bound
+                                ' in fMax; PIDTableAfterEdit makes the same call with szMin
                                 ' and szMax. Values inside the range are rewritten with two
                                 ' decimals.
-                                If IsNumeric(strText) AndAlso IsNumeric(dgvHighRange.Item(3, iRow).Value) AndAlso (CSng(strText) >= (fUplimit) And CSng(strText) <= (fInterval)) Then
+                                If IsNumeric(strText) AndAlso IsNumeric(dgvHighRange.Item(3, iRow).Value) AndAlso (CSng(strText) >= (fMin) And CSng(strText) <= (fMax)) Then
                                     dgvHighRange.Item(iCol, iRow).Value = Format(CSng(strText), "0.00")
                                 Else
                                     bError = True
@@ -280,8 +280,8 @@ Partial Public Class frmDevice
                                 End If
 
                             Case 12
-                                If IsNumeric(strText) AndAlso IsNumeric(dgvLowRange.Item(3, iRow).Value) Then getFcMaxMin(index, dgvLowRange.Item(3, iRow).Value, fUplimit, fInterval)
-                                If IsNumeric(strText) AndAlso IsNumeric(dgvLowRange.Item(3, iRow).Value) AndAlso (CSng(strText) >= (fUplimit) And CSng(strText) <= (fInterval)) Then
+                                If IsNumeric(strText) AndAlso IsNumeric(dgvLowRange.Item(3, iRow).Value) Then getFcMaxMin(index, dgvLowRange.Item(3, iRow).Value, fMin, fMax)
+                                If IsNumeric(strText) AndAlso IsNumeric(dgvLowRange.Item(3, iRow).Value) AndAlso (CSng(strText) >= (fMin) And CSng(strText) <= (fMax)) Then
                                     dgvLowRange.Item(iCol, iRow).Value = Format(CSng(strText), "0.00")
                                 Else
                                     bError = True
@@ -338,7 +338,7 @@ Partial Public Class frmDevice
     ''' the full scale in column 3 resets column 12 to its lower bound and fills in the decimal
     ''' factor and step.
     ''' </summary>
-    Private Sub vfgPID_AfterEdit(ByVal index As Integer, ByVal Row As Integer, ByVal Col As Integer)
+    Private Sub PIDTableAfterEdit(ByVal index As Integer, ByVal Row As Integer, ByVal Col As Integer)
         ' InternalFlag stays True while this method writes cells and is set back only at the
         ' normal end.
         InternalFlag = True
@@ -355,11 +355,11 @@ Partial Public Class frmDevice
                 ' Only the lower bound is used, so column 12 starts at the minimum allowed for the
                 ' new full scale.
                 getFcMaxMin(index, dgvHighRange.Item(Col, Row).Value, szMin, szMax)
-                dgvHighRange.Item(12, Row).Value = Format((CSng(szMin)), "0.00")
+                dgvHighRange.Item(12, Row).Value = Format(szMin, "0.00")
                 ' The full scale is converted to Integer to pick a preset. A value not listed
                 ' below leaves columns 4 and 6 unchanged.
-                Dim ima As Integer = dgvHighRange.Item(Col, Row).Value
-                Select Case ima
+                Dim fullScale As Integer = dgvHighRange.Item(Col, Row).Value
+                Select Case fullScale
                     ' Each preset keeps the step within the 1 to 250 count rule in CheckPIDImport.
                     ' For example, 500 at "1/10" with step 0.2 is 2 counts, and 50000 at "1/1"
                     ' with step 20 is 20 counts.
@@ -407,9 +407,9 @@ Partial Public Class frmDevice
                 Dim szMin As Single
                 Dim szMax As Single
                 getFcMaxMin(index, dgvLowRange.Item(Col, Row).Value, szMin, szMax)
-                dgvLowRange.Item(12, Row).Value = Format((CSng(szMin)), "0.00")
-                Dim ima As Integer = dgvLowRange.Item(Col, Row).Value
-                Select Case ima
+                dgvLowRange.Item(12, Row).Value = Format(szMin, "0.00")
+                Dim fullScale As Integer = dgvLowRange.Item(Col, Row).Value
+                Select Case fullScale
                     ' Low ranges use finer factors: up to 50 at "1/100", and 100 to 500 at "1/10".
                     Case 10
                         dgvLowRange.Item(4, Row).Value = "1/100"

@@ -440,7 +440,6 @@ Partial Public Class frmDevice
     Private Function InsertCommentLog() As Integer
         Dim oleDbCon As General.OleDbCon = Nothing
         Dim strSQL As String
-        Dim objDev As BaseDevice
 
         Try
             oleDbCon = New General.OleDbCon(g_Setting.DataLocation, "<DB_PASSWORD>", 1000, 10) ' Initial Connection
@@ -458,9 +457,6 @@ Partial Public Class frmDevice
 
 
                 oleDbCon.CommitTrans()        ' COMMIT TRANS
-
-                '重新回復資料
-                objDev = g_Cradles.DeviceBySerialNo(txtHeaderSerialNo.Text)
 
 
                 Return 0

@@ -9,7 +9,6 @@ Partial Public Class frmDevice
     ''' </summary>
     Private Sub btnStationImport_Click(sender As System.Object, e As System.EventArgs) Handles btnStationImport.Click
         Dim aryTmp() As String
-        Dim aryStr As String
         Dim strLine As String
         Dim i, j, k As Integer
         Dim sf As Color
@@ -26,10 +25,9 @@ Partial Public Class frmDevice
             Do
                 strLine = sr.ReadLine()
                 If strLine Is Nothing Then Exit Do
-                aryStr = strLine
                 ' Split breaks names that contain commas; the loop below joins fields 1 onward
                 ' back with commas, so "1,North,Bay" gives "North,Bay".
-                aryTmp = aryStr.Split(",")
+                aryTmp = strLine.Split(",")
                 If aryTmp.Length < 2 Then Continue Do
                 Me.dgvStation.Item(1, i).Value = aryTmp(1)
                 For j = 2 To aryTmp.Length - 1
@@ -89,7 +87,6 @@ Partial Public Class frmDevice
     ''' </summary>
     Private Sub btnUserImport_Click(sender As System.Object, e As System.EventArgs) Handles btnUserImport.Click
         Dim aryTmp() As String
-        Dim aryStr As String
         Dim strLine As String
         Dim i, j, k As Integer
         Dim sf As Color
@@ -105,8 +102,7 @@ Partial Public Class frmDevice
             Do
                 strLine = sr.ReadLine()
                 If strLine Is Nothing Then Exit Do
-                aryStr = strLine
-                aryTmp = aryStr.Split(",")
+                aryTmp = strLine.Split(",")
                 If aryTmp.Length < 2 Then Continue Do
                 Me.dgvUser.Item(1, i).Value = aryTmp(1)
                 For j = 2 To aryTmp.Length - 1
@@ -137,7 +133,6 @@ Partial Public Class frmDevice
     ''' </summary>
     Private Sub btnConvImport_Click(sender As System.Object, e As System.EventArgs) Handles btnConvImport.Click
         Dim aryTmp() As String
-        Dim aryStr As String
         Dim strLine As String
         Dim i, j, k, l As Integer
         Dim OpenFileDialog1 As New OpenFileDialog
@@ -151,8 +146,7 @@ Partial Public Class frmDevice
             Do
                 strLine = sr.ReadLine()
                 If strLine Is Nothing Then Exit Do
-                aryStr = strLine
-                aryTmp = aryStr.Split(",")
+                aryTmp = strLine.Split(",")
                 If aryTmp.Length < 8 Then Continue Do
                 If i < 5 Then    ' USER 5 group
                     Me.dgvUserdefine.Item(1, i).Value = aryTmp(1)
@@ -207,7 +201,7 @@ Partial Public Class frmDevice
         Dim bErr As Boolean
         Dim i As Integer
         Dim sConv As String
-        Dim iDensty As Single
+        Dim fDensity As Single
         Dim sf As Color
 
         For i = 0 To Me.dgvUserdefine.Rows.Count - 1
@@ -250,14 +244,14 @@ Partial Public Class frmDevice
                                 ' otherwise.
                                 If IsNumeric(Me.dgvUserdefine.Item(6, i).Value) AndAlso (CSng(sConv) >= 0 And CSng(sConv) <= Me.dgvUserdefine.Item(6, i).Value) Then
                                     If Me.dgvUserdefine.Item(6, i).Value >= 25000 Then
-                                        iDensty = g_ClsOther.CreateDenstSend(CSng(sConv), 250)
+                                        fDensity = g_ClsOther.CreateDenstSend(CSng(sConv), 250)
                                     Else
-                                        iDensty = g_ClsOther.CreateDenstSend(CSng(sConv), 100)
+                                        fDensity = g_ClsOther.CreateDenstSend(CSng(sConv), 100)
                                     End If
                                     ' Values above 50000 are rejected even when column 6 allows
                                     ' more.
                                     If CSng(sConv) <= 50000 Then
-                                        Me.dgvUserdefine.Item(j, i).Value = g_ClsOther.GasValueAtFormat(iDensty, 0, -101, -101, -101, -101, "", False)
+                                        Me.dgvUserdefine.Item(j, i).Value = g_ClsOther.GasValueAtFormat(fDensity, 0, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
                                     Else
                                         bErr = True
                                     End If
@@ -386,7 +380,6 @@ Partial Public Class frmDevice
     ''' </summary>
     Private Sub btnPIDHighImport_Click(sender As System.Object, e As System.EventArgs) Handles btnPIDHighImport.Click
         Dim aryTmp() As String
-        Dim aryStr As String
         Dim strLine As String
         Dim i, j, k As Integer
         Dim OpenFileDialog1 As New OpenFileDialog
@@ -400,8 +393,7 @@ Partial Public Class frmDevice
             Do
                 strLine = sr.ReadLine()
                 If strLine Is Nothing Then Exit Do
-                aryStr = strLine
-                aryTmp = aryStr.Split(",")
+                aryTmp = strLine.Split(",")
                 If aryTmp.Length < 13 Then Continue Do
                 Me.dgvHighRange.Item(1, i).Value = aryTmp(1)
                 Me.dgvHighRange.Item(2, i).Value = aryTmp(2)
@@ -419,8 +411,8 @@ Partial Public Class frmDevice
                     Me.dgvHighRange.Item(k, i).Value = aryTmp(j)
                     j = j + 1
                 Next
-                vfgPID_AfterEdit(0, i, 1)
-                vfgPID_AfterEdit(0, i, 2)
+                PIDTableAfterEdit(0, i, 1)
+                PIDTableAfterEdit(0, i, 2)
 
                 i = i + 1
                 ' Exits after the first line.
@@ -467,7 +459,6 @@ Partial Public Class frmDevice
     ''' </summary>
     Private Sub btnPIDLowImport_Click(sender As System.Object, e As System.EventArgs) Handles btnPIDLowImport.Click
         Dim aryTmp() As String
-        Dim aryStr As String
         Dim strLine As String
         Dim i, j, k As Integer
         Dim OpenFileDialog1 As New OpenFileDialog
@@ -481,8 +472,7 @@ Partial Public Class frmDevice
             Do
                 strLine = sr.ReadLine()
                 If strLine Is Nothing Then Exit Do
-                aryStr = strLine
-                aryTmp = aryStr.Split(",")
+                aryTmp = strLine.Split(",")
                 If aryTmp.Length < 13 Then Continue Do
                 Me.dgvLowRange.Item(1, i).Value = aryTmp(1)
                 Me.dgvLowRange.Item(2, i).Value = aryTmp(2)
@@ -497,8 +487,8 @@ Partial Public Class frmDevice
                     Me.dgvLowRange.Item(k, i).Value = aryTmp(j)
                     j = j + 1
                 Next
-                vfgPID_AfterEdit(1, i, 1)
-                vfgPID_AfterEdit(1, i, 2)
+                PIDTableAfterEdit(1, i, 1)
+                PIDTableAfterEdit(1, i, 2)
 
                 i = i + 1
                 If (i > 16) Then Exit Do

@@ -9,7 +9,7 @@ Partial Public Class frmDevice03
         Dim msg As String
         Dim strSQL As String
         Dim dr As OleDb.OleDbDataReader
-        Dim strTime, strDate, strSNO, strSUM As String
+        Dim strTime, strDate As String
 
         Try
             ''変更のあるIDSへ接続する
@@ -232,8 +232,6 @@ Partial Public Class frmDevice03
             '----------------
             ''Page BIG
             '----------------
-            strSNO = ""
-            strSUM = ""
             ' This query takes the newest IDS record for the same serial number, ordered by
             ' LOAD_DATE descending. Its non-null NOTE and OPERATOR replace the values loaded from
             ' this record.

@@ -16,10 +16,9 @@ Partial Public Class frmDevice03
     ''' after EEPROMWrite succeeds.
     ''' </summary>
     Private Function SettingDeviceAndInsertDeviceLog(ByRef dev As Series03) As Integer
-        Const NU_PASSWD As Integer = 0
+        Const SPAN_FC_DISP_OFF As Integer = 0
 
         Dim intRtn As Integer
-        Dim blnSerialNoAnalysis As Boolean
 
         Dim lngDeviceID As Long
         Dim db As OleDbCon
@@ -41,11 +40,6 @@ Partial Public Class frmDevice03
             Return -2
         End If
 
-        blnSerialNoAnalysis = False
-        If txtSerialNo.Text <> dev.SerialNo Then
-            blnSerialNoAnalysis = True
-        End If
-
         ' Set before the Try so Finally can test it when a return happens before the connection
         ' opens.
         db = Nothing
@@ -63,11 +57,11 @@ Partial Public Class frmDevice03
             If intRtn <> 0 Then
                 Return -1
             End If
-            intRtn = dev.AlarmPatternWrite(CheckFactoryValue(1))
+            intRtn = dev.AlarmPatternWrite(CheckFactoryValue(FactoryEnums.enumAlarmPattern))
             If intRtn <> 0 Then
                 Return -1
             End If
-            intRtn = dev.AlarmPattern2ndWrite(CheckFactoryValue(2))
+            intRtn = dev.AlarmPattern2ndWrite(CheckFactoryValue(FactoryEnums.enumAlarmPattern2nd))
             If intRtn <> 0 Then
                 Return -1
             End If
@@ -76,49 +70,41 @@ Partial Public Class frmDevice03
             If intRtn <> 0 Then
                 Return -1
             End If
-            intRtn = dev.CalibrationReminderWrite(CheckSetupValue(10))
+            intRtn = dev.CalibrationReminderWrite(CheckSetupValue(SetupEnums.enumCalLimDisp))
             If intRtn <> 0 Then
                 Return -1
             End If
 
-            Dim CalType As Integer = CheckSetupValue(11)
-            intRtn = dev.CalibrationPeriodCheckMethodWrite(CalType)
+            intRtn = dev.CalibrationPeriodCheckMethodWrite(CheckSetupValue(SetupEnums.enumCalLimCheck))
             If intRtn <> 0 Then
                 Return -1
             End If
-            Dim CalNum As Integer = nudCalInterval.Value
-            intRtn = dev.CalibrationIntervalWrite(CalNum)
-            If intRtn <> 0 Then
-                Return -1
-            End If
-
-            Dim AutoCalNum As Integer = CheckSetupValue(21)
-
-            ' AutoCalTimeWrite runs again further down with nudCalTime, so the device holds that
-            ' later value when EEPROMWrite runs.
-            intRtn = dev.AutoCalTimeWrite(AutoCalNum)
+            intRtn = dev.CalibrationIntervalWrite(nudCalInterval.Value)
             If intRtn <> 0 Then
                 Return -1
             End If
 
-            Dim AutoFCDisNum As Integer = CheckSetupValue(20)
-            intRtn = dev.SpanAllowDispWrite(AutoFCDisNum)
+            ' AutoCalTimeWrite runs again further down with nudCalTime, so the device holds that
+            ' later value when EEPROMWrite runs.
+            intRtn = dev.AutoCalTimeWrite(CheckSetupValue(SetupEnums.enumCaltime))
             If intRtn <> 0 Then
                 Return -1
             End If
 
-            Dim BeepNum As Integer = CheckSetupValue(7)
-            intRtn = dev.ConfirmationBeepWrite(BeepNum)
+            intRtn = dev.SpanAllowDispWrite(CheckSetupValue(SetupEnums.enumSpanAllowance))
             If intRtn <> 0 Then
                 Return -1
             End If
-            Dim OWNum As Integer = CheckSetupValue(8)
-            intRtn = dev.DataLogOverwriteOnOffWrite(OWNum)
+
+            intRtn = dev.ConfirmationBeepWrite(CheckSetupValue(SetupEnums.enumConfirmation))
             If intRtn <> 0 Then
                 Return -1
             End If
-            Dim BackLight As Integer = nudBacklight.Value
-            intRtn = dev.LCDBacklightTimeWrite(BackLight)
+            intRtn = dev.DataLogOverwriteOnOffWrite(CheckSetupValue(SetupEnums.enumLogOverWrite))
+            If intRtn <> 0 Then
+                Return -1
+            End If
+            intRtn = dev.LCDBacklightTimeWrite(nudBacklight.Value)
             If intRtn <> 0 Then
                 Return -1
             End If
@@ -126,8 +112,7 @@ Partial Public Class frmDevice03
             ' Only OX-03 receives the oxygen alarm type, and only HS-03 and CO-03 receive the TWA
             ' setting; other models skip these writes.
             If dev.Model = "OX-03" Then
-                Dim OxyAlarmName As Integer = CheckOtherValue(3)
-                intRtn = dev.OxyAlarmTypeWrite(OxyAlarmName)
+                intRtn = dev.OxyAlarmTypeWrite(CheckOtherValue(OtherEnums.enumOXYPattern))
                 If intRtn <> 0 Then
                     Return -1
                 End If
@@ -135,7 +120,7 @@ Partial Public Class frmDevice03
 
             If dev.Model = "HS-03" Or dev.Model = "CO-03" Then
 
-                intRtn = dev.TWAisAmountWrite(CheckOtherValue(5))
+                intRtn = dev.TWAisAmountWrite(CheckOtherValue(OtherEnums.enumTWAtype))
                 If intRtn <> 0 Then
                     Return -1
                 End If
@@ -184,7 +169,7 @@ Partial Public Class frmDevice03
                 If IsNumeric(Me.dgvSensor.Rows(i).Cells("Warning").Value) = True Then
                     arrAlarm(i) = Me.dgvSensor.Rows(i).Cells("Warning").Value
                 Else
-                    arrAlarm(i) = -121
+                    arrAlarm(i) = enumGasEventNODATA
                 End If
             Next
             intRtn = dev.FirstAlarmWrite(arrAlarm)
@@ -195,7 +180,7 @@ Partial Public Class frmDevice03
                 If IsNumeric(Me.dgvSensor.Rows(i).Cells("Alarm").Value) = True Then
                     arrAlarm(i) = Me.dgvSensor.Rows(i).Cells("Alarm").Value
                 Else
-                    arrAlarm(i) = -121
+                    arrAlarm(i) = enumGasEventNODATA
                 End If
             Next
             intRtn = dev.SecondAlarmWrite(arrAlarm)
@@ -206,7 +191,7 @@ Partial Public Class frmDevice03
                 If IsNumeric(Me.dgvSensor.Rows(i).Cells("STEL").Value) = True Then
                     arrAlarm(i) = Me.dgvSensor.Rows(i).Cells("STEL").Value
                 Else
-                    arrAlarm(i) = -121
+                    arrAlarm(i) = enumGasEventNODATA
                 End If
             Next
             intRtn = dev.STELAlarmWrite(arrAlarm)
@@ -217,7 +202,7 @@ Partial Public Class frmDevice03
                 If IsNumeric(Me.dgvSensor.Rows(i).Cells("TWA").Value) = True Then
                     arrAlarm(i) = Me.dgvSensor.Rows(i).Cells("TWA").Value
                 Else
-                    arrAlarm(i) = -121
+                    arrAlarm(i) = enumGasEventNODATA
                 End If
             Next
             intRtn = dev.TWAAlarmWrite(arrAlarm)
@@ -228,7 +213,7 @@ Partial Public Class frmDevice03
                 If IsNumeric(Me.dgvSensor.Rows(i).Cells("AUTO_CAL").Value) = True Then
                     arrAlarm(i) = Me.dgvSensor.Rows(i).Cells("AUTO_CAL").Value
                 Else
-                    arrAlarm(i) = -121
+                    arrAlarm(i) = enumGasEventNODATA
                 End If
             Next
             intRtn = dev.AutoCALDensityWrite(arrAlarm)
@@ -242,50 +227,44 @@ Partial Public Class frmDevice03
             ' sequence.
             intRtn = objCradle.RefreshDisplay("01")
 
-            Dim AutoZeroNum As Integer = CheckSetupValue(13)
-            intRtn = dev.AutoZeroWrite(AutoZeroNum)
+            intRtn = dev.AutoZeroWrite(CheckSetupValue(SetupEnums.enumAutoZero))
             If intRtn <> 0 Then
                 Return -1
             End If
 
             '------------------Password-----------------------------
-            Dim strPasswd As String = ""
 
             ' The protection flag goes first, then the enable setting, then the password itself,
             ' all taken from the same text box.
-            intRtn = dev.PasswordProtectionWrite(CheckSetupValue(17), txtUserPasswd.Text)
+            intRtn = dev.PasswordProtectionWrite(CheckSetupValue(SetupEnums.enumPasswordProtect), txtUserPasswd.Text)
             If intRtn <> 0 Then
                 Return -1
             End If
 
-            intRtn = dev.PasswordSetWrite(CheckSetupValue(15), Me.txtUserPasswd.Text)
+            intRtn = dev.PasswordSetWrite(CheckSetupValue(SetupEnums.enumUseUserPassword), Me.txtUserPasswd.Text)
             If intRtn <> 0 Then
                 Return -1
             End If
-            strPasswd = txtUserPasswd.Text
-            intRtn = dev.PasswordWrite(strPasswd)
+            intRtn = dev.PasswordWrite(txtUserPasswd.Text)
             If intRtn <> 0 Then
                 Return -1
             End If
             '--------------------------------------------------------------
 
-            Dim ZeroSpanFCNum As Integer = CheckSetupValue(14)
-            intRtn = dev.DemandZeroSpanFCDispWrite(ZeroSpanFCNum, NU_PASSWD)
+            intRtn = dev.DemandZeroSpanFCDispWrite(CheckSetupValue(SetupEnums.enumDemandZero), SPAN_FC_DISP_OFF)
             If intRtn <> 0 Then
                 Return -1
             End If
 
-            Dim Language As Integer = CheckOtherValue(4)
-
-            intRtn = dev.LanguageWrite(Language)
+            intRtn = dev.LanguageWrite(CheckOtherValue(OtherEnums.enumSpecType))
             If intRtn <> 0 Then
                 Return -1
             End If
-            intRtn = dev.BumpFuncWrite(CheckOtherValue(2))
+            intRtn = dev.BumpFuncWrite(CheckOtherValue(OtherEnums.enumBumpFunction))
             If intRtn <> 0 Then
                 Return -1
             End If
-            intRtn = dev.BumpReminderWrite(CheckSetupValue(1))
+            intRtn = dev.BumpReminderWrite(CheckSetupValue(SetupEnums.enumBumpLimDisp))
             If intRtn <> 0 Then
                 Return -1
             End If
@@ -295,8 +274,7 @@ Partial Public Class frmDevice03
                 Return -1
             End If
 
-            Dim BumpType As Integer = CheckSetupValue(2)
-            intRtn = dev.BumpPeriodCheckMethodWrite(BumpType)
+            intRtn = dev.BumpPeriodCheckMethodWrite(CheckSetupValue(SetupEnums.enumBumpLimCheck))
             If intRtn <> 0 Then
                 Return -1
             End If
@@ -314,7 +292,7 @@ Partial Public Class frmDevice03
             If intRtn <> 0 Then
                 Return -1
             End If
-            intRtn = dev.AutoWakeUPWrite(CheckSetupValue(18))
+            intRtn = dev.AutoWakeUPWrite(CheckSetupValue(SetupEnums.enumAutoWakeUP))
             If intRtn <> 0 Then
                 Return -1
             End If
@@ -339,7 +317,7 @@ Partial Public Class frmDevice03
                 Return -1
             End If
 
-            intRtn = dev.BuzzerSelectionWrite(CheckSetupValue(19))
+            intRtn = dev.BuzzerSelectionWrite(CheckSetupValue(SetupEnums.enumBuzzerSelect))
             If intRtn <> 0 Then
                 Return -1
             End If
@@ -406,8 +384,6 @@ Partial Public Class frmDevice03
     ''' </summary>
     Private Function InsertCommentLog() As Integer
 
-        Dim objBase As BaseDevice
-
         Dim strSQL As String
         Dim db As OleDbCon = Nothing
 
@@ -426,8 +402,6 @@ Partial Public Class frmDevice03
                 db.ExecuteSql(strSQL)
 
                 db.CommitTrans()
-
-                objBase = g_Cradles.DeviceBySerialNo((txtHeaderSerialNo.Text))
 
                 Return 0
             Catch ex As Exception

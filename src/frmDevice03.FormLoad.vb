@@ -148,19 +148,19 @@ Partial Public Class frmDevice03
                 If DR.GetValue(I * ReadCount) = "---" Then
                     Row(0) = "---(---)"
                 Else
-                    Row(0) = DR.GetValue(I * ReadCount) & "(" & g_ClsOther.GasValueAtFormat(DR.GetValue(I * ReadCount + 1), DR.GetValue(I * ReadCount + 2), -101, -101, -101, -101, "", False) & g_ClsOther.CodeUnitStr(DR.GetValue(I * ReadCount + 4)) & ")"
+                    Row(0) = DR.GetValue(I * ReadCount) & "(" & g_ClsOther.GasValueAtFormat(DR.GetValue(I * ReadCount + 1), DR.GetValue(I * ReadCount + 2), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False) & g_ClsOther.CodeUnitStr(DR.GetValue(I * ReadCount + 4)) & ")"
                 End If
                 ' POINT (offset 2) is passed with every level so each value is formatted with the
                 ' sensor's own decimal places.
-                Row(1) = g_ClsOther.GasValueAtFormat(DR.GetValue(I * ReadCount + 5), DR.GetValue(I * ReadCount + 2), -101, -101, -101, -101, "", False)
-                Row(2) = g_ClsOther.GasValueAtFormat(DR.GetValue(I * ReadCount + 6), DR.GetValue(I * ReadCount + 2), -101, -101, -101, -101, "", False)
-                Row(3) = g_ClsOther.GasValueAtFormat(DR.GetValue(I * ReadCount + 7), DR.GetValue(I * ReadCount + 2), -101, -101, -101, -101, "", False)
-                Row(4) = g_ClsOther.GasValueAtFormat(DR.GetValue(I * ReadCount + 8), DR.GetValue(I * ReadCount + 2), -101, -101, -101, -101, "", False)
+                Row(1) = g_ClsOther.GasValueAtFormat(DR.GetValue(I * ReadCount + 5), DR.GetValue(I * ReadCount + 2), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
+                Row(2) = g_ClsOther.GasValueAtFormat(DR.GetValue(I * ReadCount + 6), DR.GetValue(I * ReadCount + 2), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
+                Row(3) = g_ClsOther.GasValueAtFormat(DR.GetValue(I * ReadCount + 7), DR.GetValue(I * ReadCount + 2), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
+                Row(4) = g_ClsOther.GasValueAtFormat(DR.GetValue(I * ReadCount + 8), DR.GetValue(I * ReadCount + 2), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
                 If DR.GetValue(I * ReadCount) = "---" Then
-                    Row(5) = g_ClsOther.GasValueAtFormat(-121, DR.GetValue(I * ReadCount + 2), -101, -101, -101, -101, "", False)
-                    Row(6) = g_ClsOther.GasValueAtFormat(-121, DR.GetValue(I * ReadCount + 2), -101, -101, -101, -101, "", False)
+                    Row(5) = g_ClsOther.GasValueAtFormat(enumGasEventNODATA, DR.GetValue(I * ReadCount + 2), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
+                    Row(6) = g_ClsOther.GasValueAtFormat(enumGasEventNODATA, DR.GetValue(I * ReadCount + 2), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
                 Else
-                    Row(5) = g_ClsOther.GasValueAtFormat(DR.GetValue(I * ReadCount + 9), DR.GetValue(I * ReadCount + 2), -101, -101, -101, -101, "", False)
+                    Row(5) = g_ClsOther.GasValueAtFormat(DR.GetValue(I * ReadCount + 9), DR.GetValue(I * ReadCount + 2), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
                     ' The "G" format shows the stored date with its time.
                     Row(6) = Format(DR.GetValue(I * ReadCount + 10), "G")
                 End If
@@ -172,7 +172,7 @@ Partial Public Class frmDevice03
                 Row(12) = DR.GetValue(I * ReadCount + 0)
 
                 If DR.GetValue(I * ReadCount) = "---" Then
-                    Row(13) = g_ClsOther.GasValueAtFormat(-121, DR.GetValue(I * ReadCount + 2), -101, -101, -101, -101, "", False)
+                    Row(13) = g_ClsOther.GasValueAtFormat(enumGasEventNODATA, DR.GetValue(I * ReadCount + 2), enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, "", False)
                 Else
                     Row(13) = Format(DR.GetValue(I * ReadCount + 12), "G")
                 End If

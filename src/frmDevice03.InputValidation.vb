@@ -164,7 +164,6 @@ Partial Public Class frmDevice03
 
     End Sub
 
-    '2019/12/03 ADD S L ------
     Private Sub nudSamInterval_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles nudSamInterval.Validating
 
         Dim mMsg As String
@@ -200,7 +199,6 @@ Partial Public Class frmDevice03
         Me.nudSamInterval.Text = DataVal
 
     End Sub
-    '2019/12/03 ADD E L ------
 
     Private Sub frm_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
         Dim DeviceInfo As BaseDevice
@@ -216,7 +214,6 @@ Partial Public Class frmDevice03
             Exit Sub
         End If
 
-        '3.12.8
         If e.Shift = True And e.Control = True And e.KeyCode = Keys.T Then
             Result = DeviceInfo.DateTimeRead()
             wkDateTime = DeviceInfo.DateTime
@@ -233,14 +230,14 @@ Partial Public Class frmDevice03
 
             ' Ctrl+Shift+P writes 1 and Ctrl+Shift+O writes 0 to the cradle pump. Only a non-zero
             ' result is logged, as Message061.
-            Result = DeviceInfo.Cradle().BalvePompCradleWrite(1)
+            Result = DeviceInfo.Cradle().BalvePompCradleWrite(BaseCradle.EnumValve.OPEN)
             If Result <> 0 Then
                 g_MainForm.WriteLogList(CommTextLogLevel.LogStandard, g_ClsAppMessage.GetMessage("Message061"))
             End If
 
         ElseIf e.Shift = True And e.Control = True And e.KeyCode = Keys.O Then
 
-            Result = DeviceInfo.Cradle().BalvePompCradleWrite(0)
+            Result = DeviceInfo.Cradle().BalvePompCradleWrite(BaseCradle.EnumValve.CLOSE)
             If Result <> 0 Then
                 g_MainForm.WriteLogList(CommTextLogLevel.LogStandard, g_ClsAppMessage.GetMessage("Message061"))
             End If
@@ -290,7 +287,6 @@ Partial Public Class frmDevice03
             Me.lblSpaceCount.Text = "(Left space 0)"
         End If
     End Sub
-    '3.12.3
     Private Sub dgv_SelectionChanged(ByVal sender As Object, ByVal e As EventArgs)
         If sender.CurrentCell.Value <> "" Then
             If Trim(sender.CurrentCell.Value) <> "" Then
@@ -354,10 +350,10 @@ Partial Public Class frmDevice03
                             Else
                                 sender.text = g_ClsOther.GasValueAtFormat _
                                    ( _
-                                       CType(DenstVal, Single), _
+                                       DenstVal, _
                                        CType(dgvSensor.Item("POINT", mRowIdx).Value, Int32), _
-                                       -101.0F, -101.0F, -101, _
-                                       -101.0F, "", False _
+                                       enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, _
+                                       enumGasEventNONE, "", False _
                                    )
                             End If
                         Else
@@ -372,10 +368,10 @@ Partial Public Class frmDevice03
                             Else
                                 sender.text = g_ClsOther.GasValueAtFormat _
                                    ( _
-                                       CType(DenstVal, Single), _
+                                       DenstVal, _
                                        CType(dgvSensor.Item("POINT", mRowIdx).Value, Int32), _
-                                       -101.0F, -101.0F, -101, _
-                                       -101.0F, "", False _
+                                       enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, _
+                                       enumGasEventNONE, "", False _
                                    )
                             End If
                         Else
@@ -389,10 +385,10 @@ Partial Public Class frmDevice03
                         Else
                             sender.text = g_ClsOther.GasValueAtFormat _
                                ( _
-                                   CType(DenstVal, Single), _
+                                   DenstVal, _
                                    CType(dgvSensor.Item("POINT", mRowIdx).Value, Int32), _
-                                   -101.0F, -101.0F, -101, _
-                                   -101.0F, "", False _
+                                   enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, _
+                                   enumGasEventNONE, "", False _
                                )
                         End If
 
@@ -403,10 +399,10 @@ Partial Public Class frmDevice03
                         Else
                             sender.text = g_ClsOther.GasValueAtFormat _
                                ( _
-                                   CType(DenstVal, Single), _
+                                   DenstVal, _
                                    CType(dgvSensor.Item("POINT", mRowIdx).Value, Int32), _
-                                   -101.0F, -101.0F, -101, _
-                                   -101.0F, "", False _
+                                   enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, _
+                                   enumGasEventNONE, "", False _
                                )
                         End If
 
@@ -419,10 +415,10 @@ Partial Public Class frmDevice03
                                 DenstVal = g_ClsOther.CreateDenstSend(CType(mStr, Single), CType(dgvSensor.Item("DIGIT", mRowIdx).Value, Single))
                                 sender.text = g_ClsOther.GasValueAtFormat _
                                    ( _
-                                       CType(DenstVal, Single), _
+                                       DenstVal, _
                                        CType(dgvSensor.Item("POINT", mRowIdx).Value, Int32), _
-                                       -101.0F, -101.0F, -101, _
-                                       -101.0F, "", False _
+                                       enumGasEventNONE, enumGasEventNONE, enumGasEventNONE, _
+                                       enumGasEventNONE, "", False _
                                    )
                             Else
                                 e.Cancel = True

@@ -13,7 +13,7 @@ Partial Public Class frmDevice03
     Private Sub btnOK_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnOK.Click
         Dim strMessage As String
         Dim result As DialogResult
-        Dim intInterlock As Integer
+        Dim intSensorCount As Integer
         Dim oDevice As BaseDevice
         Dim intRow As Integer
         Dim oRowSensor As DataGridViewRow
@@ -21,7 +21,7 @@ Partial Public Class frmDevice03
         Dim oConvertUnit As New ConvertUnit
 
         Dim strGasName As String
-        Dim bIsDecimalValue As Boolean
+        Dim bIsLowToLow As Boolean
         Dim strGasUnit As String
 
         ' The lookup runs before any branch, but Nothing only matters for a settings save; a
@@ -89,13 +89,13 @@ Partial Public Class frmDevice03
 
                 ' Rows whose SensorFullName is "---(---)" are empty sensor slots. At least one
                 ' fitted sensor is required before saving.
-                intInterlock = 0
+                intSensorCount = 0
                 For intRow = 0 To dgvSensor.Rows.Count - 1
                     If dgvSensor.Item("SensorFullName", intRow).Value <> "---(---)" Then
-                        intInterlock += 1
+                        intSensorCount += 1
                     End If
                 Next
-                If intInterlock = 0 Then
+                If intSensorCount = 0 Then
                     strMessage = g_ClsAppMessage.GetMessage("Message098")
                     MessageBox.Show(strMessage, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
                     Exit Sub
@@ -115,8 +115,8 @@ Partial Public Class frmDevice03
                             ' at least Alarm (for example 19.5 and 18.0). Otherwise Warning must
                             ' not exceed Alarm. Equal values pass either way.
                             If oRowSensor.Cells("SENSOR_TYPE").Value = SensorTypeEnum.enumSensorOXY Then
-                                bIsDecimalValue = rdoL_LL.Checked
-                                If bIsDecimalValue Then
+                                bIsLowToLow = rdoL_LL.Checked
+                                If bIsLowToLow Then
                                     If CSng(oRowSensor.Cells("Warning").Value) < CSng(oRowSensor.Cells("Alarm").Value) Then
                                         strMessage = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message596"), oRowSensor.Cells("SensorFullName").Value, "", "")
                                         MessageBox.Show(strMessage, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)

@@ -478,7 +478,7 @@ Partial Public Class frmDevice03
                 Next
                 m_DoNotExec = False
             Else
-                mLs = cmbSensor.SelectedIndex
+                mSensorIndex = cmbSensor.SelectedIndex
                 Select Case txtHeaderModel.Text
                     Case "GP-03"
                         '警報項目を未使用
@@ -487,7 +487,7 @@ Partial Public Class frmDevice03
 
                         ' Index 3 gets full scale 5.00 with 2 decimals (step 0.05). Every
                         ' other index gets 100 with no decimals (step 1).
-                        If mLs = 3 Then
+                        If mSensorIndex = 3 Then
                             dgvSensor.Item("UNIT", mRow).Value = 0
                             dgvSensor.Item("FULL_SCALE", mRow).Value = 5.0
                             dgvSensor.Item("DIGIT", mRow).Value = 0.05
@@ -508,7 +508,7 @@ Partial Public Class frmDevice03
                     Case "HS-03"
                         ' Index 0 gets full scale 30.0 and any other index gets 100.0. Both
                         ' use the same thresholds.
-                        If mLs = 0 Then
+                        If mSensorIndex = 0 Then
                             dgvSensor.Item("GASNAME", mRow).Value = "H2S"
                             dgvSensor.Item("UNIT", mRow).Value = 2
                             dgvSensor.Item("FULL_SCALE", mRow).Value = 30.0
@@ -545,7 +545,7 @@ Partial Public Class frmDevice03
                     Case "OX-03"
                         ' Only index 0 writes values. Any other O2 selection changes the name
                         ' cell alone.
-                        If mLs = 0 Then
+                        If mSensorIndex = 0 Then
                             dgvSensor.Item("GASNAME", mRow).Value = "O2 "
                             dgvSensor.Item("UNIT", mRow).Value = 0
                             dgvSensor.Item("FULL_SCALE", mRow).Value = 40.0

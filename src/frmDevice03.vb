@@ -108,7 +108,7 @@ Partial Public Class frmDevice03
     ''' late bound and only checked at run time.
     ''' </summary>
     Private m_dgvSensorOrgStr As Object
-    Private mLs As Integer
+    Private mSensorIndex As Integer
     Private mCol As Integer
     Private mRow As Integer
 End Class
