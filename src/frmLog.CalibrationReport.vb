@@ -151,30 +151,29 @@ Partial Public Class frmLog
                 lvi.SubItems.Add(Format(I_ODR.GetValue(4), "G"))
 
                 'Pass & Fail
-                Dim strIrhi As String = ""
+                Dim strJudge As String = ""
 
                 ' Results 0, 1 and 2 map to FAIL, PASS and PASS & FAIL. Any other result leaves
                 ' the column empty.
-                Select Case SimpleJudge(CInt(I_ODR.GetValue(84)), 2)
+                Select Case SimpleJudge(CInt(I_ODR.GetValue(84)), DATATYPE.CALFACTOR)
                     Case 0
-                        strIrhi = "FAIL"
+                        strJudge = "FAIL"
                     Case 1
-                        strIrhi = "PASS"
+                        strJudge = "PASS"
                     Case 2
-                        strIrhi = "PASS & FAIL"
+                        strJudge = "PASS & FAIL"
                 End Select
-                lvi.SubItems.Add(strIrhi)
+                lvi.SubItems.Add(strJudge)
 
                 lvi.SubItems.Add(g_ClsAppMessage.GetMessage("String091"))
                 ' Reader ordinals: 0-5 are the key fields and LUNCHBREAK. Then each group of six
                 ' runs NAME 6, FULL 12, DESIT 18, POINT 24, UNIT 30, RATIO 36, BEFORE 42, AFTER
                 ' 48, IRHIFS 54, IRHICHG 60, IRHIPNT 66, IRHIUNIT 72, ENABLE 78, and SEQNO is 84.
-                ' The two column constants also serve as ordinals here, so reordering the SELECT
-                ' breaks every offset.
-                For Ch = 6 To LVM_HISTORY_ID_COL
+                ' Reordering the SELECT breaks every offset.
+                For Ch = 6 To 11
                     '   Liner Channel
-                    If Not ((I_ODR.GetValue(78 + Ch - 6) = False Or I_ODR.GetValue(42 + Ch - 6) Is DBNull.Value) OrElse I_ODR.GetValue(42 + Ch - 6) = (-101)) Then
-                        lvi.SubItems.Add(I_ODR.GetValue(Ch) & "(" & Format(I_ODR.GetValue(LVM_HISTORY_LOGNO_COL + Ch - 6), g_ClsOther.GasValueFormat(I_ODR.GetValue(24 + Ch - 6))) & I_ODR.GetValue(30 + Ch - 6) & ")")
+                    If Not ((I_ODR.GetValue(78 + Ch - 6) = False Or I_ODR.GetValue(42 + Ch - 6) Is DBNull.Value) OrElse I_ODR.GetValue(42 + Ch - 6) = (g_ClsConst.NO_DATA)) Then
+                        lvi.SubItems.Add(I_ODR.GetValue(Ch) & "(" & Format(I_ODR.GetValue(12 + Ch - 6), g_ClsOther.GasValueFormat(I_ODR.GetValue(24 + Ch - 6))) & I_ODR.GetValue(30 + Ch - 6) & ")")
                     Else
                         lvi.SubItems.Add("")
                     End If
@@ -191,12 +190,12 @@ Partial Public Class frmLog
                 ' iFlag is declared outside the loop. A LUNCHBREAK value other than 0, 1 or 2
                 ' reuses the previous record's flag, or 0 on the first record.
                 Select Case I_ODR.GetValue(5)
-                    Case 0
-                        iFlag = -173
-                    Case 1
-                        iFlag = -174
-                    Case 2
-                        iFlag = -175
+                    Case g_ClsConst.DAY_TIME
+                        iFlag = CAT_MEASURE
+                    Case g_ClsConst.LUNCH_TIME
+                        iFlag = CAT_MEASURE_LUNCH_BREAK
+                    Case g_ClsConst.EVENING_TIME
+                        iFlag = CAT_MEASURE_EVENING
                 End Select
 
                 ' Ch runs 42-47 over the BEFORE columns, and Ch - 42 is the channel offset used
@@ -204,19 +203,19 @@ Partial Public Class frmLog
                 For Ch = 42 To 54 - 6 - 1
                     '   Liner channel
                     Dim strTemp As String
-                    If Not ((I_ODR.GetValue(78 + Ch - 42) = False Or I_ODR.GetValue(Ch) Is DBNull.Value) OrElse I_ODR.GetValue(Ch) = (-101)) Then
+                    If Not ((I_ODR.GetValue(78 + Ch - 42) = False Or I_ODR.GetValue(Ch) Is DBNull.Value) OrElse I_ODR.GetValue(Ch) = (g_ClsConst.NO_DATA)) Then
 
 
                         strTemp = g_ClsOther.CheckGasFullScale_(g_ClsOther.catData(iFlag, _
                          g_ClsOther.GasValueAtFormat(I_ODR.GetValue(Ch), I_ODR.GetValue(24 + Ch - 42), _
-                        g_ClsOther.catFS(I_ODR.GetValue(LVM_HISTORY_LOGNO_COL + Ch - 42), I_ODR.GetValue(36 + Ch - 42)), _
+                        g_ClsOther.catFS(I_ODR.GetValue(12 + Ch - 42), I_ODR.GetValue(36 + Ch - 42)), _
                         I_ODR.GetValue(60 + Ch - 42), (I_ODR.GetValue(66 + Ch - 42)), I_ODR.GetValue(54 + Ch - 42), _
                         "", False), I_ODR.GetValue(36 + Ch - 42), True), _
-                        g_ClsOther.catFS(I_ODR.GetValue(LVM_HISTORY_LOGNO_COL + Ch - 42), I_ODR.GetValue(36 + Ch - 42)))
+                        g_ClsOther.catFS(I_ODR.GetValue(12 + Ch - 42), I_ODR.GetValue(36 + Ch - 42)))
 
                         strTemp = strTemp & g_ClsOther.UnitStr(iFlag, _
                                     I_ODR.GetValue(36 + Ch - 42), I_ODR.GetValue(Ch), _
-                                    I_ODR.GetValue(LVM_HISTORY_LOGNO_COL + Ch - 42), _
+                                    I_ODR.GetValue(12 + Ch - 42), _
                                     I_ODR.GetValue(72 + Ch - 42), _
                                     I_ODR.GetValue(30 + Ch - 42), False)
 
@@ -239,13 +238,13 @@ Partial Public Class frmLog
                 For Ch = 48 To 60 - 6 - 1
                     ' Liner Channel
                     Dim strTemp As String
-                    If Not ((I_ODR.GetValue(78 + Ch - 48) = False Or I_ODR.GetValue(Ch) Is DBNull.Value) OrElse I_ODR.GetValue(Ch) = (-101)) Then
+                    If Not ((I_ODR.GetValue(78 + Ch - 48) = False Or I_ODR.GetValue(Ch) Is DBNull.Value) OrElse I_ODR.GetValue(Ch) = (g_ClsConst.NO_DATA)) Then
 
 
                         ' Negative AFTER values are status codes, not readings. Values at or below
                         ' -101 print "---*", -4 to -6 print named states, and any other value
                         ' below -3 prints ERROR.
-                        If I_ODR.GetValue(Ch) <= -101 Then
+                        If I_ODR.GetValue(Ch) <= g_ClsConst.NO_DATA Then
 
                             '   Liner Channel
                             strTemp = "---*"
@@ -267,14 +266,14 @@ Partial Public Class frmLog
 
                             strTemp = g_ClsOther.CheckGasFullScale_(g_ClsOther.catData(iFlag, _
                                  g_ClsOther.GasValueAtFormat(I_ODR.GetValue(Ch), I_ODR.GetValue(24 + Ch - 48), _
-                                g_ClsOther.catFS(I_ODR.GetValue(LVM_HISTORY_LOGNO_COL + Ch - 48), I_ODR.GetValue(36 + Ch - 48)), _
+                                g_ClsOther.catFS(I_ODR.GetValue(12 + Ch - 48), I_ODR.GetValue(36 + Ch - 48)), _
                                 I_ODR.GetValue(60 + Ch - 48), (I_ODR.GetValue(66 + Ch - 48)), I_ODR.GetValue(54 + Ch - 48), _
                                 "", False), I_ODR.GetValue(36 + Ch - 48), True), _
-                                g_ClsOther.catFS(I_ODR.GetValue(LVM_HISTORY_LOGNO_COL + Ch - 48), I_ODR.GetValue(36 + Ch - 48)))
+                                g_ClsOther.catFS(I_ODR.GetValue(12 + Ch - 48), I_ODR.GetValue(36 + Ch - 48)))
 
                             strTemp = strTemp & g_ClsOther.UnitStr(iFlag, _
                                         I_ODR.GetValue(36 + Ch - 48), I_ODR.GetValue(Ch), _
-                                        I_ODR.GetValue(LVM_HISTORY_LOGNO_COL + Ch - 48), _
+                                        I_ODR.GetValue(12 + Ch - 48), _
                                         I_ODR.GetValue(72 + Ch - 48), _
                                         I_ODR.GetValue(30 + Ch - 48), False)
 
@@ -378,18 +377,18 @@ Partial Public Class frmLog
             Dim isTestLog As Boolean = False
 
             Dim strType As String = ""
-            ' After the offset, 14, 16, 22 and 24 print both logs with no month filter. 0 is a
+            ' ORG_INITIAL, INITIAL, CHECKED and EXECUTE print both logs with no month filter. DAY is a
             ' month node: its text becomes the dateGroup, and its parent decides which log is
             ' printed. Any other node leaves both flags False.
-            Select Case tvwHistory.SelectedNode.ImageIndex - 1 - 3
+            Select Case tvwHistory.SelectedNode.ImageIndex
 
-                Case 14, 16, 22, 24
+                Case Bitmaps.LOG.ORG_INITIAL, Bitmaps.LOG.INITIAL, Bitmaps.LOG.CHECKED, Bitmaps.LOG.EXECUTE
                     isCalLog = True
                     isTestLog = True
                     strCheckCmd = ""
                     strType = g_ClsAppMessage.GetMessage("String510")
 
-                Case 0
+                Case Bitmaps.LOG.DAY
 
                     ' A month node with no parent prints both logs.
                     If tvwHistory.SelectedNode.Parent Is Nothing Then
@@ -397,11 +396,11 @@ Partial Public Class frmLog
                         isTestLog = True
                         strType = g_ClsAppMessage.GetMessage("String510")
                     Else
-                        Select Case tvwHistory.SelectedNode.Parent.ImageIndex - 6 - 1
-                            Case 0
+                        Select Case tvwHistory.SelectedNode.Parent.ImageIndex
+                            Case Bitmaps.LOG.ORGANIZATION
                                 isCalLog = True
                                 isTestLog = False
-                            Case 1
+                            Case Bitmaps.LOG.STATION
                                 isCalLog = False
                                 isTestLog = True
                             Case Else

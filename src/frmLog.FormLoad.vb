@@ -58,7 +58,7 @@ Partial Public Class frmLog
     ' ------------------------------------------------------------------------------
     '   機能   :フォームロード処理
     ' ------------------------------------------------------------------------------
-    Private Sub frmData_Load(ByVal sender As Object, ByVal e As System.EventArgs) _
+    Private Sub frmLog_Load(ByVal sender As Object, ByVal e As System.EventArgs) _
     Handles MyBase.Load
 
         Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor

@@ -90,7 +90,7 @@ Partial Public Class frmLog
 
 #Region "Key board and mouse operation"
 
-	Private Sub frmHistory_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
+	Private Sub frmLog_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
 		If e.KeyCode = Keys.F5 Then
 			' The flag is True only while the tree is rebuilt.
 			m_DoNotExec = True
@@ -232,14 +232,14 @@ Partial Public Class frmLog
 				If reader.Read() Then
 					' Scans the six GASnRATIO columns (reader indices 6 to 11) for the first ratio
 					' above zero; col then runs 6..11, or ends at 12 when none is set.
-					For col = 6 To LVM_HISTORY_ID_COL
+					For col = 6 To 11
 						If reader.GetValue(col) > 0 Then
 							Exit For
 						End If
 					Next
 					' With no ratio set, this error is caught below and every menu text is
 					' cleared.
-					If col > LVM_HISTORY_ID_COL Then Err.Raise(-2147220991, , "blank")
+					If col > 11 Then Err.Raise(-2147220991, , "blank")
 					' gasNo is 1..6, so col 8 (GAS3RATIO) gives gasNo 3.
 					gasNo = col - 5
 
@@ -250,7 +250,7 @@ Partial Public Class frmLog
 
 					' A stored -121 or -101 is shown as "*****" instead of a number; the same rule
 					' applies to all six threshold columns.
-					If reader.GetValue(0) = -121 Or reader.GetValue(0) = -101 Then
+					If reader.GetValue(0) = enumGasEventNODATA Or reader.GetValue(0) = g_ClsConst.NO_DATA Then
 						valueText = "*****"
 					Else
 						' "#0" rounds to a whole number, so 12.6 shows as "13", which PadLeft then
@@ -259,28 +259,28 @@ Partial Public Class frmLog
 					End If
 					MenuItem4.Text = "LEL 1st " & valueText.PadLeft(10, " "c)
 
-					If reader.GetValue(1) = -121 Or reader.GetValue(1) = -101 Then
+					If reader.GetValue(1) = enumGasEventNODATA Or reader.GetValue(1) = g_ClsConst.NO_DATA Then
 						valueText = "*****"
 					Else
 						valueText = Format(reader.GetValue(1), "#0")
 					End If
 					MenuItem5.Text = "LEL 2nd " & valueText.PadLeft(10, " "c)
 
-					If reader.GetValue(2) = -121 Or reader.GetValue(2) = -101 Then
+					If reader.GetValue(2) = enumGasEventNODATA Or reader.GetValue(2) = g_ClsConst.NO_DATA Then
 						valueText = "*****"
 					Else
 						valueText = Format(reader.GetValue(2), "#0")
 					End If
 					MenuItem6.Text = "ppm 1st " & valueText.PadLeft(10, " "c)
 
-					If reader.GetValue(3) = -121 Or reader.GetValue(3) = -101 Then
+					If reader.GetValue(3) = enumGasEventNODATA Or reader.GetValue(3) = g_ClsConst.NO_DATA Then
 						valueText = "*****"
 					Else
 						valueText = Format(reader.GetValue(3), "#0")
 					End If
 					MenuItem7.Text = "ppm 2nd " & valueText.PadLeft(10, " "c)
 
-					If reader.GetValue(4) = -121 Or reader.GetValue(4) = -101 Then
+					If reader.GetValue(4) = enumGasEventNODATA Or reader.GetValue(4) = g_ClsConst.NO_DATA Then
 						valueText = "*****"
 					Else
 						' The vol thresholds keep two decimals, so 0.5 shows as "0.50".
@@ -288,7 +288,7 @@ Partial Public Class frmLog
 					End If
 					MenuItem8.Text = "vol 1st " & valueText.PadLeft(10, " "c)
 
-					If reader.GetValue(5) = -121 Or reader.GetValue(5) = -101 Then
+					If reader.GetValue(5) = enumGasEventNODATA Or reader.GetValue(5) = g_ClsConst.NO_DATA Then
 						valueText = "*****"
 					Else
 						valueText = Format(reader.GetValue(5), "#0.00")

@@ -22,10 +22,10 @@ Partial Public Class frmLog
         Dim strModel As String
         Dim lRS As OleDb.OleDbDataReader
         Dim strSql As String
-        Dim strOperator As String
+        Dim strLogNo As String
         Dim strNote As String
         Dim _itemHead As ListViewItem
-        Dim sSortKey As String
+        Dim sUnionSeparator As String
         Dim _flgNew As Boolean = False
         Dim strHist As String = tvwHistory.SelectedNode.FullPath
 
@@ -64,7 +64,7 @@ Partial Public Class frmLog
         Dim iPosTestResult As Integer
         Dim iPosConcentration As Integer
         Dim iPosJudge As Integer
-        Dim iPosSnapData As Single
+        Dim iPosSnapData As Integer
         Dim iPosSnapSts As Integer
 
         Dim RatioTempStr As String
@@ -134,7 +134,7 @@ Partial Public Class frmLog
         ' Column 1 holds the file name, which type 1 replaces with the trend file path built from
         ' the header row.
         strFileName = lvwHistory.SelectedItems(0).SubItems(1).Text
-        strOperator = lvwHistory.SelectedItems(0).SubItems(LVM_HISTORY_LOGNO_COL).Text
+        strLogNo = lvwHistory.SelectedItems(0).SubItems(LVM_HISTORY_LOGNO_COL).Text
 
         '選択ログの日時
         dtLogDate = lvwHistory.SelectedItems(0).SubItems(5).Text
@@ -324,14 +324,14 @@ Partial Public Class frmLog
                 ' センサ情報 
                 Select Case iType
                     ' One SELECT per gas slot, joined by UNION ALL, so each enabled slot becomes
-                    ' one row. sSortKey is empty on the first pass and " UNION ALL " afterwards,
+                    ' one row. sUnionSeparator is empty on the first pass and " UNION ALL " afterwards,
                     ' which puts the separator only between parts. With slots 1 and 3 enabled the
                     ' result has two rows, GASNO 1 and 3, and disabled slots return nothing.
                     Case 4, 7
-                        sSortKey = ""
+                        sUnionSeparator = ""
                         strSql = ""
                         For i = 1 To 6
-                            strSql = strSql & sSortKey
+                            strSql = strSql & sUnionSeparator
                             strSql = strSql & "SELECT"
                             strSql = strSql & " GAS" & CStr(i) & "NAME AS SENSOR ,"
                             strSql = strSql & " GAS" & CStr(i) & "FULL AS FULLSCALE ,"
@@ -358,17 +358,17 @@ Partial Public Class frmLog
                             strSql = strSql & " FROM LOG_HEAD"
                             strSql = strSql & " WHERE SEQNO = " & CStr(lRecSeqno)
                             strSql = strSql & " AND GAS" & CStr(i) & "ENABLE <> 0 "
-                            sSortKey = " UNION ALL "
+                            sUnionSeparator = " UNION ALL "
                         Next
                         ' ORDER BY follows the last part of the union and sorts the whole result.
                         strSql = strSql & "ORDER BY GASNO"
 
                     ' Type 8 uses SNAPSHOT, matched on RELNO rather than SEQNO, with slots 1 to 5.
                     Case 8
-                        sSortKey = ""
+                        sUnionSeparator = ""
                         strSql = ""
                         For i = 1 To 5
-                            strSql = strSql & sSortKey
+                            strSql = strSql & sUnionSeparator
                             strSql = strSql & "SELECT"
                             strSql = strSql & " GAS" & CStr(i) & "NAME AS SENSOR ,"
                             strSql = strSql & " GAS" & CStr(i) & "FULL AS FULLSCALE ,"
@@ -382,7 +382,7 @@ Partial Public Class frmLog
                             strSql = strSql & " FROM SNAPSHOT"
                             strSql = strSql & " WHERE RELNO = " & CStr(lRecSeqno)
                             strSql = strSql & " AND GAS" & CStr(i) & "ENABLE <> 0 "
-                            sSortKey = " UNION ALL "
+                            sUnionSeparator = " UNION ALL "
                         Next
                         strSql = strSql & "ORDER BY GASNO"
 
@@ -410,10 +410,10 @@ Partial Public Class frmLog
                         iDCount = CInt(lhdHeader.txtSampleCount.Text)
                         iDInterval = CInt(lhdHeader.txtSampleInterval.Text)
 
-                        sSortKey = ""
+                        sUnionSeparator = ""
                         strSql = ""
                         For i = 1 To 6
-                            strSql = strSql & sSortKey
+                            strSql = strSql & sUnionSeparator
                             strSql = strSql & "SELECT"
                             strSql = strSql & " GAS" & CStr(i) & "NAME AS SENSOR ,"
                             strSql = strSql & " GAS" & CStr(i) & "FULL AS FULLSCALE ,"
@@ -433,17 +433,17 @@ Partial Public Class frmLog
                             strSql = strSql & " FROM LOG_HEAD"
                             strSql = strSql & " WHERE SEQNO = " & CStr(lRecSeqno)
                             strSql = strSql & " AND GAS" & CStr(i) & "ENABLE <> 0 "
-                            sSortKey = " UNION ALL "
+                            sUnionSeparator = " UNION ALL "
                         Next
                         strSql = strSql & "ORDER BY GASNO"
                     ' Warning and alarm come from the LOG_HEAD row whose SEQNO equals the record's
                     ' RELNO. Sensor rows need an enabled slot, a BEFORE other than NO_DATA, and
                     ' PROCESS_ERR = 0.
                     Case 2
-                        sSortKey = ""
+                        sUnionSeparator = ""
                         strSql = ""
                         For i = 1 To 6
-                            strSql = strSql & sSortKey
+                            strSql = strSql & sUnionSeparator
                             strSql = strSql & "SELECT"
                             strSql = strSql & " c.GAS" & CStr(i) & "NAME AS SENSOR ,"
                             strSql = strSql & " c.GAS" & CStr(i) & "FULL AS FULLSCALE ,"
@@ -466,7 +466,7 @@ Partial Public Class frmLog
                             strSql = strSql & " AND c.GAS" & CStr(i) & "ENABLE <> 0"
                             strSql = strSql & " AND GAS" & CStr(i) & "BEFORE <>" & CStr(g_ClsConst.NO_DATA)
                             strSql = strSql & " AND PROCESS_ERR = 0 "
-                            sSortKey = " UNION ALL "
+                            sUnionSeparator = " UNION ALL "
                         Next
 
                         ' The sensor parts require PROCESS_ERR = 0 and this part requires
@@ -475,7 +475,7 @@ Partial Public Class frmLog
                         ' empty. Every column here must line up in count and order with the
                         ' per-slot SELECT, because UNION ALL matches columns by position, not by
                         ' alias.
-                        strSql = strSql & sSortKey
+                        strSql = strSql & sUnionSeparator
                         strSql = strSql & "SELECT"
                         strSql = strSql & " '' AS SENSOR,"
                         ' The error part carries PROCESS_ERR in the FULLSCALE column, and the
@@ -504,10 +504,10 @@ Partial Public Class frmLog
 
                     Case 6
 
-                        sSortKey = ""
+                        sUnionSeparator = ""
                         strSql = ""
                         For i = 1 To 6
-                            strSql = strSql & sSortKey
+                            strSql = strSql & sUnionSeparator
                             strSql = strSql & "SELECT"
                             strSql = strSql & " GAS" & CStr(i) & "NAME AS SENSOR ,"
                             strSql = strSql & " GAS" & CStr(i) & "FULL AS FULLSCALE ,"
@@ -529,10 +529,10 @@ Partial Public Class frmLog
                             strSql = strSql & " WHERE SEQNO = " & CStr(lRecSeqno)
                             strSql = strSql & " AND GAS" & CStr(i) & "ENABLE <> 0 AND GAS" & CStr(i) & "BEFORE <>" & CStr(g_ClsConst.NO_DATA)
                             strSql = strSql & " AND PROCESS_ERR = 0 "
-                            sSortKey = " UNION ALL "
+                            sUnionSeparator = " UNION ALL "
                         Next
 
-                        strSql = strSql & sSortKey
+                        strSql = strSql & sUnionSeparator
                         strSql = strSql & "SELECT"
                         strSql = strSql & " '' AS SENSOR,"
                         strSql = strSql & " PROCESS_ERR AS FULLSCALE,"
@@ -677,7 +677,6 @@ Partial Public Class frmLog
 
                         ' センサー情報の取得
                         iPosFullscale = lRS.GetOrdinal("FULLSCALE")
-                        ' iPosSnapData is a Single, so the reads below convert it back with CInt.
                         iPosSnapData = lRS.GetOrdinal("VALD")    'スナップショット値
                         iPosSnapSts = lRS.GetOrdinal("STS")      'センサーステータス
 
@@ -836,9 +835,9 @@ Partial Public Class frmLog
                             ' result is reformatted, with NO_DATA in every range argument so no
                             ' instantaneous range applies, and the unit is appended without a
                             ' space.
-                            strResult = g_ClsOther.CheckGasFullScale_(lRS.GetValue(CInt(iPosSnapData)), lRS.GetValue(iPosFullscale))
+                            strResult = g_ClsOther.CheckGasFullScale_(lRS.GetValue(iPosSnapData), lRS.GetValue(iPosFullscale))
                             If IsNumeric(strResult) Then
-                                strResult = g_ClsOther.GasValueAtFormat(lRS.GetValue(CInt(iPosSnapData)), CInt(lRS.GetValue(iPosPoint)), _
+                                strResult = g_ClsOther.GasValueAtFormat(lRS.GetValue(iPosSnapData), CInt(lRS.GetValue(iPosPoint)), _
                                 g_ClsConst.NO_DATA, g_ClsConst.NO_DATA, g_ClsConst.NO_DATA, g_ClsConst.NO_DATA, "", False)
                                 strResult = strResult & lRS.GetValue(iPosUnit)
                             End If
@@ -855,9 +854,9 @@ Partial Public Class frmLog
                                 & "(" & Format(lRS.GetValue(iPosFullscale), g_ClsOther.GasValueFormat(lRS.GetValue(iPosPoint))) & lRS.GetValue(iPosUnit) & ")")
                             _itemHead.UseItemStyleForSubItems = False
 
-                            strResult = g_ClsOther.CheckGasFullScale_(lRS.GetValue(CInt(iPosSnapData)), lRS.GetValue(iPosFullscale))
+                            strResult = g_ClsOther.CheckGasFullScale_(lRS.GetValue(iPosSnapData), lRS.GetValue(iPosFullscale))
                             If IsNumeric(strResult) Then
-                                strResult = g_ClsOther.GasValueAtFormat(lRS.GetValue(CInt(iPosSnapData)), CInt(lRS.GetValue(iPosPoint)), _
+                                strResult = g_ClsOther.GasValueAtFormat(lRS.GetValue(iPosSnapData), CInt(lRS.GetValue(iPosPoint)), _
                                 g_ClsConst.NO_DATA, g_ClsConst.NO_DATA, g_ClsConst.NO_DATA, g_ClsConst.NO_DATA, "", False)
                                 strResult = strResult & lRS.GetValue(iPosUnit)
                             End If

@@ -13,9 +13,7 @@ Partial Public Class frmLog
         ' Log‚Ìˆê——ÁĪ‚ðXV
         ' 2008/5/13 ID”‚Ì’ljÁ
         Dim lvItem As System.Windows.Forms.ListViewItem
-        ' 2009/03/03 Ver1.2.1.0 fc)e®•Û Add Start
         Dim lvSubItem As System.Windows.Forms.ListViewItem.ListViewSubItem
-        ' 2009/03/03 Ver1.2.1.0 fc)e®•Û Add End
         Dim FullPath As String = tvwHistory.SelectedNode.FullPath
         Dim DateStr As String
         Dim ListName As String
@@ -44,10 +42,10 @@ Partial Public Class frmLog
         Dim SType As String
         Dim JudgeStr As String
         Dim sqlStr_w As String
-        Dim tmpField As Integer
-        Dim tmpField2 As Integer
-        Dim tmpField3 As Integer
-        Dim tmpField4 As Integer
+        Dim AlarmTypeField As Integer
+        Dim NoteField As Integer
+        Dim GasNameField As Integer
+        Dim LogNoField As Integer
         Dim ColNO_Count As Short
         Dim tmp_prc_dt As DateTime
         Dim tmp_prd_dt As DateTime
@@ -131,31 +129,31 @@ Partial Public Class frmLog
                     ' the time. For month 12 the upper bound is the first day of month 1 of the
                     ' following year. Every branch below uses the same bounds.
                     sqlStr = sqlStr + " WHERE DATES >= #" & Format(New Date(DateStr.Substring(0, 4), DateStr.Substring(5, 2), 1), "s").Substring(0, 10) & "# AND DATES < #" & Format(New Date(DateStr.Substring(0, 4), DateStr.Substring(5, 2), 1).AddMonths(1), "s").Substring(0, 10) & "#"
-                    sqlStr = sqlStr + " AND TYPES =" & CStr(1)
+                    sqlStr = sqlStr + " AND TYPES =" & CStr(HeaderTypeEnums.enumHeadInterval)
                 Case 7 ' ƒoƒ“ƒv‚ƒeƒXƒg—š–ó
                     sqlStr = "SELECT DISTINCT"
                     sqlStr = sqlStr + " SERIALNO, STATIONID, USERID, MODEL, DATES AS LOGDATE, DCOUNT, '' AS OPT2, SEQNO AS ID, [NAMES] AS LOGNO"
                     sqlStr = sqlStr + " FROM LOG_HEAD"
                     sqlStr = sqlStr + " WHERE DATES >= #" & Format(New Date(DateStr.Substring(0, 4), DateStr.Substring(5, 2), 1), "s").Substring(0, 10) & "# AND DATES < #" & Format(New Date(DateStr.Substring(0, 4), DateStr.Substring(5, 2), 1).AddMonths(1), "s").Substring(0, 10) & "#"
-                    sqlStr = sqlStr + " AND TYPES =" & CStr(9)
+                    sqlStr = sqlStr + " AND TYPES =" & CStr(HeaderTypeEnums.enumHeadBarhole)
                 Case 8 ' “d‰Î/ƒpƒ[ƒIƒ“—š–ó
                     sqlStr = "SELECT DISTINCT"
                     sqlStr = sqlStr + " SERIALNO, STATIONID, USERID, MODEL, DATES AS LOGDATE, DCOUNT, '' AS OPT2, SEQNO AS ID, [NAMES] AS LOGNO"
                     sqlStr = sqlStr + " FROM LOG_HEAD"
                     sqlStr = sqlStr + " WHERE DATES >= #" & Format(New Date(DateStr.Substring(0, 4), DateStr.Substring(5, 2), 1), "s").Substring(0, 10) & "# AND DATES < #" & Format(New Date(DateStr.Substring(0, 4), DateStr.Substring(5, 2), 1).AddMonths(1), "s").Substring(0, 10) & "#"
-                    sqlStr = sqlStr + " AND TYPES =" & CStr(LVM_HISTORY_ID_COL)
+                    sqlStr = sqlStr + " AND TYPES =" & CStr(HeaderTypeEnums.enumHeadSnapShot)
                 Case 9 ' “d‰Î/ƒpƒ[ƒIƒtƒ‚‚è—š–ó
                     sqlStr = "SELECT DISTINCT"
                     sqlStr = sqlStr + " SERIALNO, STATIONID, USERID, MODEL, DATES AS LOGDATE, DCOUNT, '' AS OPT2, SEQNO AS ID, [NAMES] AS LOGNO"
                     sqlStr = sqlStr + " FROM LOG_HEAD"
                     sqlStr = sqlStr + " WHERE DATES >= #" & Format(New Date(DateStr.Substring(0, 4), DateStr.Substring(5, 2), 1), "s").Substring(0, 10) & "# AND DATES < #" & Format(New Date(DateStr.Substring(0, 4), DateStr.Substring(5, 2), 1).AddMonths(1), "s").Substring(0, 10) & "#"
-                    sqlStr = sqlStr + " AND TYPES =" & CStr(13)
+                    sqlStr = sqlStr + " AND TYPES =" & CStr(HeaderTypeEnums.enumHeadLeakSnapShot)
                 Case 1  ' IDSŽŽ—{—š–ó
                     sqlStr = "SELECT DISTINCT"
                     sqlStr = sqlStr + " SERIALNO, STATIONID, USERID, MODEL, DATES AS LOGDATE, DCOUNT, '' AS OPT2, SEQNO AS ID, [NAMES] AS LOGNO"
                     sqlStr = sqlStr + " FROM LOG_HEAD"
                     sqlStr = sqlStr + " WHERE DATES >= #" & Format(New Date(DateStr.Substring(0, 4), DateStr.Substring(5, 2), 1), "s").Substring(0, 10) & "# AND DATES < #" & Format(New Date(DateStr.Substring(0, 4), DateStr.Substring(5, 2), 1).AddMonths(1), "s").Substring(0, 10) & "#"
-                    sqlStr = sqlStr + " AND TYPES =" & CStr(2)
+                    sqlStr = sqlStr + " AND TYPES =" & CStr(HeaderTypeEnums.enumHeadAlarm)
                 Case 2  ' Š‰ïƒOƒ‹[ƒv—š–ó
                     sqlStr = "SELECT DISTINCT"
                     sqlStr = sqlStr + " CH.SERIALNO, CH.STATIONID , CH.USERID, LH.MODEL, CH.DATES AS LOGDATE, 0 AS JUDGE, 0 AS PC, CH.SEQNO AS ID, 0 AS LOGNO"
@@ -185,7 +183,7 @@ Partial Public Class frmLog
                     sqlStr = sqlStr + " LH.SERIALNO, LH.STATIONID, LH.USERID, LH.MODEL, AE.DATES AS LOGDATE, AE.GASNAME, AE.ALARM_TYPE, AE.SEQNO AS ID, 0 AS LOGNO, AE.GASNO"
                     sqlStr = sqlStr + " FROM ALARM_EVENT AS AE, LOG_HEAD AS LH"
                     sqlStr = sqlStr + " WHERE AE.DATES >= #" & Format(New Date(DateStr.Substring(0, 4), DateStr.Substring(5, 2), 1), "s").Substring(0, 10) & "# AND AE.DATES < #" & Format(New Date(DateStr.Substring(0, 4), DateStr.Substring(5, 2), 1).AddMonths(1), "s").Substring(0, 10) & "#"
-                    sqlStr = sqlStr + " AND LH.TYPES =" & CStr(5)
+                    sqlStr = sqlStr + " AND LH.TYPES =" & CStr(HeaderTypeEnums.enumHeadAlarmEvent)
                     sqlStr = sqlStr + " AND AE.RELNO = LH.SEQNO "
 
                 Case 5  ' IDS—š–ó
@@ -277,7 +275,7 @@ Partial Public Class frmLog
                 sqlStr = sqlStr + " LH.SERIALNO, LH.STATIONID, LH.USERID, LH.MODEL, TE.DATES AS LOGDATE, TE.GASNAME, TE.ALARM_TYPE, TE.SEQNO AS ID, 0 AS LOGNO, TE.GASNO"
                 sqlStr = sqlStr + " FROM TROUBLE_EVENT AS TE, LOG_HEAD AS LH"
                 sqlStr = sqlStr + " WHERE TE.DATES >= #" & Format(New Date(DateStr.Substring(0, 4), DateStr.Substring(5, 2), 1), "s").Substring(0, 10) & "# AND TE.DATES < #" & Format(New Date(DateStr.Substring(0, 4), DateStr.Substring(5, 2), 1).AddMonths(1), "s").Substring(0, 10) & "#"
-                sqlStr = sqlStr + " AND LH.TYPES =" & CStr(6)
+                sqlStr = sqlStr + " AND LH.TYPES =" & CStr(HeaderTypeEnums.enumHeadTrouble)
                 sqlStr = sqlStr + " AND TE.RELNO = LH.SEQNO "
                 sqlStr = sqlStr & sqlStr_w
 
@@ -291,7 +289,7 @@ Partial Public Class frmLog
                     sqlStr = sqlStr + " LH.SERIALNO, LH.STATIONID, LH.USERID, LH.MODEL, PE.DATES AS LOGDATE , 'Body' AS GASNAME, POWER_TYPE AS ALARM_TYPE, PE.SEQNO AS ID, -1 AS LOGNO, 15 AS GASNO"
                     sqlStr = sqlStr + " FROM POWER_EVENT AS PE, LOG_HEAD AS LH"
                     sqlStr = sqlStr + " WHERE PE.DATES >= #" & Format(New Date(DateStr.Substring(0, 4), DateStr.Substring(5, 2), 1), "s").Substring(0, 10) & "# AND PE.DATES < #" & Format(New Date(DateStr.Substring(0, 4), DateStr.Substring(5, 2), 1).AddMonths(1), "s").Substring(0, 10) & "#"
-                    sqlStr = sqlStr + " AND LH.TYPES =" & CStr(7)
+                    sqlStr = sqlStr + " AND LH.TYPES =" & CStr(HeaderTypeEnums.enumHeadPower)
                     sqlStr = sqlStr + " AND PE.RELNO = LH.SEQNO "
                     sqlStr = sqlStr & sqlStr_w
                 End If
@@ -331,7 +329,7 @@ Partial Public Class frmLog
             lvwHistory.Columns.Add(g_ClsAppMessage.GetMessage("String076"), 200, HorizontalAlignment.Left)
             Select Case ListType
                 Case 1, 4         ' ‹@ŠíƒGƒ‰[—š–ó,Š‰ï‚
-                    lvwHistory.Columns.Add(g_ClsAppMessage.GetMessage("String180"), 200, HorizontalAlignment.Right) ' Ver1.2.2.1
+                    lvwHistory.Columns.Add(g_ClsAppMessage.GetMessage("String180"), 200, HorizontalAlignment.Right)
 
                 Case 2, 6         ' ƒoƒ“ƒv‚ƒeƒXƒg—š–ó
                     lvwHistory.Columns.Add(g_ClsAppMessage.GetMessage("String105"), 200, HorizontalAlignment.Center)
@@ -381,15 +379,14 @@ Partial Public Class frmLog
                     JudgeField = MyReader.GetOrdinal("JUDGE")
                 Case 3
                     GasPos = MyReader.GetOrdinal("GASNO")
-                    tmpField3 = MyReader.GetOrdinal("GASNAME")
-                    tmpField = MyReader.GetOrdinal("ALARM_TYPE")
+                    GasNameField = MyReader.GetOrdinal("GASNAME")
+                    AlarmTypeField = MyReader.GetOrdinal("ALARM_TYPE")
                 Case 5
-                    tmpField2 = MyReader.GetOrdinal("NOTE")
+                    NoteField = MyReader.GetOrdinal("NOTE")
             End Select
 
             I_FIELD = MyReader.GetOrdinal("ID")
-            '2009/03/30 Ver1.2.2.1
-            tmpField4 = MyReader.GetOrdinal("LOGNO")
+            LogNoField = MyReader.GetOrdinal("LOGNO")
 
             ' ItemCount starts at 1 and is formatted to at least four digits: 7 becomes "0007",
             ' and 12345 stays "12345".
@@ -406,42 +403,42 @@ Partial Public Class frmLog
                         ' Ñº°Ù‚ð”½“]‚³‚¹‚é
                         Select Case Trim(CStr(MyReader.GetValue(M_FIELD)))
                             Case "EAGLE2"
-                                lvItem = lvwHistory.Items.Add(Format(ItemCount, "0000"), 21)
+                                lvItem = lvwHistory.Items.Add(Format(ItemCount, "0000"), EnumDataImage.DEVICEEAGLE2CL)
 
                             Case "GX-2012"
-                                lvItem = lvwHistory.Items.Add(Format(ItemCount, "0000"), 27)
+                                lvItem = lvwHistory.Items.Add(Format(ItemCount, "0000"), EnumDataImage.DEVICE2012CL)
 
                             Case "Gas Tracer"
-                                lvItem = lvwHistory.Items.Add(Format(ItemCount, "0000"), 29)
+                                lvItem = lvwHistory.Items.Add(Format(ItemCount, "0000"), EnumDataImage.DEVICE2012GTCL)
 
                             Case "GX-2009"
-                                lvItem = lvwHistory.Items.Add(Format(ItemCount, "0000"), 19)
+                                lvItem = lvwHistory.Items.Add(Format(ItemCount, "0000"), EnumDataImage.DEVICE2009CL)
 
                             Case "CX-2"
-                                lvItem = lvwHistory.Items.Add(Format(ItemCount, "0000"), 33)
+                                lvItem = lvwHistory.Items.Add(Format(ItemCount, "0000"), EnumDataImage.DEVICECX2CL)
                             Case "GP-03", "OX-03", "HS-03", "CO-03"
-                                lvItem = lvwHistory.Items.Add(Format(ItemCount, "0000"), 35)
+                                lvItem = lvwHistory.Items.Add(Format(ItemCount, "0000"), EnumDataImage.DEVICE03CL)
                             Case Else
                                 lvItem = lvwHistory.Items.Add(Format(ItemCount, "0000"))
                         End Select
                     Else
                         Select Case Trim(CStr(MyReader.GetValue(M_FIELD)))
                             Case "EAGLE2"
-                                lvItem = lvwHistory.Items.Add(Format(ItemCount, "0000"), 20)
+                                lvItem = lvwHistory.Items.Add(Format(ItemCount, "0000"), EnumDataImage.DEVICEEAGLE2)
 
                             Case "GX-2012"
-                                lvItem = lvwHistory.Items.Add(Format(ItemCount, "0000"), 26)
+                                lvItem = lvwHistory.Items.Add(Format(ItemCount, "0000"), EnumDataImage.DEVICE2012)
 
                             Case "Gas Tracer"
-                                lvItem = lvwHistory.Items.Add(Format(ItemCount, "0000"), 28)
+                                lvItem = lvwHistory.Items.Add(Format(ItemCount, "0000"), EnumDataImage.DEVICE2012GT)
 
                             Case "GX-2009"
-                                lvItem = lvwHistory.Items.Add(Format(ItemCount, "0000"), 18)
+                                lvItem = lvwHistory.Items.Add(Format(ItemCount, "0000"), EnumDataImage.DEVICE2009)
 
                             Case "CX-2"
-                                lvItem = lvwHistory.Items.Add(Format(ItemCount, "0000"), 32)
+                                lvItem = lvwHistory.Items.Add(Format(ItemCount, "0000"), EnumDataImage.DEVICECX2)
                             Case "GP-03", "OX-03", "HS-03", "CO-03"
-                                lvItem = lvwHistory.Items.Add(Format(ItemCount, "0000"), 34)
+                                lvItem = lvwHistory.Items.Add(Format(ItemCount, "0000"), EnumDataImage.DEVICE03)
                             Case Else
                                 lvItem = lvwHistory.Items.Add(Format(ItemCount, "0000"))
                         End Select
@@ -497,8 +494,7 @@ Partial Public Class frmLog
                     lvItem.SubItems.Add("")
 
                     lvItem.SubItems.Add(MyReader.GetValue(I_FIELD))
-                    '2009/03/03 Ver1.2.2.1
-                    lvItem.SubItems.Add(MyReader.GetValue(tmpField4))
+                    lvItem.SubItems.Add(MyReader.GetValue(LogNoField))
                     ItemCount += 1
 
                 Loop
@@ -514,11 +510,11 @@ Partial Public Class frmLog
                     Select Case ListType
                         Case 4 ' IDS—š–ó
                             ' Š‰ïƒOƒ‹[ƒv—š–ó
-                            lvItem = lvwHistory.Items.Add(Format(ItemCount, "0000"), 10)
+                            lvItem = lvwHistory.Items.Add(Format(ItemCount, "0000"), EnumDataImage.INTERVAL_GRAPH)
                             ItemCount += 1
                         Case 7 ' “d‰Î/ƒpƒ[ƒIƒtƒ‚‚è—š–ó
                             ' Š‰ïƒGƒ‰[
-                            lvItem = lvwHistory.Items.Add(Format(ItemCount, "0000"), 23)
+                            lvItem = lvwHistory.Items.Add(Format(ItemCount, "0000"), EnumDataImage.BARHOLE_G)
                             ItemCount += 1
                         Case 8 ' “d‰Î/ƒpƒ[ƒIƒtƒ‚‚è—š–ó
                             PonPoff(model_name, SN, prc_dt, tmp_prc_dt, tmp_prd_dt)
@@ -528,29 +524,29 @@ Partial Public Class frmLog
                             If prd_dt <> tmp_prc_dt Then
                                 prd_dt = tmp_prc_dt
                                 ' Š‰ïƒGƒ‰[
-                                lvItem = lvwHistory.Items.Add(Format(ItemCount, "0000"), 25)
+                                lvItem = lvwHistory.Items.Add(Format(ItemCount, "0000"), EnumDataImage.SNAPSHOT_G)
                                 ItemCount += 1
                             End If
                         Case 9
                             PonPoff(model_name, SN, prc_dt, tmp_prc_dt, tmp_prd_dt)
                             If prd_dt <> tmp_prc_dt Then
                                 prd_dt = tmp_prc_dt
-                                lvItem = lvwHistory.Items.Add(Format(ItemCount, "0000"), 31)
+                                lvItem = lvwHistory.Items.Add(Format(ItemCount, "0000"), EnumDataImage.LEAKSNAP_G)
                                 ItemCount += 1
                             End If
                         Case 1      ' ‹@ŠíƒGƒ‰[—š–ó
                             ' Š‰ïƒOƒ‹[ƒv—š–ó
-                            lvItem = lvwHistory.Items.Add(Format(ItemCount, "0000"), LVM_HISTORY_ID_COL)
+                            lvItem = lvwHistory.Items.Add(Format(ItemCount, "0000"), EnumDataImage.ALARM_GRAPH)
                             ItemCount += 1
                         Case 3      ' ƒAƒ‰[ƒ€—š–ó
                             ' t•¶Žš—ñƒOƒ‹[ƒW§–ï
-                            lvItem = lvwHistory.Items.Add(Format(ItemCount, "0000"), 15)
+                            lvItem = lvwHistory.Items.Add(Format(ItemCount, "0000"), EnumDataImage.EVENTDATA)
                             ItemCount += 1
                         Case 5      ' Š‰ïƒOƒ‹[ƒv—š–ó
-                            lvItem = lvwHistory.Items.Add(Format(ItemCount, "0000"), 17)
+                            lvItem = lvwHistory.Items.Add(Format(ItemCount, "0000"), EnumDataImage.NOTE)
                             ItemCount += 1
                         Case Else
-                            lvItem = lvwHistory.Items.Add(Format(ItemCount, "0000"), LVM_HISTORY_LOGNO_COL)
+                            lvItem = lvwHistory.Items.Add(Format(ItemCount, "0000"), EnumDataImage.LIST)
                             ItemCount += 1
                     End Select
 
@@ -564,9 +560,7 @@ Partial Public Class frmLog
                     If ListType = 4 Or ListType = 1 Then
                         ' IDS—š–ó
                         ' Š‰ïƒOƒ‹[ƒv—š–ó
-                        ' 20081029Add Stat
                         lvItem.SubItems.Add(MyReader.GetValue(stp_cnt))
-                        ' 20081029Add End
                         lvItem.SubItems.Add("")
                         lvItem.SubItems.Add("")
                         lvItem.SubItems.Add("")
@@ -594,7 +588,7 @@ Partial Public Class frmLog
                         ' 2016/01/20 Şìª¤×°
                         SType = g_ClsStringHandler.DBNull2NullStr(MyReader.GetValue(GasPos))
                         If SType = "15" Then
-                            ' 2015/12/18 E2->GT Union “o˜^‚ðŽÀŽ{ Start
+                            ' 2015/12/18 E2->GT Union “o˜^‚ðŽÀŽ{
                             lvItem.SubItems.Add("-")
                         Else
                             ' GASNO is stored from 0 and shown from 1, so a stored 0 displays as
@@ -603,22 +597,20 @@ Partial Public Class frmLog
                         End If
 
 
-                        SType = g_ClsStringHandler.DBNull2NullStr(MyReader.GetValue(tmpField3))
+                        SType = g_ClsStringHandler.DBNull2NullStr(MyReader.GetValue(GasNameField))
                         lvItem.SubItems.Add(SType)
                         ' LOGNO -1 occurs only on power rows. For those rows ALARM_TYPE 0 means
                         ' power off, and any other value means power on.
-                        If MyReader.GetValue(tmpField4) = -1 Then
-                            If MyReader.GetValue(tmpField) = 0 Then
+                        If MyReader.GetValue(LogNoField) = -1 Then
+                            If MyReader.GetValue(AlarmTypeField) = 0 Then
                                 SType = "POWER OFF"
                             Else
                                 SType = "POWER ON"
                             End If
                             lvItem.SubItems.Add(SType)
                         Else
-                            '2009/04/17 Ver1.2.2.1 '--------------------------------------------------------------------------------------
                             ' Ý’è’l‚ð•\Ž¦‚·‚é
-                            lvItem.SubItems.Add(g_ClsOther.GasValueAtFormat(MyReader.GetValue(tmpField), 0, -101.0F, -101.0F, -101, -101.0F, "", False))
-                            '2009/04/17 '-------------------------------------------------------------------------------------------------
+                            lvItem.SubItems.Add(g_ClsOther.GasValueAtFormat(MyReader.GetValue(AlarmTypeField), 0, g_ClsConst.NO_DATA, g_ClsConst.NO_DATA, g_ClsConst.NO_DATA, g_ClsConst.NO_DATA, "", False))
                         End If
 
 
@@ -626,8 +618,7 @@ Partial Public Class frmLog
                         lvItem.SubItems.Add("")
 
                     ElseIf ListType = 5 Then
-                        SType = g_ClsStringHandler.DBNull2NullStr(MyReader.GetValue(tmpField2))
-                        ' 20090125 Stat
+                        SType = g_ClsStringHandler.DBNull2NullStr(MyReader.GetValue(NoteField))
                         If Len(SType) > 30 Then
                             ' Notes longer than 30 characters are cut to 30 and marked with an
                             ' asterisk, so a 45-character note shows as 31 characters.
@@ -642,8 +633,7 @@ Partial Public Class frmLog
 
                     lvItem.SubItems.Add(MyReader.GetValue(I_FIELD))
 
-                    '2009/03/03 Ver1.2.2.1
-                    lvItem.SubItems.Add(MyReader.GetValue(tmpField4))
+                    lvItem.SubItems.Add(MyReader.GetValue(LogNoField))
 
                 Loop
                 MyReader.Close()

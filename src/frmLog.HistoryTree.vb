@@ -15,12 +15,10 @@ Partial Public Class frmLog
         Dim j As Integer
         Dim intSerialNoOrdinal As Integer
         Dim strFieldName As String
-        Dim strFileName As String
         Dim Node As TreeNode
         Dim strName As String
         Dim intIndex As Integer
         Dim strSQL As String
-        Dim strTemp As String
         Dim strType As String
         Dim strDevice As String
         Dim bUpdating As Boolean = False
@@ -68,7 +66,7 @@ Partial Public Class frmLog
                 strSQL += " MODEL, FORMAT(DATES,'yyyy/MM') AS DATE_GROUP, " & 1 & " AS TYPE"
             End If
             strSQL += " FROM LOG_HEAD"
-            strSQL += " WHERE TYPES =" & 2
+            strSQL += " WHERE TYPES =" & CStr(HeaderTypeEnums.enumHeadAlarm)
             If m_SerialNo <> "" Then
                 ' Quotes are doubled so a serial number containing an apostrophe stays inside the
                 ' SQL string literal.
@@ -95,7 +93,7 @@ Partial Public Class frmLog
             strSQL += " FROM LOG_HEAD"
             ' LOG_HEAD rows with TYPES 1 are shown as TYPE 4. TYPES 9, 11 and 13 map to 7, 8 and 9
             ' in the branches below.
-            strSQL += " WHERE TYPES =" & 1
+            strSQL += " WHERE TYPES =" & CStr(HeaderTypeEnums.enumHeadInterval)
             If m_SerialNo <> "" Then
                 strSQL += " AND SERIALNO = '" & m_SerialNo.Replace("'", "''") & "'"
             End If
@@ -119,7 +117,7 @@ Partial Public Class frmLog
                 strSQL += " MODEL, FORMAT(DATES,'yyyy/MM') AS DATE_GROUP, " & 7 & " AS TYPE"
             End If
             strSQL += " FROM LOG_HEAD"
-            strSQL += " WHERE TYPES =" & 9
+            strSQL += " WHERE TYPES =" & CStr(HeaderTypeEnums.enumHeadBarhole)
             If m_SerialNo <> "" Then
                 strSQL += " AND SERIALNO = '" & m_SerialNo.Replace("'", "''") & "'"
             End If
@@ -252,7 +250,7 @@ Partial Public Class frmLog
             End If
 
             strSQL += " FROM LOG_HEAD"
-            strSQL += " WHERE TYPES =" & 11
+            strSQL += " WHERE TYPES =" & CStr(HeaderTypeEnums.enumHeadSnapShot)
             If m_SerialNo <> "" Then
                 strSQL += " AND SERIALNO = '" & m_SerialNo.Replace("'", "''") & "'"
             End If
@@ -278,7 +276,7 @@ Partial Public Class frmLog
             End If
 
             strSQL += " FROM LOG_HEAD"
-            strSQL += " WHERE TYPES =" & 13
+            strSQL += " WHERE TYPES =" & CStr(HeaderTypeEnums.enumHeadLeakSnapShot)
 
             If m_SerialNo <> "" Then
                 strSQL += " AND SERIALNO = '" & m_SerialNo.Replace("'", "''") & "'"
@@ -487,32 +485,30 @@ Partial Public Class frmLog
 
                             ' The icon depends on which column this level came from, not on its
                             ' text, except for the TYPE level.
-                            strFileName = strFieldName
 
-                            Select Case strFileName
+                            Select Case strFieldName
                                 Case "TYPE"
                                     ' The icon is found by matching the localized text back to its
                                     ' message. If two messages had the same text, the first match
                                     ' here would win.
-                                    strTemp = strName
-                                    If strTemp = g_ClsAppMessage.GetMessage("String061") Then
-                                        Node.ImageIndex = 5
-                                    ElseIf strTemp = g_ClsAppMessage.GetMessage("String062") Then
-                                        Node.ImageIndex = 6
-                                    ElseIf strTemp = g_ClsAppMessage.GetMessage("String063") Then
-                                        Node.ImageIndex = 7
-                                    ElseIf strTemp = g_ClsAppMessage.GetMessage("String064") Then
-                                        Node.ImageIndex = 8
-                                    ElseIf strTemp = g_ClsAppMessage.GetMessage("String065") Then
-                                        Node.ImageIndex = 9
-                                    ElseIf strTemp = g_ClsAppMessage.GetMessage("String066") Then
-                                        Node.ImageIndex = 16
-                                    ElseIf strTemp = g_ClsAppMessage.GetMessage("String069") Then
-                                        Node.ImageIndex = 22
-                                    ElseIf strTemp = g_ClsAppMessage.GetMessage("String070") Then
-                                        Node.ImageIndex = 24
-                                    ElseIf strTemp = g_ClsAppMessage.GetMessage("String080") Then
-                                        Node.ImageIndex = 30
+                                    If strName = g_ClsAppMessage.GetMessage("String061") Then
+                                        Node.ImageIndex = EnumDataImage.INTERVAL
+                                    ElseIf strName = g_ClsAppMessage.GetMessage("String062") Then
+                                        Node.ImageIndex = EnumDataImage.ALARM
+                                    ElseIf strName = g_ClsAppMessage.GetMessage("String063") Then
+                                        Node.ImageIndex = EnumDataImage.CALIBRATION
+                                    ElseIf strName = g_ClsAppMessage.GetMessage("String064") Then
+                                        Node.ImageIndex = EnumDataImage.TEST
+                                    ElseIf strName = g_ClsAppMessage.GetMessage("String065") Then
+                                        Node.ImageIndex = EnumDataImage.EVNT
+                                    ElseIf strName = g_ClsAppMessage.GetMessage("String066") Then
+                                        Node.ImageIndex = EnumDataImage.MEMO
+                                    ElseIf strName = g_ClsAppMessage.GetMessage("String069") Then
+                                        Node.ImageIndex = EnumDataImage.BARHOLE
+                                    ElseIf strName = g_ClsAppMessage.GetMessage("String070") Then
+                                        Node.ImageIndex = EnumDataImage.SNAPSHOT
+                                    ElseIf strName = g_ClsAppMessage.GetMessage("String080") Then
+                                        Node.ImageIndex = EnumDataImage.LEAKSNAP
                                     End If
                                 Case "SERIALNO"
                                     ' The model is read from the row that first creates this
@@ -521,30 +517,30 @@ Partial Public Class frmLog
                                     ' icon index from this code.
                                     strDevice = Trim(reader.GetValue(intSerialNoOrdinal))
                                     If strDevice = "EAGLE2" Then
-                                        Node.ImageIndex = 20
+                                        Node.ImageIndex = EnumDataImage.DEVICEEAGLE2
                                     ElseIf strDevice = "GX-2012" Then
-                                        Node.ImageIndex = 26
+                                        Node.ImageIndex = EnumDataImage.DEVICE2012
                                     ElseIf strDevice = "Gas Tracer" Then
-                                        Node.ImageIndex = 28
+                                        Node.ImageIndex = EnumDataImage.DEVICE2012GT
                                     ElseIf strDevice = "GX-2009" Then
-                                        Node.ImageIndex = 18
+                                        Node.ImageIndex = EnumDataImage.DEVICE2009
                                     ElseIf strDevice = "CX-2" Then
-                                        Node.ImageIndex = 32
+                                        Node.ImageIndex = EnumDataImage.DEVICECX2
                                     ElseIf strDevice = "GP-03" _
                                         OrElse strDevice = "OX-03" _
                                         OrElse strDevice = "HS-03" _
                                         OrElse strDevice = "CO-03" _
                                         Then
-                                        Node.ImageIndex = 34
+                                        Node.ImageIndex = EnumDataImage.DEVICE03
                                     End If
                                 Case "STATIONID"
-                                    Node.ImageIndex = 2
+                                    Node.ImageIndex = EnumDataImage.STATION
                                 Case "USERID"
-                                    Node.ImageIndex = 3
+                                    Node.ImageIndex = EnumDataImage.USER
                                 ' Any other column reaching this point is DATE_GROUP, the month
                                 ' level.
                                 Case Else
-                                    Node.ImageIndex = 4
+                                    Node.ImageIndex = EnumDataImage.YEARMONTH
                             End Select
 
                             ' Keeping the selected icon equal to the normal one stops the icon

@@ -22,7 +22,7 @@ Partial Public Class frmLog
 		Dim strName As String = ""
 		Dim strLogNO As String = ""
 		Dim objOleDbCon As OleDbCon = Nothing
-		Dim strStationID As String = ""
+		Dim strSerialNo As String = ""
 		Dim blnSingleLog As Boolean
 		Dim strSQL As String = ""
 		Dim strSerialSQL As String = ""
@@ -43,14 +43,14 @@ Partial Public Class frmLog
 		Dim strComma As String
 		Dim lngTarget As Short
 		Dim lngCount As Integer
-		Dim lngRelno As Integer
+		Dim lngNodeIndex As Integer
 		Dim objTreeNodes As TreeNodeCollection
 		Dim strNode As String
 		
 		Try
 			If lvwHistory.Columns(0).Text = g_ClsAppMessage.GetMessage("String121") Then
 				lngSeqno = CInt(lvwHistory.Items(m_lastSelectedIndex).SubItems(LVM_HISTORY_ID_COL).Text)
-				strStationID = lvwHistory.Items(m_lastSelectedIndex).SubItems(1).Text
+				strSerialNo = lvwHistory.Items(m_lastSelectedIndex).SubItems(1).Text
 				strName = lvwHistory.Items(m_lastSelectedIndex).SubItems(4).Text
 				strLogNO = lvwHistory.Items(m_lastSelectedIndex).SubItems(LVM_HISTORY_LOGNO_COL).Text
 				strEventDate = lvwHistory.Items(m_lastSelectedIndex).SubItems(5).Text
@@ -72,7 +72,7 @@ Partial Public Class frmLog
 			
 			If Not blnSingleLog Then
 				If rdbType.Checked Then
-					If msgType = 4 Then
+					If msgType = EnumDataImage.YEARMONTH Then
 						strSource = lvwHistory.Items(m_lastSelectedIndex).Text
 					Else
 						strSource = Mid(strSeries, InStrRev(strSeries, "\", -1, CompareMethod.Binary) + 1)
@@ -86,14 +86,14 @@ Partial Public Class frmLog
 				End If
 				
 				Select Case msgType
-					Case 2, 3, 18, 20, 26, 28
+					Case EnumDataImage.STATION, EnumDataImage.USER, EnumDataImage.DEVICE2009, EnumDataImage.DEVICEEAGLE2, EnumDataImage.DEVICE2012, EnumDataImage.DEVICE2012GT
 						delType = 1
-					Case 4
+					Case EnumDataImage.YEARMONTH
 						If selected Is Nothing Then
 							delType = 6
 						Else
 							Select Case selected.ImageIndex
-								Case 5, 6, 7, 8, 9, 16, 22, 24, 30
+								Case EnumDataImage.INTERVAL, EnumDataImage.ALARM, EnumDataImage.CALIBRATION, EnumDataImage.TEST, EnumDataImage.EVNT, EnumDataImage.MEMO, EnumDataImage.BARHOLE, EnumDataImage.SNAPSHOT, EnumDataImage.LEAKSNAP
 									parentNode = selected.Parent
 									If parentNode Is Nothing Then
 										delType = 5
@@ -103,14 +103,14 @@ Partial Public Class frmLog
 							End Select
 						End If
 						
-					Case 5, 6, 7, 8, 9, 16, 22, 24, 30
+					Case EnumDataImage.INTERVAL, EnumDataImage.ALARM, EnumDataImage.CALIBRATION, EnumDataImage.TEST, EnumDataImage.EVNT, EnumDataImage.MEMO, EnumDataImage.BARHOLE, EnumDataImage.SNAPSHOT, EnumDataImage.LEAKSNAP
 						If selected Is Nothing Then
 							delType = 4
 						Else
 							Select Case selected.ImageIndex
-								Case 2, 3, 18, 20, 26, 28
+								Case EnumDataImage.STATION, EnumDataImage.USER, EnumDataImage.DEVICE2009, EnumDataImage.DEVICEEAGLE2, EnumDataImage.DEVICE2012, EnumDataImage.DEVICE2012GT
 									delType = 2
-								Case 4
+								Case EnumDataImage.YEARMONTH
 									delType = 7
 							End Select
 						End If
@@ -271,14 +271,14 @@ Partial Public Class frmLog
 					objOleDbCon.ExecuteSql(strSQL)
 				ElseIf delType = 2 Then
 					Select Case msgType
-						Case 6
+						Case EnumDataImage.ALARM
 							strSQL = "DELETE"
 							strSQL = strSQL & " FROM LOG_HEAD"
 							strSQL = strSQL & " WHERE SEQNO IN (" & strNames & ") AND [NAMES] LIKE 'AL%'"
 							getTrendFolder(objOleDbCon, strSQL, strRemoveList)
 							objOleDbCon.ExecuteSql(strSQL)
 							
-						Case 5
+						Case EnumDataImage.INTERVAL
 							strSQL = "DELETE"
 							strSQL = strSQL & " FROM LOG_HEAD"
 							strSQL = strSQL & " WHERE SEQNO IN (" & strNames & ") AND [NAMES] LIKE 'IV%'"
@@ -290,19 +290,19 @@ Partial Public Class frmLog
 							strSQL = strSQL & " WHERE RELNO IN (" & strNames & ")"
 							objOleDbCon.ExecuteSql(strSQL)
 							
-						Case 7
+						Case EnumDataImage.CALIBRATION
 							strSQL = "DELETE"
 							strSQL = strSQL & " FROM CHISTORY"
 							strSQL = strSQL & " WHERE RELNO IN (" & strNames & ")"
 							objOleDbCon.ExecuteSql(strSQL)
 							
-						Case 8
+						Case EnumDataImage.TEST
 							strSQL = "DELETE"
 							strSQL = strSQL & " FROM BUMP"
 							strSQL = strSQL & " WHERE RELNO IN (" & strNames & ")"
 							objOleDbCon.ExecuteSql(strSQL)
 							
-						Case 9
+						Case EnumDataImage.EVNT
 							strSQL = "DELETE"
 							strSQL = strSQL & " FROM ALARM_EVENT"
 							strSQL = strSQL & " WHERE RELNO IN (" & strNames & ")"
@@ -317,7 +317,7 @@ Partial Public Class frmLog
 							strSQL = strSQL & " WHERE RELNO IN (" & strNames & ")"
 							objOleDbCon.ExecuteSql(strSQL)
 							
-						Case 24
+						Case EnumDataImage.SNAPSHOT
 							strSQL = "DELETE"
 							strSQL = strSQL & " FROM LOG_HEAD"
 							strSQL = strSQL & " WHERE SEQNO IN (" & strNames & ") AND [NAMES] LIKE 'SS%'"
@@ -329,7 +329,7 @@ Partial Public Class frmLog
 							strSQL = strSQL & " WHERE RELNO IN (" & strNames & ")"
 							objOleDbCon.ExecuteSql(strSQL)
 							
-						Case 30
+						Case EnumDataImage.LEAKSNAP
 							strSQL = "DELETE"
 							strSQL = strSQL & " FROM LOG_HEAD"
 							strSQL = strSQL & " WHERE SEQNO IN (" & strNames & ") AND [NAMES] LIKE 'LK%'"
@@ -344,7 +344,7 @@ Partial Public Class frmLog
 					
 				ElseIf delType = 3 Then
 					Select Case selected.ImageIndex
-						Case 6
+						Case EnumDataImage.ALARM
 							strSQL = "DELETE"
 							strSQL = strSQL & " FROM LOG_HEAD"
 							strSQL = strSQL & " WHERE SEQNO IN (" & strNames & ") AND [NAMES] LIKE 'AL%'"
@@ -352,7 +352,7 @@ Partial Public Class frmLog
 							getTrendFolder(objOleDbCon, strSQL, strRemoveList)
 							objOleDbCon.ExecuteSql(strSQL)
 							
-						Case 5
+						Case EnumDataImage.INTERVAL
 							strSQL = "DELETE"
 							strSQL = strSQL & " FROM LOG_HEAD"
 							strSQL = strSQL & " WHERE SEQNO IN (" & strNames & ") AND [NAMES] LIKE 'IV%'"
@@ -366,7 +366,7 @@ Partial Public Class frmLog
 							strSQL = strSQL & " AND DATETIMES >= #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1), "s").Substring(0, 10) & "# AND DATETIMES < #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1).AddMonths(1), "s").Substring(0, 10) & "#"
 							objOleDbCon.ExecuteSql(strSQL)
 							
-						Case 7
+						Case EnumDataImage.CALIBRATION
 							strSQL = "DELETE"
 							strSQL = strSQL & " FROM CHISTORY"
 							strSQL = strSQL & " WHERE RELNO IN (" & strNames & ")"
@@ -381,7 +381,7 @@ Partial Public Class frmLog
 							strSQL = strSQL & " AND CAL_DATE_PC <> #12/31/1899#"
 							objOleDbCon.ExecuteSql(strSQL)
 							
-						Case 8
+						Case EnumDataImage.TEST
 							strSQL = "DELETE"
 							strSQL = strSQL & " FROM BUMP"
 							strSQL = strSQL & " WHERE RELNO IN (" & strNames & ")"
@@ -396,7 +396,7 @@ Partial Public Class frmLog
 							strSQL = strSQL & " AND DATE_PC <> #12/31/1899#"
 							objOleDbCon.ExecuteSql(strSQL)
 							
-						Case 9
+						Case EnumDataImage.EVNT
 							strSQL = "DELETE"
 							strSQL = strSQL & " FROM ALARM_EVENT"
 							strSQL = strSQL & " WHERE RELNO IN (" & strNames & ")"
@@ -414,7 +414,7 @@ Partial Public Class frmLog
 							strSQL = strSQL & " AND DATES >= #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1), "s").Substring(0, 10) & "# AND DATES < #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1).AddMonths(1), "s").Substring(0, 10) & "#"
 							objOleDbCon.ExecuteSql(strSQL)
 							
-						Case 24
+						Case EnumDataImage.SNAPSHOT
 							strSQL = "DELETE"
 							strSQL = strSQL & " FROM LOG_HEAD"
 							strSQL = strSQL & " WHERE SEQNO IN (" & strNames & ") AND [NAMES] LIKE 'SS%'"
@@ -428,7 +428,7 @@ Partial Public Class frmLog
 							strSQL = strSQL & " AND DATES >= #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1), "s").Substring(0, 10) & "# AND DATES < #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1).AddMonths(1), "s").Substring(0, 10) & "#"
 							objOleDbCon.ExecuteSql(strSQL)
 							
-						Case 30
+						Case EnumDataImage.LEAKSNAP
 							strSQL = "DELETE"
 							strSQL = strSQL & " FROM LOG_HEAD"
 							strSQL = strSQL & " WHERE SEQNO IN (" & strNames & ") AND [NAMES] LIKE 'LK%'"
@@ -445,14 +445,14 @@ Partial Public Class frmLog
 					
 				ElseIf delType = 4 Then
 					Select Case msgType
-						Case 6
+						Case EnumDataImage.ALARM
 							strSQL = "DELETE"
 							strSQL = strSQL & " FROM LOG_HEAD"
 							strSQL = strSQL & " WHERE [NAMES] LIKE 'AL%'"
 							getTrendFolder(objOleDbCon, strSQL, strRemoveList)
 							objOleDbCon.ExecuteSql(strSQL)
 							
-						Case 5
+						Case EnumDataImage.INTERVAL
 							strSQL = "DELETE"
 							strSQL = strSQL & " FROM LOG_HEAD"
 							strSQL = strSQL & " WHERE [NAMES] LIKE 'IV%'"
@@ -463,17 +463,17 @@ Partial Public Class frmLog
 							strSQL = strSQL & " FROM INTERVAL_EVENT"
 							objOleDbCon.ExecuteSql(strSQL)
 							
-						Case 7
+						Case EnumDataImage.CALIBRATION
 							strSQL = "DELETE"
 							strSQL = strSQL & " FROM CHISTORY"
 							objOleDbCon.ExecuteSql(strSQL)
 							
-						Case 8
+						Case EnumDataImage.TEST
 							strSQL = "DELETE"
 							strSQL = strSQL & " FROM BUMP"
 							objOleDbCon.ExecuteSql(strSQL)
 							
-						Case 9
+						Case EnumDataImage.EVNT
 							strSQL = "DELETE"
 							strSQL = strSQL & " FROM ALARM_EVENT"
 							objOleDbCon.ExecuteSql(strSQL)
@@ -485,7 +485,7 @@ Partial Public Class frmLog
 							strSQL = strSQL & " FROM POWER_EVENT"
 							objOleDbCon.ExecuteSql(strSQL)
 							
-						Case 24
+						Case EnumDataImage.SNAPSHOT
 							strSQL = "DELETE"
 							strSQL = strSQL & " FROM LOG_HEAD"
 							strSQL = strSQL & " WHERE [NAMES] LIKE 'SS%'"
@@ -496,7 +496,7 @@ Partial Public Class frmLog
 							strSQL = strSQL & " FROM SNAPSHOT"
 							objOleDbCon.ExecuteSql(strSQL)
 							
-						Case 30
+						Case EnumDataImage.LEAKSNAP
 							strSQL = "DELETE"
 							strSQL = strSQL & " FROM LOG_HEAD"
 							strSQL = strSQL & " WHERE [NAMES] LIKE 'LK%'"
@@ -515,7 +515,7 @@ Partial Public Class frmLog
 						lngTarget = msgType
 					End If
 					Select Case lngTarget
-						Case 6
+						Case EnumDataImage.ALARM
 							strSQL = "DELETE"
 							strSQL = strSQL & " FROM LOG_HEAD"
 							strSQL = strSQL & " WHERE [NAMES] LIKE 'AL%'"
@@ -523,7 +523,7 @@ Partial Public Class frmLog
 							getTrendFolder(objOleDbCon, strSQL, strRemoveList)
 							objOleDbCon.ExecuteSql(strSQL)
 							
-						Case 5
+						Case EnumDataImage.INTERVAL
 							strSQL = "DELETE"
 							strSQL = strSQL & " FROM LOG_HEAD"
 							strSQL = strSQL & " WHERE [NAMES] LIKE 'IV%'"
@@ -537,7 +537,7 @@ Partial Public Class frmLog
 							strSQL = strSQL & " DATETIMES >= #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1), "s").Substring(0, 10) & "# AND DATETIMES < #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1).AddMonths(1), "s").Substring(0, 10) & "#"
 							objOleDbCon.ExecuteSql(strSQL)
 							
-						Case 7
+						Case EnumDataImage.CALIBRATION
 							strSQL = "DELETE"
 							strSQL = strSQL & " FROM CHISTORY"
 							strSQL = strSQL & " WHERE "
@@ -552,7 +552,7 @@ Partial Public Class frmLog
 							strSQL = strSQL & " AND CAL_DATE_PC <> #12/31/1899#"
 							objOleDbCon.ExecuteSql(strSQL)
 							
-						Case 8
+						Case EnumDataImage.TEST
 							strSQL = "DELETE"
 							strSQL = strSQL & " FROM BUMP"
 							strSQL = strSQL & " WHERE DATES >= #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1), "s").Substring(0, 10) & "# AND DATES < #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1).AddMonths(1), "s").Substring(0, 10) & "#"
@@ -565,7 +565,7 @@ Partial Public Class frmLog
 							strSQL = strSQL & " AND DATE_PC <> #12/31/1899#"
 							objOleDbCon.ExecuteSql(strSQL)
 							
-						Case 9
+						Case EnumDataImage.EVNT
 							strSQL = "DELETE"
 							strSQL = strSQL & " FROM ALARM_EVENT"
 							strSQL = strSQL & " WHERE DATES >= #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1), "s").Substring(0, 10) & "# AND DATES < #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1).AddMonths(1), "s").Substring(0, 10) & "#"
@@ -580,7 +580,7 @@ Partial Public Class frmLog
 							strSQL = strSQL & " WHERE DATES >= #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1), "s").Substring(0, 10) & "# AND DATES < #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1).AddMonths(1), "s").Substring(0, 10) & "#"
 							objOleDbCon.ExecuteSql(strSQL)
 							
-						Case 24
+						Case EnumDataImage.SNAPSHOT
 							strSQL = "DELETE"
 							strSQL = strSQL & " FROM LOG_HEAD"
 							strSQL = strSQL & " WHERE [NAMES] LIKE 'SS%'"
@@ -594,7 +594,7 @@ Partial Public Class frmLog
 							strSQL = strSQL & " DATES >= #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1), "s").Substring(0, 10) & "# AND DATES < #" & Format(New Date(CInt(strSource.Substring(0, 4)), CInt(strSource.Substring(5, 2)), 1).AddMonths(1), "s").Substring(0, 10) & "#"
 							objOleDbCon.ExecuteSql(strSQL)
 							
-						Case 30
+						Case EnumDataImage.LEAKSNAP
 							strSQL = "DELETE"
 							strSQL = strSQL & " FROM LOG_HEAD"
 							strSQL = strSQL & " WHERE [NAMES] LIKE 'LK%'"
@@ -739,7 +739,7 @@ Partial Public Class frmLog
 						strSQL = strSQL & " WHERE SEQNO = " & lngSeqno
 						objOleDbCon.ExecuteSql(strSQL)
 					Case 8
-						PonPoff(strName, strStationID, strEventDate, dtSnapshotStart, dtSnapshotEnd)
+						PonPoff(strName, strSerialNo, strEventDate, dtSnapshotStart, dtSnapshotEnd)
 						
 						strSQL = "DELETE"
 						strSQL = strSQL & " FROM LOG_HEAD"
@@ -756,7 +756,7 @@ Partial Public Class frmLog
 						objOleDbCon.ExecuteSql(strSQL)
 						
 					Case 9
-						PonPoff(strName, strStationID, strEventDate, dtLeakStart, dtLeakEnd)
+						PonPoff(strName, strSerialNo, strEventDate, dtLeakStart, dtLeakEnd)
 						
 						strSQL = "DELETE"
 						strSQL = strSQL & " FROM LOG_HEAD"
@@ -795,12 +795,12 @@ Partial Public Class frmLog
 						strNode = strSeries2
 						strSeries2 = ""
 					End If
-					lngRelno = g_ClsOther.GetTreeViewNodeIndex(objTreeNodes, strNode)
-					If lngRelno < 0 Then
+					lngNodeIndex = g_ClsOther.GetTreeViewNodeIndex(objTreeNodes, strNode)
+					If lngNodeIndex < 0 Then
 						lvwHistory.Clear()
 						Exit Do
 					Else
-						tvwHistory.SelectedNode = objTreeNodes.Item(lngRelno)
+						tvwHistory.SelectedNode = objTreeNodes.Item(lngNodeIndex)
 						tvwHistory.SelectedNode.Expand()
 					End If
 					objTreeNodes = tvwHistory.SelectedNode.Nodes

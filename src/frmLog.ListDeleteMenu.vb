@@ -46,10 +46,10 @@ Partial Public Class frmLog
         If tvwHistory.SelectedNode Is Nothing Or lvwHistory.Items.Count - 1 < m_lastSelectedIndex Then
             Me.mniDeleteList.Enabled = False
             Exit Sub
-        ElseIf tvwHistory.SelectedNode.ImageIndex = 16 Then
+        ElseIf tvwHistory.SelectedNode.ImageIndex = enumTreeIndex.Message Then
             Me.mniDeleteList.Enabled = False
             Exit Sub
-        ElseIf lvwHistory.Items.Item(m_lastSelectedIndex).ImageIndex = 16 Then
+        ElseIf lvwHistory.Items.Item(m_lastSelectedIndex).ImageIndex = enumTreeIndex.Message Then
             Me.mniDeleteList.Enabled = False
             Exit Sub
         End If
@@ -61,7 +61,7 @@ Partial Public Class frmLog
         If l_treeNode Is Nothing Then
             Me.mniDeleteList.Enabled = True
         Else
-            If l_treeNode.ImageIndex = 16 Then
+            If l_treeNode.ImageIndex = enumTreeIndex.Message Then
                 Me.mniDeleteList.Enabled = False
             Else
                 Me.mniDeleteList.Enabled = True
@@ -80,15 +80,15 @@ Partial Public Class frmLog
             '------ Check Header of List
             If tvwHistory.SelectedNode Is Nothing Or lvwHistory.Items.Count - 1 < m_lastSelectedIndex Then
                 Exit Sub
-            ElseIf tvwHistory.SelectedNode.ImageIndex = 16 Then
+            ElseIf tvwHistory.SelectedNode.ImageIndex = enumTreeIndex.Message Then
                 Exit Sub
-            ElseIf lvwHistory.Items.Item(m_lastSelectedIndex).ImageIndex = 16 Then
+            ElseIf lvwHistory.Items.Item(m_lastSelectedIndex).ImageIndex = enumTreeIndex.Message Then
                 Exit Sub
             End If
 
             Dim l_treeNode As TreeNode = tvwHistory.SelectedNode.Parent
             If l_treeNode IsNot Nothing Then
-                If l_treeNode.ImageIndex = 16 Then Exit Sub
+                If l_treeNode.ImageIndex = enumTreeIndex.Message Then Exit Sub
             End If
 
             Try

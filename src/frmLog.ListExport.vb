@@ -164,7 +164,7 @@ Partial Public Class frmLog
         Close()
     End Sub
 
-    Private Sub frmHistory_Closed(ByVal sender As Object, ByVal e As System.EventArgs) _
+    Private Sub frmLog_Closed(ByVal sender As Object, ByVal e As System.EventArgs) _
         Handles Me.Closed
         ' The form must have an Owner, because this line dereferences it.
         Owner.RemoveOwnedForm(Me)
@@ -179,7 +179,7 @@ Partial Public Class frmLog
         Dim strm As MemoryStream
         Dim pd As PrintDocument
         Dim strPrinterName As String
-        Dim stfC, stfL, stfR As StringFormat
+        Dim stfC, stfRight, stfLeft As StringFormat
 
         Try
             msg = g_ClsAppMessage.GetMessage("Message037")
@@ -193,10 +193,10 @@ Partial Public Class frmLog
                 strPrinterName = ""
             End If
 
-            stfR = New StringFormat
-            stfR.Alignment = StringAlignment.Near
-            stfL = New StringFormat
-            stfL.Alignment = StringAlignment.Far
+            stfLeft = New StringFormat
+            stfLeft.Alignment = StringAlignment.Near
+            stfRight = New StringFormat
+            stfRight.Alignment = StringAlignment.Far
             stfC = New StringFormat
             stfC.Alignment = StringAlignment.Center
 
@@ -210,15 +210,15 @@ Partial Public Class frmLog
             ReDim m_PrintAttr(lvwHistory.Columns.Count - 1)
             For i = 0 To lvwHistory.Columns.Count - 1
                 m_PrintAttr(i).Width = lvwHistory.Columns(i).Width * fntRatio
-                ' stfR holds Near and is used for left-aligned columns, while stfL holds Far and
+                ' stfLeft holds Near and is used for left-aligned columns, while stfRight holds Far and
                 ' is used for right-aligned columns.
                 Select Case lvwHistory.Columns(i).TextAlign
                     Case HorizontalAlignment.Center
                         m_PrintAttr(i).StrFormat = stfC
                     Case HorizontalAlignment.Left
-                        m_PrintAttr(i).StrFormat = stfR
+                        m_PrintAttr(i).StrFormat = stfLeft
                     Case HorizontalAlignment.Right
-                        m_PrintAttr(i).StrFormat = stfL
+                        m_PrintAttr(i).StrFormat = stfRight
                 End Select
             Next
 
@@ -324,24 +324,22 @@ Partial Public Class frmLog
     ''' example, root "A" with child "B" gives "A   B". With nothing selected the path is empty.
     ''' </summary>
     Private Function MakeHistoryStream(ByVal sep As String) As MemoryStream
-        Dim strlv As String
         Dim historyTreeNode As TreeNode
         Dim indent As String
         Dim sHistoryPath As String
 
-        strlv = ""
+        sHistoryPath = ""
         historyTreeNode = tvwHistory.SelectedNode
         indent = ""
         Do
             If historyTreeNode Is Nothing Then
                 Exit Do
             End If
-            strlv = historyTreeNode.Text & indent & strlv
+            sHistoryPath = historyTreeNode.Text & indent & sHistoryPath
             historyTreeNode = historyTreeNode.Parent
             indent = "   "
         Loop
 
-        sHistoryPath = strlv
         Return g_ClsOther.ListView2Stream(lvwHistory, sHistoryPath, sep)
     End Function
 
@@ -353,9 +351,9 @@ Partial Public Class frmLog
         Dim linesPerPage As Integer
         Dim maxLines As Integer
         Dim BorderPen, LinePen As Pen
-        Dim s, cr, bodyLine, wCol As String
+        Dim s, tabSep, bodyLine, wCol As String
         Dim stf, stf2 As StringFormat
-        Dim columnWidth, columnLeft, tw As String
+        Dim columnText, columnLeft, tw As String
         Dim lineNo, posLeft, posTop As Integer
         Dim marginOfColumn As Int16
         Dim msg As String
@@ -370,14 +368,14 @@ Partial Public Class frmLog
             BorderPen = New Pen(Color.Black, 1)
             LinePen = New Pen(Color.Black, 2)
 
-            cr = vbTab
+            tabSep = vbTab
 
             stf = New StringFormat()
             stf.Alignment = StringAlignment.Near
             stf2 = New StringFormat()
             stf2.Alignment = StringAlignment.Far
 
-            lineHeightBody = CSng(fntBody.GetHeight(e.Graphics) + 2)
+            lineHeightBody = fntBody.GetHeight(e.Graphics) + 2
 
             ' Assigning to an Integer rounds the result. For example, a margin height of 1000 over
             ' 18-unit lines gives 55.6, so 56 lines.
@@ -467,17 +465,17 @@ Partial Public Class frmLog
                 ' Fields are split on tabs. A trailing empty field ends the loop and is not drawn.
                 ' Each field needs its own m_PrintAttr entry, so a line with more fields than list
                 ' columns ends the page in the Catch.
-                If InStr(bodyLine, cr) > 0 Then
-                    columnWidth = Strings.Left(bodyLine, InStr(bodyLine, cr) - 1)
-                    bodyLine = Mid(bodyLine, InStr(bodyLine, cr) + 1)
+                If InStr(bodyLine, tabSep) > 0 Then
+                    columnText = Strings.Left(bodyLine, InStr(bodyLine, tabSep) - 1)
+                    bodyLine = Mid(bodyLine, InStr(bodyLine, tabSep) + 1)
                 ElseIf bodyLine = "" Then
                     Exit Do
                 Else
-                    columnWidth = bodyLine
+                    columnText = bodyLine
                     bodyLine = ""
                 End If
 
-                e.Graphics.DrawString(columnWidth, fntBody, BR, New RectangleF(e.MarginBounds.Left + posLeft, posTop, m_PrintAttr(i - 1).Width + marginOfColumn, fntBody.GetHeight(e.Graphics)), m_PrintAttr(i - 1).StrFormat)
+                e.Graphics.DrawString(columnText, fntBody, BR, New RectangleF(e.MarginBounds.Left + posLeft, posTop, m_PrintAttr(i - 1).Width + marginOfColumn, fntBody.GetHeight(e.Graphics)), m_PrintAttr(i - 1).StrFormat)
 
                 posLeft = CInt(posLeft + m_PrintAttr(i - 1).Width + marginOfColumn)
                 i = i + 1
@@ -498,17 +496,17 @@ Partial Public Class frmLog
                 i = 1
                 posLeft = 0
                 Do
-                    If InStr(bodyLine, cr) > 0 Then
-                        columnWidth = Strings.Left(bodyLine, InStr(bodyLine, cr) - 1)
-                        bodyLine = Mid(bodyLine, InStr(bodyLine, cr) + 1)
+                    If InStr(bodyLine, tabSep) > 0 Then
+                        columnText = Strings.Left(bodyLine, InStr(bodyLine, tabSep) - 1)
+                        bodyLine = Mid(bodyLine, InStr(bodyLine, tabSep) + 1)
                     ElseIf bodyLine = "" Then
                         Exit Do
                     Else
-                        columnWidth = bodyLine
+                        columnText = bodyLine
                         bodyLine = ""
                     End If
 
-                    e.Graphics.DrawString(columnWidth, fntBody, BR, New RectangleF(e.MarginBounds.Left + posLeft, posTop, m_PrintAttr(i - 1).Width + marginOfColumn, fntBody.GetHeight(e.Graphics)), m_PrintAttr(i - 1).StrFormat)
+                    e.Graphics.DrawString(columnText, fntBody, BR, New RectangleF(e.MarginBounds.Left + posLeft, posTop, m_PrintAttr(i - 1).Width + marginOfColumn, fntBody.GetHeight(e.Graphics)), m_PrintAttr(i - 1).StrFormat)
 
                     posLeft = CInt(posLeft + m_PrintAttr(i - 1).Width + marginOfColumn)
                     i = i + 1

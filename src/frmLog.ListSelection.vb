@@ -22,7 +22,7 @@ Partial Public Class frmLog
         Dim drResult As OleDb.OleDbDataReader
         Dim nTotalSampleCount As Integer
         Dim nTotalFailCount As Integer
-        Dim nLogNo As Integer
+        Dim nProcessErr As Integer
 
         Try
             objCon = New OleDbCon(g_Setting.DataLocation, "YOUR_DB_PASSWORD", 1000, 10)
@@ -41,7 +41,7 @@ Partial Public Class frmLog
 
                 nTotalSampleCount = 0
                 nTotalFailCount = 0
-                nLogNo = 0
+                nProcessErr = 0
 
                 Do While drResult.Read()
                     '--Total Sample Count
@@ -49,7 +49,7 @@ Partial Public Class frmLog
                         ' A gas counts only when its BEFORE value is present and not -101. Its
                         ' AFTER value then decides: 0 or above is a pass, below 0 a fail.
                         If drResult.GetValue(i + 6) IsNot System.DBNull.Value Then
-                            If drResult.GetValue(i + 6) <> -101 Then
+                            If drResult.GetValue(i + 6) <> g_ClsConst.NO_DATA Then
                                 If CInt(drResult.GetValue(i)) >= 0 Then
                                     nTotalSampleCount = nTotalSampleCount + 1 '성공 발생 수
                                 Else
@@ -58,8 +58,8 @@ Partial Public Class frmLog
                             End If
                         End If
                     Next
-                    '--Log No
-                    nLogNo = drResult.GetValue(LVM_HISTORY_LOGNO_COL)
+                    '--PROCESS_ERR
+                    nProcessErr = drResult.GetValue(12)
 
                 Loop
 
@@ -67,8 +67,8 @@ Partial Public Class frmLog
                 ' means every counted gas passed, 2 means mixed, and 0 means no pass at all (no
                 ' rows, nothing counted, or only failures). E.g. 3 passes and 1 fail give 2; 0
                 ' passes and 2 fails give 0.
-                If nLogNo <> 0 Then
-                    returnValue = nLogNo
+                If nProcessErr <> 0 Then
+                    returnValue = nProcessErr
                 ElseIf (nTotalSampleCount > 0) And (nTotalFailCount = 0) Then  '전체 성공
                     returnValue = 1
                 ElseIf (nTotalSampleCount > 0) And (nTotalFailCount > 0) Then
@@ -91,7 +91,7 @@ Partial Public Class frmLog
 
                 nTotalSampleCount = 0
                 nTotalFailCount = 0
-                nLogNo = 0
+                nProcessErr = 0
                 Do While drResult.Read()
                     For i = 0 To 5
                         If drResult.GetValue(i + 6) = True Then
@@ -115,12 +115,12 @@ Partial Public Class frmLog
                         End If
                     Next
 
-                    '--Log No
-                    nLogNo = drResult.GetValue(LVM_HISTORY_LOGNO_COL)
+                    '--PROCESS_ERR
+                    nProcessErr = drResult.GetValue(12)
                 Loop
 
-                If nLogNo <> 0 Then
-                    returnValue = nLogNo
+                If nProcessErr <> 0 Then
+                    returnValue = nProcessErr
                 ElseIf (nTotalSampleCount > 0) And (nTotalFailCount = 0) Then  '전체 성공
                     returnValue = 1
                 ElseIf (nTotalSampleCount > 0) And (nTotalFailCount > 0) Then

@@ -127,7 +127,7 @@ Partial Public Class frmLog
             Dim SOneLine As String = ""
             Dim nRecO As Integer = 0
             Dim nLeftRec As Short = 0
-            Dim nCurrRecTyp As Integer
+            Dim nPageLine As Integer
             Dim sCurrTypStr As String = ""
             Dim chrType As String = ""
             Dim sHeadLine As String
@@ -147,7 +147,7 @@ Partial Public Class frmLog
                 ' Overhead starts at three rows for the page header. Each change of record type
                 ' adds a three-row column block, and each page break adds six rows.
                 LineCount = LineCount + 3
-                nCurrRecTyp = LineCount
+                nPageLine = LineCount
 
                 Do
                     'Read one line Data
@@ -163,18 +163,18 @@ Partial Public Class frmLog
                             If Not sLineTyp = sCurrTypStr Then
                                 LineCount = LineCount + 3
                                 sCurrTypStr = sLineTyp
-                                nCurrRecTyp = nCurrRecTyp + 3
+                                nPageLine = nPageLine + 3
                             End If
                         End If
                     End If
 
                     i = i + 1
-                    nCurrRecTyp = nCurrRecTyp + 1
-                    If nCurrRecTyp > nLines Then
+                    nPageLine = nPageLine + 1
+                    If nPageLine > nLines Then
                         'one page
                         LineCount = LineCount + 3
                         LineCount = LineCount + 3
-                        nCurrRecTyp = 7
+                        nPageLine = 7
                         m_TotalPage = m_TotalPage + 1
                     End If
 

@@ -28,9 +28,9 @@ Partial Public Class frmLog
         Dim strSubItem As String
         Dim strFlow As String
 
-        Dim SStringFormat As StringFormat
-        Dim CStringFormat As StringFormat
-        Dim EStringFormat As StringFormat
+        Dim NearStringFormat As StringFormat
+        Dim FarStringFormat As StringFormat
+        Dim CenterStringFormat As StringFormat
         Dim strJudge As String
         Dim strfullp1 As String
         Dim strfullp2 As String
@@ -176,10 +176,10 @@ Partial Public Class frmLog
                 li.SubItems.Add(m_DataReader.GetValue(2))
                 li.SubItems.Add(m_DataReader.GetValue(3))
                 '2007. 02. 22
-                li.SubItems.Add(CStr(Format(m_DataReader.GetValue(4), "G")))
+                li.SubItems.Add(Format(m_DataReader.GetValue(4), "G"))
                 strJudge = ""
                 '///////////////////////////////////////////////////////
-                Select Case SimpleJudge(CInt(m_DataReader.GetValue(90)), 6)
+                Select Case SimpleJudge(CInt(m_DataReader.GetValue(90)), DATATYPE.SAMPLE)
                     Case 0
                         strJudge = "FAIL"
                     Case 1
@@ -195,14 +195,14 @@ Partial Public Class frmLog
                 ' nCh runs over the gas-name columns 6-11, and each offset below picks the
                 ' matching channel from another group. A channel stays blank when it is disabled,
                 ' when its before value is null, or when that value is -101.
-                For nCh = 6 To LVM_HISTORY_ID_COL
+                For nCh = 6 To 11
                     If (m_DataReader.GetValue(84 + nCh - 6) = False Or m_DataReader.GetValue(42 + nCh - 6) Is DBNull.Value) _
-                    OrElse m_DataReader.GetValue(42 + nCh - 6) = -101 Then
+                    OrElse m_DataReader.GetValue(42 + nCh - 6) = g_ClsConst.NO_DATA Then
                         li.SubItems.Add("")
                     Else
                         ' This shows the gas name followed by the full scale and unit in brackets,
                         ' with the full scale formatted by the channel's POINT value.
-                        li.SubItems.Add(m_DataReader.GetValue(nCh) & "(" & Format(m_DataReader.GetValue(LVM_HISTORY_LOGNO_COL + nCh - 6), g_ClsOther.GasValueFormat(CInt(m_DataReader.GetValue(24 + nCh - 6)))) & m_DataReader.GetValue(30 + nCh - 6) & ")")
+                        li.SubItems.Add(m_DataReader.GetValue(nCh) & "(" & Format(m_DataReader.GetValue(12 + nCh - 6), g_ClsOther.GasValueFormat(CInt(m_DataReader.GetValue(24 + nCh - 6)))) & m_DataReader.GetValue(30 + nCh - 6) & ")")
                     End If
                 Next nCh
 
@@ -215,7 +215,7 @@ Partial Public Class frmLog
                 For nCh = 42 To 47
 
                     If (m_DataReader.GetValue(84 + nCh - 42) = False Or m_DataReader.GetValue(nCh) Is DBNull.Value) _
-                    OrElse m_DataReader.GetValue(nCh) = -101 Then
+                    OrElse m_DataReader.GetValue(nCh) = g_ClsConst.NO_DATA Then
                         strCal = ""
                     Else
                         ' If the corrected value for the same channel holds an error code (below
@@ -228,8 +228,8 @@ Partial Public Class frmLog
                     End If
                     ' Only numeric text gets a unit, so an empty cell and "---" stay as they are.
                     If IsNumeric(strCal) Then
-                        strCal = strCal & g_ClsOther.UnitStr(-173, CSng(m_DataReader.GetValue(36 + nCh - 42)), _
-                                                                     CSng(m_DataReader.GetValue(nCh)), CSng(m_DataReader.GetValue(LVM_HISTORY_LOGNO_COL + nCh - 42)), _
+                        strCal = strCal & g_ClsOther.UnitStr(CAT_MEASURE, CSng(m_DataReader.GetValue(36 + nCh - 42)), _
+                                                                     CSng(m_DataReader.GetValue(nCh)), CSng(m_DataReader.GetValue(12 + nCh - 42)), _
                                                                      g_ClsStringHandler.DBNull2NullStr(m_DataReader.GetValue(78 + nCh - 42)), CStr(m_DataReader.GetValue(30 + nCh - 42)), False)
                     End If
 
@@ -245,7 +245,7 @@ Partial Public Class frmLog
                 For nCh = 48 To 53
 
                     If (m_DataReader.GetValue(84 + nCh - 48) = False Or m_DataReader.GetValue(nCh) Is DBNull.Value) _
-                    OrElse m_DataReader.GetValue(nCh) = -101 Then
+                    OrElse m_DataReader.GetValue(nCh) = g_ClsConst.NO_DATA Then
                         strCorr = ""
                     Else
                         If m_DataReader.GetValue(nCh) < -3 Then
@@ -265,8 +265,8 @@ Partial Public Class frmLog
                         Else
                             strCorr = g_ClsOther.DigitToFormat2(CSng(m_DataReader.GetValue(nCh)), CSng(m_DataReader.GetValue(18 + nCh - 48)))
                             If IsNumeric(strCorr) Then
-                                strCorr = strCorr & g_ClsOther.UnitStr(-173, CSng(m_DataReader.GetValue(36 + nCh - 48)), _
-                                                                           CSng(m_DataReader.GetValue(nCh)), CSng(m_DataReader.GetValue(LVM_HISTORY_LOGNO_COL + nCh - 48)), _
+                                strCorr = strCorr & g_ClsOther.UnitStr(CAT_MEASURE, CSng(m_DataReader.GetValue(36 + nCh - 48)), _
+                                                                           CSng(m_DataReader.GetValue(nCh)), CSng(m_DataReader.GetValue(12 + nCh - 48)), _
                                                                            g_ClsStringHandler.DBNull2NullStr(m_DataReader.GetValue(78 + nCh - 48)), CStr(m_DataReader.GetValue(30 + nCh - 48)), False)
                             End If
 
@@ -285,12 +285,12 @@ Partial Public Class frmLog
 
             m_DataReader.Close()
 
-            SStringFormat = New StringFormat
-            SStringFormat.Alignment = StringAlignment.Near
-            CStringFormat = New StringFormat
-            CStringFormat.Alignment = StringAlignment.Far
-            EStringFormat = New StringFormat
-            EStringFormat.Alignment = StringAlignment.Center
+            NearStringFormat = New StringFormat
+            NearStringFormat.Alignment = StringAlignment.Near
+            FarStringFormat = New StringFormat
+            FarStringFormat.Alignment = StringAlignment.Far
+            CenterStringFormat = New StringFormat
+            CenterStringFormat.Alignment = StringAlignment.Center
 
             lvwPrintTest.Font = m_fntCalTest
 
@@ -318,11 +318,11 @@ Partial Public Class frmLog
                 ' For ListView alignment, Right maps to Far and Left maps to Near.
                 Select Case objLst.Columns(ncol).TextAlign
                     Case HorizontalAlignment.Center
-                        m_PrintAttr(ncol).StrFormat = EStringFormat
+                        m_PrintAttr(ncol).StrFormat = CenterStringFormat
                     Case HorizontalAlignment.Left
-                        m_PrintAttr(ncol).StrFormat = SStringFormat
+                        m_PrintAttr(ncol).StrFormat = NearStringFormat
                     Case HorizontalAlignment.Right
-                        m_PrintAttr(ncol).StrFormat = CStringFormat
+                        m_PrintAttr(ncol).StrFormat = FarStringFormat
                 End Select
             Next
             objLst.EndUpdate()

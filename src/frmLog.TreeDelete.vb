@@ -41,7 +41,7 @@ Partial Public Class frmLog
         Dim Folder() As String = Nothing
         Dim Ret As Integer
         Dim ErrMsg As String
-        Dim fLogSerialNo As String = ""
+        Dim SerialSelStr As String = ""
 
         ' Cursor to hourglass.
         Cursor.Current = Cursors.WaitCursor
@@ -92,18 +92,17 @@ Partial Public Class frmLog
             ' the parent's index. iFlag 4 and 6 are nodes without a parent, and 3 versus 5 depends
             ' on whether a grandparent exists.
             Select Case typ
-                'Rev 3.0.B Add this msg.
 
-                Case 2, 3, 18, 20, 26, 28
+                Case EnumDataImage.STATION, EnumDataImage.USER, EnumDataImage.DEVICE2009, EnumDataImage.DEVICEEAGLE2, EnumDataImage.DEVICE2012, EnumDataImage.DEVICE2012GT
                     iFlag = 1
-                Case 4
+                Case EnumDataImage.YEARMONTH
                     ' Index 4 with no parent is a root node and takes iFlag 6, which deletes by
                     ' month across all tables.
                     If parent Is Nothing Then
                         iFlag = 6
                     Else
                         Select Case parent.ImageIndex
-                            Case 5, 6, 7, 8, 9, 16, 22, 24, 30
+                            Case EnumDataImage.INTERVAL, EnumDataImage.ALARM, EnumDataImage.CALIBRATION, EnumDataImage.TEST, EnumDataImage.EVNT, EnumDataImage.MEMO, EnumDataImage.BARHOLE, EnumDataImage.SNAPSHOT, EnumDataImage.LEAKSNAP
                                 ' Only the existence of a grandparent is tested, not its image
                                 ' index.
                                 Dim parentNode As TreeNode = parent.Parent
@@ -116,14 +115,14 @@ Partial Public Class frmLog
                     End If
                 ' With no parent the node is a root folder (iFlag 4), whose branch deletes by
                 ' TYPES or empties whole tables without any month or SEQNO filter.
-                Case 5, 6, 7, 8, 9, 16, 22, 24, 30
+                Case EnumDataImage.INTERVAL, EnumDataImage.ALARM, EnumDataImage.CALIBRATION, EnumDataImage.TEST, EnumDataImage.EVNT, EnumDataImage.MEMO, EnumDataImage.BARHOLE, EnumDataImage.SNAPSHOT, EnumDataImage.LEAKSNAP
                     If parent Is Nothing Then
                         iFlag = 4
                     Else
                         Select Case parent.ImageIndex
-                            Case 2, 3, 18, 20, 26, 28
+                            Case EnumDataImage.STATION, EnumDataImage.USER, EnumDataImage.DEVICE2009, EnumDataImage.DEVICEEAGLE2, EnumDataImage.DEVICE2012, EnumDataImage.DEVICE2012GT
                                 iFlag = 2
-                            Case 4
+                            Case EnumDataImage.YEARMONTH
                                 iFlag = 7
                         End Select
                     End If
@@ -194,7 +193,7 @@ Partial Public Class frmLog
 
             ' With no box checked SelStr is empty, no lookup runs and SeqList stays empty.
             If (SelStr <> "") Then
-                fLogSerialNo = "SELECT DISTINCT SERIALNO FROM LOG_HEAD " & SelStr
+                SerialSelStr = "SELECT DISTINCT SERIALNO FROM LOG_HEAD " & SelStr
                 SelStr = "SELECT DISTINCT SEQNO FROM LOG_HEAD " & SelStr
                 Rs = cnt.SelectSql(SelStr)
                 Delim = ""
@@ -292,16 +291,16 @@ Partial Public Class frmLog
                     ' Delete Test or AutoCal folder is selected.
                     '
                     Select Case typ
-                        Case 6
+                        Case EnumDataImage.ALARM
                             SelStr = "DELETE"
                             SelStr = SelStr & " FROM LOG_HEAD"
-                            SelStr = SelStr & " WHERE SEQNO IN (" & SeqList & ")" & " AND TYPES =" & 2
+                            SelStr = SelStr & " WHERE SEQNO IN (" & SeqList & ")" & " AND TYPES =" & CStr(HeaderTypeEnums.enumHeadAlarm)
                             Call getTrendFolder(cnt, SelStr, Folder)
                             cnt.ExecuteSql(SelStr)
-                        Case 5
+                        Case EnumDataImage.INTERVAL
                             SelStr = "DELETE"
                             SelStr = SelStr & " FROM LOG_HEAD"
-                            SelStr = SelStr & " WHERE SEQNO IN (" & SeqList & ")" & " AND TYPES =" & 1
+                            SelStr = SelStr & " WHERE SEQNO IN (" & SeqList & ")" & " AND TYPES =" & CStr(HeaderTypeEnums.enumHeadInterval)
                             Call getTrendFolder(cnt, SelStr, Folder)
                             cnt.ExecuteSql(SelStr)
                             ' INTERVAL_EVENT rows are removed for every SEQNO in the list,
@@ -310,45 +309,43 @@ Partial Public Class frmLog
                             SelStr = SelStr & " FROM INTERVAL_EVENT"
                             SelStr = SelStr & " WHERE RELNO IN (" & SeqList & ")"
                             cnt.ExecuteSql(SelStr)
-                        Case 22
+                        Case EnumDataImage.BARHOLE
                             SelStr = "DELETE"
                             SelStr = SelStr & " FROM LOG_HEAD"
-                            SelStr = SelStr & " WHERE SEQNO IN (" & SeqList & ")" & " AND TYPES =" & 9
+                            SelStr = SelStr & " WHERE SEQNO IN (" & SeqList & ")" & " AND TYPES =" & CStr(HeaderTypeEnums.enumHeadBarhole)
                             Call getTrendFolder(cnt, SelStr, Folder)
                             cnt.ExecuteSql(SelStr)
                         ' Index 7, 8 and 9 branches touch only their detail tables and leave
                         ' LOG_HEAD rows in place.
-                        Case 7
+                        Case EnumDataImage.CALIBRATION
                             SelStr = "DELETE"
                             SelStr = SelStr & " FROM CHISTORY"
                             SelStr = SelStr & " WHERE RELNO IN (" & SeqList & ")"
                             cnt.ExecuteSql(SelStr)
-                        Case 8
+                        Case EnumDataImage.TEST
                             SelStr = "DELETE"
                             SelStr = SelStr & " FROM BUMP"
                             SelStr = SelStr & " WHERE RELNO IN (" & SeqList & ")"
                             cnt.ExecuteSql(SelStr)
-                        Case 24
+                        Case EnumDataImage.SNAPSHOT
                             SelStr = "DELETE"
                             SelStr = SelStr & " FROM LOG_HEAD"
-                            ' The TYPES value here is whatever LVM_HISTORY_ID_COL holds. Changing
-                            ' that constant changes which headers this branch deletes.
-                            SelStr = SelStr & " WHERE SEQNO IN (" & SeqList & ")" & " AND TYPES =" & LVM_HISTORY_ID_COL
+                            SelStr = SelStr & " WHERE SEQNO IN (" & SeqList & ")" & " AND TYPES =" & CStr(HeaderTypeEnums.enumHeadSnapShot)
                             cnt.ExecuteSql(SelStr)
                             SelStr = "DELETE"
                             SelStr = SelStr & " FROM SNAPSHOT"
                             SelStr = SelStr & " WHERE RELNO IN (" & SeqList & ")"
                             cnt.ExecuteSql(SelStr)
-                        Case 30
+                        Case EnumDataImage.LEAKSNAP
                             SelStr = "DELETE"
                             SelStr = SelStr & " FROM LOG_HEAD"
-                            SelStr = SelStr & " WHERE SEQNO IN (" & SeqList & ")" & " AND TYPES =" & 13
+                            SelStr = SelStr & " WHERE SEQNO IN (" & SeqList & ")" & " AND TYPES =" & CStr(HeaderTypeEnums.enumHeadLeakSnapShot)
                             cnt.ExecuteSql(SelStr)
                             SelStr = "DELETE"
                             SelStr = SelStr & " FROM LEAK"
                             SelStr = SelStr & " WHERE RELNO IN (" & SeqList & ")"
                             cnt.ExecuteSql(SelStr)
-                        Case 9
+                        Case EnumDataImage.EVNT
                             SelStr = "DELETE"
                             SelStr = SelStr & " FROM ALARM_EVENT"
                             SelStr = SelStr & " WHERE RELNO IN (" & SeqList & ")"
@@ -373,10 +370,10 @@ Partial Public Class frmLog
                     ' Get type
                     '
                     Select Case parent.ImageIndex
-                        Case 6
+                        Case EnumDataImage.ALARM
                             SelStr = "DELETE"
                             SelStr = SelStr & " FROM LOG_HEAD"
-                            SelStr = SelStr & " WHERE SEQNO IN (" & SeqList & ")" & " AND TYPES =" & 2
+                            SelStr = SelStr & " WHERE SEQNO IN (" & SeqList & ")" & " AND TYPES =" & CStr(HeaderTypeEnums.enumHeadAlarm)
                             ' Month range is from the first of the month, inclusive, to the first
                             ' of the next month, exclusive. Format "s" gives
                             ' "yyyy-MM-ddTHH:mm:ss", and the first 10 characters go into an Access
@@ -385,10 +382,10 @@ Partial Public Class frmLog
                             SelStr = SelStr & " AND DATES >= #" & Format(New Date(s2.Substring(0, 4), s2.Substring(5, 2), 1), "s").Substring(0, 10) & "# AND DATES < #" & Format(New Date(s2.Substring(0, 4), s2.Substring(5, 2), 1).AddMonths(1), "s").Substring(0, 10) & "#"
                             Call getTrendFolder(cnt, SelStr, Folder)
                             cnt.ExecuteSql(SelStr)
-                        Case 5
+                        Case EnumDataImage.INTERVAL
                             SelStr = "DELETE"
                             SelStr = SelStr & " FROM LOG_HEAD"
-                            SelStr = SelStr & " WHERE SEQNO IN (" & SeqList & ")" & " AND TYPES =" & 1
+                            SelStr = SelStr & " WHERE SEQNO IN (" & SeqList & ")" & " AND TYPES =" & CStr(HeaderTypeEnums.enumHeadInterval)
                             SelStr = SelStr & " AND DATES >= #" & Format(New Date(s2.Substring(0, 4), s2.Substring(5, 2), 1), "s").Substring(0, 10) & "# AND DATES < #" & Format(New Date(s2.Substring(0, 4), s2.Substring(5, 2), 1).AddMonths(1), "s").Substring(0, 10) & "#"
                             Call getTrendFolder(cnt, SelStr, Folder)
                             cnt.ExecuteSql(SelStr)
@@ -396,13 +393,13 @@ Partial Public Class frmLog
                             SelStr = SelStr & " FROM INTERVAL_EVENT"
                             SelStr = SelStr & " WHERE RELNO IN (" & SeqList & ")" & " AND DATETIMES >= #" & Format(New Date(s2.Substring(0, 4), s2.Substring(5, 2), 1), "s").Substring(0, 10) & "# AND DATETIMES < #" & Format(New Date(s2.Substring(0, 4), s2.Substring(5, 2), 1).AddMonths(1), "s").Substring(0, 10) & "#"
                             cnt.ExecuteSql(SelStr)
-                        Case 22
+                        Case EnumDataImage.BARHOLE
                             SelStr = "DELETE"
                             SelStr = SelStr & " FROM LOG_HEAD"
-                            SelStr = SelStr & " WHERE SEQNO IN (" & SeqList & ")" & " AND TYPES =" & 9
+                            SelStr = SelStr & " WHERE SEQNO IN (" & SeqList & ")" & " AND TYPES =" & CStr(HeaderTypeEnums.enumHeadBarhole)
                             SelStr = SelStr & " AND DATES >= #" & Format(New Date(s2.Substring(0, 4), s2.Substring(5, 2), 1), "s").Substring(0, 10) & "# AND DATES < #" & Format(New Date(s2.Substring(0, 4), s2.Substring(5, 2), 1).AddMonths(1), "s").Substring(0, 10) & "#"
                             cnt.ExecuteSql(SelStr)
-                        Case 7
+                        Case EnumDataImage.CALIBRATION
                             SelStr = "DELETE"
                             SelStr = SelStr & " FROM CHISTORY"
                             ' Rows whose CAL_DATE_PC equals #12/31/1899# are matched on DATES. The
@@ -416,7 +413,7 @@ Partial Public Class frmLog
                             SelStr = SelStr & " WHERE RELNO IN (" & SeqList & ")" & " AND CAL_DATE_PC >= #" & Format(New Date(s2.Substring(0, 4), s2.Substring(5, 2), 1), "s").Substring(0, 10) & "# AND CAL_DATE_PC < #" & Format(New Date(s2.Substring(0, 4), s2.Substring(5, 2), 1).AddMonths(1), "s").Substring(0, 10) & "#"
                             SelStr = SelStr & " AND CAL_DATE_PC <> #12/31/1899#"
                             cnt.ExecuteSql(SelStr)
-                        Case 8
+                        Case EnumDataImage.TEST
                             SelStr = "DELETE"
                             SelStr = SelStr & " FROM BUMP"
                             SelStr = SelStr & " WHERE RELNO IN (" & SeqList & ")" & " AND DATES >= #" & Format(New Date(s2.Substring(0, 4), s2.Substring(5, 2), 1), "s").Substring(0, 10) & "# AND DATES < #" & Format(New Date(s2.Substring(0, 4), s2.Substring(5, 2), 1).AddMonths(1), "s").Substring(0, 10) & "#"
@@ -427,27 +424,27 @@ Partial Public Class frmLog
                             SelStr = SelStr & " WHERE RELNO IN (" & SeqList & ")" & " AND DATE_PC >= #" & Format(New Date(s2.Substring(0, 4), s2.Substring(5, 2), 1), "s").Substring(0, 10) & "# AND DATE_PC < #" & Format(New Date(s2.Substring(0, 4), s2.Substring(5, 2), 1).AddMonths(1), "s").Substring(0, 10) & "#"
                             SelStr = SelStr & " AND DATE_PC <> #12/31/1899#"
                             cnt.ExecuteSql(SelStr)
-                        Case 24
+                        Case EnumDataImage.SNAPSHOT
                             SelStr = "DELETE"
                             SelStr = SelStr & " FROM LOG_HEAD"
-                            SelStr = SelStr & " WHERE SEQNO IN (" & SeqList & ")" & " AND TYPES =" & LVM_HISTORY_ID_COL
+                            SelStr = SelStr & " WHERE SEQNO IN (" & SeqList & ")" & " AND TYPES =" & CStr(HeaderTypeEnums.enumHeadSnapShot)
                             SelStr = SelStr & " AND DATES >= #" & Format(New Date(s2.Substring(0, 4), s2.Substring(5, 2), 1), "s").Substring(0, 10) & "# AND DATES < #" & Format(New Date(s2.Substring(0, 4), s2.Substring(5, 2), 1).AddMonths(1), "s").Substring(0, 10) & "#"
                             cnt.ExecuteSql(SelStr)
                             SelStr = "DELETE"
                             SelStr = SelStr & " FROM SNAPSHOT"
                             SelStr = SelStr & " WHERE RELNO IN (" & SeqList & ")" & " AND DATES >= #" & Format(New Date(s2.Substring(0, 4), s2.Substring(5, 2), 1), "s").Substring(0, 10) & "# AND DATES < #" & Format(New Date(s2.Substring(0, 4), s2.Substring(5, 2), 1).AddMonths(1), "s").Substring(0, 10) & "#"
                             cnt.ExecuteSql(SelStr)
-                        Case 30
+                        Case EnumDataImage.LEAKSNAP
                             SelStr = "DELETE"
                             SelStr = SelStr & " FROM LOG_HEAD"
-                            SelStr = SelStr & " WHERE SEQNO IN (" & SeqList & ")" & " AND TYPES =" & 13
+                            SelStr = SelStr & " WHERE SEQNO IN (" & SeqList & ")" & " AND TYPES =" & CStr(HeaderTypeEnums.enumHeadLeakSnapShot)
                             SelStr = SelStr & " AND DATES >= #" & Format(New Date(s2.Substring(0, 4), s2.Substring(5, 2), 1), "s").Substring(0, 10) & "# AND DATES < #" & Format(New Date(s2.Substring(0, 4), s2.Substring(5, 2), 1).AddMonths(1), "s").Substring(0, 10) & "#"
                             cnt.ExecuteSql(SelStr)
                             SelStr = "DELETE"
                             SelStr = SelStr & " FROM LEAK"
                             SelStr = SelStr & " WHERE RELNO IN (" & SeqList & ")" & " AND DATES >= #" & Format(New Date(s2.Substring(0, 4), s2.Substring(5, 2), 1), "s").Substring(0, 10) & "# AND DATES < #" & Format(New Date(s2.Substring(0, 4), s2.Substring(5, 2), 1).AddMonths(1), "s").Substring(0, 10) & "#"
                             cnt.ExecuteSql(SelStr)
-                        Case 9
+                        Case EnumDataImage.EVNT
                             SelStr = "DELETE"
                             SelStr = SelStr & " FROM ALARM_EVENT"
                             SelStr = SelStr & " WHERE RELNO IN (" & SeqList & ")" & " AND DATES >= #" & Format(New Date(s2.Substring(0, 4), s2.Substring(5, 2), 1), "s").Substring(0, 10) & "# AND DATES < #" & Format(New Date(s2.Substring(0, 4), s2.Substring(5, 2), 1).AddMonths(1), "s").Substring(0, 10) & "#"
@@ -469,53 +466,53 @@ Partial Public Class frmLog
                     ' Delete in sub-three node for folder named Power On, Interval Check or Bump Check.
                     '
                     Select Case typ
-                        Case 6
+                        Case EnumDataImage.ALARM
                             SelStr = "DELETE"
                             SelStr = SelStr & " FROM LOG_HEAD"
-                            SelStr = SelStr & " WHERE TYPES =" & 2
+                            SelStr = SelStr & " WHERE TYPES =" & CStr(HeaderTypeEnums.enumHeadAlarm)
                             Call getTrendFolder(cnt, SelStr, Folder)
                             cnt.ExecuteSql(SelStr)
-                        Case 5
+                        Case EnumDataImage.INTERVAL
                             SelStr = "DELETE"
                             SelStr = SelStr & " FROM LOG_HEAD"
-                            SelStr = SelStr & " WHERE TYPES =" & 1
+                            SelStr = SelStr & " WHERE TYPES =" & CStr(HeaderTypeEnums.enumHeadInterval)
                             Call getTrendFolder(cnt, SelStr, Folder)
                             cnt.ExecuteSql(SelStr)
                             SelStr = "DELETE"
                             SelStr = SelStr & " FROM INTERVAL_EVENT"
                             ' No WHERE clause: every INTERVAL_EVENT row is deleted.
                             cnt.ExecuteSql(SelStr)
-                        Case 22
+                        Case EnumDataImage.BARHOLE
                             SelStr = "DELETE"
                             SelStr = SelStr & " FROM LOG_HEAD"
-                            SelStr = SelStr & " WHERE TYPES =" & 9
+                            SelStr = SelStr & " WHERE TYPES =" & CStr(HeaderTypeEnums.enumHeadBarhole)
                             Call getTrendFolder(cnt, SelStr, Folder)
                             cnt.ExecuteSql(SelStr)
-                        Case 7
+                        Case EnumDataImage.CALIBRATION
                             SelStr = "DELETE"
                             SelStr = SelStr & " FROM CHISTORY"
                             cnt.ExecuteSql(SelStr)
-                        Case 8
+                        Case EnumDataImage.TEST
                             SelStr = "DELETE"
                             SelStr = SelStr & " FROM BUMP"
                             cnt.ExecuteSql(SelStr)
-                        Case 24
+                        Case EnumDataImage.SNAPSHOT
                             SelStr = "DELETE"
                             SelStr = SelStr & " FROM LOG_HEAD"
-                            SelStr = SelStr & " WHERE TYPES =" & LVM_HISTORY_ID_COL
+                            SelStr = SelStr & " WHERE TYPES =" & CStr(HeaderTypeEnums.enumHeadSnapShot)
                             cnt.ExecuteSql(SelStr)
                             SelStr = "DELETE"
                             SelStr = SelStr & " FROM SNAPSHOT"
                             cnt.ExecuteSql(SelStr)
-                        Case 30
+                        Case EnumDataImage.LEAKSNAP
                             SelStr = "DELETE"
                             SelStr = SelStr & " FROM LOG_HEAD"
-                            SelStr = SelStr & " WHERE TYPES =" & 13
+                            SelStr = SelStr & " WHERE TYPES =" & CStr(HeaderTypeEnums.enumHeadLeakSnapShot)
                             cnt.ExecuteSql(SelStr)
                             SelStr = "DELETE"
                             SelStr = SelStr & " FROM LEAK"
                             cnt.ExecuteSql(SelStr)
-                        Case 9
+                        Case EnumDataImage.EVNT
                             SelStr = "DELETE"
                             SelStr = SelStr & " FROM ALARM_EVENT"
                             cnt.ExecuteSql(SelStr)
@@ -540,17 +537,17 @@ Partial Public Class frmLog
 
                     ' Ret is reused later as a tree node index.
                     Select Case Ret
-                        Case 6
+                        Case EnumDataImage.ALARM
                             SelStr = "DELETE"
                             SelStr = SelStr & " FROM LOG_HEAD"
-                            SelStr = SelStr & " WHERE TYPES =" & 2
+                            SelStr = SelStr & " WHERE TYPES =" & CStr(HeaderTypeEnums.enumHeadAlarm)
                             SelStr = SelStr & " AND DATES >= #" & Format(New Date(s2.Substring(0, 4), s2.Substring(5, 2), 1), "s").Substring(0, 10) & "# AND DATES < #" & Format(New Date(s2.Substring(0, 4), s2.Substring(5, 2), 1).AddMonths(1), "s").Substring(0, 10) & "#"
                             Call getTrendFolder(cnt, SelStr, Folder)
                             cnt.ExecuteSql(SelStr)
-                        Case 5
+                        Case EnumDataImage.INTERVAL
                             SelStr = "DELETE"
                             SelStr = SelStr & " FROM LOG_HEAD"
-                            SelStr = SelStr & " WHERE TYPES =" & 1
+                            SelStr = SelStr & " WHERE TYPES =" & CStr(HeaderTypeEnums.enumHeadInterval)
                             SelStr = SelStr & " AND DATES >= #" & Format(New Date(s2.Substring(0, 4), s2.Substring(5, 2), 1), "s").Substring(0, 10) & "# AND DATES < #" & Format(New Date(s2.Substring(0, 4), s2.Substring(5, 2), 1).AddMonths(1), "s").Substring(0, 10) & "#"
                             Call getTrendFolder(cnt, SelStr, Folder)
                             cnt.ExecuteSql(SelStr)
@@ -560,14 +557,14 @@ Partial Public Class frmLog
                             ' INTERVAL_EVENT is filtered on DATETIMES, not DATES.
                             SelStr = SelStr & " DATETIMES >= #" & Format(New Date(s2.Substring(0, 4), s2.Substring(5, 2), 1), "s").Substring(0, 10) & "# AND DATETIMES < #" & Format(New Date(s2.Substring(0, 4), s2.Substring(5, 2), 1).AddMonths(1), "s").Substring(0, 10) & "#"
                             cnt.ExecuteSql(SelStr)
-                        Case 22
+                        Case EnumDataImage.BARHOLE
                             SelStr = "DELETE"
                             SelStr = SelStr & " FROM LOG_HEAD"
-                            SelStr = SelStr & " WHERE TYPES =" & 9
+                            SelStr = SelStr & " WHERE TYPES =" & CStr(HeaderTypeEnums.enumHeadBarhole)
                             SelStr = SelStr & " AND DATES >= #" & Format(New Date(s2.Substring(0, 4), s2.Substring(5, 2), 1), "s").Substring(0, 10) & "# AND DATES < #" & Format(New Date(s2.Substring(0, 4), s2.Substring(5, 2), 1).AddMonths(1), "s").Substring(0, 10) & "#"
                             Call getTrendFolder(cnt, SelStr, Folder)
                             cnt.ExecuteSql(SelStr)
-                        Case 7
+                        Case EnumDataImage.CALIBRATION
                             SelStr = "DELETE"
                             SelStr = SelStr & " FROM CHISTORY"
                             SelStr = SelStr & " WHERE "
@@ -580,7 +577,7 @@ Partial Public Class frmLog
                             SelStr = SelStr & " CAL_DATE_PC >= #" & Format(New Date(s2.Substring(0, 4), s2.Substring(5, 2), 1), "s").Substring(0, 10) & "# AND CAL_DATE_PC < #" & Format(New Date(s2.Substring(0, 4), s2.Substring(5, 2), 1).AddMonths(1), "s").Substring(0, 10) & "#"
                             SelStr = SelStr & " AND CAL_DATE_PC <> #12/31/1899#"
                             cnt.ExecuteSql(SelStr)
-                        Case 8
+                        Case EnumDataImage.TEST
                             SelStr = "DELETE"
                             SelStr = SelStr & " FROM BUMP"
                             SelStr = SelStr & " WHERE "
@@ -595,7 +592,7 @@ Partial Public Class frmLog
                             SelStr = SelStr & " DATE_PC >= #" & Format(New Date(s2.Substring(0, 4), s2.Substring(5, 2), 1), "s").Substring(0, 10) & "# AND DATE_PC < #" & Format(New Date(s2.Substring(0, 4), s2.Substring(5, 2), 1).AddMonths(1), "s").Substring(0, 10) & "#"
                             SelStr = SelStr & " AND DATE_PC <> #12/31/1899#"
                             cnt.ExecuteSql(SelStr)
-                        Case 9
+                        Case EnumDataImage.EVNT
                             SelStr = "DELETE"
                             SelStr = SelStr & " FROM ALARM_EVENT"
                             SelStr = SelStr & " WHERE "
@@ -611,10 +608,10 @@ Partial Public Class frmLog
                             SelStr = SelStr & " WHERE "
                             SelStr = SelStr & " DATES >= #" & Format(New Date(s2.Substring(0, 4), s2.Substring(5, 2), 1), "s").Substring(0, 10) & "# AND DATES < #" & Format(New Date(s2.Substring(0, 4), s2.Substring(5, 2), 1).AddMonths(1), "s").Substring(0, 10) & "#"
                             cnt.ExecuteSql(SelStr)
-                        Case 24
+                        Case EnumDataImage.SNAPSHOT
                             SelStr = "DELETE"
                             SelStr = SelStr & " FROM LOG_HEAD"
-                            SelStr = SelStr & " WHERE TYPES =" & LVM_HISTORY_ID_COL
+                            SelStr = SelStr & " WHERE TYPES =" & CStr(HeaderTypeEnums.enumHeadSnapShot)
                             SelStr = SelStr & " AND DATES >= #" & Format(New Date(s2.Substring(0, 4), s2.Substring(5, 2), 1), "s").Substring(0, 10) & "# AND DATES < #" & Format(New Date(s2.Substring(0, 4), s2.Substring(5, 2), 1).AddMonths(1), "s").Substring(0, 10) & "#"
                             Call getTrendFolder(cnt, SelStr, Folder)
                             cnt.ExecuteSql(SelStr)
@@ -623,10 +620,10 @@ Partial Public Class frmLog
                             SelStr = SelStr & " WHERE "
                             SelStr = SelStr & " DATES >= #" & Format(New Date(s2.Substring(0, 4), s2.Substring(5, 2), 1), "s").Substring(0, 10) & "# AND DATES < #" & Format(New Date(s2.Substring(0, 4), s2.Substring(5, 2), 1).AddMonths(1), "s").Substring(0, 10) & "#"
                             cnt.ExecuteSql(SelStr)
-                        Case 30
+                        Case EnumDataImage.LEAKSNAP
                             SelStr = "DELETE"
                             SelStr = SelStr & " FROM LOG_HEAD"
-                            SelStr = SelStr & " WHERE TYPES =" & 13
+                            SelStr = SelStr & " WHERE TYPES =" & CStr(HeaderTypeEnums.enumHeadLeakSnapShot)
                             SelStr = SelStr & " AND DATES >= #" & Format(New Date(s2.Substring(0, 4), s2.Substring(5, 2), 1), "s").Substring(0, 10) & "# AND DATES < #" & Format(New Date(s2.Substring(0, 4), s2.Substring(5, 2), 1).AddMonths(1), "s").Substring(0, 10) & "#"
                             Call getTrendFolder(cnt, SelStr, Folder)
                             cnt.ExecuteSql(SelStr)
@@ -723,7 +720,6 @@ Partial Public Class frmLog
                 Next
             End If
 
-            'Rev 3.0.B Add Kill(Folder(KeyValue))
 
             ' Refresh tree for history.
             m_DoNotExec = True

@@ -17,7 +17,7 @@ Partial Public Class frmTrend
     ''' m_DoNotExec stays True while the controls are filled and is cleared only just before the CAT
     ''' radio buttons are set.
     ''' </summary>
-    Private Sub frmData_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmTrend_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         Dim bRet As Boolean
         Dim sz As System.Drawing.Size
@@ -32,25 +32,25 @@ Partial Public Class frmTrend
         Me.MinimumSize = sz
 
 
-        If Me.m_LogType = 0 Then
+        If Me.m_LogType = EnumLogType.NORMAL Then
             Me.Icon = New System.Drawing.Icon(Application.StartupPath & "\bmp\Interval.ico")
         Else
             Me.Icon = New System.Drawing.Icon(Application.StartupPath & "\bmp\Alarm.ico")
         End If
 
         'フォントサイズの設定
-        Me.Font = g_Setting.Font                '-V1.25
-        Me.lhdHeader.Font = g_Setting.Font      '-V1.25
+        Me.Font = g_Setting.Font
+        Me.lhdHeader.Font = g_Setting.Font
 
         '各コントロールに画像を貼り付け
         Me.btnPrint.Image = New System.Drawing.Bitmap(IO.File.OpenRead(Application.StartupPath & "\bmp\btnPrint.gif"))
         Me.btnSave.Image = New System.Drawing.Bitmap(IO.File.OpenRead(Application.StartupPath & "\bmp\btnSave.gif"))
         Me.btnClipBoard.Image = New System.Drawing.Bitmap(IO.File.OpenRead(Application.StartupPath & "\bmp\btnClipBoard.gif"))
         Me.btnHeader.Image = New Bitmap(IO.File.OpenRead(Application.StartupPath & "\bmp\LogHeader.gif"))
-        Me.btnLeftRight.Image = New Bitmap(IO.File.OpenRead(Application.StartupPath & "\bmp\LogPlacement1.gif")) '-V1.26
-        Me.btnRightLeft.Image = New Bitmap(IO.File.OpenRead(Application.StartupPath & "\bmp\LogPlacement2.gif")) '-V1.26
-        Me.btnUpDown.Image = New Bitmap(IO.File.OpenRead(Application.StartupPath & "\bmp\LogPlacement3.gif")) '-V1.26
-        Me.btnDownUp.Image = New Bitmap(IO.File.OpenRead(Application.StartupPath & "\bmp\LogPlacement4.gif")) '-V1.26
+        Me.btnLeftRight.Image = New Bitmap(IO.File.OpenRead(Application.StartupPath & "\bmp\LogPlacement1.gif"))
+        Me.btnRightLeft.Image = New Bitmap(IO.File.OpenRead(Application.StartupPath & "\bmp\LogPlacement2.gif"))
+        Me.btnUpDown.Image = New Bitmap(IO.File.OpenRead(Application.StartupPath & "\bmp\LogPlacement3.gif"))
+        Me.btnDownUp.Image = New Bitmap(IO.File.OpenRead(Application.StartupPath & "\bmp\LogPlacement4.gif"))
         Me.btnRestore.Image = New Bitmap(IO.File.OpenRead(Application.StartupPath & "\bmp\LogGraphRestore.gif"))
         Me.btnPrevious.Image = New Bitmap(IO.File.OpenRead(Application.StartupPath & "\bmp\LogGraphPrevious.gif"))
 
@@ -59,7 +59,7 @@ Partial Public Class frmTrend
         Me.pnlList.Width = Me.pnlListAndGraph.Width / 2
 
         Dim s As String
-        If Me.m_LogType = 0 Then
+        If Me.m_LogType = EnumLogType.NORMAL Then
             s = g_ClsAppMessage.GetMessage("String131")
         Else
             s = g_ClsAppMessage.GetMessage("String132")
@@ -69,7 +69,6 @@ Partial Public Class frmTrend
 
         ' The IR graph always opens in absolute mode.
         Me.m_CurrentGraphUnitIR = EnumIRGraphType.ABSOLUTE
-        '-V1.11変更
 
         m_Graph.DataMagnification = DATABUFF
 
@@ -89,7 +88,7 @@ Partial Public Class frmTrend
             ' The folder path uses the serial shown in the header text box, not the SERIALNO value
             ' read from the database.
             sSerial = Me.lhdHeader.txtSerialNo.Text
-            strDB = g_ClsStringHandler.GetMainFileName(g_Setting.DataLocation) & "_Trend" & "\" & ValideName(Trim(sSerial)) & "\" & g_ClsOther.SwitchRL(Me.m_folder) & "\" & ValideName(Me.m_LogSamID) & ".Dat" '-V1.20
+            strDB = g_ClsStringHandler.GetMainFileName(g_Setting.DataLocation) & "_Trend" & "\" & ValideName(Trim(sSerial)) & "\" & g_ClsOther.SwitchRL(Me.m_folder) & "\" & ValideName(Me.m_LogSamID) & ".Dat"
 
             bRet = GetLogDataFile(strDB)
         End If
@@ -182,8 +181,6 @@ Partial Public Class frmTrend
             chkData3.Visible = False
         End If
 
-        'V1.18 追加
-        '----------------------------------------------------------
         chkData4.Left = chkData3.Left + chkData3.Width
         chkData4.Top = chkData0.Top
         ' Only EAGLE2 can show a fifth and a sixth sensor.
@@ -208,8 +205,6 @@ Partial Public Class frmTrend
             chkData4.Visible = False
             chkData5.Visible = False
         End If
-        '----------------------------------------------------------
-        'V1.18 追加 ここまで
         If Me.m_LogModel = "EAGLE2" Then
 
             ' PosX values are set per model. On EAGLE2 the first three sensors get positive values
@@ -284,7 +279,7 @@ Partial Public Class frmTrend
 
         ' Interval logs (type 0) show the event filters. Alarm logs hide them and scroll the list
         ' to a fixed row for each model.
-        If Me.m_LogType = 0 Then
+        If Me.m_LogType = EnumLogType.NORMAL Then
             Me.chkOnlyEvent.Visible = True
             Me.chkEvent.Visible = True
         Else
@@ -318,10 +313,10 @@ Partial Public Class frmTrend
         Dim sSQL As String
         Dim sSerial As String = ""
         Dim Count As Integer
-        Dim SQLSentence As String
+        Dim UnionSeparator As String
         Try
 
-            oCon = New General.OleDbCon(g_Setting.DataLocation, "YOUR_DB_PASSWORD", 1000, 10) '-V1.11 追加
+            oCon = New General.OleDbCon(g_Setting.DataLocation, "YOUR_DB_PASSWORD", 1000, 10)
 
             ' Count is the number of sensor column sets queried for each model. A model not listed
             ' here gets 5.
@@ -332,38 +327,32 @@ Partial Public Class frmTrend
             ElseIf Me.m_LogModel = "GP-03" Or Me.m_LogModel = "HS-03" Or Me.m_LogModel = "CO-03" Or Me.m_LogModel = "OX-03" Then
                 Count = 1
             ElseIf Me.m_LogModel = "GX-2009" Then
-                '-V2.5.7.2
                 'ｶﾗﾑ数を1個減らした
                 Count = 4
             Else
-                'V2.5.7.2
                 'ｶﾗﾑ数を1個減らした
                 Count = 5
             End If
 
-            SQLSentence = ""
+            UnionSeparator = ""
             sSQL = ""
 
             Dim j As Integer
             For j = 1 To Count
-                sSQL += SQLSentence
+                sSQL += UnionSeparator
                 sSQL += "SELECT "
                 sSQL += j & " AS GASNO ,"
                 sSQL += " GAS" & j & "FULL AS FULLSCALE ,"
                 sSQL += " GAS" & j & "NAME AS SENSOR ,"
                 sSQL += " GAS" & j & "UNIT AS UNIT ,"
                 sSQL += " GAS" & j & "DESIT AS DIGIT ,"
-                sSQL += " FOLDERID ,"                       '-V1.17追加 -Ver2.3.1.0
-                sSQL += " SERIALNO ,"                       '-V1.17追加 -Ver2.3.1.0
-                '-------------------------
-                'V1.12０　追加ここから
+                sSQL += " FOLDERID ,"
+                sSQL += " SERIALNO ,"
                 sSQL += " GAS" & j & "RATIO AS RATIO ,"
                 sSQL += " GAS" & j & "_IRHIFS AS IRHIFS, "
                 sSQL += " GAS" & j & "_IRHICHG AS IRHICHG, "
                 sSQL += " GAS" & j & "_IRHIPNT AS IRHIPNT, "
                 sSQL += " GAS" & j & "_IRHIUNIT AS IRHIUNIT, "
-                'V1.12０　追加ここまで
-                '-------------------------
 
                 sSQL += " GAS" & j & "POINT AS POINT, "
                 sSQL += " GAS" & j & "ENABLE AS ENABLE"
@@ -371,7 +360,7 @@ Partial Public Class frmTrend
                 ' Quotes in the sample ID are doubled so the value stays a literal inside the SQL
                 ' string.
                 sSQL += " WHERE [NAMES] = '" & Replace(Me.m_LogSamID, "'", "''") & "'"
-                SQLSentence = " UNION ALL "
+                UnionSeparator = " UNION ALL "
             Next
 
             ' ORDER BY applies to the whole UNION ALL. It makes row n fill PointDatas(n-1) in
@@ -389,18 +378,16 @@ Partial Public Class frmTrend
                     Me.m_Graph.PointDatas.Add(New General.Graph.PointData)
                 End If
 
-                '-----------------
-                'V1.20　追加
                 If (m_LogModel = "GX-2012" Or m_LogModel = "Gas Tracer") And GasCount = Count Then
                     If Not m_Graph.PointDatas(0).Enable And oRead.GetValue(13) = True Then
 
                         m_Graph.PointDatas(0).SensorNo = oRead.GetValue(0)
-                        m_Graph.PointDatas(0).DefMinY = -0.001 * oRead.GetValue(1) * m_Graph.DataMagnification 'V2.0.0.3 追加
-                        m_Graph.PointDatas(0).DefMaxY = oRead.GetValue(1) * m_Graph.DataMagnification 'V1.29 変更
-                        m_Graph.PointDatas(0).MinY = -0.001 * oRead.GetValue(1) * m_Graph.DataMagnification 'V2.0.0.3 追加
-                        m_Graph.PointDatas(0).MaxY = oRead.GetValue(1) * m_Graph.DataMagnification 'V1.29　変更
-                        m_Graph.PointDatas(0).OldMinY = -0.001 * oRead.GetValue(1) * m_Graph.DataMagnification 'V2.0.0.3 追加
-                        m_Graph.PointDatas(0).OldMaxY = oRead.GetValue(1) * m_Graph.DataMagnification 'V1.29　変更
+                        m_Graph.PointDatas(0).DefMinY = -0.001 * oRead.GetValue(1) * m_Graph.DataMagnification
+                        m_Graph.PointDatas(0).DefMaxY = oRead.GetValue(1) * m_Graph.DataMagnification
+                        m_Graph.PointDatas(0).MinY = -0.001 * oRead.GetValue(1) * m_Graph.DataMagnification
+                        m_Graph.PointDatas(0).MaxY = oRead.GetValue(1) * m_Graph.DataMagnification
+                        m_Graph.PointDatas(0).OldMinY = -0.001 * oRead.GetValue(1) * m_Graph.DataMagnification
+                        m_Graph.PointDatas(0).OldMaxY = oRead.GetValue(1) * m_Graph.DataMagnification
                         m_Graph.PointDatas(0).Caption = oRead.GetValue(2)
                         m_Graph.PointDatas(0).Unit = oRead.GetValue(3)
                         m_Graph.PointDatas(0).Digit = oRead.GetValue(4)
@@ -417,23 +404,22 @@ Partial Public Class frmTrend
                         m_Graph.PointDatas(0).Enable = oRead.GetValue(13)
                     End If
                 End If
-                '-----------------
 
                 m_Graph.PointDatas(GasCount - 1).SensorNo = oRead.GetValue(0)
 
                 ' The lower Y limit is 0.1% of full scale below zero, scaled the same way as the
                 ' upper limit.
-                m_Graph.PointDatas(GasCount - 1).DefMinY = -0.001 * oRead.GetValue(1) * m_Graph.DataMagnification 'V2.0.0.3 追加
+                m_Graph.PointDatas(GasCount - 1).DefMinY = -0.001 * oRead.GetValue(1) * m_Graph.DataMagnification
 
-                m_Graph.PointDatas(GasCount - 1).DefMaxY = oRead.GetValue(1) * m_Graph.DataMagnification 'V1.29 変更
+                m_Graph.PointDatas(GasCount - 1).DefMaxY = oRead.GetValue(1) * m_Graph.DataMagnification
 
-                m_Graph.PointDatas(GasCount - 1).MinY = -0.001 * oRead.GetValue(1) * m_Graph.DataMagnification 'V2.0.0 追加
+                m_Graph.PointDatas(GasCount - 1).MinY = -0.001 * oRead.GetValue(1) * m_Graph.DataMagnification
 
-                m_Graph.PointDatas(GasCount - 1).MaxY = oRead.GetValue(1) * m_Graph.DataMagnification  'V1.29 変更
+                m_Graph.PointDatas(GasCount - 1).MaxY = oRead.GetValue(1) * m_Graph.DataMagnification
 
-                m_Graph.PointDatas(GasCount - 1).OldMinY = -0.001 * oRead.GetValue(1) * m_Graph.DataMagnification 'V2.0.0 追加
+                m_Graph.PointDatas(GasCount - 1).OldMinY = -0.001 * oRead.GetValue(1) * m_Graph.DataMagnification
 
-                m_Graph.PointDatas(GasCount - 1).OldMaxY = oRead.GetValue(1) * m_Graph.DataMagnification  'V1.29 変更
+                m_Graph.PointDatas(GasCount - 1).OldMaxY = oRead.GetValue(1) * m_Graph.DataMagnification
 
                 m_Graph.PointDatas(GasCount - 1).Caption = oRead.GetValue(2)
                 m_Graph.PointDatas(GasCount - 1).Unit = oRead.GetValue(3)
@@ -446,7 +432,6 @@ Partial Public Class frmTrend
                 '常時使われるようになるようにする
                 m_Graph.PointDatas(GasCount - 1).FullScale = oRead.GetValue(1)
 
-                'V1.12　以下追加
                 '比率グラフの対応
                 m_Graph.PointDatas(GasCount - 1).Ratio = oRead.GetValue(7)
 
@@ -461,7 +446,6 @@ Partial Public Class frmTrend
 
                 '常時使われるようになるようにする
                 m_Graph.PointDatas(GasCount - 1).Enable = oRead.GetValue(13)
-                'V1.12　追加ここまで
                 GasCount += 1
 
             Loop
@@ -470,7 +454,6 @@ Partial Public Class frmTrend
             ' GasCount still being 1 means the query returned no rows. Exit Sub still runs the
             ' Finally block, so the connection is closed.
             If GasCount = 1 Then
-                '-V1.16変更
                 'GasCountが1でSELECTに失敗したことを前提に処理を行う。
                 sMsg = g_ClsAppMessage.GetMessage("Message035")
 

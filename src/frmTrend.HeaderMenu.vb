@@ -17,7 +17,7 @@ Partial Public Class frmTrend
         ' the one becoming checked goes on, so the data is loaded once per switch.
         If sender.Checked = True Then
             If rdoIRGraph0.Checked = True Then
-                Me.m_CurrentGraphUnitIR = -173
+                Me.m_CurrentGraphUnitIR = EnumIRGraphType.ABSOLUTE
             ElseIf rdoIRGraph1.Checked = True Then
                 Me.m_CurrentGraphUnitIR = -175
             End If
@@ -45,7 +45,7 @@ Partial Public Class frmTrend
         Dim Con As OleDbCon = Nothing
         Dim ldr As OleDbDataReader
         Dim str As String
-        Dim LngFC As Integer
+        Dim GasNo As Integer
         Dim j As Short
         Dim valString As String
 
@@ -83,14 +83,14 @@ Partial Public Class frmTrend
 
                 ' This is the 1-based gas number. For example, GAS3RATIO at column 8 gives 3, its
                 ' ratio is at column 3 + 5 = 8, and its name is at 3 + 5 + 6 = 14, GAS3NAME.
-                LngFC = j - 5
+                GasNo = j - 5
 
-                MenuItem1.Text = ">>> " & ldr.GetValue(LngFC + 5 + 6) & " <<<"
-                MenuItem2.Text = "Ratio " & ldr.GetValue(LngFC + 5)
+                MenuItem1.Text = ">>> " & ldr.GetValue(GasNo + 5 + 6) & " <<<"
+                MenuItem2.Text = "Ratio " & ldr.GetValue(GasNo + 5)
 
                 ' A stored -121 or -101 is shown as asterisks, not as a number. The same rule
                 ' applies to all six setpoints.
-                If ldr.GetValue(0) = -121 Or ldr.GetValue(0) = -101 Then
+                If ldr.GetValue(0) = enumGasEventNODATA Or ldr.GetValue(0) = g_ClsConst.NO_DATA Then
                     valString = "*****"
                 Else
                     valString = Format(ldr.GetValue(0), "#0")
@@ -99,35 +99,35 @@ Partial Public Class frmTrend
                 ' whole numbers, and vol has two decimals.
                 MenuItem4.Text = "LEL 1st " & valString.PadLeft(10, " "c)
 
-                If ldr.GetValue(1) = -121 Or ldr.GetValue(1) = -101 Then
+                If ldr.GetValue(1) = enumGasEventNODATA Or ldr.GetValue(1) = g_ClsConst.NO_DATA Then
                     valString = "*****"
                 Else
                     valString = Format(ldr.GetValue(1), "#0")
                 End If
                 MenuItem5.Text = "LEL 2nd " & valString.PadLeft(10, " "c)
 
-                If ldr.GetValue(2) = -121 Or ldr.GetValue(2) = -101 Then
+                If ldr.GetValue(2) = enumGasEventNODATA Or ldr.GetValue(2) = g_ClsConst.NO_DATA Then
                     valString = "*****"
                 Else
                     valString = Format(ldr.GetValue(2), "#0")
                 End If
                 MenuItem6.Text = "ppm 1st " & valString.PadLeft(10, " "c)
 
-                If ldr.GetValue(3) = -121 Or ldr.GetValue(3) = -101 Then
+                If ldr.GetValue(3) = enumGasEventNODATA Or ldr.GetValue(3) = g_ClsConst.NO_DATA Then
                     valString = "*****"
                 Else
                     valString = Format(ldr.GetValue(3), "#0")
                 End If
                 MenuItem7.Text = "ppm 2nd " & valString.PadLeft(10, " "c)
 
-                If ldr.GetValue(4) = -121 Or ldr.GetValue(4) = -101 Then
+                If ldr.GetValue(4) = enumGasEventNODATA Or ldr.GetValue(4) = g_ClsConst.NO_DATA Then
                     valString = "*****"
                 Else
                     valString = Format(ldr.GetValue(4), "#0.00")
                 End If
                 MenuItem8.Text = "vol 1st " & valString.PadLeft(10, " "c)
 
-                If ldr.GetValue(5) = -121 Or ldr.GetValue(5) = -101 Then
+                If ldr.GetValue(5) = enumGasEventNODATA Or ldr.GetValue(5) = g_ClsConst.NO_DATA Then
                     valString = "*****"
                 Else
                     valString = Format(ldr.GetValue(5), "#0.00")

@@ -52,14 +52,14 @@ Partial Public Class frmTrend
             End If
         Next ch
 
-        Dim sstrDateTime As String
+        Dim sSql As String
         Dim dblValue As Single
         Dim sCh1 As String
         Dim itmX As ListViewItem
         Dim pntdats As Graph.PointDataCollection
         Dim nAddMeasureStateEvent As Boolean
         Dim nSelectIndex As Integer
-        Dim nRow As Integer
+        Dim nMeasureState As Integer
         Dim intDataNo As Integer
         Dim nSerialNo As Integer
         Dim nLastEvent As Integer
@@ -77,16 +77,16 @@ Partial Public Class frmTrend
             nSerialNo = 1           'No欄
             nSelectIndex = -1
             sCh1 = ""
-            nRow = 0
+            nMeasureState = 0
             intDataNo = 0
             If m_LogType = EnumLogType.CALIBRATION Then
-                ' nRow carries the measurement state from row to row. It changes only when a
+                ' nMeasureState carries the measurement state from row to row. It changes only when a
                 ' channel value equals INHIBITION, PURGE or COMP1, and later normal rows are
                 ' formatted and given units under the last state seen. Calibration logs start from
                 ' m_CurrentGraphUnit; other logs start as INHIBITION.
-                nRow = m_CurrentGraphUnit
+                nMeasureState = m_CurrentGraphUnit
             Else
-                nRow = EnumLogData.INHIBITION
+                nMeasureState = EnumLogData.INHIBITION
             End If
 
             For intRow As Integer = 0 To m_Graph.DataUBound
@@ -101,7 +101,7 @@ Partial Public Class frmTrend
 
                 ' The row whose time matches the header time is marked red and selected once the
                 ' list is filled.
-                If m_LogType = 1 AndAlso m_Graph.DataDate(intRow) = CDate(lhdHeader.txtDateTime.Text) Then
+                If m_LogType = EnumLogType.CALIBRATION AndAlso m_Graph.DataDate(intRow) = CDate(lhdHeader.txtDateTime.Text) Then
                     itmX.BackColor = System.Drawing.Color.Red
                     ' No text always equals the item index plus one, because removed rows do not
                     ' advance nSerialNo. That is why nSerialNo - 1 is the index of the item just
@@ -118,27 +118,27 @@ Partial Public Class frmTrend
 
                         ' Cell back colours set through EventColor only show when
                         ' UseItemStyleForSubItems is False. Only this log type turns it off.
-                        If (m_LogType = 0) Then itmX.UseItemStyleForSubItems = False
+                        If (m_LogType = EnumLogType.NORMAL) Then itmX.UseItemStyleForSubItems = False
 
                         bFs = False
                         nAddMeasureStateEvent = False
                         Select Case dblValue
                             Case EnumLogData.INHIBITION
-                                nRow = EnumLogData.INHIBITION
+                                nMeasureState = EnumLogData.INHIBITION
                                 nAddMeasureStateEvent = True
                             Case EnumLogData.PURGE
-                                nRow = EnumLogData.PURGE
+                                nMeasureState = EnumLogData.PURGE
                                 nAddMeasureStateEvent = True
                             Case EnumLogData.COMP1
-                                nRow = EnumLogData.COMP1
+                                nMeasureState = EnumLogData.COMP1
                                 nAddMeasureStateEvent = True
                             Case EnumLogData.CALIBRATION
                                 ' With g_DevEnv True, a CALIBRATION code is shown as event text
-                                ' rather than "-----", and nRow is left unchanged.
+                                ' rather than "-----", and nMeasureState is left unchanged.
                                 If g_DevEnv = False Then nAddMeasureStateEvent = True
                             ' Values below -101 are not state codes and still get event text in
                             ' non-normal rows.
-                            Case Is < -101
+                            Case Is < g_ClsConst.NO_DATA
                                 bFs = True
                             Case Else
                         End Select
@@ -154,20 +154,20 @@ Partial Public Class frmTrend
                                     End If
                                 End If
                                 '濃度が振り切る場合は、Ch=5の濃度を表示する
-                                If (ch = 1 AndAlso nRow = EnumLogData.COMP1) Or (IsZero And pntdats(4).DataY(intRow) > 0) Then
+                                If (ch = 1 AndAlso nMeasureState = EnumLogData.COMP1) Or (IsZero And pntdats(4).DataY(intRow) > 0) Then
                                     dblValue = CSng(pntdats(4).DataY(intRow) / m_Graph.DataMagnification)
                                     sCh1 = g_ClsOther.CheckGasFullScale _
-                                          (g_ClsOther.GasValueAtFormat(dblValue, CInt(pntdats(4).Point), -101, -101, -101, -101, "", False), pntdats(4).FullScale)
+                                          (g_ClsOther.GasValueAtFormat(dblValue, CInt(pntdats(4).Point), g_ClsConst.NO_DATA, g_ClsConst.NO_DATA, g_ClsConst.NO_DATA, g_ClsConst.NO_DATA, "", False), pntdats(4).FullScale)
 
                                     If IsNumeric(sCh1) Then
-                                        sCh1 &= g_ClsOther.UnitStr(nRow, pntdats(4).Ratio, dblValue, pntdats(4).FullScale, pntdats(4).IrHighUnit, pntdats(4).Unit, False)
+                                        sCh1 &= g_ClsOther.UnitStr(nMeasureState, pntdats(4).Ratio, dblValue, pntdats(4).FullScale, pntdats(4).IrHighUnit, pntdats(4).Unit, False)
                                     End If
                                 Else
                                     sCh1 = g_ClsOther.CheckGasFullScale _
-                                          (g_ClsOther.GasValueAtFormat(dblValue, CInt(pntdats(ch - 1).Point), -101, -101, -101, -101, "", False), pntdats(ch - 1).FullScale)
+                                          (g_ClsOther.GasValueAtFormat(dblValue, CInt(pntdats(ch - 1).Point), g_ClsConst.NO_DATA, g_ClsConst.NO_DATA, g_ClsConst.NO_DATA, g_ClsConst.NO_DATA, "", False), pntdats(ch - 1).FullScale)
 
                                     If IsNumeric(sCh1) Then
-                                        sCh1 &= g_ClsOther.UnitStr(nRow, pntdats(ch - 1).Ratio, dblValue, pntdats(ch - 1).FullScale, pntdats(ch - 1).IrHighUnit, pntdats(ch - 1).Unit, False)
+                                        sCh1 &= g_ClsOther.UnitStr(nMeasureState, pntdats(ch - 1).Ratio, dblValue, pntdats(ch - 1).FullScale, pntdats(ch - 1).IrHighUnit, pntdats(ch - 1).Unit, False)
                                     End If
                                 End If
                             Else
@@ -177,15 +177,15 @@ Partial Public Class frmTrend
                                             pntdats(ch - 1).IrHighChg, CInt(pntdats(ch - 1).IrHighPoint), pntdats(ch - 1).IrHighFS, pntdats(ch - 1).Caption, False)
 
                                 ' Only EAGLE2 normal logs pass through catData, which also depends
-                                ' on the current nRow state.
+                                ' on the current nMeasureState.
                                 If m_LogModel = "EAGLE2" Then
-                                    If m_LogType = EnumLogType.NORMAL Then sCh1 = CStr(g_ClsOther.catData(nRow, sCh1, pntdats(ch - 1).Ratio, True))
+                                    If m_LogType = EnumLogType.NORMAL Then sCh1 = CStr(g_ClsOther.catData(nMeasureState, sCh1, pntdats(ch - 1).Ratio, True))
                                 End If
 
                                 ' A unit is appended only to a numeric result, so non-numeric text
                                 ' from the formatter stays bare.
                                 If IsNumeric(sCh1) Then
-                                    sCh1 &= g_ClsOther.UnitStr(nRow, pntdats(ch - 1).Ratio, dblValue, _
+                                    sCh1 &= g_ClsOther.UnitStr(nMeasureState, pntdats(ch - 1).Ratio, dblValue, _
                                          pntdats(ch - 1).FullScale, pntdats(ch - 1).IrHighUnit, pntdats(ch - 1).Unit, False)
                                 End If
                             End If
@@ -200,17 +200,17 @@ Partial Public Class frmTrend
                                     '**********************************************************************************
                                     'INTERVAL_EVENTのID_CHANGE処理
                                     '**********************************************************************************
-                                    sstrDateTime = "SELECT COMMONDATA FROM INTERVAL_EVENT"
-                                    sstrDateTime &= " WHERE SEQNO = " & CStr(m_Graph.DataSEQNO(intRow))
-                                    drTmp = con.SelectSql(sstrDateTime)
+                                    sSql = "SELECT COMMONDATA FROM INTERVAL_EVENT"
+                                    sSql &= " WHERE SEQNO = " & CStr(m_Graph.DataSEQNO(intRow))
+                                    drTmp = con.SelectSql(sSql)
                                     ' Read's result is not checked, so a SEQNO with no
                                     ' INTERVAL_EVENT row makes GetValue throw. The exception
                                     ' leaves the method and Finally still disconnects.
                                     drTmp.Read()
-                                    sCh1 = CStr("S ID Change:" & drTmp.GetValue(0))
+                                    sCh1 = "S ID Change:" & drTmp.GetValue(0)
                                     drTmp.Close()
                                 Else
-                                    sCh1 = g_ClsOther.GasValueAtFormat(dblValue, 0, -101, -101, -101, -101, "", False)
+                                    sCh1 = g_ClsOther.GasValueAtFormat(dblValue, 0, g_ClsConst.NO_DATA, g_ClsConst.NO_DATA, g_ClsConst.NO_DATA, g_ClsConst.NO_DATA, "", False)
                                 End If
 
                                 stSubItem = itmX.SubItems.Add(sCh1)
@@ -232,7 +232,7 @@ Partial Public Class frmTrend
                             dblValue = CSng(pntdats(4).DataY(intRow) / m_Graph.DataMagnification)
 
                             If dblValue <> -1 Then
-                                sCh1 = g_ClsOther.GasValueAtFormat(dblValue, 0, -101, -101, -101, -101, "", False)
+                                sCh1 = g_ClsOther.GasValueAtFormat(dblValue, 0, g_ClsConst.NO_DATA, g_ClsConst.NO_DATA, g_ClsConst.NO_DATA, g_ClsConst.NO_DATA, "", False)
                                 If EventType = 2 Then
                                     ' A channel-5 event goes into the first channel cell when that
                                     ' cell is empty. Otherwise it is shown on its own extra row
@@ -466,9 +466,9 @@ Partial Public Class frmTrend
         strDateTime = g_ClsAppMessage.GetMessage("String154")
         ' DataDate(0) requires at least one row. An empty log throws here and the graph is hidden
         ' by the Paint handler.
-        strDateTime &= CStr(Format(m_Graph.DataDate(0), "G"))
+        strDateTime &= Format(m_Graph.DataDate(0), "G")
         strDateTime &= " " & g_ClsAppMessage.GetMessage("String155") & " "
-        strDateTime &= CStr(Format(m_Graph.DataDate(m_Graph.DataDate.GetUpperBound(0)), "G"))
+        strDateTime &= Format(m_Graph.DataDate(m_Graph.DataDate.GetUpperBound(0)), "G")
 
         m_Graph.DrawGraphFooter(strDateTime)
 
@@ -516,7 +516,7 @@ Partial Public Class frmTrend
                                     strEvent = CStr(drTmp.GetValue(0))
                                     drTmp.Close()
                                 Else
-                                    strEvent = g_ClsOther.GasValueAtFormat(intValue, 0, -101, -101, -101, -101, "", False)
+                                    strEvent = g_ClsOther.GasValueAtFormat(intValue, 0, g_ClsConst.NO_DATA, g_ClsConst.NO_DATA, g_ClsConst.NO_DATA, g_ClsConst.NO_DATA, "", False)
                                 End If
 
                                 ' Every marker for a row is drawn at that row's X position, so
@@ -542,7 +542,7 @@ Partial Public Class frmTrend
                                     strEvent = CStr(drTmp.GetValue(0))
                                     drTmp.Close()
                                 Else
-                                    strEvent = g_ClsOther.GasValueAtFormat(intValue, 0, -101, -101, -101, -101, "", False)
+                                    strEvent = g_ClsOther.GasValueAtFormat(intValue, 0, g_ClsConst.NO_DATA, g_ClsConst.NO_DATA, g_ClsConst.NO_DATA, g_ClsConst.NO_DATA, "", False)
                                 End If
 
                                 m_Graph.DrawEvent(m_Graph.DataX(intRow), 4, 6, strEvent, 0)
@@ -566,7 +566,7 @@ Partial Public Class frmTrend
                                     strEvent = CStr(drTmp.GetValue(0))
                                     drTmp.Close()
                                 Else
-                                    strEvent = g_ClsOther.GasValueAtFormat(intValue, 0, -101, -101, -101, -101, "", False)
+                                    strEvent = g_ClsOther.GasValueAtFormat(intValue, 0, g_ClsConst.NO_DATA, g_ClsConst.NO_DATA, g_ClsConst.NO_DATA, g_ClsConst.NO_DATA, "", False)
                                 End If
 
                                 m_Graph.DrawEvent(m_Graph.DataX(intRow), 4, 6, strEvent, 0)
@@ -589,7 +589,7 @@ Partial Public Class frmTrend
                                     strEvent = CStr(drTmp.GetValue(0))
                                     drTmp.Close()
                                 Else
-                                    strEvent = g_ClsOther.GasValueAtFormat(intValue, 0, -101, -101, -101, -101, "", False)
+                                    strEvent = g_ClsOther.GasValueAtFormat(intValue, 0, g_ClsConst.NO_DATA, g_ClsConst.NO_DATA, g_ClsConst.NO_DATA, g_ClsConst.NO_DATA, "", False)
                                 End If
 
                                 m_Graph.DrawEvent(m_Graph.DataX(intRow), 4, 6, strEvent, 0)
@@ -613,7 +613,7 @@ Partial Public Class frmTrend
                                     strEvent = CStr(drTmp.GetValue(0))
                                     drTmp.Close()
                                 Else
-                                    strEvent = g_ClsOther.GasValueAtFormat(intValue, 0, -101, -101, -101, -101, "", False)
+                                    strEvent = g_ClsOther.GasValueAtFormat(intValue, 0, g_ClsConst.NO_DATA, g_ClsConst.NO_DATA, g_ClsConst.NO_DATA, g_ClsConst.NO_DATA, "", False)
                                 End If
 
                                 m_Graph.DrawEvent(m_Graph.DataX(intRow), 4, 6, strEvent, 0)
@@ -638,7 +638,7 @@ Partial Public Class frmTrend
                                     strEvent = CStr(drTmp.GetValue(0))
                                     drTmp.Close()
                                 Else
-                                    strEvent = g_ClsOther.GasValueAtFormat(intValue, 0, -101, -101, -101, -101, "", False)
+                                    strEvent = g_ClsOther.GasValueAtFormat(intValue, 0, g_ClsConst.NO_DATA, g_ClsConst.NO_DATA, g_ClsConst.NO_DATA, g_ClsConst.NO_DATA, "", False)
                                 End If
 
                                 m_Graph.DrawEvent(m_Graph.DataX(intRow), 4, 6, strEvent, 0)

@@ -41,9 +41,9 @@ Partial Public Class frmTrend
 
         Try
             cn = New General.OleDbCon(g_Setting.DataLocation, "DB_PASSWORD_PLACEHOLDER", 1000, 10)
-            If m_LogType = 1 Then
+            If m_LogType = EnumLogType.CALIBRATION Then
 
-            ElseIf m_LogType = 0 Then '--Interval log data set from zone's view(value,evnet in the same record) 
+            ElseIf m_LogType = EnumLogType.NORMAL Then '--Interval log data set from zone's view(value,evnet in the same record) 
                 l_strSQL = ""
                 ' One SELECT per point is joined with UNION ALL. Each SELECT puts its own
                 ' GASnEVENT in that point's column and -1 in all the others. With three points,
@@ -64,7 +64,7 @@ Partial Public Class frmTrend
                     Next
                     l_strSQL = l_strSQL & " FROM INTERVAL_EVENT"
                     l_strSQL = l_strSQL & " WHERE RELNO = " & m_LogID
-                    l_strSQL = l_strSQL & " AND GAS" & m_Graph.PointDatas(l_intCount - 1).SensorNo & "EVENT <> " & -101
+                    l_strSQL = l_strSQL & " AND GAS" & m_Graph.PointDatas(l_intCount - 1).SensorNo & "EVENT <> " & CStr(g_ClsConst.NO_DATA)
                     If l_intCount > 1 Then l_strSQL = l_strSQL & ")"
                 Next
 
@@ -86,7 +86,7 @@ Partial Public Class frmTrend
                 Dim l_dtmLast As DateTime
                 Dim l_shtLast As Short
                 Dim l_blnTypeChanged As Boolean
-                Dim l_intMaxSeqno As Integer
+                Dim l_intLastRow As Integer
 
                 ' Now and -1 are only starting compare keys, so the first row can fall into the
                 ' merge branch only if it matches them.
@@ -129,7 +129,7 @@ Partial Public Class frmTrend
                             ' is in column n + 2, so point 2 reads column 4.
                             objGraph.PointDatas(l_intCount - 1).DataY(l_NoLog) = rsTmp.GetValue(l_intCount + 2) * m_Graph.DataMagnification
                         Next
-                        l_intMaxSeqno = l_NoLog
+                        l_intLastRow = l_NoLog
                         l_NoLog = l_NoLog + 1
                     Else
                         ' A column that is not -1 fills the last entry only where that slot still
@@ -137,8 +137,8 @@ Partial Public Class frmTrend
                         l_blnTypeChanged = False
                         For l_intCount = 0 To objGraph.PointDatas.Count - 1 Step 1
                             If rsTmp.GetValue(l_intCount + 3) <> -1 Then
-                                If objGraph.PointDatas(l_intCount).DataY(l_intMaxSeqno) = -100 Then
-                                    objGraph.PointDatas(l_intCount).DataY(l_intMaxSeqno) = rsTmp.GetValue(l_intCount + 3) * m_Graph.DataMagnification
+                                If objGraph.PointDatas(l_intCount).DataY(l_intLastRow) = -100 Then
+                                    objGraph.PointDatas(l_intCount).DataY(l_intLastRow) = rsTmp.GetValue(l_intCount + 3) * m_Graph.DataMagnification
                                 Else
                                     l_blnTypeChanged = True
                                 End If
@@ -153,7 +153,7 @@ Partial Public Class frmTrend
                             For l_intCount = 2 To objGraph.PointDatas.Count Step 1
                                 objGraph.PointDatas(l_intCount - 1).DataY(l_NoLog) = rsTmp.GetValue(l_intCount + 2) * m_Graph.DataMagnification
                             Next
-                            l_intMaxSeqno = l_NoLog
+                            l_intLastRow = l_NoLog
                             l_NoLog = l_NoLog + 1
                         End If
                     End If
@@ -174,9 +174,9 @@ Partial Public Class frmTrend
             l_intTotalPointDatas1 = l_NoLog
             l_intTotalPointDatas2 = 0
             If m_first = True Then
-                m_CurrentGraphUnit = -173
-                m_CurrentGraphUnit1st = -173
-                l_intGraphUnit = -173
+                m_CurrentGraphUnit = EnumCATGraphType.PERCENT
+                m_CurrentGraphUnit1st = EnumCATGraphType.PERCENT
+                l_intGraphUnit = EnumCATGraphType.PERCENT
             End If
             If l_intTotalPointDatas1 > 0 Then
                 ' ReDim without Preserve clears m_Graph. Its arrays are filled again from objGraph
@@ -193,14 +193,14 @@ Partial Public Class frmTrend
                     If m_first = True AndAlso m_LogModel = "EAGLE2" Then
                         If m_Graph.PointDatas(l_intCount - 1).Ratio > 0.0# Then
                             For l_intCount3 = 0 To l_intTotalPointDatas1 - 1
-                                If objGraph.PointDatas(l_intCount - 1).DataY(l_intCount3) / m_Graph.DataMagnification = -173 Then
-                                    m_CurrentGraphUnit1st = -173
+                                If objGraph.PointDatas(l_intCount - 1).DataY(l_intCount3) / m_Graph.DataMagnification = EnumLogData.INHIBITION Then
+                                    m_CurrentGraphUnit1st = EnumCATGraphType.PERCENT
                                     Exit For
-                                ElseIf objGraph.PointDatas(l_intCount - 1).DataY(l_intCount3) / m_Graph.DataMagnification = -174 Then
-                                    m_CurrentGraphUnit1st = -174
+                                ElseIf objGraph.PointDatas(l_intCount - 1).DataY(l_intCount3) / m_Graph.DataMagnification = EnumLogData.PURGE Then
+                                    m_CurrentGraphUnit1st = EnumCATGraphType.PERCENTTLV
                                     Exit For
-                                ElseIf objGraph.PointDatas(l_intCount - 1).DataY(l_intCount3) / m_Graph.DataMagnification = -175 Then
-                                    m_CurrentGraphUnit1st = -175
+                                ElseIf objGraph.PointDatas(l_intCount - 1).DataY(l_intCount3) / m_Graph.DataMagnification = EnumLogData.COMP1 Then
+                                    m_CurrentGraphUnit1st = EnumCATGraphType.LIE
                                     Exit For
                                 End If
                             Next
@@ -209,7 +209,7 @@ Partial Public Class frmTrend
                 Next
             End If
 
-            If m_first = True Then m_first = False : m_CurrentGraphUnit = -174
+            If m_first = True Then m_first = False : m_CurrentGraphUnit = EnumCATGraphType.PERCENTTLV
             If Dir(fpath, FileAttribute.Normal) = "" Then
                 l_strMessage = g_ClsAppMessage.GetMessage("Message619")
                 MessageBox.Show(l_strMessage, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -255,7 +255,7 @@ Partial Public Class frmTrend
                                 ' In the file, 0 becomes -101, which is treated below as no
                                 ' reading, and -100 becomes 0.
                                 If l_dSmpData(x) = 0 Then
-                                    l_dSmpData(x) = -101
+                                    l_dSmpData(x) = g_ClsConst.NO_DATA
                                 ElseIf l_dSmpData(x) = -100 Then
                                     l_dSmpData(x) = 0
                                 End If
@@ -270,14 +270,14 @@ Partial Public Class frmTrend
                                     ' The EAGLE2 unit conversion runs only on channels that have a
                                     ' reading and a Ratio above zero. For other channels, a
                                     ' positive IrHighChg allows the IR conversion instead.
-                                    If l_dSmpData(l_intCount) <> -101 AndAlso l_dSmpData(l_intCount) <> -121 AndAlso m_Graph.PointDatas(l_intCount).Ratio > 0.0# Then
-                                        If m_CurrentGraphUnit = -173 Then
+                                    If l_dSmpData(l_intCount) <> g_ClsConst.NO_DATA AndAlso l_dSmpData(l_intCount) <> enumGasEventNODATA AndAlso m_Graph.PointDatas(l_intCount).Ratio > 0.0# Then
+                                        If m_CurrentGraphUnit = EnumCATGraphType.PERCENT Then
                                             m_Graph.PointDatas(l_intCount).Unit = "%LEL"
-                                        ElseIf m_CurrentGraphUnit = -174 Then
+                                        ElseIf m_CurrentGraphUnit = EnumCATGraphType.PERCENTTLV Then
                                             m_Graph.PointDatas(l_intCount).Unit = "ppm"
                                             ' In ppm, full scale is replaced by the Ratio.
                                             m_Graph.PointDatas(l_intCount).FullScale = m_Graph.PointDatas(l_intCount).Ratio
-                                        ElseIf m_CurrentGraphUnit = -175 Then
+                                        ElseIf m_CurrentGraphUnit = EnumCATGraphType.LIE Then
                                             m_Graph.PointDatas(l_intCount).Unit = "vol%"
                                             m_Graph.PointDatas(l_intCount).Point = 2
                                             m_Graph.PointDatas(l_intCount).Digit = 0.01
@@ -293,14 +293,14 @@ Partial Public Class frmTrend
                                         m_Graph.PointDatas(l_intCount).OldMinY = -0.001 * m_Graph.PointDatas(l_intCount).FullScale * m_Graph.DataMagnification
                                         m_Graph.PointDatas(l_intCount).OldMaxY = m_Graph.PointDatas(l_intCount).FullScale * m_Graph.DataMagnification
 
-                                        l_strItem1 = g_ClsOther.GasValueAtFormat(g_ClsOther.catData(m_CurrentGraphUnit, l_dSmpData(l_intCount), m_Graph.PointDatas(l_intCount).Ratio, False), m_Graph.PointDatas(l_intCount).Point, g_ClsOther.catFS(m_Graph.PointDatas(l_intCount).FullScale, m_Graph.PointDatas(l_intCount).Ratio), -101, -101, -101, "", False)
+                                        l_strItem1 = g_ClsOther.GasValueAtFormat(g_ClsOther.catData(m_CurrentGraphUnit, l_dSmpData(l_intCount), m_Graph.PointDatas(l_intCount).Ratio, False), m_Graph.PointDatas(l_intCount).Point, g_ClsOther.catFS(m_Graph.PointDatas(l_intCount).FullScale, m_Graph.PointDatas(l_intCount).Ratio), g_ClsConst.NO_DATA, g_ClsConst.NO_DATA, g_ClsConst.NO_DATA, "", False)
                                         ' Only a numeric formatted result replaces the sample.
                                         ' Otherwise the raw value is plotted.
                                         If IsNumeric(l_strItem1) Then
                                             l_dSmpData(l_intCount) = l_strItem1
                                         End If
 
-                                    ElseIf l_dSmpData(l_intCount) <> -101 AndAlso l_dSmpData(l_intCount) <> -121 AndAlso m_Graph.PointDatas(l_intCount).IrHighChg > 0.0# Then
+                                    ElseIf l_dSmpData(l_intCount) <> g_ClsConst.NO_DATA AndAlso l_dSmpData(l_intCount) <> enumGasEventNODATA AndAlso m_Graph.PointDatas(l_intCount).IrHighChg > 0.0# Then
                                         If m_CurrentGraphUnitIR = -175 Then
                                             m_Graph.PointDatas(l_intCount).Unit = m_Graph.PointDatas(l_intCount).IrHighUnit
                                             m_Graph.PointDatas(l_intCount).Point = m_Graph.PointDatas(l_intCount).IrHighPoint
@@ -334,12 +334,12 @@ Partial Public Class frmTrend
                             ' For these models, a marker value in a database entry sets the unit,
                             ' and that unit applies to the file records that follow it.
                             If m_LogModel = "GX-2012" Or m_LogModel = "Gas Tracer" Then
-                                If objGraph.PointDatas(l_intCount).DataY(l_intTotalPointDatas2) / m_Graph.DataMagnification = -173 Then
-                                    l_intGraphUnit = -173
-                                ElseIf objGraph.PointDatas(l_intCount).DataY(l_intTotalPointDatas2) / m_Graph.DataMagnification = -174 Then
-                                    l_intGraphUnit = -174
-                                ElseIf objGraph.PointDatas(l_intCount).DataY(l_intTotalPointDatas2) / m_Graph.DataMagnification = -175 Then
-                                    l_intGraphUnit = -175
+                                If objGraph.PointDatas(l_intCount).DataY(l_intTotalPointDatas2) / m_Graph.DataMagnification = EnumLogData.INHIBITION Then
+                                    l_intGraphUnit = EnumCATGraphType.PERCENT
+                                ElseIf objGraph.PointDatas(l_intCount).DataY(l_intTotalPointDatas2) / m_Graph.DataMagnification = EnumLogData.PURGE Then
+                                    l_intGraphUnit = EnumCATGraphType.PERCENTTLV
+                                ElseIf objGraph.PointDatas(l_intCount).DataY(l_intTotalPointDatas2) / m_Graph.DataMagnification = EnumLogData.COMP1 Then
+                                    l_intGraphUnit = EnumCATGraphType.LIE
                                 End If
                             End If
                             m_Graph.PointDatas(l_intCount).DataY(l_intCount1) = objGraph.PointDatas(l_intCount).DataY(l_intTotalPointDatas2)
@@ -363,7 +363,7 @@ Partial Public Class frmTrend
 
                         For l_intCount = 0 To l_intPointCount - 1 Step 1
                             If m_LogModel = "GX-2012" Or m_LogModel = "Gas Tracer" Then
-                                If l_intCount = 0 And l_intGraphUnit = -175 Then
+                                If l_intCount = 0 And l_intGraphUnit = EnumCATGraphType.LIE Then
                                     Dim l_sngtmp As Single
                                     ' This needs at least five points. In vol%, point 0 plots the
                                     ' channel of point 4 × 10^6 / Ratio, rounded by CInt. A value
@@ -437,11 +437,11 @@ Partial Public Class frmTrend
         ' only on the set one gives a single reload per change.
         If sender.Checked = True Then
             If rdoCATGraph0.Checked = True Then
-                m_CurrentGraphUnit = -173
+                m_CurrentGraphUnit = EnumCATGraphType.PERCENT
             ElseIf rdoCATGraph1.Checked = True Then
-                m_CurrentGraphUnit = -174
+                m_CurrentGraphUnit = EnumCATGraphType.PERCENTTLV
             ElseIf rdoCATGraph2.Checked = True Then
-                m_CurrentGraphUnit = -175
+                m_CurrentGraphUnit = EnumCATGraphType.LIE
             End If
 
             ' GetLogDataFile sizes its work from m_Graph.PointDatas, so it has to run after
@@ -454,7 +454,7 @@ Partial Public Class frmTrend
                     & g_ClsOther.SwitchRL(m_folder) & "\" & modTrendFile.ValideName(m_LogSamID) & ".Dat"
                 GetLogDataFile(fpath)
             End If
-            If m_LogType = 1 Then
+            If m_LogType = EnumLogType.CALIBRATION Then
                 CopyLogDataFromGraphClsToListView()
 
                 If m_LogModel = "CX-2" Or m_LogModel = "GP-03" Or m_LogModel = "HS-03" Or m_LogModel = "CO-03" Or m_LogModel = "OX-03" Then

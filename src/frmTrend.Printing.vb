@@ -37,9 +37,9 @@ Partial Public Class frmTrend
         ' Write the ListViewItems' text.
         Dim item As System.Windows.Forms.ListViewItem
 
-        Dim logN_S As String
+        Dim fieldSep As String
         Dim strType As String
-        If m_LogType = 0 Then
+        If m_LogType = EnumLogType.NORMAL Then
             strType = g_ClsAppMessage.GetMessage("String131")
         Else
             strType = g_ClsAppMessage.GetMessage("String132")
@@ -85,30 +85,30 @@ Partial Public Class frmTrend
 
 
         ' Empty before the first column, so the line has no leading separator.
-        logN_S = ""
+        fieldSep = ""
         For Each header In lhdHeader.lvwSensor.Columns
-            swWriter.Write(logN_S)
+            swWriter.Write(fieldSep)
             swWriter.Write(header.Text)
-            logN_S = sep
+            fieldSep = sep
         Next
         swWriter.Write(ControlChars.NewLine)
 
         For Each item In lhdHeader.lvwSensor.Items
 
             ' No separator before the first subitem.
-            logN_S = ""
+            fieldSep = ""
 
             ' Loop over the SubItems.
             For idxItem = 0 To lhdHeader.lvwSensor.Columns.Count - 1
 
                 ' Add the subitem to the file.
-                swWriter.Write(logN_S)
+                swWriter.Write(fieldSep)
                 ' Each sensor row must have at least as many subitems as there are sensor
                 ' columns, or this index throws.
                 swWriter.Write(item.SubItems.Item(idxItem).Text)
 
                 ' Put a separator between the subitems.
-                logN_S = sep
+                fieldSep = sep
 
             Next
 
@@ -119,28 +119,28 @@ Partial Public Class frmTrend
         ' A blank line separates the sensor table from the log list.
         swWriter.Write(ControlChars.NewLine)
 
-        logN_S = ""
+        fieldSep = ""
         For Each header In lvwLogList.Columns
-            swWriter.Write(logN_S)
+            swWriter.Write(fieldSep)
             swWriter.Write(header.Text)
-            logN_S = sep
+            fieldSep = sep
         Next
         swWriter.Write(ControlChars.NewLine)
 
         For Each item In lvwLogList.Items
 
             ' No separator before the first subitem.
-            logN_S = ""
+            fieldSep = ""
 
             ' Loop over the SubItems.
             For idxSubItem = 0 To lvwLogList.Columns.Count - 1
 
                 ' Add the subitem to the file.
-                swWriter.Write(logN_S)
+                swWriter.Write(fieldSep)
                 swWriter.Write(item.SubItems.Item(idxSubItem).Text)
 
                 ' Put a separator between the subitems.
-                logN_S = sep
+                fieldSep = sep
 
             Next
 
@@ -219,7 +219,7 @@ Partial Public Class frmTrend
                 j = pageSeparator
 
                 Do
-                    strData = m_SRforPrint.ReadLine()        '@@@@ 변경 No 473
+                    strData = m_SRforPrint.ReadLine()
                     If strData Is Nothing Then Exit Do
                     lineCount += 1
                     j += 1
@@ -271,39 +271,39 @@ Partial Public Class frmTrend
             End If
 
 
-            strHeader = m_LogColName '@@@@ 변경 No 498
+            strHeader = m_LogColName
             yPos = e.MarginBounds.Top + (i * lineHeight)
-            Dim subLHeaderN As String
+            Dim cellText As String
 
             ' Every line split here needs at least two tabs. Without one, InStr returns 0,
             ' Left gets a length of -1 and throws, and the catch below ends the page.
-            subLHeaderN = Microsoft.VisualBasic.Left(strHeader, InStr(strHeader, sep) - 1)
+            cellText = Microsoft.VisualBasic.Left(strHeader, InStr(strHeader, sep) - 1)
             strHeader = Mid(strHeader, InStr(strHeader, sep) + 1)
             ' The first column is right-aligned so it ends at Left + 40. The second column is
             ' left-aligned from Left + 60.
-            e.Graphics.DrawString(subLHeaderN, n8, myBrush, e.MarginBounds.Left + 40, yPos, sf2)
+            e.Graphics.DrawString(cellText, n8, myBrush, e.MarginBounds.Left + 40, yPos, sf2)
 
-            subLHeaderN = Microsoft.VisualBasic.Left(strHeader, InStr(strHeader, sep) - 1)
+            cellText = Microsoft.VisualBasic.Left(strHeader, InStr(strHeader, sep) - 1)
             strHeader = Mid(strHeader, InStr(strHeader, sep) + 1)
-            e.Graphics.DrawString(subLHeaderN, n8, myBrush, e.MarginBounds.Left + 60, yPos, sf1)
+            e.Graphics.DrawString(cellText, n8, myBrush, e.MarginBounds.Left + 60, yPos, sf1)
 
 
             j = 1
             Do
                 If InStr(strHeader, sep) > 0 Then
-                    subLHeaderN = Microsoft.VisualBasic.Left(strHeader, InStr(strHeader, sep) - 1)
+                    cellText = Microsoft.VisualBasic.Left(strHeader, InStr(strHeader, sep) - 1)
                     strHeader = Mid(strHeader, InStr(strHeader, sep) + 1)
 
                 ElseIf strHeader = "" Then
                     Exit Do
                 Else
-                    subLHeaderN = strHeader
+                    cellText = strHeader
                     strHeader = ""
                 End If
 
                 ' Remaining columns are right-aligned 90 units apart: j = 1 ends at Left +
                 ' 330, j = 2 at Left + 420.
-                e.Graphics.DrawString(subLHeaderN, n8, myBrush, e.MarginBounds.Left + 240 + (90 * j), yPos, sf2)
+                e.Graphics.DrawString(cellText, n8, myBrush, e.MarginBounds.Left + 240 + (90 * j), yPos, sf2)
 
                 j += 1
             Loop
@@ -314,34 +314,34 @@ Partial Public Class frmTrend
             ' Data rows fill the page until the row index reaches linesPerPage, or until the
             ' reader runs out.
             Do While (i < linesPerPage)
-                strHeader = m_SRforPrint.ReadLine() '@@@@ 변경 No 540
+                strHeader = m_SRforPrint.ReadLine()
 
                 If strHeader Is Nothing Then
                     Exit Do
                 End If
                 yPos = e.MarginBounds.Top + (i * lineHeight)
-                subLHeaderN = Microsoft.VisualBasic.Left(strHeader, InStr(strHeader, sep) - 1)
+                cellText = Microsoft.VisualBasic.Left(strHeader, InStr(strHeader, sep) - 1)
                 strHeader = Mid(strHeader, InStr(strHeader, sep) + 1)
-                e.Graphics.DrawString(subLHeaderN, n8, myBrush, e.MarginBounds.Left + 40, yPos, sf2)
+                e.Graphics.DrawString(cellText, n8, myBrush, e.MarginBounds.Left + 40, yPos, sf2)
 
-                subLHeaderN = Microsoft.VisualBasic.Left(strHeader, InStr(strHeader, sep) - 1)
+                cellText = Microsoft.VisualBasic.Left(strHeader, InStr(strHeader, sep) - 1)
                 strHeader = Mid(strHeader, InStr(strHeader, sep) + 1)
-                e.Graphics.DrawString(subLHeaderN, n8, myBrush, e.MarginBounds.Left + 60, yPos, sf1)
+                e.Graphics.DrawString(cellText, n8, myBrush, e.MarginBounds.Left + 60, yPos, sf1)
 
                 j = 1
                 Do
                     If InStr(strHeader, sep) > 0 Then
-                        subLHeaderN = Microsoft.VisualBasic.Left(strHeader, InStr(strHeader, sep) - 1)
+                        cellText = Microsoft.VisualBasic.Left(strHeader, InStr(strHeader, sep) - 1)
                         strHeader = Mid(strHeader, InStr(strHeader, sep) + 1)
 
                     ElseIf strHeader = "" Then
                         Exit Do
                     Else
-                        subLHeaderN = strHeader
+                        cellText = strHeader
                         strHeader = ""
                     End If
 
-                    e.Graphics.DrawString(subLHeaderN, n8, myBrush, e.MarginBounds.Left + 240 + (90 * j), yPos, sf2)
+                    e.Graphics.DrawString(cellText, n8, myBrush, e.MarginBounds.Left + 240 + (90 * j), yPos, sf2)
 
                     j += 1
                 Loop
@@ -374,7 +374,7 @@ Partial Public Class frmTrend
             g_AppLog.WriteLine(General.AppLog.EnumLogMode.RELEASE, ex.Message + ControlChars.NewLine + ex.StackTrace)
 
             Dim strMSG As String
-            strMSG = g_ClsAppMessage.GetMessage("Message000")      '@@@@ 변경 No 582
+            strMSG = g_ClsAppMessage.GetMessage("Message000")
             Windows.Forms.MessageBox.Show(strMSG, _
                                           Application.ProductName, MessageBoxButtons.OK, _
                                           MessageBoxIcon.Error)
@@ -425,7 +425,7 @@ Partial Public Class frmTrend
             ' The title is the next line of the reader, so the reader must be at the start of
             ' the text. HasMorePages is never set here, so the graph always prints as a single
             ' page.
-            m_HeaderTitle = m_SRforPrint.ReadLine()         '@@@@ 변경 No 710
+            m_HeaderTitle = m_SRforPrint.ReadLine()
             m_HeaderDateTime = Format(Now, "G")
 
             yPos = e.MarginBounds.Top + (i * lineHeight)
@@ -452,7 +452,7 @@ Partial Public Class frmTrend
             g_AppLog.WriteLine(General.AppLog.EnumLogMode.RELEASE, ex.Message + ControlChars.NewLine + ex.StackTrace)
 
             Dim strMSG As String
-            strMSG = g_ClsAppMessage.GetMessage("Message000")        '@@@@ 변경 No 752
+            strMSG = g_ClsAppMessage.GetMessage("Message000")
             Windows.Forms.MessageBox.Show(strMSG, _
                                           Application.ProductName, MessageBoxButtons.OK, _
                                           MessageBoxIcon.Error)

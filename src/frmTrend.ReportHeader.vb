@@ -24,16 +24,16 @@ Partial Public Class frmTrend
         Dim line As String
         Dim cnt As Integer
         Dim Fontheight As Integer
-        Dim Symbol As Boolean
+        Dim FirstRow As Boolean
         Dim Rect As Rectangle
         Dim PrintPen As New Pen(Color.Black, 1)
         Dim DrawPen As New Pen(Color.Black, 2)
-        Dim Format As New StringFormat
-        Dim Format2 As StringFormat
-        Format.Alignment = StringAlignment.Near
-        Format2 = New StringFormat
+        Dim NearFormat As New StringFormat
+        Dim FarFormat As StringFormat
+        NearFormat.Alignment = StringAlignment.Near
+        FarFormat = New StringFormat
 
-        Format2.Alignment = StringAlignment.Far
+        FarFormat.Alignment = StringAlignment.Far
 
         ' Adds 2 pixels of spacing between printed rows.
         Fontheight = PrintFont.GetHeight(e.Graphics) + 2
@@ -45,12 +45,12 @@ Partial Public Class frmTrend
         ' Every header and table line must contain sep. Otherwise InStr gives 0, and Left with -1
         ' throws.
         kind = Strings.Left(line, InStr(line, sep) - 1)
-        e.Graphics.DrawString(kind, PrintFont, PrintBrush, e.MarginBounds.Left, YPos, Format)
+        e.Graphics.DrawString(kind, PrintFont, PrintBrush, e.MarginBounds.Left, YPos, NearFormat)
 
 
 
         kind = Mid(line, InStr(line, sep) + 1)
-        e.Graphics.DrawString(kind, PrintFont, PrintBrush, e.MarginBounds.Left + 300, YPos, Format)
+        e.Graphics.DrawString(kind, PrintFont, PrintBrush, e.MarginBounds.Left + 300, YPos, NearFormat)
 
         cnt_r += 1
         '구분선
@@ -62,16 +62,16 @@ Partial Public Class frmTrend
             'MTS START, PLS END 처리
             YPos = e.MarginBounds.Top + (cnt_r * Fontheight)
             kind = Strings.Left(line, InStr(line, sep) - 1)
-            e.Graphics.DrawString(kind, PrintFont, PrintBrush, e.MarginBounds.Left, YPos, Format)
+            e.Graphics.DrawString(kind, PrintFont, PrintBrush, e.MarginBounds.Left, YPos, NearFormat)
 
             kind = Mid(line, InStr(line, sep) + 1)
-            e.Graphics.DrawString(kind, PrintFont, PrintBrush, e.MarginBounds.Left + 300, YPos, Format)
+            e.Graphics.DrawString(kind, PrintFont, PrintBrush, e.MarginBounds.Left + 300, YPos, NearFormat)
             cnt_r += 1
         Next
 
         '표 그리기
         cnt_r += 1
-        Symbol = True
+        FirstRow = True
 
         Do
             line = m_SRforPrint.ReadLine
@@ -87,60 +87,60 @@ Partial Public Class frmTrend
                 kind = Strings.Left(line, InStr(line, sep) - 1)
                 line = Mid(line, InStr(line, sep) + 1)
 
-                e.Graphics.DrawString(kind, PrintFont, PrintBrush, e.MarginBounds.Left, YPos, Format)
+                e.Graphics.DrawString(kind, PrintFont, PrintBrush, e.MarginBounds.Left, YPos, NearFormat)
 
                 kind = Strings.Left(line, InStr(line, sep) - 1)
                 line = Mid(line, InStr(line, sep) + 1)
-                e.Graphics.DrawString(kind, PrintFont, PrintBrush, e.MarginBounds.Left + 160, YPos, Format2) 'Number
+                e.Graphics.DrawString(kind, PrintFont, PrintBrush, e.MarginBounds.Left + 160, YPos, FarFormat) 'Number
 
                 kind = Strings.Left(line, InStr(line, sep) - 1)
                 line = Mid(line, InStr(line, sep) + 1)
-                e.Graphics.DrawString(kind, PrintFont, PrintBrush, e.MarginBounds.Left + 220, YPos, Format2) 'Round
+                e.Graphics.DrawString(kind, PrintFont, PrintBrush, e.MarginBounds.Left + 220, YPos, FarFormat) 'Round
 
                 kind = Strings.Left(line, InStr(line, sep) - 1)
                 line = Mid(line, InStr(line, sep) + 1)
-                e.Graphics.DrawString(kind, PrintFont, PrintBrush, e.MarginBounds.Left + 280, YPos, Format2) 'Step
+                e.Graphics.DrawString(kind, PrintFont, PrintBrush, e.MarginBounds.Left + 280, YPos, FarFormat) 'Step
 
                 ' Log type 1 has up to two trailing columns, the second optional. Every other type
                 ' must have six more fields.
-                If m_LogType = 1 Then
+                If m_LogType = EnumLogType.CALIBRATION Then
                     'MTS
                     If InStr(line, sep) = 0 Then kind = line Else kind = Strings.Left(line, InStr(line, sep) - 1)
-                    e.Graphics.DrawString(kind, PrintFont, PrintBrush, e.MarginBounds.Left + 340, YPos, Format2)
+                    e.Graphics.DrawString(kind, PrintFont, PrintBrush, e.MarginBounds.Left + 340, YPos, FarFormat)
                     If Not InStr(line, sep) = 0 Then
                         kind = Mid(line, InStr(line, sep) + 1)
-                        e.Graphics.DrawString(kind, PrintFont, PrintBrush, e.MarginBounds.Left + 400, YPos, Format2)
+                        e.Graphics.DrawString(kind, PrintFont, PrintBrush, e.MarginBounds.Left + 400, YPos, FarFormat)
                     End If
 
                 Else
                     kind = Strings.Left(line, InStr(line, sep) - 1)
                     line = Mid(line, InStr(line, sep) + 1)
-                    e.Graphics.DrawString(kind, PrintFont, PrintBrush, e.MarginBounds.Left + 290, YPos, Format)
+                    e.Graphics.DrawString(kind, PrintFont, PrintBrush, e.MarginBounds.Left + 290, YPos, NearFormat)
                     kind = Strings.Left(line, InStr(line, sep) - 1)
                     line = Mid(line, InStr(line, sep) + 1)
-                    e.Graphics.DrawString(kind, PrintFont, PrintBrush, e.MarginBounds.Left + 420, YPos, Format)
+                    e.Graphics.DrawString(kind, PrintFont, PrintBrush, e.MarginBounds.Left + 420, YPos, NearFormat)
                     kind = Strings.Left(line, InStr(line, sep) - 1)
                     line = Mid(line, InStr(line, sep) + 1)
-                    e.Graphics.DrawString(kind, PrintFont, PrintBrush, e.MarginBounds.Left + 610, YPos, Format2)
+                    e.Graphics.DrawString(kind, PrintFont, PrintBrush, e.MarginBounds.Left + 610, YPos, FarFormat)
 
                     kind = Strings.Left(line, InStr(line, sep) - 1)
                     line = Mid(line, InStr(line, sep) + 1)
-                    e.Graphics.DrawString(kind, PrintFont, PrintBrush, e.MarginBounds.Left + 670, YPos, Format2)
+                    e.Graphics.DrawString(kind, PrintFont, PrintBrush, e.MarginBounds.Left + 670, YPos, FarFormat)
 
                     kind = Strings.Left(line, InStr(line, sep) - 1)
                     line = Mid(line, InStr(line, sep) + 1)
-                    e.Graphics.DrawString(kind, PrintFont, PrintBrush, e.MarginBounds.Left + 730, YPos, Format2)
+                    e.Graphics.DrawString(kind, PrintFont, PrintBrush, e.MarginBounds.Left + 730, YPos, FarFormat)
 
                     kind = line
-                    e.Graphics.DrawString(kind, PrintFont, PrintBrush, e.MarginBounds.Left + 790, YPos, Format2) 'Less True
+                    e.Graphics.DrawString(kind, PrintFont, PrintBrush, e.MarginBounds.Left + 790, YPos, FarFormat) 'Less True
                 End If
 
                 '구분선
-                If Symbol = True Then
+                If FirstRow = True Then
  
                     YPos = YPos + PrintFont.GetHeight(e.Graphics)
                     e.Graphics.DrawLine(PrintPen, e.MarginBounds.Left, YPos, e.MarginBounds.Right, YPos)
-                    Symbol = False
+                    FirstRow = False
                 End If
                 cnt_r += 1
             End If
@@ -155,8 +155,8 @@ Partial Public Class frmTrend
         PrintBrush.Dispose()
         PrintPen.Dispose()
         DrawPen.Dispose()
-        Format.Dispose()
-        Format2.Dispose()
+        NearFormat.Dispose()
+        FarFormat.Dispose()
 
 
     End Sub

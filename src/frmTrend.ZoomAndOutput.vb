@@ -90,24 +90,24 @@ Partial Public Class frmTrend
                     If m_P1.X = e.X And m_P1.Y = e.Y Then
                         Dim t_I As Integer
                         Dim t_Index As Integer
-                        Dim t_CntDigit As Integer
-                        Dim t_Time As Integer
-                        Dim t_PreTime As Integer
+                        Dim t_ColCount As Integer
+                        Dim t_DataIndex As Integer
+                        Dim t_PrevDataIndex As Integer
 
                         t_I = 0
                         If lvwLogList.Items.Count >= 2 Then
                             t_P0 = m_Graph.TranslatePoint(m_P1, 0)
                             t_P0.X = Int(t_P0.X)
-                            t_CntDigit = lvwLogList.Columns.Count
+                            t_ColCount = lvwLogList.Columns.Count
                             ' The scan starts at row 1 so the previous row can be compared. The
                             ' time is read from the subitem at index Columns.Count, one past the
                             ' shown columns. Example: rows at DataX 10 and 20 with a click at 16
                             ' keep row 20, since 4 is not greater than 6.
                             For t_I = 1 To lvwLogList.Items.Count - 1
-                                t_Time = CInt(lvwLogList.Items(t_I).SubItems(t_CntDigit).Text)
-                                If m_Graph.DataX(t_Time) >= t_P0.X Then
-                                    t_PreTime = CInt(lvwLogList.Items(t_I - 1).SubItems(t_CntDigit).Text)
-                                    If Math.Abs(m_Graph.DataX(t_Time) - t_P0.X) > Math.Abs(m_Graph.DataX(t_PreTime) - t_P0.X) Then
+                                t_DataIndex = CInt(lvwLogList.Items(t_I).SubItems(t_ColCount).Text)
+                                If m_Graph.DataX(t_DataIndex) >= t_P0.X Then
+                                    t_PrevDataIndex = CInt(lvwLogList.Items(t_I - 1).SubItems(t_ColCount).Text)
+                                    If Math.Abs(m_Graph.DataX(t_DataIndex) - t_P0.X) > Math.Abs(m_Graph.DataX(t_PrevDataIndex) - t_P0.X) Then
                                         t_I = t_I - 1
                                     End If
                                     Exit For
@@ -359,30 +359,30 @@ Partial Public Class frmTrend
     Public Sub DrawPreviousGraph()
         Dim t_PointData As General.Graph.PointData
         Dim t_Buff As Integer
-        Dim t_Count As Integer
+        Dim t_MaxBuff As Integer
         Dim t_Value As Integer
-        Dim t_SmallChanegeCnt As Integer
+        Dim t_ValueY As Integer
 
         ' Each value is swapped with its Old copy, not just restored. Pressing Previous again
         ' therefore returns to the zoom just undone.
         For Each t_PointData In m_Graph.PointDatas
             t_Buff = t_PointData.MinY
-            t_Count = t_PointData.MaxY
+            t_MaxBuff = t_PointData.MaxY
             t_PointData.MinY = t_PointData.OldMinY
             t_PointData.MaxY = t_PointData.OldMaxY
             t_PointData.OldMinY = t_Buff
-            t_PointData.OldMaxY = t_Count
+            t_PointData.OldMaxY = t_MaxBuff
         Next
 
         t_Buff = m_Graph.MinX
-        t_Count = m_Graph.MaxX
+        t_MaxBuff = m_Graph.MaxX
         m_Graph.MinX = m_Graph.OldMinX
         m_Graph.MaxX = m_Graph.OldMaxX
         m_Graph.OldMinX = t_Buff
-        m_Graph.OldMaxX = t_Count
+        m_Graph.OldMaxX = t_MaxBuff
 
         t_Value = hsbLogGraph.Value
-        t_SmallChanegeCnt = vsbLogGraph.Value
+        t_ValueY = vsbLogGraph.Value
 
         ' The bars' Minimum and Maximum are not reset here. They keep whatever range was set when
         ' zooming.
@@ -390,7 +390,7 @@ Partial Public Class frmTrend
         vsbLogGraph.Value = m_Graph.OldValY
 
         m_Graph.OldValX = t_Value
-        m_Graph.OldValY = t_SmallChanegeCnt
+        m_Graph.OldValY = t_ValueY
 
         ' These are the same enable rules as after a zoom, applied to the swapped ranges.
         If m_Graph.MinX > m_Graph.DefMinX Or m_Graph.MaxX < m_Graph.DefMaxX Then
@@ -506,7 +506,7 @@ Partial Public Class frmTrend
                 '***************
                 Dim t_MemStream As System.IO.MemoryStream = MakeLogStream(separater)
                 Dim t_Reader As New StreamReader(t_MemStream)
-                Dim t_LogArray As String = t_Reader.ReadToEnd
+                Dim t_LogText As String = t_Reader.ReadToEnd
                 t_Reader.Close()
 
                 '***************
@@ -515,7 +515,7 @@ Partial Public Class frmTrend
                 Dim t_File As New FileStream(t_SaveDlg.FileName, FileMode.Create)
                 ' Encoding.Default writes with the system ANSI code page.
                 Dim t_Writer As New StreamWriter(t_File, System.Text.Encoding.Default)
-                t_Writer.Write(t_LogArray)
+                t_Writer.Write(t_LogText)
                 t_Writer.Close()
 
                 '***************************************
@@ -570,10 +570,10 @@ Partial Public Class frmTrend
                 '***************
                 Dim t_MemStream As System.IO.MemoryStream = MakeLogStream(vbTab)
                 Dim t_Reader As New StreamReader(t_MemStream)
-                Dim t_LogArray As String = t_Reader.ReadToEnd
+                Dim t_LogText As String = t_Reader.ReadToEnd
                 t_Reader.Close()
                 ' Passing True keeps the data on the clipboard after the application exits.
-                Clipboard.SetDataObject(t_LogArray, True)
+                Clipboard.SetDataObject(t_LogText, True)
                 '***************************************
                 ' GRHである場合
                 '***************************************
