@@ -331,9 +331,9 @@ Public MustInherit Class BaseCradle
     Public MustOverride Function SerialNumberWrite(ByVal sno As String) As Integer
     Public MustOverride Function RomNumberRead() As Integer
     Public MustOverride Function SUMValueRead() As Integer
-    Public MustOverride Function ChargeStateRead() As Integer                           '20140106
-    Public MustOverride Function ChargeStart() As Integer                               '20150427
-    Public MustOverride Function ChargeStop() As Integer                                '20140106
+    Public MustOverride Function ChargeStateRead() As Integer
+    Public MustOverride Function ChargeStart() As Integer
+    Public MustOverride Function ChargeStop() As Integer
     Friend MustOverride Function RefreshDisplay(Optional ByVal dat As String = "01") As Integer     '20140212 Add for Instrument Display
     Friend MustOverride Function InstrumentDisplayRead() As Integer                     '20140212 Add for Instrument Display
 #End Region
@@ -617,7 +617,7 @@ Public MustInherit Class BaseCradle
     Friend Sub AutoCheck(ByVal oldDev As BaseDevice)
         Dim iRet As Integer
         Dim msg As String
-        g_MainForm.CheckBumpAndCalibrationDate(oldDev)      '20150302
+        g_MainForm.CheckBumpAndCalibrationDate(oldDev)
 
         If oldDev.Status = BaseDevice.EnumStatus.Download Then oldDev.Status = BaseDevice.EnumStatus.Standby                     '20140202 Add for Fail Download DierectShow
         ' Each call pushes the power-off deadline forward. With a wait of 300 seconds, the
@@ -630,24 +630,24 @@ Public MustInherit Class BaseCradle
         If oldDev.Status = BaseDevice.EnumStatus.Standby Then       '20130409 Modify cradle check
             iRet = CradleLEDWrite(EnumLED.ORANGE, EnumLEDPosition.CAL)
             If iRet <> 0 Then
-                msg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), CType(SerialNumber.Read, String), "", "")
+                msg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), SerialNumber.Read, "", "")
                 Err.Raise(vbObjectError + 513, , msg)             'abort checking cradle
             End If
             iRet = CradleLEDWrite(EnumLED.ORANGE, EnumLEDPosition.BUMP)
             If iRet <> 0 Then
-                msg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), CType(SerialNumber.Read, String), "", "")
+                msg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), SerialNumber.Read, "", "")
                 Err.Raise(vbObjectError + 513, , msg)             'abort checking cradle
             End If
         ElseIf oldDev.Status = BaseDevice.EnumStatus.BumpStandby Then       '20130409 Modify cradle check
             iRet = CradleLEDWrite(EnumLED.ORANGE, EnumLEDPosition.CAL)
             If iRet <> 0 Then
-                msg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), CType(SerialNumber.Read, String), "", "")
+                msg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), SerialNumber.Read, "", "")
                 Err.Raise(vbObjectError + 513, , msg)             'abort checking cradle
             End If
         ElseIf oldDev.Status = BaseDevice.EnumStatus.CalibrationStandby Then
             iRet = CradleLEDWrite(EnumLED.ORANGE, EnumLEDPosition.BUMP)
             If iRet <> 0 Then
-                msg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), CType(SerialNumber.Read, String), "", "")
+                msg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), SerialNumber.Read, "", "")
                 Err.Raise(vbObjectError + 513, , msg)             'abort checking cradle
             End If
         End If  '20130822 Add for Alkali Battery Gas Cradle
@@ -692,7 +692,7 @@ Public MustInherit Class BaseCradle
                         oldDev = Nothing                                '20140314 Modify for auto power off
 
                         g_MainForm.RefreshDeviceList()                  '20130319 Add for Refresh POWER OFF
-                    End If                         '20140106 Add
+                    End If
                 Else
                     g_MainForm.WriteLogList(2, "Wait PowerOff : " + oldDev.SerialNo)
                 End If
@@ -707,13 +707,13 @@ Public MustInherit Class BaseCradle
     ''' <param name="oldSerialNo"></param>
     ''' <remarks></remarks>
     Friend Sub Delete_object(ByVal oldSerialNo As String)     '20130428 Add for Execution Winsock Error
-        Dim bModel As String
+        Dim strModel As String
         Dim msg As String
         ' The model must be read before Device is cleared. After that, Device is Nothing and
         ' cannot be read.
-        bModel = Device.Model
+        strModel = Device.Model
         Device = Nothing
-        g_MainForm.CheckDeviceWin(oldSerialNo, bModel)
+        g_MainForm.CheckDeviceWin(oldSerialNo, strModel)
 
         msg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message069"), Trim(oldSerialNo), m_CommPort, "")
         g_MainForm.WriteLogList(1, msg)
@@ -771,7 +771,7 @@ Public MustInherit Class BaseCradle
                     ' cradle gets order 1. Otherwise the order is the highest stored value plus
                     ' one. For example, a highest stored value of 3 gives the new cradle order 4.
                     If objTmp Is DBNull.Value Then
-                        objTmp = CType(0, Integer)
+                        objTmp = 0
                     End If
                     sqlStr = "INSERT INTO M_CRADLE ("
                     sqlStr = sqlStr & " DISPLAY_ORDER,"

@@ -14,7 +14,6 @@ Public MustInherit Class BaseDevice
     ''' </summary>
     Protected Const START = &HEEEEL
 
-    '2015/08/28 プログラム構造の変更（ver.E2-3向け）
     Protected IntervalSectorSp As Long
     ''' <summary>
     ''' Sp and Ep are zero-based offsets in the dump file of the first and last sector of an area,
@@ -27,50 +26,37 @@ Public MustInherit Class BaseDevice
     Protected CalibrationSectorSp As Long
     Protected CalibrationSectorEp As Long
     Protected CalibrationSectorSz As Long
-    '2015/08/28 End of patch
 
-    '2015/11/20 プログラム構造の変更（ver.E2-3向け）
     Protected AlarmTrendSectorSp As Long
     Protected AlarmTrendSectorEp As Long
     Protected AlarmTrendSectorSz As Long
     Protected AlarmTrendSectorGap As Long
-    '2015/11/20 End of patch
 
-    '2015/12/04 プログラム構造の変更（ver.E2-3向け）
     Protected AlarmHeadSectorSp As Long
     ''' <summary>
     ''' Same Sp, Ep and Sz layout as the interval fields; getAlarmSp reads these.
     ''' </summary>
     Protected AlarmHeadSectorEp As Long
     Protected AlarmHeadSectorSz As Long
-    '2015/12/04 End of patch
 
-    '2015/09/11 プログラム構造の変更（ver.E2-3向け）
     Protected EventAlarmSectorSp As Long
     Protected EventAlarmSectorEp As Long
     Protected EventAlarmSectorSz As Long
-    '2015/09/11 End of Patch
 
-    '2015/09/15 プログラム構造の変更（ver.E2-3向け）
     Protected EventTroubleSectorSp As Long
     Protected EventTroubleSectorEp As Long
     Protected EventTroubleSectorSz As Long
-    '2015/09/15 End of Patch
 
-    '2015/08/28 プログラム構造の変更（ver.E2-3向け）
     Protected AlarmWorkSectorSp As Long
     Protected AlarmWorkSectorEp As Long
     Protected AlarmWorkSectorESp As Long
     Protected AlarmWorkSectorSz As Long
-    '2015/08/28 End of patch
 
-    '2015/09/21 プログラム構造の変更（ver.E2-3向け）
     Protected PowerSectorSp As Long
     Protected PowerSectorEp As Long
     Protected PowerSectorSz As Long
-    '2015/09/21 End of Patch
 
-    '2015/08/28 プログラム構造の変更（ver.E2-3向け）: レコードレイアウト毎の長さ
+    'レコードレイアウト毎の長さ
     Protected LG_POWER_SZ As Integer
     Protected LG_CALIBRATION_SZ As Integer
     Protected LG_ALARM_EVENT_SZ As Integer
@@ -80,13 +66,10 @@ Public MustInherit Class BaseDevice
     Protected LG_ALARM_DATA_SZ As Integer
     Protected LG_ALARM_RECORD As Integer
     Protected LG_SNAP_REC_SZ As Integer
-    '2015/08/28 End of patch
 
     Protected FLASH_SIZE As Long
 
-    '2015/12/07 プログラム構造の変更（ver.E2-3向け）
     Protected IRDA_GETN As Integer
-    '2015/12/07 End of patch
 
     Protected m_lastCalpage As Long
 
@@ -1245,8 +1228,7 @@ Public MustInherit Class BaseDevice
             Dim HH As String = dateTimeStr.Substring(6, 2)
             Dim nn As String = dateTimeStr.Substring(8, 2)
             Dim ss As String = dateTimeStr.Substring(10, 2)
-            Dim s As DateTime = New DateTime(yyyy, MM, dd, HH, nn, ss)
-            Return s
+            Return New DateTime(yyyy, MM, dd, HH, nn, ss)
         Catch ex As Exception
             Return New DateTime(1900, 1, 1)
         End Try
@@ -1269,8 +1251,7 @@ Public MustInherit Class BaseDevice
             Dim ss As String = vData(st + 5)
             ' CDate parses this year-first text with the current culture, so the result depends on
             ' that culture accepting it.
-            Dim s As DateTime = CDate(yy & "/" & mm & "/" & dd & " " & HH & ":" & nn & ":" & ss)
-            Return s
+            Return CDate(yy & "/" & mm & "/" & dd & " " & HH & ":" & nn & ":" & ss)
         Catch ex As Exception
             Return New DateTime(1900, 1, 1)
         End Try
@@ -1303,11 +1284,11 @@ Public MustInherit Class BaseDevice
     Public Function isConcentration(ByVal v1 As Byte, ByVal v2 As Byte) As Integer
         isConcentration = 0
         If v1 = &HDD And v2 = &HDD Then
-            isConcentration = -121
+            isConcentration = enumGasEventNODATA
         ElseIf v1 = &HFE And v2 = &HFE Then
-            isConcentration = -118
+            isConcentration = enumGasEventIMPOSSIBLE
         ElseIf v1 = &HFF And v2 = &HFF Then
-            isConcentration = -101
+            isConcentration = enumGasEventNONE
         End If
     End Function
 
@@ -1348,9 +1329,8 @@ Public MustInherit Class BaseDevice
         Dim sEd() As Byte
         Dim eEd() As Byte
         Dim ln As Integer = 4
-        '2017/02/10 #269対応：イベントレイアウト変更によるイレギュラーに対応
+        'イベントレイアウト変更によるイレギュラーに対応
         Dim ck As Byte
-        '2017/02/10 End of patch
 
         fno = FreeFile()
         FileOpen(fno, fpath, OpenMode.Binary, OpenAccess.Read)
@@ -1853,7 +1833,7 @@ Public MustInherit Class BaseDevice
     Friend MustOverride Function getAllParameter() As Integer
     Friend MustOverride Function InsertDeviceLog(ByVal typ As Integer, ByVal newID As Long, ByVal logOleDB As General.OleDbCon, ByVal GetTime As DateTime) As Integer
 
-    '2014/02/12 E2-LCD対応: ログ操作用サブルーチン郡
+    'ログ操作用サブルーチン郡
     Friend MustOverride Sub Prepare_read()
 
 

@@ -338,7 +338,7 @@ Public Class LogHeader
         e.Graphics.DrawString(sLeft, fntPrint, brsPrint, e.MarginBounds.Left + 300, sy, sfLeft)
         cnt_r = cnt_r + 1
         ' Underlines the first header row one font height below its top.
-        sy = CType(sy + fntPrint.GetHeight(e.Graphics), Single)
+        sy = sy + fntPrint.GetHeight(e.Graphics)
         e.Graphics.DrawLine(penThin, e.MarginBounds.Left, sy, e.MarginBounds.Right, sy)
 
         Dim hcnt As Integer
@@ -463,7 +463,7 @@ Public Class LogHeader
             ' Only the column-header line, the first one read, gets a rule under it.
             If blnFirst = True Then
 
-                sy = CType(sy + (fntPrint.GetHeight(e.Graphics)), Single)
+                sy = sy + (fntPrint.GetHeight(e.Graphics))
                 e.Graphics.DrawLine(penThin, e.MarginBounds.Left, sy, e.MarginBounds.Right, sy)
                 blnFirst = False
 
@@ -474,7 +474,7 @@ Public Class LogHeader
         Loop
 
         ' The closing thick rule sits two font heights below the top of the last row drawn.
-        sy = CType(sy + fntPrint.GetHeight(e.Graphics) * 2, Single)
+        sy = sy + fntPrint.GetHeight(e.Graphics) * 2
         e.Graphics.DrawLine(penWide, e.MarginBounds.Left, sy, e.MarginBounds.Right, sy)
         cnt_r = cnt_r + 2
 
@@ -1081,7 +1081,7 @@ Public Class LogHeader
         cnt_r = cnt_r + 1
 
         Y_Axis = e.MarginBounds.Top + cnt_r * print_h
-        e.Graphics.DrawLine(penThin, x2, Y_Axis, CType(e.MarginBounds.Right, Integer), Y_Axis)
+        e.Graphics.DrawLine(penThin, x2, Y_Axis, e.MarginBounds.Right, Y_Axis)
 
         Y_Axis = Y_Axis + Y_Adjust
 
@@ -1093,7 +1093,7 @@ Public Class LogHeader
         cnt_r = cnt_r + 1
 
         Y_Axis = e.MarginBounds.Top + cnt_r * print_h
-        e.Graphics.DrawLine(penThin, x2, Y_Axis, CType(e.MarginBounds.Right, Integer), Y_Axis)
+        e.Graphics.DrawLine(penThin, x2, Y_Axis, e.MarginBounds.Right, Y_Axis)
 
         Y_Axis = Y_Axis + Y_Adjust
 
@@ -1105,7 +1105,7 @@ Public Class LogHeader
         cnt_r = cnt_r + 1
 
         Y_Axis = e.MarginBounds.Top + cnt_r * print_h
-        e.Graphics.DrawLine(penThin, x2, Y_Axis, CType(e.MarginBounds.Right, Integer), Y_Axis)
+        e.Graphics.DrawLine(penThin, x2, Y_Axis, e.MarginBounds.Right, Y_Axis)
 
         Y_Axis = Y_Axis + Y_Adjust
 
@@ -1118,7 +1118,7 @@ Public Class LogHeader
 
         Y_Axis = e.MarginBounds.Top + cnt_r * print_h
 
-        e.Graphics.DrawLine(penThin, x2, Y_Axis, CType(e.MarginBounds.Right, Integer), Y_Axis)
+        e.Graphics.DrawLine(penThin, x2, Y_Axis, e.MarginBounds.Right, Y_Axis)
 
         Y_Axis = Y_Axis + Y_Adjust
 
@@ -1132,7 +1132,7 @@ Public Class LogHeader
         '業者
         Y_Axis = e.MarginBounds.Top + cnt_r * print_h
 
-        e.Graphics.DrawLine(penThin, x2, Y_Axis, CType(e.MarginBounds.Right, Integer), Y_Axis)
+        e.Graphics.DrawLine(penThin, x2, Y_Axis, e.MarginBounds.Right, Y_Axis)
 
         'ｾﾝｻ項目
         Y_Axis = e.MarginBounds.Top + 9 * print_h + Y_Adjust
@@ -1144,7 +1144,7 @@ Public Class LogHeader
 
         retrec.X = e.MarginBounds.Left
         retrec.Y = CType(Y_Axis + print_h / 2 - Y_Adjust, Single)
-        retrec.Width = CType(x2 - e.MarginBounds.Left, Single)
+        retrec.Width = x2 - e.MarginBounds.Left
         retrec.Height = CType(print_h * 2 - print_h / 2 + Y_Adjust, Single)
         e.Graphics.DrawString(g_ClsAppMessage.GetMessage("Certificate15"), fntItem_b, brsPrint, retrec, sfCenter)
 
@@ -1175,10 +1175,10 @@ Public Class LogHeader
         e.Graphics.DrawLine(penThin, e.MarginBounds.Left, Y_Axis, e.MarginBounds.Right, Y_Axis)
 
         If m_frmCertificate.rdoEng.Checked Then
-            retrec = New RectangleF(e.MarginBounds.Left, Y_Axis + print_h, CType(x2 - e.MarginBounds.Left, Single), print_h * 3 - print_h)
+            retrec = New RectangleF(e.MarginBounds.Left, Y_Axis + print_h, x2 - e.MarginBounds.Left, print_h * 3 - print_h)
             e.Graphics.DrawString(g_ClsAppMessage.GetMessage("Certificate16"), fntItem_b, brsPrint, retrec, sfCenter)
         Else
-            retrec = New RectangleF(e.MarginBounds.Left, CType(Y_Axis + print_h / 2 - Y_Adjust, Single), CType(x2 - e.MarginBounds.Left, Single), CType(print_h * 3 - print_h / 2, Single))
+            retrec = New RectangleF(e.MarginBounds.Left, CType(Y_Axis + print_h / 2 - Y_Adjust, Single), x2 - e.MarginBounds.Left, CType(print_h * 3 - print_h / 2, Single))
             e.Graphics.DrawString(g_ClsAppMessage.GetMessage("Certificate16"), fntItem_b, brsPrint, retrec, sfCenter)
         End If
 
@@ -1228,7 +1228,7 @@ Public Class LogHeader
 
         Y_Axis = e.MarginBounds.Top + cnt_r * print_h
 
-        e.Graphics.DrawLine(penThin, x2, Y_Axis, CType(e.MarginBounds.Right, Integer), Y_Axis)
+        e.Graphics.DrawLine(penThin, x2, Y_Axis, e.MarginBounds.Right, Y_Axis)
 
         Y_Axis = Y_Axis + Y_Adjust
 
@@ -1247,7 +1247,7 @@ Public Class LogHeader
         cnt_r = cnt_r + 1
         Y_Axis = e.MarginBounds.Top + cnt_r * print_h
 
-        e.Graphics.DrawLine(penThin, x2, Y_Axis, CType(e.MarginBounds.Right, Integer), Y_Axis)
+        e.Graphics.DrawLine(penThin, x2, Y_Axis, e.MarginBounds.Right, Y_Axis)
 
         Y_Axis = Y_Axis + Y_Adjust
 
@@ -1266,7 +1266,7 @@ Public Class LogHeader
 
         Y_Axis = e.MarginBounds.Top + cnt_r * print_h
 
-        e.Graphics.DrawLine(penThin, x2, Y_Axis, CType(e.MarginBounds.Right, Integer), Y_Axis)
+        e.Graphics.DrawLine(penThin, x2, Y_Axis, e.MarginBounds.Right, Y_Axis)
 
         Y_Axis = Y_Axis + Y_Adjust
 
@@ -1284,7 +1284,7 @@ Public Class LogHeader
         cnt_r = cnt_r + 1
 
         Y_Axis = e.MarginBounds.Top + cnt_r * print_h
-        e.Graphics.DrawLine(penThin, x2, Y_Axis, CType(e.MarginBounds.Right, Integer), Y_Axis)
+        e.Graphics.DrawLine(penThin, x2, Y_Axis, e.MarginBounds.Right, Y_Axis)
 
         Y_Axis = Y_Axis + Y_Adjust
 
@@ -1301,7 +1301,7 @@ Public Class LogHeader
         cnt_r = cnt_r + 1
 
         Y_Axis = e.MarginBounds.Top + cnt_r * print_h
-        e.Graphics.DrawLine(penThin, x2, Y_Axis, CType(e.MarginBounds.Right, Integer), Y_Axis)
+        e.Graphics.DrawLine(penThin, x2, Y_Axis, e.MarginBounds.Right, Y_Axis)
 
         Dim i As Integer
 
@@ -1390,7 +1390,7 @@ Public Class LogHeader
 
         cnt_r = cnt_r + 2
         Y_Axis = e.MarginBounds.Top + cnt_r * print_h
-        e.Graphics.DrawLine(penThin, z2, Y_Axis, CType(e.MarginBounds.Right, Integer), Y_Axis)
+        e.Graphics.DrawLine(penThin, z2, Y_Axis, e.MarginBounds.Right, Y_Axis)
 
         If m_frmCertificate.rdoLeft.Checked Then
             e.Graphics.DrawString(m_frmCertificate.txtEXEC.Text, fntItem, brsPrint, z2 + Y_Adjust2, Y_Axis, sfLeft)

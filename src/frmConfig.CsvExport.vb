@@ -22,7 +22,7 @@ Partial Public Class frmConfig
         ' Some types match on Dates as well, so each date gets its own header. The rest match one
         ' header per serial, user, station and type. A type not listed here adds no Types filter,
         ' so any header for that serial, user and station matches.
-        Select Case CType(typ, HeaderTypeEnums)
+        Select Case typ
             Case HeaderTypeEnums.ADJUST_LAMP_SC_CURVE_CD
                 strSQL = strSQL & " And Types=" & CStr(HeaderTypeEnums.ADJUST_LAMP_SC_CURVE_CD) & ";"
             ' Single CD and single gain adjustments share one header. Either type matches, but
@@ -171,10 +171,10 @@ Partial Public Class frmConfig
     Private Sub tmrWait_Tick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles tmrWait.Tick
         Dim msg As String
         Dim chk As Integer
-        Dim serialNo As String
+        Dim separator As String
         Dim fileType As String
         Dim lvw As ListViewItem
-        Dim oldSerialNo As String
+        Dim serialNoList As String
         Try
             ' Disabled first so the tick runs once per request, even if the work below throws.
             tmrWait.Enabled = False
@@ -195,14 +195,14 @@ Partial Public Class frmConfig
                 msg = g_ClsAppMessage.GetMessage("Message046")
                 MessageBox.Show(msg, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Information)
             Else
-                oldSerialNo = ""
-                serialNo = ""
+                serialNoList = ""
+                separator = ""
                 For Each lvw In lvwDevice.SelectedItems
                     ' Builds the SQL IN list with every serial quoted and embedded quotes doubled.
-                    ' For example, selected items A1 and B'2 give 'A1','B''2'. serialNo starts
+                    ' For example, selected items A1 and B'2 give 'A1','B''2'. separator starts
                     ' empty and becomes the comma separator after the first item.
-                    oldSerialNo = oldSerialNo & serialNo & "'" & lvw.Text.Replace("'", "''") & "'"
-                    serialNo = ","
+                    serialNoList = serialNoList & separator & "'" & lvw.Text.Replace("'", "''") & "'"
+                    separator = ","
                 Next
 
                 fileType = ""
@@ -213,13 +213,13 @@ Partial Public Class frmConfig
                 End If
                 Select Case fileType
                     Case "MDB"
-                        ExportDataToMDB(oldSerialNo, m_fileName)
+                        ExportDataToMDB(serialNoList, m_fileName)
                         ' chkRemove can only be checked while MDB is selected, because the CSV
                         ' radio clears and disables it.
                         If chkRemove.Checked = True Then
                             ' Removal runs only after ExportDataToMDB has returned. If the export
                             ' throws, control jumps to the Catch and the devices are kept.
-                            RemoveDevice(oldSerialNo)
+                            RemoveDevice(serialNoList)
                             RefreshDeviceListForExport()
                             g_MainForm.RefreshDeviceList()
                             ' Compacts the working database after the deletes. Removing rows alone
@@ -227,7 +227,7 @@ Partial Public Class frmConfig
                             g_ClsOther.CompactMDB(g_Setting.DataLocation, "")
                         End If
                     Case "CSV"
-                        ExportDataToCSV(oldSerialNo, m_fileName)
+                        ExportDataToCSV(serialNoList, m_fileName)
 
                 End Select
                 msg = g_ClsAppMessage.GetMessage("Message047")

@@ -32,11 +32,9 @@ Partial Public Class frmConfig
         Dim grdBoolColumn As DataGridBoolColumn
         Dim Index As Integer
 
-        '### 20100811 Added If  »Ç±ÇÃÉtÉHÅ[ÉÄÇÃÉTÉCÉYÇå≈íË ###
         SizeMin.Width = Me.Width
         SizeMin.Height = Me.Height
         Me.MinimumSize = SizeMin
-        '### 20100811 Added Fin ###
 
         Me.Icon = New System.Drawing.Icon(Application.StartupPath & "\bmp\Config.ico")
 

@@ -18,13 +18,13 @@ Partial Public Class frmConfig
     ''' told, and rows copied before the failure stay in the export file.
     ''' </summary>
     Private Sub ExportDataToMDB(ByVal serialNoStr As String, ByVal fileName As String)
-        Dim SrcOleDB As OleDbCon = Nothing
-        Dim DstOleDB As OleDbCon = Nothing
+        Dim ExportOleDB As OleDbCon = Nothing
+        Dim StationOleDB As OleDbCon = Nothing
         ' The template database is written to fileName before the schema calls and the connection
         ' below use that path.
         g_ClsOther.Resorce2File("DockingE2.SDMLogOrg.mdb", fileName)
 
-        SrcOleDB = Nothing
+        ExportOleDB = Nothing
 
         Try
 
@@ -32,11 +32,11 @@ Partial Public Class frmConfig
             Call mdlCalibrationStation.CreateLoggerDb(fileName)
             Call mdlCalibrationStation.AlterLoggerDb(fileName)
 
-            ' Despite the names, SrcOleDB is opened on the new export file and receives the rows,
-            ' while DstOleDB is opened on the station's own database at g_Setting.DataLocation and
+            ' ExportOleDB is opened on the new export file and receives the rows,
+            ' while StationOleDB is opened on the station's own database at g_Setting.DataLocation and
             ' is only read from.
-            SrcOleDB = New OleDbCon(fileName, "<db-password>", 1000, 10)
-            DstOleDB = New OleDbCon(g_Setting.DataLocation, "<db-password>", 1000, 10)
+            ExportOleDB = New OleDbCon(fileName, "<db-password>", 1000, 10)
+            StationOleDB = New OleDbCon(g_Setting.DataLocation, "<db-password>", 1000, 10)
 
             Dim sqlStr As String
             Dim datReader As OleDb.OleDbDataReader
@@ -45,187 +45,180 @@ Partial Public Class frmConfig
             sqlStr = "SELECT * FROM IDS WHERE"
             sqlStr += " SERIALNO IN (" & serialNoStr & ")"
             sqlStr += " ORDER BY ID"
-            datReader = DstOleDB.SelectSql(sqlStr)
-            Call DataReaderToOleDb("IDS", datReader, SrcOleDB)
+            datReader = StationOleDB.SelectSql(sqlStr)
+            Call DataReaderToOleDb("IDS", datReader, ExportOleDB)
 
             sqlStr = "SELECT * FROM PORT WHERE"
             sqlStr += " ID IN (SELECT ID FROM IDS WHERE SERIALNO IN (" & serialNoStr & "))"
             sqlStr += " ORDER BY ID"
-            datReader = DstOleDB.SelectSql(sqlStr)
-            Call DataReaderToOleDb("PORT", datReader, SrcOleDB)
+            datReader = StationOleDB.SelectSql(sqlStr)
+            Call DataReaderToOleDb("PORT", datReader, ExportOleDB)
 
             sqlStr = "SELECT * FROM SETUP WHERE"
             sqlStr += " ID IN (SELECT ID FROM IDS WHERE SERIALNO IN (" & serialNoStr & "))"
             sqlStr += " ORDER BY ID"
-            datReader = DstOleDB.SelectSql(sqlStr)
-            Call DataReaderToOleDb("SETUP", datReader, SrcOleDB)
+            datReader = StationOleDB.SelectSql(sqlStr)
+            Call DataReaderToOleDb("SETUP", datReader, ExportOleDB)
 
             sqlStr = "SELECT * FROM FACTORY WHERE"
             sqlStr += " ID IN (SELECT ID FROM IDS WHERE SERIALNO IN (" & serialNoStr & "))"
             sqlStr += " ORDER BY ID"
-            datReader = DstOleDB.SelectSql(sqlStr)
-            Call DataReaderToOleDb("FACTORY", datReader, SrcOleDB)
+            datReader = StationOleDB.SelectSql(sqlStr)
+            Call DataReaderToOleDb("FACTORY", datReader, ExportOleDB)
 
             sqlStr = "SELECT * FROM OTHER WHERE"
             sqlStr += " ID IN (SELECT ID FROM IDS WHERE SERIALNO IN (" & serialNoStr & "))"
             sqlStr += " ORDER BY ID"
-            datReader = DstOleDB.SelectSql(sqlStr)
-            Call DataReaderToOleDb("OTHER", datReader, SrcOleDB)
+            datReader = StationOleDB.SelectSql(sqlStr)
+            Call DataReaderToOleDb("OTHER", datReader, ExportOleDB)
 
             sqlStr = "SELECT * FROM OPT WHERE"
             sqlStr += " ID IN (SELECT ID FROM IDS WHERE SERIALNO IN (" & serialNoStr & "))"
             sqlStr += " ORDER BY ID"
-            datReader = DstOleDB.SelectSql(sqlStr)
-            Call DataReaderToOleDb("OPT", datReader, SrcOleDB)
+            datReader = StationOleDB.SelectSql(sqlStr)
+            Call DataReaderToOleDb("OPT", datReader, ExportOleDB)
 
             sqlStr = "SELECT * FROM INTERNAL WHERE"
             sqlStr += " ID IN (SELECT ID FROM IDS WHERE SERIALNO IN (" & serialNoStr & "))"
             sqlStr += " ORDER BY ID"
-            datReader = DstOleDB.SelectSql(sqlStr)
-            Call DataReaderToOleDb("INTERNAL", datReader, SrcOleDB)
+            datReader = StationOleDB.SelectSql(sqlStr)
+            Call DataReaderToOleDb("INTERNAL", datReader, ExportOleDB)
 
             sqlStr = "SELECT * FROM GASNAME WHERE"
             sqlStr += " ID IN (SELECT ID FROM IDS WHERE SERIALNO IN (" & serialNoStr & "))"
             sqlStr += " ORDER BY ID"
-            datReader = DstOleDB.SelectSql(sqlStr)
-            Call DataReaderToOleDb("GASNAME", datReader, SrcOleDB)
+            datReader = StationOleDB.SelectSql(sqlStr)
+            Call DataReaderToOleDb("GASNAME", datReader, ExportOleDB)
 
             sqlStr = "SELECT * FROM CAT_ALARM WHERE"
             sqlStr += " ID IN (SELECT ID FROM IDS WHERE SERIALNO IN (" & serialNoStr & "))"
             sqlStr += " ORDER BY ID"
-            datReader = DstOleDB.SelectSql(sqlStr)
-            Call DataReaderToOleDb("CAT_ALARM", datReader, SrcOleDB)
+            datReader = StationOleDB.SelectSql(sqlStr)
+            Call DataReaderToOleDb("CAT_ALARM", datReader, ExportOleDB)
 
-            '--- 07.09.2007
             sqlStr = "SELECT * FROM TABLE_DATA WHERE"
             sqlStr += " ID IN (SELECT ID FROM IDS WHERE SERIALNO IN (" & serialNoStr & "))"
             sqlStr += " ORDER BY ID"
-            datReader = DstOleDB.SelectSql(sqlStr)
-            Call DataReaderToOleDb("TABLE_DATA", datReader, SrcOleDB)
+            datReader = StationOleDB.SelectSql(sqlStr)
+            Call DataReaderToOleDb("TABLE_DATA", datReader, ExportOleDB)
 
             '=== GX2012 ==
             sqlStr = "SELECT * FROM SETUP2012 WHERE"
             sqlStr += " ID IN (SELECT ID FROM IDS WHERE SERIALNO IN (" & serialNoStr & "))"
             sqlStr += " ORDER BY ID"
-            datReader = DstOleDB.SelectSql(sqlStr)
-            Call DataReaderToOleDb("SETUP2012", datReader, SrcOleDB)
+            datReader = StationOleDB.SelectSql(sqlStr)
+            Call DataReaderToOleDb("SETUP2012", datReader, ExportOleDB)
 
             sqlStr = "SELECT * FROM FACTORY2012 WHERE"
             sqlStr += " ID IN (SELECT ID FROM IDS WHERE SERIALNO IN (" & serialNoStr & "))"
             sqlStr += " ORDER BY ID"
-            datReader = DstOleDB.SelectSql(sqlStr)
-            Call DataReaderToOleDb("FACTORY2012", datReader, SrcOleDB)
+            datReader = StationOleDB.SelectSql(sqlStr)
+            Call DataReaderToOleDb("FACTORY2012", datReader, ExportOleDB)
 
             sqlStr = "SELECT * FROM OTHER2012 WHERE"
             sqlStr += " ID IN (SELECT ID FROM IDS WHERE SERIALNO IN (" & serialNoStr & "))"
             sqlStr += " ORDER BY ID"
-            datReader = DstOleDB.SelectSql(sqlStr)
-            Call DataReaderToOleDb("OTHER2012", datReader, SrcOleDB)
+            datReader = StationOleDB.SelectSql(sqlStr)
+            Call DataReaderToOleDb("OTHER2012", datReader, ExportOleDB)
 
             sqlStr = "SELECT * FROM INTERNAL2012 WHERE"
             sqlStr += " ID IN (SELECT ID FROM IDS WHERE SERIALNO IN (" & serialNoStr & "))"
             sqlStr += " ORDER BY ID"
-            datReader = DstOleDB.SelectSql(sqlStr)
-            Call DataReaderToOleDb("INTERNAL2012", datReader, SrcOleDB)
+            datReader = StationOleDB.SelectSql(sqlStr)
+            Call DataReaderToOleDb("INTERNAL2012", datReader, ExportOleDB)
 
             sqlStr = "SELECT * FROM TABLE_DATA2012 WHERE"
             sqlStr += " ID IN (SELECT ID FROM IDS WHERE SERIALNO IN (" & serialNoStr & "))"
             sqlStr += " ORDER BY ID"
-            datReader = DstOleDB.SelectSql(sqlStr)
-            Call DataReaderToOleDb("TABLE_DATA2012", datReader, SrcOleDB)
+            datReader = StationOleDB.SelectSql(sqlStr)
+            Call DataReaderToOleDb("TABLE_DATA2012", datReader, ExportOleDB)
 
             '*** User Logs ***
             sqlStr = "SELECT * FROM LOG_HEAD WHERE"
             sqlStr += " SERIALNO IN (" & serialNoStr & ")"
             sqlStr += " ORDER BY SEQNO"
-            datReader = DstOleDB.SelectSql(sqlStr)
-            Call DataReaderToOleDb("LOG_HEAD", datReader, SrcOleDB)
+            datReader = StationOleDB.SelectSql(sqlStr)
+            Call DataReaderToOleDb("LOG_HEAD", datReader, ExportOleDB)
 
-            '--- 17.11.2007
             sqlStr = "SELECT * FROM INTERVAL_DATA WHERE"
             sqlStr += " RELNO IN (SELECT SEQNO FROM LOG_HEAD WHERE SERIALNO IN (" & serialNoStr & "))"
             sqlStr += " ORDER BY SEQNO"
-            datReader = DstOleDB.SelectSql(sqlStr)
-            Call DataReaderToOleDb("INTERVAL_DATA", datReader, SrcOleDB)
+            datReader = StationOleDB.SelectSql(sqlStr)
+            Call DataReaderToOleDb("INTERVAL_DATA", datReader, ExportOleDB)
 
             '*** System Logs ***
             sqlStr = "SELECT * FROM INTERVAL_EVENT WHERE"
             sqlStr += " RELNO IN (SELECT SEQNO FROM LOG_HEAD WHERE SERIALNO IN (" & serialNoStr & "))"
             sqlStr += " ORDER BY SEQNO"
-            datReader = DstOleDB.SelectSql(sqlStr)
-            Call DataReaderToOleDb("INTERVAL_EVENT", datReader, SrcOleDB)
+            datReader = StationOleDB.SelectSql(sqlStr)
+            Call DataReaderToOleDb("INTERVAL_EVENT", datReader, ExportOleDB)
 
-            '--- 17.11.2007
             sqlStr = "SELECT * FROM ALARM_DATA WHERE"
             sqlStr += " RELNO IN (SELECT SEQNO FROM LOG_HEAD WHERE SERIALNO IN (" & serialNoStr & "))"
             sqlStr += " ORDER BY SEQNO"
-            datReader = DstOleDB.SelectSql(sqlStr)
-            Call DataReaderToOleDb("ALARM_DATA", datReader, SrcOleDB)
+            datReader = StationOleDB.SelectSql(sqlStr)
+            Call DataReaderToOleDb("ALARM_DATA", datReader, ExportOleDB)
 
-            '--- 26.08.2010
             sqlStr = "SELECT * FROM CHISTORY WHERE"
             sqlStr += " RELNO IN (SELECT SEQNO FROM LOG_HEAD WHERE SERIALNO IN (" & serialNoStr & "))"
             sqlStr += " ORDER BY SEQNO"
-            datReader = DstOleDB.SelectSql(sqlStr)
-            Call DataReaderToOleDb("CHISTORY", datReader, SrcOleDB)
+            datReader = StationOleDB.SelectSql(sqlStr)
+            Call DataReaderToOleDb("CHISTORY", datReader, ExportOleDB)
 
             sqlStr = "SELECT * FROM BUMP WHERE"
             sqlStr += " RELNO IN (SELECT SEQNO FROM LOG_HEAD WHERE SERIALNO IN (" & serialNoStr & "))"
             sqlStr += " ORDER BY SEQNO"
-            datReader = DstOleDB.SelectSql(sqlStr)
-            Call DataReaderToOleDb("BUMP", datReader, SrcOleDB)
+            datReader = StationOleDB.SelectSql(sqlStr)
+            Call DataReaderToOleDb("BUMP", datReader, ExportOleDB)
 
             ' This table and CLATESTBUMPHIST, SNAPSHOT and LEAK are keyed on SERIALNO directly,
             ' not through LOG_HEAD.
             sqlStr = "SELECT * FROM CLATESTHIST WHERE"
             sqlStr += " SERIALNO IN (" & serialNoStr & ")"
             sqlStr += " ORDER BY SEQNO"
-            datReader = DstOleDB.SelectSql(sqlStr)
-            Call DataReaderToOleDb("CLATESTHIST", datReader, SrcOleDB)
+            datReader = StationOleDB.SelectSql(sqlStr)
+            Call DataReaderToOleDb("CLATESTHIST", datReader, ExportOleDB)
 
             sqlStr = "SELECT * FROM ALARM_EVENT WHERE"
             sqlStr += " RELNO IN (SELECT SEQNO FROM LOG_HEAD WHERE SERIALNO IN (" & serialNoStr & "))"
             sqlStr += " ORDER BY SEQNO"
-            datReader = DstOleDB.SelectSql(sqlStr)
-            Call DataReaderToOleDb("ALARM_EVENT", datReader, SrcOleDB)
+            datReader = StationOleDB.SelectSql(sqlStr)
+            Call DataReaderToOleDb("ALARM_EVENT", datReader, ExportOleDB)
 
             sqlStr = "SELECT * FROM TROUBLE_EVENT WHERE"
             sqlStr += " RELNO IN (SELECT SEQNO FROM LOG_HEAD WHERE SERIALNO IN (" & serialNoStr & "))"
             sqlStr += " ORDER BY SEQNO"
-            datReader = DstOleDB.SelectSql(sqlStr)
-            Call DataReaderToOleDb("TROUBLE_EVENT", datReader, SrcOleDB)
+            datReader = StationOleDB.SelectSql(sqlStr)
+            Call DataReaderToOleDb("TROUBLE_EVENT", datReader, ExportOleDB)
 
             sqlStr = "SELECT * FROM POWER_EVENT WHERE"
             sqlStr += " RELNO IN (SELECT SEQNO FROM LOG_HEAD WHERE SERIALNO IN (" & serialNoStr & "))"
             sqlStr += " ORDER BY SEQNO"
-            datReader = DstOleDB.SelectSql(sqlStr)
-            Call DataReaderToOleDb("POWER_EVENT", datReader, SrcOleDB)
+            datReader = StationOleDB.SelectSql(sqlStr)
+            Call DataReaderToOleDb("POWER_EVENT", datReader, ExportOleDB)
 
-            '--- 12.03.2012
             sqlStr = "SELECT * FROM CLATESTBUMPHIST WHERE"
             sqlStr += " SERIALNO IN (" & serialNoStr & ")"
             sqlStr += " ORDER BY SEQNO"
-            datReader = DstOleDB.SelectSql(sqlStr)
-            Call DataReaderToOleDb("CLATESTBUMPHIST", datReader, SrcOleDB)
+            datReader = StationOleDB.SelectSql(sqlStr)
+            Call DataReaderToOleDb("CLATESTBUMPHIST", datReader, ExportOleDB)
 
-            '--- 13.05.2015
             sqlStr = "SELECT * FROM SNAPSHOT WHERE"
             sqlStr += " SERIALNO IN (" & serialNoStr & ")"
             sqlStr += " ORDER BY SEQNO"
-            datReader = DstOleDB.SelectSql(sqlStr)
-            Call DataReaderToOleDb("SNAPSHOT", datReader, SrcOleDB)
+            datReader = StationOleDB.SelectSql(sqlStr)
+            Call DataReaderToOleDb("SNAPSHOT", datReader, ExportOleDB)
 
-            '--- 05.10.2015
             sqlStr = "SELECT * FROM LEAK WHERE"
             sqlStr += " SERIALNO IN (" & serialNoStr & ")"
             sqlStr += " ORDER BY SEQNO"
-            datReader = DstOleDB.SelectSql(sqlStr)
-            Call DataReaderToOleDb("LEAK", datReader, SrcOleDB)
+            datReader = StationOleDB.SelectSql(sqlStr)
+            Call DataReaderToOleDb("LEAK", datReader, ExportOleDB)
 
 
             ' FOLDERID '-----' marks a log with no trend folder. The export's "_Trend" folder is
             ' only created when at least one log of these detectors has a folder.
-            If DstOleDB.SelectSqlScalar("SELECT count(*) FROM LOG_HEAD WHERE SERIALNO IN (" & serialNoStr & ") AND FOLDERID <> '-----' ") > 0 Then
+            If StationOleDB.SelectSqlScalar("SELECT count(*) FROM LOG_HEAD WHERE SERIALNO IN (" & serialNoStr & ") AND FOLDERID <> '-----' ") > 0 Then
 
                 Dim dataFolderPath As String = g_ClsStringHandler.GetMainFileName(g_Setting.DataLocation) & "_Trend"
                 Dim trendFolderPath As String = g_ClsStringHandler.GetMainFileName(fileName) & "_Trend"
@@ -234,7 +227,7 @@ Partial Public Class frmConfig
                 ' The folder is chosen by SERIALNO (column 2). DISTINCT covers all three columns,
                 ' so the same serial can come back more than once. The copy overwrites, so repeats
                 ' are harmless, and a serial whose folder is absent is skipped.
-                datReader = DstOleDB.SelectSql("SELECT DISTINCT FOLDERID, [NAMES], SERIALNO FROM LOG_HEAD WHERE SERIALNO IN (" & serialNoStr & ") AND FOLDERID <> '-----' ")
+                datReader = StationOleDB.SelectSql("SELECT DISTINCT FOLDERID, [NAMES], SERIALNO FROM LOG_HEAD WHERE SERIALNO IN (" & serialNoStr & ") AND FOLDERID <> '-----' ")
 
                 Do While datReader.Read()
                     If Dir(dataFolderPath & "\" & datReader.GetValue(2), vbDirectory) = "" Then 'not exist data folder
@@ -251,8 +244,8 @@ Partial Public Class frmConfig
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message + vbCrLf + ex.StackTrace)
         Finally
-            If SrcOleDB IsNot Nothing Then SrcOleDB.Disconnect()
-            If DstOleDB IsNot Nothing Then DstOleDB.Disconnect()
+            If ExportOleDB IsNot Nothing Then ExportOleDB.Disconnect()
+            If StationOleDB IsNot Nothing Then StationOleDB.Disconnect()
         End Try
     End Sub
     ''' <summary>
@@ -353,7 +346,6 @@ Partial Public Class frmConfig
                 sqlStr += " ID IN (SELECT ID FROM IDS WHERE SERIALNO IN (" & serialNoStr & "))"
                 OleDbCon.ExecuteSql(sqlStr)
 
-                '--- 07.09.2007
                 sqlStr = "DELETE FROM TABLE_DATA WHERE"
                 sqlStr += " ID IN (SELECT ID FROM IDS WHERE SERIALNO IN (" & serialNoStr & "))"
                 OleDbCon.ExecuteSql(sqlStr)
@@ -384,7 +376,6 @@ Partial Public Class frmConfig
                 OleDbCon.ExecuteSql(sqlStr)
 
                 '*** User Logs ***
-                '--- 17.11.2007
                 sqlStr = "DELETE FROM INTERVAL_DATA WHERE"
                 sqlStr += " RELNO IN (SELECT SEQNO FROM LOG_HEAD WHERE SERIALNO IN (" & serialNoStr & "))"
                 OleDbCon.ExecuteSql(sqlStr)
@@ -394,12 +385,10 @@ Partial Public Class frmConfig
                 sqlStr += " RELNO IN (SELECT SEQNO FROM LOG_HEAD WHERE SERIALNO IN (" & serialNoStr & "))"
                 OleDbCon.ExecuteSql(sqlStr)
 
-                '--- 17.11.2007
                 sqlStr = "DELETE FROM ALARM_DATA WHERE"
                 sqlStr += " RELNO IN (SELECT SEQNO FROM LOG_HEAD WHERE SERIALNO IN (" & serialNoStr & "))"
                 OleDbCon.ExecuteSql(sqlStr)
 
-                '--- 26.08.2010
                 sqlStr = "DELETE FROM CHISTORY WHERE"
                 sqlStr += " RELNO IN (SELECT SEQNO FROM LOG_HEAD WHERE SERIALNO IN (" & serialNoStr & "))"
                 OleDbCon.ExecuteSql(sqlStr)
@@ -492,8 +481,6 @@ Partial Public Class frmConfig
 
             Dim tmpItem As ListViewItem
 
-            Dim tmpScalar As Object
-
             lvwDevice.BeginUpdate()
             lvwDevice.Items.Clear()
             Do While datReader.Read()
@@ -503,9 +490,7 @@ Partial Public Class frmConfig
                 ' model shows its MODEL text.
                 If datReader.GetValue(1) = "GX-2012" Then
                     sqlStr = "SELECT BOARD_TYPE FROM OTHER2012 WHERE ID=" & datReader.GetValue(6)
-                    tmpScalar = OleDbCon.SelectSqlScalar(sqlStr)
-
-                    If CInt(tmpScalar) = 1 Then
+                    If CInt(OleDbCon.SelectSqlScalar(sqlStr)) = 1 Then
                         tmpItem.SubItems.Add("Gas Tracer")
                     Else
                         tmpItem.SubItems.Add("GX-2012")

@@ -93,18 +93,18 @@ Partial Public Class frmConfig
             sqlCmd &= " WHERE SERIALNO IN (" & allNewDataStr & ")"
             sqlCmd &= " ORDER BY SERIALNO"
             dr = dstOleDB.SelectSql(sqlCmd)
-            Dim hasNewData As Boolean = False
-            Dim isExistingData As Boolean = False
+            Dim hasStoredSerial As Boolean = False
+            Dim isDeviceDocked As Boolean = False
             While dr.Read
-                hasNewData = True 'At least one new data
+                hasStoredSerial = True
                 If g_Cradles.DeviceBySerialNo(CStr(dr.GetValue(0))) IsNot Nothing Then
-                    isExistingData = True 'Already has the same serial no in the main database
+                    isDeviceDocked = True
                     Exit While
                 End If
             End While
             dr.Close()
-            If isExistingData Then Return -1 'Skip import
-            If hasNewData Then
+            If isDeviceDocked Then Return -1 'Skip import
+            If hasStoredSerial Then
                 msg = g_ClsAppMessage.GetMessage("Message055") & vbCrLf & g_ClsAppMessage.GetMessage("Message008")
                 If MessageBox.Show(msg, Application.ProductName, MessageBoxButtons.OKCancel, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Cancel Then Return -2 'Cancel import
             End If
@@ -205,43 +205,43 @@ Partial Public Class frmConfig
                         sqlCmd &= ")"
                         dstOleDB.ExecuteSql(sqlCmd)
                         Select Case tp
-                            Case 1, 9 'EVENT_INTERVAL, CAL_INTERVAL
+                            Case HeaderTypeEnums.enumHeadInterval, HeaderTypeEnums.enumHeadBarhole 'EVENT_INTERVAL, CAL_INTERVAL
                                 sqlCmd = "SELECT * FROM INTERVAL_EVENT WHERE"
                                 sqlCmd &= " RELNO = " & srcOleDB.Val2SqlStr(seq)
                                 dr2 = srcOleDB.SelectSql(sqlCmd)
                                 DataReaderToOleDbWithNewSEQ("INTERVAL_EVENT", dr2, dstOleDB, allNewIDAry, newSEQ)
                             Case 2 'EVENT_CARBON
-                            Case 3 'EVENT_CALIBRATION
+                            Case HeaderTypeEnums.enumHeadHistory 'EVENT_CALIBRATION
                                 sqlCmd = "SELECT * FROM CHISTORY WHERE"
                                 sqlCmd &= " RELNO = " & srcOleDB.Val2SqlStr(seq)
                                 dr2 = srcOleDB.SelectSql(sqlCmd)
                                 DataReaderToOleDbWithNewSEQ("CHISTORY", dr2, dstOleDB, allNewIDAry, newSEQ)
-                            Case 10 'EVENT_BUMP
+                            Case HeaderTypeEnums.enumHeadBumpTest 'EVENT_BUMP
                                 sqlCmd = "SELECT * FROM BUMP WHERE"
                                 sqlCmd &= " RELNO = " & srcOleDB.Val2SqlStr(seq)
                                 dr2 = srcOleDB.SelectSql(sqlCmd)
                                 DataReaderToOleDbWithNewSEQ("BUMP", dr2, dstOleDB, allNewIDAry, newSEQ)
-                            Case 5 'EVENT_ALARM
+                            Case HeaderTypeEnums.enumHeadAlarmEvent 'EVENT_ALARM
                                 sqlCmd = "SELECT * FROM ALARM_EVENT WHERE"
                                 sqlCmd &= " RELNO = " & srcOleDB.Val2SqlStr(seq)
                                 dr2 = srcOleDB.SelectSql(sqlCmd)
                                 DataReaderToOleDbWithNewSEQ("ALARM_EVENT", dr2, dstOleDB, allNewIDAry, newSEQ)
-                            Case 6 'EVENT_FAULT
+                            Case HeaderTypeEnums.enumHeadTrouble 'EVENT_FAULT
                                 sqlCmd = "SELECT * FROM TROUBLE_EVENT WHERE"
                                 sqlCmd &= " RELNO = " & srcOleDB.Val2SqlStr(seq)
                                 dr2 = srcOleDB.SelectSql(sqlCmd)
                                 DataReaderToOleDbWithNewSEQ("TROUBLE_EVENT", dr2, dstOleDB, allNewIDAry, newSEQ)
-                            Case 11 'EVENT_SNAP
+                            Case HeaderTypeEnums.enumHeadSnapShot 'EVENT_SNAP
                                 sqlCmd = "SELECT * FROM SNAPSHOT WHERE"
                                 sqlCmd &= " RELNO = " & srcOleDB.Val2SqlStr(seq)
                                 dr2 = srcOleDB.SelectSql(sqlCmd)
                                 DataReaderToOleDbWithNewSEQ("SNAPSHOT", dr2, dstOleDB, allNewIDAry, newSEQ)
-                            Case 13 'EVENT_LEAK
+                            Case HeaderTypeEnums.enumHeadLeakSnapShot 'EVENT_LEAK
                                 sqlCmd = "SELECT * FROM LEAK WHERE"
                                 sqlCmd &= " RELNO = " & srcOleDB.Val2SqlStr(seq)
                                 dr2 = srcOleDB.SelectSql(sqlCmd)
                                 DataReaderToOleDbWithNewSEQ("LEAK", dr2, dstOleDB, allNewIDAry, newSEQ)
-                            Case 7 'EVENT_POWER
+                            Case HeaderTypeEnums.enumHeadPower 'EVENT_POWER
                                 sqlCmd = "SELECT * FROM POWER_EVENT WHERE"
                                 sqlCmd &= " RELNO = " & srcOleDB.Val2SqlStr(seq)
                                 dr2 = srcOleDB.SelectSql(sqlCmd)
@@ -386,38 +386,36 @@ Partial Public Class frmConfig
     End Function
 
     Private Sub DataReaderToOleDbWithNewID(ByVal tblName As String, ByVal datReader As OleDbDataReader, ByVal dstOleDB As OleDbCon, ByVal idAry As ArrayList, ByVal offsetID As Integer)
-        Dim dr As OleDbDataReader = datReader
-        While dr.Read
+        While datReader.Read
             Dim sqlCmd As String
             Dim seperator As String
             sqlCmd = "INSERT INTO " & tblName
             sqlCmd &= " ("
             seperator = ""
-            For i As Integer = 0 To dr.FieldCount - 1
+            For i As Integer = 0 To datReader.FieldCount - 1
                 sqlCmd &= seperator
-                sqlCmd &= " " & BracketName(dr.GetName(i))
+                sqlCmd &= " " & BracketName(datReader.GetName(i))
                 seperator = ","
             Next
             sqlCmd &= ")"
             sqlCmd &= " VALUES ("
             seperator = ""
-            For i As Integer = 0 To dr.FieldCount - 1
+            For i As Integer = 0 To datReader.FieldCount - 1
                 sqlCmd &= seperator
-                If dr.GetName(i) = "ID" Then
-                    sqlCmd &= " " & dstOleDB.Val2SqlStr(CLng(dr.GetValue(i) + offsetID))
+                If datReader.GetName(i) = "ID" Then
+                    sqlCmd &= " " & dstOleDB.Val2SqlStr(CLng(datReader.GetValue(i) + offsetID))
                 Else
-                    sqlCmd &= " " & dstOleDB.Val2SqlStr(dr.GetValue(i))
+                    sqlCmd &= " " & dstOleDB.Val2SqlStr(datReader.GetValue(i))
                 End If
                 seperator = ","
             Next
             sqlCmd &= ")"
             dstOleDB.ExecuteSql(sqlCmd)
         End While
-        dr.Close()
+        datReader.Close()
     End Sub
 
     Private Sub DataReaderToOleDbWithNewSEQ(ByVal tblName As String, ByVal datReader As OleDbDataReader, ByVal dstOleDB As OleDbCon, ByVal idAry As ArrayList, ByVal relno As Integer)
-        Dim dr As OleDbDataReader = datReader
         Dim newSEQ As Integer = 1
         Dim sqlCmd As String
         Dim seperator As String
@@ -428,26 +426,26 @@ Partial Public Class frmConfig
         Else
             newSEQ = CInt(dstOleDB.SelectSqlScalar(sqlCmd))
         End If
-        While dr.Read
+        While datReader.Read
             sqlCmd = "INSERT INTO " & tblName
             sqlCmd &= " ("
             seperator = ""
-            For i As Integer = 0 To dr.FieldCount - 1
+            For i As Integer = 0 To datReader.FieldCount - 1
                 sqlCmd &= seperator
-                sqlCmd &= " " & BracketName(dr.GetName(i))
+                sqlCmd &= " " & BracketName(datReader.GetName(i))
                 seperator = ","
             Next
             sqlCmd &= ")"
             sqlCmd &= " VALUES ("
             seperator = ""
-            For i As Integer = 0 To dr.FieldCount - 1
+            For i As Integer = 0 To datReader.FieldCount - 1
                 sqlCmd &= seperator
-                If dr.GetName(i) = "SEQNO" Then
+                If datReader.GetName(i) = "SEQNO" Then
                     sqlCmd &= " " & dstOleDB.Val2SqlStr(newSEQ)
-                ElseIf dr.GetName(i) = "RELNO" Then
+                ElseIf datReader.GetName(i) = "RELNO" Then
                     sqlCmd &= " " & dstOleDB.Val2SqlStr(relno)
                 Else
-                    sqlCmd &= " " & dstOleDB.Val2SqlStr(dr.GetValue(i))
+                    sqlCmd &= " " & dstOleDB.Val2SqlStr(datReader.GetValue(i))
                 End If
                 seperator = ","
             Next
@@ -455,7 +453,7 @@ Partial Public Class frmConfig
             dstOleDB.ExecuteSql(sqlCmd)
             newSEQ += 1
         End While
-        dr.Close()
+        datReader.Close()
     End Sub
 
     Private Shared Function BracketName(ByVal name As String) As String

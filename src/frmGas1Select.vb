@@ -37,7 +37,7 @@ Public Class frmGas1Select
 
             ' Check database connection
             ' ----------------------------------------------
-            Dim ConnectionOk As Boolean = False
+            Dim StdGasTableEmpty As Boolean = False
             Dim ClsSQL As OleDbCon = Nothing
             Dim Sql As String = ""
             Dim Check As Object
@@ -48,11 +48,11 @@ Public Class frmGas1Select
 
                 Sql = "SELECT COUNT(*) FROM M_STDGAS "
                 Check = ClsSQL.SelectSqlScalar(Sql)
-                ' ConnectionOk is True only when M_STDGAS has no rows. In that case defaults come
+                ' StdGasTableEmpty is True only when M_STDGAS has no rows. In that case defaults come
                 ' from the "STD=" captions. Otherwise checkStdGas applies the stored choices. If
                 ' the query throws, the outer handler logs it and the grid is not built.
                 If Check Is DBNull.Value OrElse Check = Nothing OrElse Check = 0 Then
-                    ConnectionOk = True
+                    StdGasTableEmpty = True
                 End If
 
             Finally
@@ -61,8 +61,8 @@ Public Class frmGas1Select
                 End If
             End Try
 
-            initGrid(ConnectionOk)
-            If ConnectionOk = False Then
+            initGrid(StdGasTableEmpty)
+            If StdGasTableEmpty = False Then
                 checkStdGas()
             End If
 
@@ -110,14 +110,13 @@ Public Class frmGas1Select
                 .Columns(1).Name = "Check"
                 .Columns(1).ReadOnly = False
 
-                ' 20101020
                 ' -----------------------------------------------------'
                 Dim Device As BaseDevice = Nothing
                 Dim DataRowSource As DataRow = Nothing
                 Dim DataRowDes As DataRow = Nothing
                 Dim CompactMode As Boolean = False
                 Dim CalibrationValue_New As String = ""
-                Dim CalibrationValue_Units As String = ""
+                Dim CalibrationValue_Separator As String = ""
 
                 For Each Cradle As BaseCradle In g_Cradles
                     Device = Cradle.Device
@@ -132,15 +131,15 @@ Public Class frmGas1Select
                             (Device.Cradle.Model = "SDM-2009" Or Device.Cradle.Model = "SDM-03") AndAlso Device.Cradle.SolenoidCount = 1 Then
 
                             If (Device.Cradle.Model = "SDM-2009" Or Device.Cradle.Model = "SDM-03") AndAlso Device.Cradle.SolenoidCount = 1 Then
-                                CalibrationValue_Units = ""
+                                CalibrationValue_Separator = ""
 
                                 ' Gases fed through a single solenoid are collected here. The
                                 ' matching below is by substring, so the "+" separators do not
                                 ' affect it.
                                 For SensorCount As Integer = 0 To Cradle.Device.SensorCmdCount - 1
                                     If Device.GasCombination.Read.Sensor(SensorCount) > 0 Then
-                                        CalibrationValue_New = CalibrationValue_New & CalibrationValue_Units & g_ClsOther.GasNameAndUnitStr(Trim(Device.Name.Read.Data(SensorCount)), g_ClsOther.CodeUnitStr(Device.Unit.Read.Data(SensorCount)), Device.AutoCALDensity.Read.SensorValue(SensorCount), Device.Point.Read.Point(SensorCount))
-                                        CalibrationValue_Units = "+"
+                                        CalibrationValue_New = CalibrationValue_New & CalibrationValue_Separator & g_ClsOther.GasNameAndUnitStr(Trim(Device.Name.Read.Data(SensorCount)), g_ClsOther.CodeUnitStr(Device.Unit.Read.Data(SensorCount)), Device.AutoCALDensity.Read.SensorValue(SensorCount), Device.Point.Read.Point(SensorCount))
+                                        CalibrationValue_Separator = "+"
                                     End If
                                 Next
                             End If
@@ -307,12 +306,12 @@ Public Class frmGas1Select
 
             dtbGasGroup.Rows.Clear()
 
-            Dim stdGasCount As String = "STD="
+            Dim stdGasCaption As String = "STD="
             Dim i As Short
-            Dim tempGasConfig As String = ""
+            Dim gasSeparator As String = ""
             Dim stdGasWithUnit As String = ""
             Dim calGas As String
-            Dim stderror As Single
+            Dim stdGasValue As Single
 
 
             '*****************************************************
@@ -331,22 +330,22 @@ Public Class frmGas1Select
                     dtbGasGroup.Rows.Add(DataRow)
 
                     If DataRow.Item("STD=") <> "---(---)" Then
-                        g_ClsOther.PickupNumeric(CStr(DataRow.Item("STD=")), stdGasWithUnit, stderror)
+                        g_ClsOther.PickupNumeric(CStr(DataRow.Item("STD=")), stdGasWithUnit, stdGasValue)
 
                         ' Each checked gas adds the part of its unit string before "(" plus its
                         ' number in brackets, joined by "+". For example, if PickupNumeric yields
                         ' "CO(ppm)" and 50, the piece is "CO(50)". A string with no "(" makes Mid
                         ' throw, and the catch below ends the build.
-                        stdGasCount = stdGasCount & tempGasConfig & Mid(stdGasWithUnit, 1, InStr(stdGasWithUnit, "(") - 1) & "(" & CStr(stderror) & ")"
+                        stdGasCaption = stdGasCaption & gasSeparator & Mid(stdGasWithUnit, 1, InStr(stdGasWithUnit, "(") - 1) & "(" & CStr(stdGasValue) & ")"
                     Else
-                        stdGasCount = stdGasCount & tempGasConfig & "---(---)"
+                        stdGasCaption = stdGasCaption & gasSeparator & "---(---)"
                     End If
-                    tempGasConfig = "+"
+                    gasSeparator = "+"
                 End If
             Next
             ' With nothing checked, the caption stays "STD=", so column 1 still counts as the
             ' standard column when gas1 is worked out.
-            dtbGasGroup.Columns(1).Caption = stdGasCount
+            dtbGasGroup.Columns(1).Caption = stdGasCaption
 
             ' ****************************************************
 
@@ -401,7 +400,6 @@ Public Class frmGas1Select
                                                                           DeviceItem.AutoCALDensity.Read.SensorValue(iGasId), _
                                                                           DeviceItem.Point.Read.Point(iGasId))
 
-                                    ' behavior 20110420
                                     ' add code 
                                     '1. add to info for each sensor on same index to merge all the sensor
                                     GASGROUPCnt = g_MixCnt
@@ -536,7 +534,7 @@ Public Class frmGas1Select
                     Solenoid = CInt(IIf(dgvGas1Select.Rows(iIndex).Cells("Check").Value = True, 1, 2))
 
                     Sql = "UPDATE M_STDGAS SET SOLENOID = "
-                    Sql += ClsSQL.Val2SqlStr(CObj(Solenoid))
+                    Sql += ClsSQL.Val2SqlStr(Solenoid)
                     Sql += " WHERE GAS = " & ClsSQL.Val2SqlStr(Gas)
 
                     iret = ClsSQL.ExecuteSql(Sql)
@@ -546,7 +544,7 @@ Public Class frmGas1Select
                         Sql = "INSERT INTO M_STDGAS (GAS, SOLENOID) "
                         Sql += " VALUES ("
                         Sql += ClsSQL.Val2SqlStr(Gas) & ","
-                        Sql += ClsSQL.Val2SqlStr(CObj(Solenoid))
+                        Sql += ClsSQL.Val2SqlStr(Solenoid)
                         Sql += " );"
 
                         ClsSQL.ExecuteSql(Sql)

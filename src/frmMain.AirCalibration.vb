@@ -6,16 +6,12 @@ Partial Public Class frmMain
 
 #Region "Windows Form Designer generated code "
     ''AirCal()----Zero Calibration
-    ''Created  :2004/03/17
 
     Private Function AirCal(ByVal CalFlag As Short, ByVal OpenSec As Integer, ByVal isSHdry As Integer) As Integer
         'function AirCal stands for air calibration, it will measure gas sensor zero value in air and then save the measure value in device;
         'as to sample calculation, it will do calibration according to zero value below;
         'Case CalFlag:0 ->first air calibration, 1->second air calibration
-        'Modified   :2008/02/18
-        'Modified   :2016/09/29
         'add an argument 'isSHdry' to check if it's normal air(1) or dry air(0)
-        'Modified   :2017/01/20
 
         Dim Time As Date, TimeCount As Integer
         Dim booleanGasNeedCal As Boolean, Str As String
@@ -34,8 +30,6 @@ Partial Public Class frmMain
 
         WriteLogList(EnumLogMode.DEBUG, Str)
 
-        Dim tmpValue As String = "0"
-
         For Each clsCrd As BaseCradle In g_Cradles
             Dim clsDvc As BaseDevice
             clsDvc = clsCrd.Device
@@ -44,7 +38,7 @@ Partial Public Class frmMain
                 ' The valve control value "0" is written to every docked cradle before the timed
                 ' window starts. The first nonzero result ends the whole run with -2, and the
                 ' cradles after it are not written.
-                result = clsDvc.Cradle.ElectromagneticValveControlWrite(tmpValue)
+                result = clsDvc.Cradle.ElectromagneticValveControlWrite(BaseCradle.EnumValve.CLOSE)
                 If Not result = 0 Then
                     Str = g_ClsAppMessage.GetMessage("Message061")
                     WriteLogList(EnumLogMode.DEBUG, Str)
@@ -110,7 +104,6 @@ Partial Public Class frmMain
 L0001:
                                     If CalFlag = 0 OrElse (CalFlag = 1 And booleanGasNeedCal) Then
                                         If clsDvc.Model = "GX-2009" Or clsDvc.Model = "CX-2" Or clsDvc.Model = "GP-03" Or clsDvc.Model = "HS-03" Or clsDvc.Model = "CO-03" Or clsDvc.Model = "OX-03" Then
-                                            'Modified 20080202
                                             i = clsDvc.FlowVolumeRead
                                         Else
                                             i = clsDvc.ADValueRead
@@ -459,7 +452,6 @@ L0003:
                                         End If
                                     Next iCountGas
 
-                                    'XCP2011000901
                                     needToPumpGasBoolean = False
                                     ' An enabled sensor with no "1" in any row has no cylinder to
                                     ' supply its gas.

@@ -93,7 +93,7 @@ Partial Public Class frmMain
         Dim xValue As String
         Dim Result As Boolean = True
         Dim USBDeviceWMIInfo As String
-        Dim Device As BaseCradle
+        Dim cradle As BaseCradle
         Dim QueryCollection As ManagementObjectCollection = Nothing
         Dim ManagementObject As ManagementObject
         Dim Searcher As ManagementObjectSearcher = Nothing
@@ -177,10 +177,10 @@ Partial Public Class frmMain
                                 ' Only the PortName value is used. It is the key both for finding
                                 ' an existing cradle and for building a new one.
                                 xValue = DeviceKey.GetValue(valueList(devPos))
-                                Device = g_Cradles.CradleByPort(xValue)
+                                cradle = g_Cradles.CradleByPort(xValue)
                                 ' A port not yet known becomes a new cradle of the kind given by
                                 ' its marker. It is confirmed at once so the sweep keeps it.
-                                If Device Is Nothing Then
+                                If cradle Is Nothing Then
                                     If InStr(USBDeviceWMIInfo, "\VID_23B1&PID_0002\") Then
 
                                         Dim p As New CradleEAGLE2(xValue)
@@ -225,7 +225,7 @@ Partial Public Class frmMain
                                 Else
                                     ' An already known port is only re-confirmed, so its polling
                                     ' state and device stay as they are.
-                                    Device.Confirm = True
+                                    cradle.Confirm = True
                                 End If
                             End If
                         Next
@@ -237,16 +237,16 @@ Partial Public Class frmMain
 
             ' Runs backwards because removing by port shrinks g_Cradles while it is being indexed.
             For devPos = g_Cradles.Count - 1 To 0 Step -1
-                Device = g_Cradles(devPos)
-                If Device.Confirm = False Then
+                cradle = g_Cradles(devPos)
+                If cradle.Confirm = False Then
                     ' Any removal returns False, and ComCheck then scans again until one pass
                     ' removes nothing.
                     Result = False
                     ' Polling stops before the cradle leaves the list, so its thread does not keep
                     ' using a port that is gone.
-                    Device.AbortPolling()
-                    g_Cradles.RemoveByPort(Device.CommPort)
-                    name = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message620"), Device.CommPort, "", "")
+                    cradle.AbortPolling()
+                    g_Cradles.RemoveByPort(cradle.CommPort)
+                    name = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message620"), cradle.CommPort, "", "")
                     WriteLogList(1, name)
                 End If
             Next
@@ -271,7 +271,7 @@ Partial Public Class frmMain
         ' The first check waits 5 s after the thread starts.
         Thread.Sleep(5000)
         Dim m_strLogText As String
-        Dim Device As BaseCradle
+        Dim cradle As BaseCradle
         Dim d As BaseDevice
         While True
             Try
@@ -286,9 +286,8 @@ Partial Public Class frmMain
                     Dim hasAutoCalItem As Boolean = False
                     Dim hasCX2 As Boolean = False
                     Dim hasGX03 As Boolean = False
-                    '//// +Sync2016 20160520
-                    For Each Device In g_Cradles
-                        d = Device.Device
+                    For Each cradle In g_Cradles
+                        d = cradle.Device
                         If Not d Is Nothing Then
                             Select Case d.Status
                                 Case BaseDevice.EnumStatus.Bump, BaseDevice.EnumStatus.ExtendOperation, BaseDevice.EnumStatus.Calibration, BaseDevice.EnumStatus.Stabilization
@@ -307,7 +306,6 @@ Partial Public Class frmMain
 
                         End If
                     Next
-                    '//// -Sync2016 20160520
                     If hasBusyItem OrElse Not hasAutoBumpItem AndAlso Not hasAutoCalItem OrElse Now < m_AutoProcessTime Then
                     ElseIf hasAutoBumpItem Then
                         Try
@@ -355,8 +353,8 @@ Partial Public Class frmMain
                                     m_PollingThreadCommand = "ExecuteAutoBump"
                                     ExecuteAutoBump()
                                 Else
-                                    For Each Device In g_Cradles
-                                        d = Device.Device
+                                    For Each cradle In g_Cradles
+                                        d = cradle.Device
                                         If Not d Is Nothing Then
                                             If d.Status = BaseDevice.EnumStatus.BumpStandby Then
                                                 d.Status = BaseDevice.EnumStatus.Standby
@@ -371,8 +369,8 @@ Partial Public Class frmMain
 
                                 ' Every selected device is marked AutoBumpProcDone and polling is
                                 ' turned back on, whether the bump ran or was cancelled.
-                                For Each Device In g_Cradles
-                                    d = Device.Device
+                                For Each cradle In g_Cradles
+                                    d = cradle.Device
                                     If Not d Is Nothing Then
                                         If d.IsSelected Then
                                             d.IsSelected = False
@@ -422,8 +420,8 @@ Partial Public Class frmMain
                                     m_PollingThreadCommand = "ExecuteAutoCalibration"
                                     ExecuteAutoCalibration()
                                 Else
-                                    For Each Device In g_Cradles
-                                        d = Device.Device
+                                    For Each cradle In g_Cradles
+                                        d = cradle.Device
                                         If Not d Is Nothing Then
                                             If d.Status = BaseDevice.EnumStatus.CalibrationStandby Then
                                                 d.Status = BaseDevice.EnumStatus.Standby
@@ -436,8 +434,8 @@ Partial Public Class frmMain
                                     WriteLogList(1, m_strLogText)
                                 End If
 
-                                For Each Device In g_Cradles
-                                    d = Device.Device
+                                For Each cradle In g_Cradles
+                                    d = cradle.Device
                                     If Not d Is Nothing Then
                                         If d.IsSelected Then
                                             d.IsSelected = False

@@ -617,7 +617,7 @@ Partial Public Class frmMain
                                                 If tmpCode <> 0 Then
                                                     str = g_ClsAppMessage.GetMessage("Message061")
                                                     WriteLogList(1, str)
-                                                    dev.err = -5
+                                                    dev.err = ERR_CONNECTION_OTHER
                                                     Err.Raise(vbObjectError + 513, , str)
                                                 End If
                                                 ' Low-flow readings add up per cradle; past TimeOutB the
@@ -625,10 +625,10 @@ Partial Public Class frmMain
                                                 If Not FlowCheck(dev) Then
                                                     dev.Cradle.CradleErrorCount += 1
                                                     If dev.Cradle.CradleErrorCount > g_Setting.TimeOutB Then
-                                                        dev.Cradle.ElectromagneticValveControlWrite(CStr(0))
+                                                        dev.Cradle.ElectromagneticValveControlWrite(BaseCradle.EnumValve.CLOSE)
                                                         str = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message050"), Trim(dev.SerialNo), "", "")
                                                         WriteLogList(1, str)
-                                                        dev.err = -4
+                                                        dev.err = EnumError.AirFlow_Low
                                                         dev.Cradle.CradleErrorCount = 0
                                                         Err.Raise(vbObjectError + 513, , str)
                                                     End If

@@ -32,64 +32,57 @@ Partial Public Class frmMain
             '----- INITIALIZE VARIABLES -------------------------------------------
             '----- START MONITORING -----------------------------------------------
             If dev.status = BaseDevice.EnumStatus.Bump AndAlso InStr(dev.Item(cylinderCnt - 1), "1") <> 0 And dev.err = 0 Then
-                '[ADD] frmMain_Load Start Bump 2005.10.25 number-2
                 msg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message067"), Trim(dev.SerialNo))
                 WriteLogList(LOG_LEVEL_1, msg)
-                '-- only for command 7                                                                              '[Add] 10-16-2007
-                If UseBumpFunc(dev) Then                                                                            '[Add] 10-16-2007
+                '-- only for command 7
+                If UseBumpFunc(dev) Then
                     ' On the bump-command path the device judges each sensor itself. The history
                     ' date comes from the device's own execDate(0) rather than testDate.
-                    ret = dev.bumpExec()                                                                            '[Add] 10-16-2007
-                    If (ret <> 0) Then                                                                              '[Add] 10-16-2007
-                        msg = g_ClsAppMessage.GetMessage("Message061")                                                   '[Add] 10-16-2007
-                        WriteLogList(LOG_LEVEL_1, msg)                                                              '[Add] 10-16-2007
-                        dev.err = -5                                                                                '[Add] 10-16-2007
+                    ret = dev.bumpExec()
+                    If (ret <> 0) Then
+                        msg = g_ClsAppMessage.GetMessage("Message061")
+                        WriteLogList(LOG_LEVEL_1, msg)
+                        dev.err = ERR_CONNECTION_OTHER
                         ' Raising vbObjectError + 513 tells the catch below that the message is
                         ' already logged and dev.err is already -5, so that value is kept rather
                         ' than replaced by -9.
-                        Err.Raise(vbObjectError + 513, , msg)                                                       '[Add] 10-16-2007
-                    End If                                                                                          '[Add] 10-16-2007
-                    dev.setHeaderBuffer()                                                                           '[Add] 10-02-2007
-                    dev.setHistBuffer(dev.BumpResult.read.execDate(0))                                              '[Add] 10-02-2007
-                    '2011/01/05 Oracleエラー対応 start
+                        Err.Raise(vbObjectError + 513, , msg)
+                    End If
+                    dev.setHeaderBuffer()
+                    dev.setHistBuffer(dev.BumpResult.read.execDate(0))
                 Else
                     ret = dev.NowDensityValueRead()
-                    If (ret <> 0) Then                                                                              '[Add] 10-16-2007
-                        msg = g_ClsAppMessage.GetMessage("Message061")                                                   '[Add] 10-16-2007
-                        WriteLogList(LOG_LEVEL_1, msg)                                                              '[Add] 10-16-2007
-                        dev.err = -5                                                                                '[Add] 10-16-2007
-                        Err.Raise(vbObjectError + 513, , msg)                                                       '[Add] 10-16-2007
-                    End If                                                                                          '[Add] 10-16-2007
-                    dev.setHeaderBuffer()                                                                           '[Add] 10-02-2007
-                    dev.setHistBuffer(testDate)                                                                     '[Add] 10-02-2007
-                    '2011/01/05 Oracleエラー対応 end
+                    If (ret <> 0) Then
+                        msg = g_ClsAppMessage.GetMessage("Message061")
+                        WriteLogList(LOG_LEVEL_1, msg)
+                        dev.err = ERR_CONNECTION_OTHER
+                        Err.Raise(vbObjectError + 513, , msg)
+                    End If
+                    dev.setHeaderBuffer()
+                    dev.setHistBuffer(testDate)
                 End If
 
                 dev.did = True
                 ' Character i of dev.Item(cylinderCnt - 1) set to "1" selects sensor i for this
                 ' cylinder. The device arrays are zero-based, hence i - 1.
-                For i = 1 To dev.SensorCmdCount                                                     '170213
+                For i = 1 To dev.SensorCmdCount
                     If Mid(dev.Item(cylinderCnt - 1), i, 1) = "1" Then
                         If UseBumpFunc(dev) Then
                             ' A judge value of 0 from the device means the sensor passed.
-                            If dev.BumpResult.read.judge(i - 1) = 0 Then '[Add] 10-02-2007
+                            If dev.BumpResult.read.judge(i - 1) = 0 Then
                                 gasF = 2
                                 ' BumpIsFail stays set once any sensor fails, so a later passing
                                 ' sensor never turns LastStatus back to BumpSuccess. One failure
                                 ' marks the whole device as failed.
                                 If Not (dev.BumpIsFail) Then
-                                    '[ADD] frmMain_Load End   Bump 2007.03.28
                                     dev.LastStatus = BaseDevice.EnumStatus.BumpSuccess
-                                    '[ADD] frmMain_Load End   Bump 2007.03.28
                                 End If
                             Else
                                 gasF = 1
                                 dev.BumpIsFail = True
-                                '[ADD] frmMain_Load End   Bump 2007.03.28
                                 dev.LastStatus = BaseDevice.EnumStatus.BumpFail
-                                '[ADD] frmMain_Load End   Bump 2007.03.28
                             End If
-                            dev.setBumpBuffer(i - 1, dev.BumpResult.read.result(i - 1), dev.BumpResult.read.test(i - 1), gasF) '[Add] 10-02-2007
+                            dev.setBumpBuffer(i - 1, dev.BumpResult.read.result(i - 1), dev.BumpResult.read.test(i - 1), gasF)
                         Else
                             'Get Gas name
                             gas_name_and_unit = g_ClsOther.GasNameAndUnitStr(Trim(dev.Name.read.Data(i - 1)), g_ClsOther.CodeUnitStr(dev.Unit.read.Data(i - 1)), dev.AutoCALDensity.read.SensorValue(i - 1), dev.Point.read.Point(i - 1))
@@ -117,13 +110,11 @@ Partial Public Class frmMain
                                 ' writes nothing to the bump buffer or LastBump.
                                 gasF = 1
                                 dev.BumpIsFail = True
-                                '[ADD] frmMain_Load End   Bump 2007.03.28
                                 dev.LastStatus = BaseDevice.EnumStatus.BumpFail
-                                '[ADD] frmMain_Load End   Bump 2007.03.28
 
                             Else
                                 'Calculation D60
-                                If dev.SensorType.read.Type(i - 1) = 1 Then                     '1:O2
+                                If dev.SensorType.read.Type(i - 1) = SensorTypeEnum.enumSensorOXY Then                     '1:O2
                                     ' For O2 (type 1) the tolerance is taken from the gap between
                                     ' 20.9 and the cylinder value, not from the value itself.
                                     ' Example: cylinder 18.0 and threshold 50 give (20.9 - 18.0) *
@@ -140,21 +131,17 @@ Partial Public Class frmMain
                                 If System.Math.Abs(Density2 - Density1) <= D60 Then
                                     gasF = 2
                                     If Not (dev.BumpIsFail) Then
-                                        '[ADD] frmMain_Load End   Bump 2007.03.28
                                         dev.LastStatus = BaseDevice.EnumStatus.BumpSuccess
-                                        '[ADD] frmMain_Load End   Bump 2007.03.28
                                     End If
                                 Else
                                     'No
                                     gasF = 1
                                     dev.BumpIsFail = True
-                                    '[ADD] frmMain_Load End   Bump 2007.03.28
                                     dev.LastStatus = BaseDevice.EnumStatus.BumpFail
-                                    '[ADD] frmMain_Load End   Bump 2007.03.28
                                 End If
                                 '----- SAVE HISTORY RESULT --------------------------------------
                                 '-- save history in device(buffer)
-                                dev.setBumpBuffer(i - 1, Density1, Density2, gasF)                          '[Mod] 10-02-2007
+                                dev.setBumpBuffer(i - 1, Density1, Density2, gasF)
                                 '-- save calibration date in device(buffer)
                                 If gasF = 2 Then
                                     dev.LastBump.read.CalDate(i - 1) = calDatePc
@@ -162,7 +149,6 @@ Partial Public Class frmMain
                                     dev.LastBump.read.After(i - 1) = Density2
                                 Else
                                     If gasF = 1 Then       'Bump Err
-                                        '2008/09/10 Bump Err時も前回ガス校正時の値をBump履歴に入れる対応 start
                                         sql = "SELECT "
                                         ' Column names carry the 1-based sensor number. For i = 3
                                         ' the query reads BUMP_DATE3, BUMP_RESULT3 and
@@ -185,7 +171,6 @@ Partial Public Class frmMain
                                         dev.LastBump.read.After(i - 1) = g_ClsStringHandler.DBNull2Zero(reader.GetValue(2))                                    'CAL_CONCENTRATION
 
                                         reader.Close()
-                                        '2008/09/10 Bump Err時も前回ガス校正時の値をBump履歴に入れる対応 end
                                     End If
 
                                 End If
@@ -195,33 +180,33 @@ Partial Public Class frmMain
                     End If
                 Next i
                 'Update new historie      01/02/2007
-                dev.InsertBumpHist(logOleDB, dev.cradle.SerialNumber.read, calDatePc)                        '[Add] 11-03
+                dev.InsertBumpHist(logOleDB, dev.cradle.SerialNumber.read, calDatePc)
                 ' Only these models re-read their last-bump data from the device afterwards, and
                 ' only on the bump-command path.
                 If (dev.Model = "GX-2012" Or dev.Model = "GX-2009" Or dev.Model = "GP-03" Or dev.Model = "HS-03" _
                     Or dev.Model = "CO-03" Or dev.Model = "OX-03") _
-                    AndAlso UseBumpFunc(dev) Then                                                           '[ADD] frmMain_Load End   Bump 2005.10.25 number-2
-                    ret = dev.LastBumpRead()                                                                '[Add] 10-16-2007
+                    AndAlso UseBumpFunc(dev) Then
+                    ret = dev.LastBumpRead()
                     If (ret <> 0) Then
                         msg = g_ClsAppMessage.GetMessage("Message061")
                         WriteLogList(LOG_LEVEL_1, msg)
-                        dev.err = -5
+                        dev.err = ERR_CONNECTION_OTHER
                         Err.Raise(vbObjectError + 513, , msg)
                     End If
                 Else
                 End If
                 ' doneBump is reached only if no step raised, so a failed read or write leaves it
                 ' False.
-                dev.UpdatePortBump(logOleDB)                                                            '[ADD] frmMain_Load End   Bump 2005.10.25 number-2
-                doneBump = True                                                                             '[Add] 10-16-2007
+                dev.UpdatePortBump(logOleDB)
+                doneBump = True
             ElseIf dev.status = BaseDevice.EnumStatus.Bump AndAlso InStr(dev.Item(cylinderCnt - 1), "1") = 0 And dev.err = 0 Then
                 If dev.BalvePomp.read = 1 Then
                     If Now >= timeoutDTAir Then
-                        ret = dev.BalvePompWrite(0)
+                        ret = dev.BalvePompWrite(BaseCradle.EnumValve.CLOSE)
                         If (ret <> 0) Then
                             msg = g_ClsAppMessage.GetMessage("Message061")
                             WriteLogList(LOG_LEVEL_1, msg)
-                            dev.err = -5
+                            dev.err = BaseDevice.EnumErr.SolenoidFault
                             Err.Raise(vbObjectError + 513, , msg)
                         End If
 
@@ -242,7 +227,7 @@ Partial Public Class frmMain
             ' stack and set dev.err to -9. The error raised on purpose above keeps its -5.
             If Err.Number <> vbObjectError + 513 Then
                 g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, Ex.Message & vbNewLine & Ex.StackTrace)
-                dev.err = -9
+                dev.err = BaseDevice.EnumErr.CradleFault
                 dev.ErrDescription = "6973:ExecuteBump() " & Ex.Message
             End If
         End Try
@@ -272,7 +257,6 @@ Partial Public Class frmMain
                     Else
                         ret = Dev.cradle.CradleLEDWrite(BaseCradle.EnumLED.RED, BaseCradle.EnumLEDPosition.BUMP)
                     End If
-                    '20241216
                     'Active Check with no calibration
                     If forceCalibration Then
                         ' With forced calibration the CAL LED also shows the calibration outcome.
@@ -288,7 +272,7 @@ Partial Public Class frmMain
                     ' recorded. Such a device goes back to Standby with an orange bump LED.
                     If Dev.status = BaseDevice.EnumStatus.Bump Then
                         Dev.status = BaseDevice.EnumStatus.Standby
-                        ret = Dev.cradle.CradleLEDWrite(BaseCradle.EnumLED.ORANGE, BaseCradle.EnumLEDPosition.BUMP)         '[Add] Standbyに戻す際にLEDをオレンジにする 10-23-2007
+                        ret = Dev.cradle.CradleLEDWrite(BaseCradle.EnumLED.ORANGE, BaseCradle.EnumLEDPosition.BUMP)         'Standbyに戻す際にLEDをオレンジにする
                     End If
                     'Active Check with no calibration
 
@@ -296,7 +280,7 @@ Partial Public Class frmMain
                     If (Dev.status = BaseDevice.EnumStatus.BumpError) And Not (Dev.err = ERR_NONE) Then
                         Select Case Dev.err
                             ' Error -4 blinks green and every other error blinks red.
-                            Case -4
+                            Case EnumError.AirFlow_Low
                                 ret = Dev.cradle.CradleLEDWrite(BaseCradle.EnumLED.BLINK_GREEN, BaseCradle.EnumLEDPosition.BUMP)
                             Case Else
                                 ret = Dev.cradle.CradleLEDWrite(BaseCradle.EnumLED.BLINK_RED, BaseCradle.EnumLEDPosition.BUMP)
@@ -320,28 +304,28 @@ Partial Public Class frmMain
     Private Function FlowCheck(ByVal dev As BaseDevice) As Boolean
         '----- DEFINE VARIABLES -----------------------------------------------
         Dim cnt As Short
-        ' flowErr = True means the flow is acceptable. The function returns False on low or over
+        ' flowOk = True means the flow is acceptable. The function returns False on low or over
         ' flow, and models not listed always pass.
-        Dim flowErr As Boolean
+        Dim flowOk As Boolean
 
-        flowErr = True
+        flowOk = True
         cnt = dev.cradle.CradleErrorCount
         If dev.Model = "EAGLE2" Then
             ' For EAGLE2, a threshold at or below AD channel 6 counts as low flow.
             If (dev.FlowValueThreshold.Read <= dev.ADValue.read.Ch(6)) Then
-                flowErr = False
+                flowOk = False
                 g_AppLog.WriteLine(AppLog.EnumLogMode.RECEIVE, "Low Flow (" + Trim(dev.SerialNo) + ") [" & cnt & "] " & dev.FlowValueThreshold.Read & "<" & dev.ADValue.read.Ch(6))
             End If
         ElseIf dev.Model = "GX-2012" Then
             'Check the low flow
-            If (dev.BaseFlow + dev.FlowValueThreshold.Read) > dev.ADValue.read.Ch(0) Then                                       '[Change] 04-06-2007
-                flowErr = False
+            If (dev.BaseFlow + dev.FlowValueThreshold.Read) > dev.ADValue.read.Ch(0) Then
+                flowOk = False
                 g_AppLog.WriteLine(AppLog.EnumLogMode.RECEIVE, "Low Flow (" + Trim(dev.SerialNo) + ") [" _
                                           & cnt & "] " & (dev.BaseFlow + dev.FlowValueThreshold.Read) & " > " & dev.ADValue.read.Ch(0))
             'Check the over flow
-            ElseIf dev.FlowUpperLevel < dev.ADValue.read.Ch(0) Then                                                             '[Add] 04-06-2007
+            ElseIf dev.FlowUpperLevel < dev.ADValue.read.Ch(0) Then
                 ' Over flow is checked only when low flow was not found.
-                flowErr = False
+                flowOk = False
                 g_AppLog.WriteLine(AppLog.EnumLogMode.RECEIVE, "Over Flow (" + Trim(dev.SerialNo) + ") [" _
                                           & cnt & "] " & dev.FlowUpperLevel & " < " & dev.ADValue.read.Ch(0))
             End If
@@ -350,11 +334,11 @@ Partial Public Class frmMain
             g_MainForm.WriteLogList(LOG_LEVEL_2, dev.FlowValueThreshold.Read & " > " & dev.FlowVolume.Read)
             ' These models compare the measured flow volume, not an AD channel.
             If dev.FlowVolume.Read < dev.FlowValueThreshold.Read Then
-                flowErr = False
+                flowOk = False
                 g_AppLog.WriteLine(AppLog.EnumLogMode.RECEIVE, "Low Flow (" + Trim(dev.SerialNo) + ") [" & cnt & "] " & dev.FlowValueThreshold.Read & " > " & dev.FlowVolume.Read)
             End If
         End If
-        Return flowErr
+        Return flowOk
     End Function
 
     '++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++
@@ -380,9 +364,9 @@ Partial Public Class frmMain
                 If ret = 0 Then
                     ' FlammableNew devices take the STATE subcommands, others take the CONC ones.
                     If dev.FlammableNew = True Then
-                        ret = dev.FlammablePatternWrite(SUBCMD_LEL_VOL_STATE, 0)                                    'No.24
+                        ret = dev.FlammablePatternWrite(SUBCMD_LEL_VOL_STATE, 0)
                     Else
-                        ret = dev.FlammablePatternWrite(SUBCMD_LEL_VOL_CONC1, 0)                                    'No.24
+                        ret = dev.FlammablePatternWrite(SUBCMD_LEL_VOL_CONC1, 0)
                     End If
                 End If
                 ' gasF is added to, not replaced, so the caller's starting value matters. GAS_NULL
@@ -391,9 +375,9 @@ Partial Public Class frmMain
             ElseIf Mid(dev.Item(cylinderCnt - 1), 5, 1) = "1" Then
                 If ret = 0 Then
                     If dev.FlammableNew = True Then
-                        ret = dev.FlammablePatternWrite(SUBCMD_LEL_VOL_STATE2, 0)                                   'No24
+                        ret = dev.FlammablePatternWrite(SUBCMD_LEL_VOL_STATE2, 0)
                     Else
-                        ret = dev.FlammablePatternWrite(SUBCMD_LEL_VOL_CONC2, 0)                                    'No24
+                        ret = dev.FlammablePatternWrite(SUBCMD_LEL_VOL_CONC2, 0)
                     End If
                 End If
                 gasF = gasF + GAS_VOL                                        'COMBUSTIBLE(VOL)
@@ -411,7 +395,6 @@ Partial Public Class frmMain
     End Function
 
 
-    '20241216
     'PPM_ON/S_H_DRY ON
     Private Function ppmOn(ByVal cylinderCnt As Integer, ByVal onoff As Integer, ByVal DryFlag As Integer) As Integer
         '----- DEFINE VARIABLES -----------------------------------------------
@@ -429,26 +412,24 @@ Partial Public Class frmMain
                 Dev.booleanTmp = False
                 If (Dev.status = BaseDevice.EnumStatus.Calibration Or Dev.status = BaseDevice.EnumStatus.Bump) And _
                 Dev.err = ERR_NONE And Dev.Model = "GX-2012" Then
-                    If Dev.SensorType.Read.Type(3) = 7 And Mid(Dev.Item(cylinderCnt - 1), 4, 1) = "1" Then                      '7:CO2
+                    If Dev.SensorType.Read.Type(3) = EnumCO2SensorType.IR_10000_PPM And Mid(Dev.Item(cylinderCnt - 1), 4, 1) = "1" Then                      '7:CO2
                         Dev.datetimeTmp = Now
                         ret = Dev.ppmRangeWrite(onoff)
                         ' Both statements after Else belong to the single-line If, so cnt counts
                         ' successful writes only.
                         If (ret <> 0) Then Dev.err = ERR_CONNECTION_OTHER Else Dev.booleanTmp = True : cnt = cnt + 1      '2009/04/07 Add 5回Err削除
-                        'S.H DRY on/off     '2008/05/16 Add
+                        'S.H DRY on/off
                         If onoff = 1 Then
                             ' S.H DRY is written only when switching on, and after the range
                             ' write.
                             ret = Dev.ShDryWrite(DryFlag)                                                               '2009/12/28 S.H DRY ONのタイミングを修正
                             If (ret <> 0) Then Dev.err = ERR_CONNECTION_OTHER                                           '2009/04/07 Add 5回Err削除
                         End If
-                        '2008/05/16 Add end
                     End If
                 End If
             End If
         Next
     End Function
-    '20241216
     'Shift wet / dry
     Private Function SHwet_dry(ByVal cylinderCnt As Integer, ByVal DryFlag As Integer) As Integer
         '----- DEFINE VARIABLES -----------------------------------------------
@@ -463,7 +444,7 @@ Partial Public Class frmMain
                 Dev.booleanTmp = False
                 If (Dev.status = BaseDevice.EnumStatus.Calibration Or Dev.status = BaseDevice.EnumStatus.Bump) And _
                 Dev.err = ERR_NONE And Dev.Model = "GX-2012" Then
-                    If Dev.SensorType.Read.Type(3) = 7 And Mid(Dev.Item(cylinderCnt - 1), 4, 1) = "1" Then                      '7:CO2
+                    If Dev.SensorType.Read.Type(3) = EnumCO2SensorType.IR_10000_PPM And Mid(Dev.Item(cylinderCnt - 1), 4, 1) = "1" Then                      '7:CO2
                         ret = Dev.ShDryWrite(DryFlag)                                                               '2009/12/28 S.H DRY ONのタイミングを修正
                         If (ret <> 0) Then Dev.err = ERR_CONNECTION_OTHER                                           '2009/04/07 Add 5回Err削除
                     End If
@@ -497,7 +478,7 @@ Partial Public Class frmMain
         Dim Tmp As String
         Dim IsExist As Boolean = False
         Dim idx As Integer
-        Dim SensorCode(6) As Integer            '20241216
+        Dim SensorCode(6) As Integer
 
         If dev.catOnOff <> DeviceItem.EnumFunctionStatus.NOTSUPPORT Then
             If ShowOn = False Then

@@ -91,11 +91,11 @@ Partial Public Class frmMain
             End If
         Next
 
-        Dim IsB301 As Boolean = False
+        Dim EAGLE2Exists As Boolean = False
         For Each cradle As BaseCradle In g_Cradles
             dev = cradle.Device
             If dev IsNot Nothing Then
-                If dev.Model = "EAGLE2" Then IsB301 = True
+                If dev.Model = "EAGLE2" Then EAGLE2Exists = True
             End If
         Next
         Dim count As Integer = 0
@@ -132,12 +132,12 @@ Partial Public Class frmMain
                 Dim strMsg As String = g_ClsAppMessage.GetMessage("Message571")
                 ' Cancel is turned into an exception so that both dialogs share the one restore
                 ' path in the Catch block.
-                Err.Raise(-2147220991, , strMsg)
+                Err.Raise(vbObjectError + 513, , strMsg)
             End If
             dr = frmGasGroup.ShowDialog()
             If dr = System.Windows.Forms.DialogResult.Cancel Then
                 Dim strMsg As String = g_ClsAppMessage.GetMessage("Message571")
-                Err.Raise(-2147220991, , strMsg)
+                Err.Raise(vbObjectError + 513, , strMsg)
             End If
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message + vbCrLf + ex.StackTrace)
@@ -313,7 +313,7 @@ Partial Public Class frmMain
     ''' below 100 it is airOpen when CallF is set, otherwise 5.
     ''' </summary>
     Private Function AirTime(ByVal CallF As Boolean, ByVal airOpen As Integer, ByVal gasF As Integer) As Integer
-        If gasF >= 100 Then
+        If gasF >= GAS_VOL Then
             If airOpen >= 30 Then
                 Return airOpen
             Else

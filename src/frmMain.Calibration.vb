@@ -27,7 +27,7 @@ Partial Public Class frmMain
         Dim deviceInProcess As BaseDevice
         Dim tmpCode As Integer
         Dim i As Integer
-        Dim bDone As Integer
+        Dim eepromPendingCount As Integer
         Dim bIsEAGLE2_EnableCat As Boolean = False
         Dim SHisDryGasFirst As Boolean = False
         Dim bShowResult As Boolean = False
@@ -129,17 +129,17 @@ Partial Public Class frmMain
             For Each pCradle As BaseCradle In g_Cradles
                 deviceInProcess = pCradle.Device
                 If Not deviceInProcess Is Nothing Then
-                    Dim bAlreadyTurnOff As Boolean = False
-                    ' bAlreadyTurnOff becomes True when any row's entry for the device contains
+                    Dim bHasGas As Boolean = False
+                    ' bHasGas becomes True when any row's entry for the device contains
                     ' "1". Without such an entry the device goes back to Standby with polling on,
                     ' and its serial number is logged.
                     For Idx As Integer = 0 To dtbSolenoidAndGas.Rows.Count - 1
                         If InStr(deviceInProcess(Idx), "1") > 0 Then
-                            bAlreadyTurnOff = True
+                            bHasGas = True
                         End If
                     Next
 
-                    If deviceInProcess.Status = BaseDevice.EnumStatus.Calibration And bAlreadyTurnOff = False Then
+                    If deviceInProcess.Status = BaseDevice.EnumStatus.Calibration And bHasGas = False Then
                         deviceInProcess.Status = BaseDevice.EnumStatus.Standby
                         deviceInProcess.Cradle.EnablePolling = True
                         tmpCode = deviceInProcess.Cradle.CradleLEDWrite(BaseCradle.EnumLED.ORANGE, BaseCradle.EnumLEDPosition.CAL)
@@ -156,7 +156,7 @@ Partial Public Class frmMain
 
             ' Air valve open time from settings, used for the zero and, through AirTime, for the
             ' closing flush.
-            Dim tmpCodeDO As Integer = g_Setting.ValveOpenTimeAirCalibration
+            Dim airValveOpenSeconds As Integer = g_Setting.ValveOpenTimeAirCalibration
 
             Dim newRowIndex As String = ""
             Dim lastSolinNo As Integer = 0
@@ -186,7 +186,7 @@ Partial Public Class frmMain
                                 ' g_SHisDryGasZero is 1. With 1 it is still opened for a GX-2012
                                 ' whose Type(3) is 7 and whose Sensor(3) is above 0. A failure
                                 ' marks the device SolenoidFault but does not stop the run.
-                                If g_SHisDryGasZero <> 1 OrElse (g_SHisDryGasZero = 1 AndAlso deviceInProcess.Model = "GX-2012" AndAlso deviceInProcess.SensorType.Read.Type(3) = 7 AndAlso deviceInProcess.GasCombination.Read.Sensor(3) > 0) Then
+                                If g_SHisDryGasZero <> 1 OrElse (g_SHisDryGasZero = 1 AndAlso deviceInProcess.Model = "GX-2012" AndAlso deviceInProcess.SensorType.Read.Type(3) = EnumCO2SensorType.IR_10000_PPM AndAlso deviceInProcess.GasCombination.Read.Sensor(3) > 0) Then
                                     tmpCode = deviceInProcess.BalvePompWrite(BaseCradle.EnumValve.OPEN)
                                     If tmpCode <> 0 Then
                                         str = g_ClsAppMessage.GetMessage("Message061")
@@ -214,7 +214,7 @@ Partial Public Class frmMain
                     ' treats as already reported.
                     If tmpCode <> 0 Then Err.Raise(vbObjectError + 513)
 
-                    tmpCode = AirCal(0, tmpCodeDO, g_SHisDryGasZero)
+                    tmpCode = AirCal(0, airValveOpenSeconds, g_SHisDryGasZero)
                     ' A nonzero AirCal result does not stop the run.
                     If tmpCode <> 0 Then
 
@@ -273,7 +273,7 @@ Partial Public Class frmMain
                             ' The first calibrated row has no previous cylinder to shut, so this
                             ' block runs only from the second calibrated row on.
                             If Not IsFirstCal Then
-                                bDone = 0
+                                eepromPendingCount = 0
 #Region "Turn OFF previous solenoid"
 
                                 For Each pCradle As BaseCradle In g_Cradles
@@ -294,7 +294,7 @@ Partial Public Class frmMain
                                                 ' FlammablePatternWrite is called with 0 at index 5
                                                 ' when FlammableNew is set, otherwise at the saved
                                                 ' index. Units without FlammableNew also need an
-                                                ' EEPROMWrite and are counted in bDone for the
+                                                ' EEPROMWrite and are counted in eepromPendingCount for the
                                                 ' verify loop.
                                                 If deviceInProcess.Model = "GX-2012" AndAlso deviceInProcess.intTmp2 <> -1 Then
                                                     Dim bytflammablePatternWriteIndex As Integer
@@ -325,7 +325,7 @@ Partial Public Class frmMain
                                                         End If
 
                                                         deviceInProcess.booleanTmp2 = True
-                                                        bDone += 1
+                                                        eepromPendingCount += 1
                                                     End If
                                                 End If
                                             ElseIf deviceInProcess.Status = BaseDevice.EnumStatus.Calibration AndAlso InStr(deviceInProcess(SolenoidIdx - 1), "1") Then
@@ -355,10 +355,10 @@ Partial Public Class frmMain
                                 Next
 #End Region
 
-                                ' Polls EEPROM_Check until every device counted in bDone has
+                                ' Polls EEPROM_Check until every device counted in eepromPendingCount has
                                 ' verified, or has thrown and been counted down. Devices not being
                                 ' verified add a 100 ms pause to each pass.
-                                While bDone > 0
+                                While eepromPendingCount > 0
 
 #Region "Check the pattern"
                                     For Each pCradle As BaseCradle In g_Cradles
@@ -368,19 +368,19 @@ Partial Public Class frmMain
                                                 If deviceInProcess.Model = "GX-2012" AndAlso deviceInProcess.intTmp2 <> -1 AndAlso deviceInProcess.booleanTmp2 Then
                                                     If EEPROM_Check(deviceInProcess, True) Then
                                                         deviceInProcess.booleanTmp2 = False
-                                                        bDone -= 1
+                                                        eepromPendingCount -= 1
                                                     End If
                                                 Else
                                                     Thread.Sleep(100)
                                                 End If
                                             Catch ex As Threading.ThreadAbortException
-                                                bDone -= 1
+                                                eepromPendingCount -= 1
                                             Catch ex As Exception
                                                 If Err.Number <> vbObjectError + 513 Then
                                                     deviceInProcess.err = BaseDevice.EnumErr.CradleFault  '-9
                                                     deviceInProcess.ErrDescription = "5187:ExecuteCalibration() " & ex.Message
                                                 End If
-                                                bDone -= 1
+                                                eepromPendingCount -= 1
                                             End Try
                                         End If
                                     Next
@@ -398,7 +398,7 @@ Partial Public Class frmMain
                                         str = g_ClsAppMessage.GetMessage("Message061")
                                         WriteLogList(EnumMessageType.ProcessInfo, str)
                                     End If
-                                    tmpCode = AirCal(0, tmpCodeDO, -1)
+                                    tmpCode = AirCal(0, airValveOpenSeconds, -1)
                                     If tmpCode <> 0 Then
 
                                     End If
@@ -688,7 +688,7 @@ Partial Public Class frmMain
 
                     ' A failure of the closing air flush aborts through the error handler, which
                     ' runs the flush again when bHaveCalibrated is set.
-                    tmpCode = AirCal(2, AirTime(bShowResult, tmpCodeDO, lElvolAirStart), -1)
+                    tmpCode = AirCal(2, AirTime(bShowResult, airValveOpenSeconds, lElvolAirStart), -1)
                     If tmpCode <> 0 Then
                         Err.Raise(vbObjectError + 513)
                     End If
@@ -697,7 +697,7 @@ Partial Public Class frmMain
                     ' The cleanup covers every docked device regardless of status: the pump valve
                     ' is closed on each. GX-2012 units with a saved pattern also get ppmOn(1, 0,
                     ' 0), the pattern write and the EEPROM verify, as above.
-                    bDone = 0
+                    eepromPendingCount = 0
                     For Each pCradle As BaseCradle In g_Cradles
                         deviceInProcess = pCradle.Device
                         If Not deviceInProcess Is Nothing Then
@@ -749,7 +749,7 @@ Partial Public Class frmMain
                                         End If
 
                                         deviceInProcess.booleanTmp2 = True
-                                        bDone += 1
+                                        eepromPendingCount += 1
                                     End If
                                 End If
                             Catch ex As Exception
@@ -768,7 +768,7 @@ Partial Public Class frmMain
                         End If
                     Next
                     bIsEAGLE2_EnableCat = False
-                    While bDone > 0
+                    While eepromPendingCount > 0
                         For Each pCradle As BaseCradle In g_Cradles
                             deviceInProcess = pCradle.Device
                             If Not deviceInProcess Is Nothing Then
@@ -776,20 +776,20 @@ Partial Public Class frmMain
                                     If deviceInProcess.Model = "GX-2012" AndAlso deviceInProcess.intTmp2 <> -1 AndAlso deviceInProcess.booleanTmp2 Then
                                         If EEPROM_Check(deviceInProcess, True) Then
                                             deviceInProcess.booleanTmp2 = False
-                                            bDone -= 1
+                                            eepromPendingCount -= 1
                                         End If
                                     Else
                                         Thread.Sleep(100)
                                     End If
 
                                 Catch ex As Threading.ThreadAbortException
-                                    bDone -= 1
+                                    eepromPendingCount -= 1
                                 Catch ex As Exception
                                     If Err.Number <> vbObjectError + 513 Then
                                         deviceInProcess.err = BaseDevice.EnumErr.CradleFault  '-9
                                         deviceInProcess.ErrDescription = "5187:ExecuteCalibration() " & ex.Message
                                     End If
-                                    bDone -= 1
+                                    eepromPendingCount -= 1
                                 End Try
                             End If
                         Next
@@ -807,9 +807,9 @@ Partial Public Class frmMain
                     WriteLogList(EnumMessageType.ProcessInfo, str)
                     CommandEnable(EnumStatus.CANCEL)
 
-                    If bHaveCalibrated Then tmpCode = AirCal(2, AirTime(bShowResult, tmpCodeDO, lElvolAirStart), -1)
+                    If bHaveCalibrated Then tmpCode = AirCal(2, AirTime(bShowResult, airValveOpenSeconds, lElvolAirStart), -1)
 
-                    bDone = 0
+                    eepromPendingCount = 0
                     For Each pCradle As BaseCradle In g_Cradles
                         deviceInProcess = pCradle.Device
                         If Not deviceInProcess Is Nothing Then
@@ -862,13 +862,13 @@ Partial Public Class frmMain
                                     End If
 
                                     deviceInProcess.booleanTmp2 = True
-                                    bDone += 1
+                                    eepromPendingCount += 1
                                 End If
                             End If
                         End If
                     Next
                     bIsEAGLE2_EnableCat = False
-                    While bDone > 0
+                    While eepromPendingCount > 0
                         For Each pCradle As BaseCradle In g_Cradles
                             deviceInProcess = pCradle.Device
                             If Not deviceInProcess Is Nothing Then
@@ -876,20 +876,20 @@ Partial Public Class frmMain
                                     If deviceInProcess.Model = "GX-2012" AndAlso deviceInProcess.intTmp2 <> -1 AndAlso deviceInProcess.booleanTmp2 Then
                                         If EEPROM_Check(deviceInProcess, True) Then
                                             deviceInProcess.booleanTmp2 = False
-                                            bDone -= 1
+                                            eepromPendingCount -= 1
                                         End If
                                     Else
                                         Thread.Sleep(100)
                                     End If
 
                                 Catch ex1 As Threading.ThreadAbortException
-                                    bDone -= 1
+                                    eepromPendingCount -= 1
                                 Catch ex2 As Exception
                                     If Err.Number <> vbObjectError + 513 Then
                                         deviceInProcess.err = BaseDevice.EnumErr.CradleFault  '-9
                                         deviceInProcess.ErrDescription = "5187:ExecuteCalibration() " & ex2.Message
                                     End If
-                                    bDone -= 1
+                                    eepromPendingCount -= 1
                                 End Try
                             End If
                         Next
@@ -923,9 +923,9 @@ Partial Public Class frmMain
                     WriteLogList(EnumMessageType.ProcessInfo, str)
                     CommandEnable(EnumStatus.CANCEL)
 
-                    If bHaveCalibrated And Not SHisDryGasFirst Then tmpCode = AirCal(2, AirTime(bShowResult, tmpCodeDO, lElvolAirStart), -1)
+                    If bHaveCalibrated And Not SHisDryGasFirst Then tmpCode = AirCal(2, AirTime(bShowResult, airValveOpenSeconds, lElvolAirStart), -1)
 
-                    bDone = 0
+                    eepromPendingCount = 0
                     For Each pCradle As BaseCradle In g_Cradles
                         deviceInProcess = pCradle.Device
                         If Not deviceInProcess Is Nothing Then
@@ -977,13 +977,13 @@ Partial Public Class frmMain
                                     End If
 
                                     deviceInProcess.booleanTmp2 = True
-                                    bDone += 1
+                                    eepromPendingCount += 1
                                 End If
                             End If
                         End If
                     Next
                     bIsEAGLE2_EnableCat = False
-                    While bDone > 0
+                    While eepromPendingCount > 0
                         For Each pCradle As BaseCradle In g_Cradles
                             deviceInProcess = pCradle.Device
                             If Not deviceInProcess Is Nothing Then
@@ -991,20 +991,20 @@ Partial Public Class frmMain
                                     If deviceInProcess.Model = "GX-2012" AndAlso deviceInProcess.intTmp2 <> -1 AndAlso deviceInProcess.booleanTmp2 Then
                                         If EEPROM_Check(deviceInProcess, True) Then
                                             deviceInProcess.booleanTmp2 = False
-                                            bDone -= 1
+                                            eepromPendingCount -= 1
                                         End If
                                     Else
                                         Thread.Sleep(100)
                                     End If
 
                                 Catch ex1 As Threading.ThreadAbortException
-                                    bDone -= 1
+                                    eepromPendingCount -= 1
                                 Catch ex2 As Exception
                                     If Err.Number <> vbObjectError + 513 Then
                                         deviceInProcess.err = BaseDevice.EnumErr.CradleFault  '-9
                                         deviceInProcess.ErrDescription = "5187:ExecuteCalibration() " & ex2.Message
                                     End If
-                                    bDone -= 1
+                                    eepromPendingCount -= 1
                                 End Try
                             End If
                         Next

@@ -110,8 +110,8 @@ Partial Public Class frmMain
                         device.booleanTmp = False
                     End If
                 Catch ex As Exception
-                    If Err.Number <> -2147220991 Then
-                        device.err = -9
+                    If Err.Number <> vbObjectError + 513 Then
+                        device.err = BaseDevice.EnumErr.CradleFault
                         device.ErrDescription = ERRMSG & ex.Message
                         g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
                     End If
@@ -129,11 +129,11 @@ Partial Public Class frmMain
                         If iRTN <> 0 Then
                             errMessage = g_ClsAppMessage.GetMessage("Message061")
                             Me.WriteLogList(1, errMessage)
-                            device.err = -5
+                            device.err = ERR_CONNECTION_OTHER
                             ' Raising this code sends control to the Catch, which skips the
                             ' history, file and bump steps for this device. The Catch recognises
                             ' the code and leaves err at -5 instead of overwriting it with -9.
-                            Err.Raise(-2147220991, , errMessage)
+                            Err.Raise(vbObjectError + 513, , errMessage)
                         End If
                         device.InsertLastCalHist(logOleDB)
                         device.UpdatePortCal(logOleDB)
@@ -161,10 +161,10 @@ Partial Public Class frmMain
                         If iRTN <> 0 Then
                             errMessage = g_ClsAppMessage.GetMessage("Message061")
                             Me.WriteLogList(1, errMessage)
-                            device.err = -5
+                            device.err = ERR_CONNECTION_OTHER
                             ' Same code as the calibration read failure, so the Catch keeps err at
                             ' -5.
-                            Err.Raise(-2147220991, , errMessage)
+                            Err.Raise(vbObjectError + 513, , errMessage)
                         End If
                         For i As Integer = 1 To device.SensorCmdCount
                             ' If a sensor's new bump CalDate differs from its last calibration
@@ -182,8 +182,8 @@ Partial Public Class frmMain
                 Catch ex As Exception
                     ' Codes raised in this method were already logged with err set to -5. Any
                     ' other exception marks the device -9 and is written to the application log.
-                    If Err.Number <> -2147220991 Then
-                        device.err = -9
+                    If Err.Number <> vbObjectError + 513 Then
+                        device.err = BaseDevice.EnumErr.CradleFault
                         device.ErrDescription = "5155:ExecuteCalibration() " + ex.Message
                         g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
                     End If
@@ -252,7 +252,7 @@ Partial Public Class frmMain
             Next
 
         Catch ex As Exception
-            If Err.Number <> -2147220991 Then
+            If Err.Number <> vbObjectError + 513 Then
                 g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
             End If
         Finally
@@ -309,7 +309,7 @@ Partial Public Class frmMain
 
     Public Sub stabirizeWait(ByVal sec As Integer)
         Dim cradle As Object
-        Dim hdlRead As BaseDevice = Nothing
+        Dim device As BaseDevice = Nothing
         Dim lRTN As Integer
         ' The deadline is checked only between full passes. Each cradle adds a 1 s sleep. With 4
         ' cradles and sec = 10, passes start at 0, 4 and 8 s, so the wait ends near 12 s.
@@ -317,13 +317,13 @@ Partial Public Class frmMain
 
         Do While Now < dtEnd
             For Each cradle In g_Cradles
-                hdlRead = cradle.Device
-                If Not hdlRead Is Nothing Then
+                device = cradle.Device
+                If Not device Is Nothing Then
                     Try
                         ' Only devices in calibration or bump are polled. Read errors are ignored
                         ' so polling continues for the rest.
-                        If hdlRead.Status = BaseDevice.EnumStatus.Calibration Or hdlRead.Status = BaseDevice.EnumStatus.Bump Then
-                            lRTN = hdlRead.ADValueRead
+                        If device.Status = BaseDevice.EnumStatus.Calibration Or device.Status = BaseDevice.EnumStatus.Bump Then
+                            lRTN = device.ADValueRead
                         End If
                     Catch ex As Exception
                     End Try

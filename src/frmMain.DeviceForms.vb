@@ -31,7 +31,7 @@ Partial Public Class frmMain
             Dim strStatus As String
 
             lvwDevice.BeginUpdate()
-            For Each lvi In lvwDevice.Items 'SF0630
+            For Each lvi In lvwDevice.Items
                 ' Rows are matched to devices and cradles through their serial and port text. This
                 ' text must stay equal to what g_Cradles uses as keys.
                 strSerial = lvi.SubItems(Me.chdSerialNo.Index).Text
@@ -48,7 +48,7 @@ Partial Public Class frmMain
                 Else
                     ' "----" marks a row with no port, and its text is left as it is.
                     If strPort <> "----" Then
-                        crd = g_Cradles.CradleByPort(strPort) 'SF0630
+                        crd = g_Cradles.CradleByPort(strPort)
                         ' A row whose cradle is no longer registered keeps its previous text.
                         If Not crd Is Nothing Then
                             strStatus = GetCradleStr(crd.CradleErrString)
@@ -132,9 +132,6 @@ Partial Public Class frmMain
     End Function
 
 
-    'SF0019 Start
-
-
     '-----------------------------------------------------------------------------------
     'Event - DoubleClick
     '   Show device form when doubling click item in device list
@@ -204,10 +201,10 @@ Partial Public Class frmMain
             Dim strModel As String
             Dim lngDevID As Integer
             Dim gasDeviceForm As frmDevice ' Eagle 2 Device Form
-            Dim gasDeviceForm2 As frmDevice2012 ' GX-2012 Device Form 'SF0688
-            Dim gasDeviceForm3 As frmDevice2009 ' GX-2009 Device Form 'SF0714
-            Dim cx2DeviceForm As frmDeviceCX2 ' CX-2 Device Form 'SF0793
-            Dim gasDeviceForm4 As frmDevice03 ' XX-03 Device Form 'SF0955
+            Dim gasDeviceForm2 As frmDevice2012 ' GX-2012 Device Form
+            Dim gasDeviceForm3 As frmDevice2009 ' GX-2009 Device Form
+            Dim cx2DeviceForm As frmDeviceCX2 ' CX-2 Device Form
+            Dim gasDeviceForm4 As frmDevice03 ' XX-03 Device Form
 
             ' An empty selection returns before the wait cursor is set.
             If Me.lvwDevice.SelectedItems.Count = 0 Then Return
@@ -220,17 +217,15 @@ Partial Public Class frmMain
             ' ID is -1. The hidden ID sits in the subitem at index Columns.Count, one past the
             ' last visible column. If that text is not numeric, CInt throws, and the Catch below
             ' shows the error.
-            For Each lvi In lvwDevice.SelectedItems 'SF0882
-                'SF0688 Start
+            For Each lvi In lvwDevice.SelectedItems
                 If lvi.SubItems(chdModel.Index).Text = "SDM-E2" OrElse _
                    lvi.SubItems(chdModel.Index).Text = "SDM-2012" OrElse _
                    lvi.SubItems(chdModel.Index).Text = "SDM-2009" OrElse _
                    lvi.SubItems(chdModel.Index).Text = "SDM-CX2" OrElse _
                    lvi.SubItems(chdModel.Index).Text = "SDM-03" OrElse _
                    CInt(lvi.SubItems(lvwDevice.Columns.Count).Text) = -1 _
-                   Then 'SF0793, SF0955
+                   Then
                 Else
-                    'SF0688 End
 
                     strSerialNo = lvi.SubItems(chdSerialNo.Index).Text
 
@@ -243,18 +238,15 @@ Partial Public Class frmMain
                     ' Calibration status is skipped without a message.
                     dev = g_Cradles.DeviceBySerialNo(strSerialNo)
 
-                    'SF0013 Start
                     'Edit the setting only if the device is not busy or not polling a multi-step operation
                     If dev Is Nothing OrElse _
                        (dev.Status <> BaseDevice.EnumStatus.Download And _
                         dev.Status <> BaseDevice.EnumStatus.ClearLogs And _
                         dev.Status <> BaseDevice.EnumStatus.Bump And _
                         dev.Status <> BaseDevice.EnumStatus.Calibration) Then
-                        'SF0013 End
 
                         lngDevID = CInt(lvi.SubItems(lvwDevice.Columns.Count).Text)
 
-                        'SF0688 Start
                         If strModel = "EAGLE2" Then
                             ' Only one form is kept per serial number. An open one is brought
                             ' forward instead of opening a duplicate.
@@ -303,11 +295,10 @@ Partial Public Class frmMain
 
                             End If
 
-                        ElseIf strModel = "GX-2012" Or strModel = "Gas Tracer" Then 'SF0688
-                            'For GX-2012 device 'SF0688
-                            gasDeviceForm2 = GetDeviceFormBySerialNo2012(strSerialNo) 'SF0688
+                        ElseIf strModel = "GX-2012" Or strModel = "Gas Tracer" Then
+                            'For GX-2012 device
+                            gasDeviceForm2 = GetDeviceFormBySerialNo2012(strSerialNo)
 
-                            'SF0688 Start
                             If gasDeviceForm2 Is Nothing Then
 
                                 ' Both GX-2012 and Gas Tracer rows use this form.
@@ -339,8 +330,6 @@ Partial Public Class frmMain
                                 End If
 
                             End If
-                            'SF0688 End
-                            'SF0714 Start
                         ElseIf strModel = "GX-2009" Then
                             'For GX-2009 device
                             gasDeviceForm3 = GetDeviceFormBySerialNo2009(strSerialNo)
@@ -368,8 +357,6 @@ Partial Public Class frmMain
                                     gasDeviceForm3.ReloadDevice(lngDevID)
                                 End If
                             End If
-                            'SF0714 End
-                            'SF0793 Start
                         ElseIf strModel = "CX-2" Then
                             'For CX-2 device
                             cx2DeviceForm = GetDeviceFormBySerialNoCX2(strSerialNo)
@@ -396,9 +383,7 @@ Partial Public Class frmMain
                                 End If
 
                             End If
-                            'SF0793 End
-                            'SF0955   Start
-                        ElseIf strModel = "GP-03" Or strModel = "OX-03" Or strModel = "HS-03" Or strModel = "CO-03" Then '	SF0698
+                        ElseIf strModel = "GP-03" Or strModel = "OX-03" Or strModel = "HS-03" Or strModel = "CO-03" Then
                             'XX-03 device is found
                             gasDeviceForm4 = GetDeviceFormBySerialNo03(strSerialNo)
 
@@ -432,12 +417,10 @@ Partial Public Class frmMain
                                 End If
 
                             End If
-                            'SF0955   End
-                        End If 'SF0793SF0955
-                        'SF0688 End
+                        End If
                     End If
                 End If
-            Next 'SF0882
+            Next
 
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message + vbNewLine + ex.StackTrace)
@@ -471,7 +454,6 @@ Partial Public Class frmMain
     End Function
 
 
-    'SF0688 Start
     '-----------------------------------------------------------------------------------
     'Member - GetDeviceFormBySerialNo2012
     '	<Gets device form by serial No>
@@ -485,15 +467,13 @@ Partial Public Class frmMain
     Public Function GetDeviceFormBySerialNo2012(ByVal serialNo As String) As frmDevice2012
         For Each frm As Form In Me.OwnedForms
             If TypeOf frm Is frmDevice2012 Then
-                If DirectCast(frm, frmDevice2012).txtHeaderSerialNo.Text = serialNo Then Return DirectCast(CObj(frm), frmDevice2012)
+                If DirectCast(frm, frmDevice2012).txtHeaderSerialNo.Text = serialNo Then Return DirectCast(frm, frmDevice2012)
             End If
         Next
 
         Return Nothing
     End Function
-    'SF0688 End
 
-    'SF0714 Start
     '-----------------------------------------------------------------------------------
     'Member - GetDeviceFormBySerialNo2009
     '	<Gets device form by serial No>
@@ -507,15 +487,13 @@ Partial Public Class frmMain
     Public Function GetDeviceFormBySerialNo2009(ByVal serialNo As String) As frmDevice2009
         For Each frm As Form In Me.OwnedForms
             If TypeOf frm Is frmDevice2009 Then
-                If DirectCast(frm, frmDevice2009).txtHeaderSerialNo.Text = serialNo Then Return DirectCast(CObj(frm), frmDevice2009)
+                If DirectCast(frm, frmDevice2009).txtHeaderSerialNo.Text = serialNo Then Return DirectCast(frm, frmDevice2009)
             End If
         Next
 
         Return Nothing
     End Function
-    'SF0714 End
 
-    'SF0793 Start
     '-----------------------------------------------------------------------------------
     'Member - GetDeviceFormBySerialNoCX2
     '	<Gets device form by serial No>
@@ -529,15 +507,13 @@ Partial Public Class frmMain
     Public Function GetDeviceFormBySerialNoCX2(ByVal serialNo As String) As frmDeviceCX2
         For Each frm As Form In Me.OwnedForms
             If TypeOf frm Is frmDeviceCX2 Then
-                If DirectCast(frm, frmDeviceCX2).txtHeaderSerialNo.Text = serialNo Then Return DirectCast(CObj(frm), frmDeviceCX2)
+                If DirectCast(frm, frmDeviceCX2).txtHeaderSerialNo.Text = serialNo Then Return DirectCast(frm, frmDeviceCX2)
             End If
         Next
 
         Return Nothing
     End Function
-    'SF0793 End
 
-    'SF0955   Start
     '-----------------------------------------------------------------------------------
     'Member - GetDeviceFormBySerialNo03
     '	<Gets device form by serial No>
@@ -551,14 +527,12 @@ Partial Public Class frmMain
     Public Function GetDeviceFormBySerialNo03(ByVal serialNo As String) As frmDevice03
         For Each frm As Form In Me.OwnedForms
             If TypeOf frm Is frmDevice03 Then
-                If DirectCast(frm, frmDevice03).txtHeaderSerialNo.Text = serialNo Then Return DirectCast(CObj(frm), frmDevice03)
+                If DirectCast(frm, frmDevice03).txtHeaderSerialNo.Text = serialNo Then Return DirectCast(frm, frmDevice03)
             End If
         Next
 
         Return Nothing
     End Function
-
-    'SF0955   End
 
 
 #Region "Delete Device"
@@ -623,7 +597,7 @@ Partial Public Class frmMain
             ' Sub inside the Try still runs the Finally block, which disconnects.
             oleCmd = New OleDbCon(g_Setting.DataLocation, "DB_PASSWORD_PLACEHOLDER", 1000, 10)
 
-            Dim lvi As ListViewItem ' SF0882
+            Dim lvi As ListViewItem
 
             strSerialNo = ""
             strID = ""
@@ -631,7 +605,6 @@ Partial Public Class frmMain
             ' Rows whose model is one of the SDM-* names add no IDs and are never deleted.
             For Each lvi In lvwDevice.SelectedItems
                 strDevModel = lvi.SubItems(chdModel.Index).Text
-                'SF0688 
                 If strDevModel <> "SDM-E2" _
                  And strDevModel <> "SDM-2012" _
                  And strDevModel <> "SDM-2009" _
@@ -668,7 +641,6 @@ Partial Public Class frmMain
                     ' list is built, for example 'A1','B2'.
                     If strSerialList <> "" Then strSerialList = strSerialList & ","
                     strSerialList = strSerialList & "'" & strSerialNo.Replace("'", "''") & "'"
-                    'SF0688 
                 End If
             Next
             'Exit the sub if not related data was found
@@ -736,13 +708,11 @@ Partial Public Class frmMain
 
             oleCmd.ExecuteSql(strSQL)
 
-            'SF0980
             strSQL = "DELETE"
             strSQL = strSQL & " FROM CAT_ALARM"
             strSQL = strSQL & " WHERE ID IN (" + strID + ")"
 
             oleCmd.ExecuteSql(strSQL)
-            'SF0980
             strSQL = "DELETE"
             strSQL = strSQL & " FROM TABLE_DATA"
             strSQL = strSQL & " WHERE ID IN (" + strID + ")"
@@ -756,7 +726,7 @@ Partial Public Class frmMain
 
             oleCmd.ExecuteSql(strSQL)
 
-            'SDM2012 Table									SF0688
+            'SDM2012 Table
             strSQL = "DELETE"
             ' The 2012 tables are cleared for every selected instrument whatever its model. IDs
             ' with no rows there simply delete nothing.

@@ -24,8 +24,8 @@ Partial Public Class frmMain
             Dim strSqlWhere As String
             Dim dr As OleDb.OleDbDataReader
 
-            Dim strModelCol As Integer
-            Dim strTypeCol As Integer
+            Dim nModelCol As Integer
+            Dim nTypeCol As Integer
             Dim nIDCol As Integer
             Dim nUserCol As Integer
             Dim nSerialNoCol_ As Integer
@@ -62,7 +62,7 @@ Partial Public Class frmMain
 
             Dim nDateFormatCol As Integer
 
-            Dim strCalStrVal As String
+            Dim strPortList As String
             Dim strGasType As String
             Dim strAlarmPattern As String
             Dim dtLeastBumpDateTime As DateTime
@@ -76,7 +76,7 @@ Partial Public Class frmMain
             Dim strValue As String
 
             Dim strCradleId As String
-            Dim strSerialNo As String
+            Dim strCradleAddress As String
             Dim strCradleSerialNo As String
 
             Dim oCradle As BaseCradle
@@ -104,7 +104,6 @@ Partial Public Class frmMain
             Try
                 strSqlWhere = ""
 
-                '2008/06/27 changes [13]
                 If chkConnectedDevice.Checked = True Then
                     ' This filter is appended to both halves of the union, after WHERE conditions
                     ' that already exist, so it must start with " AND". It restricts the list to
@@ -252,8 +251,8 @@ Partial Public Class frmMain
                          " ORDER BY SERIALNO ASC"
                 ' Column ordinals are looked up once, before reading, and reused for every row.
                 dr = DB.SelectSql(strSql)
-                strModelCol = dr.GetOrdinal("MODEL")
-                strTypeCol = dr.GetOrdinal("TYPE")
+                nModelCol = dr.GetOrdinal("MODEL")
+                nTypeCol = dr.GetOrdinal("TYPE")
                 nIDCol = dr.GetOrdinal("ID")
                 nSerialNoCol_ = dr.GetOrdinal("SERIALNO")
                 nStationCol = dr.GetOrdinal("STATION")
@@ -262,7 +261,6 @@ Partial Public Class frmMain
                 nLoadDateCol = dr.GetOrdinal("LOAD_DATE")
                 nTrendCycleCol = dr.GetOrdinal("TREND_CYCLE")
                 nCradleCol = dr.GetOrdinal("CRADLE_SERIALNO")
-                '2008/08/13 changes
                 nContrastCol = dr.GetOrdinal("CONTRAST")
                 nSpanFactorCol = dr.GetOrdinal("SPAN_FACTOR")
                 nAutoZeroCol = dr.GetOrdinal("AUTO_ZERO")
@@ -290,7 +288,7 @@ Partial Public Class frmMain
                 nDateFormatCol = dr.GetOrdinal("DATE_FORMAT")
 
                 strCalPassDueAct = ""
-                strCalStrVal = ""
+                strPortList = ""
                 strStatus = ""
                 While dr.Read
                     ' A non-Nothing result means the detector is docked right now. Otherwise the
@@ -300,15 +298,15 @@ Partial Public Class frmMain
                         strCradleId = oBaseDevice.Cradle.CommPort
                         sSerialNumber = oBaseDevice.Cradle.SerialNumber
                         strCradleSerialNo = Trim(sSerialNumber.Read)
-                        ' Despite its name, strSerialNo holds the cradle address, left-padded to
+                        ' strCradleAddress holds the cradle address, left-padded to
                         ' two characters. Address 3 becomes " 3", so the item text "[ 3]" sorts
                         ' before "[12]" when the list is sorted by text at 865.
-                        strSerialNo = CType(oBaseDevice.Cradle.Address, String).PadLeft(2, " "c)
+                        strCradleAddress = CType(oBaseDevice.Cradle.Address, String).PadLeft(2, " "c)
                         strStatus = GetStatusStr(oBaseDevice.Status)
                         ' The trailing comma separates ports in the list searched at 793.
-                        strCalStrVal = strCalStrVal & strCradleId & ","
+                        strPortList = strPortList & strCradleId & ","
                     Else
-                        strSerialNo = "----"
+                        strCradleAddress = "----"
                         strCradleId = "----"
                         strCradleSerialNo = "----"
                         strStatus = ""
@@ -322,8 +320,8 @@ Partial Public Class frmMain
                                 Case "EAGLE2"
                                     lvItem = New System.Windows.Forms.ListViewItem(strCradleId, 17)
                                 Case "GX-2012"
-                                    Dim oGX2011 As GX2012 = oBaseDevice
-                                    sCustomize = oGX2011.Customize
+                                    Dim oGX2012 As GX2012 = oBaseDevice
+                                    sCustomize = oGX2012.Customize
                                     If sCustomize.Read = 1 Then
                                         lvItem = New System.Windows.Forms.ListViewItem(strCradleId, 27)
                                     Else
@@ -344,8 +342,8 @@ Partial Public Class frmMain
                                 Case "EAGLE2"
                                     lvItem = New System.Windows.Forms.ListViewItem(strCradleId, 16)
                                 Case "GX-2012"
-                                    Dim oGX2011 As GX2012 = oBaseDevice
-                                    sCustomize = oGX2011.Customize
+                                    Dim oGX2012 As GX2012 = oBaseDevice
+                                    sCustomize = oGX2012.Customize
                                     If sCustomize.Read = 1 Then
                                         lvItem = New System.Windows.Forms.ListViewItem(strCradleId, 26)
                                     Else
@@ -366,8 +364,8 @@ Partial Public Class frmMain
                                 Case "EAGLE2"
                                     lvItem = New System.Windows.Forms.ListViewItem(strCradleId, 15)
                                 Case "GX-2012"
-                                    Dim oGX2011 As GX2012 = oBaseDevice
-                                    sCustomize = oGX2011.Customize
+                                    Dim oGX2012 As GX2012 = oBaseDevice
+                                    sCustomize = oGX2012.Customize
                                     If sCustomize.Read = 1 Then
                                         lvItem = New System.Windows.Forms.ListViewItem(strCradleId, 25)
                                     Else
@@ -387,7 +385,7 @@ Partial Public Class frmMain
                     Else
                         ' For detectors not in a cradle, the icon depends only on the stored
                         ' model.
-                        Select Case dr.GetValue(strModelCol)
+                        Select Case dr.GetValue(nModelCol)
                             Case "EAGLE2"
                                 lvItem = New System.Windows.Forms.ListViewItem("", 14)
                             Case "GX-2012"
@@ -445,7 +443,7 @@ Partial Public Class frmMain
                     ' The OXY_ALARM_TYPE coding is inverted for CX-2: 0 means L-LL there, while
                     ' for every other model 1 means L-LL. A NULL value shows "-".
                     If Not dr.IsDBNull(nAlarmTypeCol) Then
-                        If dr.GetValue(strModelCol) = "CX-2" Then
+                        If dr.GetValue(nModelCol) = "CX-2" Then
                             If dr.GetValue(nAlarmTypeCol) = 0 Then
                                 strAlarmType = "L-LL"
                             Else
@@ -464,11 +462,11 @@ Partial Public Class frmMain
                     ' The HC_MODE gas type applies only to these models, and code 0 has a
                     ' different text for EAGLE2. NULL shows empty, codes outside 0 to 3 show "-",
                     ' and other models show "---".
-                    If dr.GetValue(strModelCol) = "GX-2012" Or dr.GetValue(strModelCol) = "Gas Tracer" Or dr.GetValue(strModelCol) = "EAGLE2" Then
+                    If dr.GetValue(nModelCol) = "GX-2012" Or dr.GetValue(nModelCol) = "Gas Tracer" Or dr.GetValue(nModelCol) = "EAGLE2" Then
                         If Not dr.IsDBNull(nHCModeCol) Then
                             Select Case CInt(dr.GetValue(nHCModeCol))
                                 Case 0
-                                    If dr.GetValue(strModelCol) = "EAGLE2" Then
+                                    If dr.GetValue(nModelCol) = "EAGLE2" Then
                                         strGasType = g_ClsAppMessage.GetMessage("String201")
                                     Else
                                         strGasType = g_ClsAppMessage.GetMessage("String513")
@@ -489,7 +487,7 @@ Partial Public Class frmMain
                         strGasType = "---"
                     End If
                     If Not dr.IsDBNull(nAlarmPatternCol) Then
-                        If dr.GetValue(strModelCol) = "EAGLE2" Then
+                        If dr.GetValue(nModelCol) = "EAGLE2" Then
                             ' For EAGLE2 the alarm pattern flag is inverted: a stored 0 is shown
                             ' as ON. Other models pass the stored value straight to Bool2OnOff.
                             strAlarmPattern = g_ClsStringHandler.Bool2OnOff(IIf(dr.GetValue(nAlarmPatternCol) = 0, True, False))
@@ -523,14 +521,14 @@ Partial Public Class frmMain
                     With lvItem
                         ' The item text has two lines: the padded address and status, then the
                         ' detector serial number.
-                        .Text = "[" & strSerialNo & "] " & strStatus & vbCrLf & dr.GetValue(nSerialNoCol_)
+                        .Text = "[" & strCradleAddress & "] " & strStatus & vbCrLf & dr.GetValue(nSerialNoCol_)
                         ' Subitems are added positionally, so their order must follow the column
                         ' order. Values are read back by column index, for example
                         ' chdSerialNo.Index at 92 and 884.
-                        .SubItems.Add(strSerialNo)
+                        .SubItems.Add(strCradleAddress)
                         .SubItems.Add(dr.GetValue(nSerialNoCol_))
                         .SubItems.Add(strCradleId)
-                        Select Case dr.GetValue(strModelCol)
+                        Select Case dr.GetValue(nModelCol)
                             Case "EAGLE2"
                                 .SubItems.Add("EAGLE2")
                             Case "GX-2012"
@@ -562,66 +560,66 @@ Partial Public Class frmMain
                         .SubItems.Add(Format(dr.GetValue(nDateTimeCol), "G"))
                         ' TYPE = -1 rows show "-" in every settings column. Otherwise each model
                         ' fills its own subset, and "---" marks settings the model does not have.
-                        If dr.GetValue(strTypeCol) <> -1 Then
+                        If dr.GetValue(nTypeCol) <> -1 Then
                             .SubItems.Add(strLeastBumpDate)
                             .SubItems.Add(strLeastCalDate)
                             .SubItems.Add(strAlarmType)
                             .SubItems.Add(strGasType)
                             .SubItems.Add(strAlarmPattern)
-                            If dr.GetValue(strModelCol) <> "CX-2" Then
+                            If dr.GetValue(nModelCol) <> "CX-2" Then
                                 .SubItems.Add(g_ClsStringHandler.DBNull2NullStr(dr.GetValue(nCalLimitCol)))
                                 .SubItems.Add(g_ClsStringHandler.DBNull2NullStr(dr.GetValue(nTrendCycleCol)))
                             Else
                                 .SubItems.Add("---")
                                 .SubItems.Add("---")
                             End If
-                            If dr.GetValue(strModelCol) <> "GX-2009" And _
-                                    dr.GetValue(strModelCol) <> "CX-2" And _
-                                    dr.GetValue(strModelCol) <> "GP-03" And _
-                                    dr.GetValue(strModelCol) <> "HS-03" And _
-                                    dr.GetValue(strModelCol) <> "CO-03" And _
-                                    dr.GetValue(strModelCol) <> "OX-03" Then
+                            If dr.GetValue(nModelCol) <> "GX-2009" And _
+                                    dr.GetValue(nModelCol) <> "CX-2" And _
+                                    dr.GetValue(nModelCol) <> "GP-03" And _
+                                    dr.GetValue(nModelCol) <> "HS-03" And _
+                                    dr.GetValue(nModelCol) <> "CO-03" And _
+                                    dr.GetValue(nModelCol) <> "OX-03" Then
                                 .SubItems.Add(g_ClsStringHandler.Bool2OnOff(dr.GetValue(nIDDisplayCol)))
                             Else
                                 .SubItems.Add("---")
                             End If
-                            If dr.GetValue(strModelCol) <> "CX-2" Then
+                            If dr.GetValue(nModelCol) <> "CX-2" Then
                                 .SubItems.Add(g_ClsStringHandler.Bool2OnOff(dr.GetValue(nCalReminderCol)))
                                 .SubItems.Add(strCalPassDueAct)
                             Else
                                 .SubItems.Add("---")
                                 .SubItems.Add("---")
                             End If
-                            If dr.GetValue(strModelCol) <> "GX-2009" And _
-                                    dr.GetValue(strModelCol) <> "CX-2" And _
-                                    dr.GetValue(strModelCol) <> "GP-03" And _
-                                    dr.GetValue(strModelCol) <> "HS-03" And _
-                                    dr.GetValue(strModelCol) <> "CO-03" And _
-                                    dr.GetValue(strModelCol) <> "OX-03" Then
+                            If dr.GetValue(nModelCol) <> "GX-2009" And _
+                                    dr.GetValue(nModelCol) <> "CX-2" And _
+                                    dr.GetValue(nModelCol) <> "GP-03" And _
+                                    dr.GetValue(nModelCol) <> "HS-03" And _
+                                    dr.GetValue(nModelCol) <> "CO-03" And _
+                                    dr.GetValue(nModelCol) <> "OX-03" Then
                                 .SubItems.Add(g_ClsStringHandler.Bool2OnOff(dr.GetValue(nLunchBreakCol)))
                                 .SubItems.Add(g_ClsStringHandler.Bool2OnOff(dr.GetValue(nAlarmSilenceCol)))
                             Else
                                 .SubItems.Add("---")
                                 .SubItems.Add("---")
                             End If
-                            If dr.GetValue(strModelCol) <> "CX-2" Then
+                            If dr.GetValue(nModelCol) <> "CX-2" Then
                                 .SubItems.Add(g_ClsStringHandler.Bool2OnOff(dr.GetValue(nDataOverWriteCol)))
                             Else
                                 .SubItems.Add("---")
                             End If
 
-                            If dr.GetValue(strModelCol) <> "GX-2009" And _
-                            dr.GetValue(strModelCol) <> "CX-2" And _
-                            dr.GetValue(strModelCol) <> "GP-03" And _
-                            dr.GetValue(strModelCol) <> "HS-03" And _
-                            dr.GetValue(strModelCol) <> "CO-03" And _
-                            dr.GetValue(strModelCol) <> "OX-03" Then
+                            If dr.GetValue(nModelCol) <> "GX-2009" And _
+                            dr.GetValue(nModelCol) <> "CX-2" And _
+                            dr.GetValue(nModelCol) <> "GP-03" And _
+                            dr.GetValue(nModelCol) <> "HS-03" And _
+                            dr.GetValue(nModelCol) <> "CO-03" And _
+                            dr.GetValue(nModelCol) <> "OX-03" Then
                                 .SubItems.Add(g_ClsStringHandler.Bool2OnOff(dr.GetValue(nLogClearCol)))
                             Else
                                 .SubItems.Add("---")
                             End If
 
-                            Select Case dr.GetValue(strModelCol)
+                            Select Case dr.GetValue(nModelCol)
                                 Case "EAGLE2"
                                     .SubItems.Add(g_ClsStringHandler.DBNull2NullStr(dr.GetValue(nContrastCol)))
                                 Case "GX-2012"
@@ -641,12 +639,12 @@ Partial Public Class frmMain
                                 Case Else
                                     .SubItems.Add("-")
                             End Select
-                            If dr.GetValue(strModelCol) <> "GX-2009" Then
+                            If dr.GetValue(nModelCol) <> "GX-2009" Then
                                 .SubItems.Add(g_ClsStringHandler.DBNull2NullStr(dr.GetValue(nBackLightTimeCol)))
                             Else
                                 .SubItems.Add("---")
                             End If
-                            Select Case dr.GetValue(strModelCol)
+                            Select Case dr.GetValue(nModelCol)
                                 Case "EAGLE2"
                                     ' The language text is looked up by a key computed from the
                                     ' stored code. For example, language 2 gives "String230".
@@ -668,12 +666,12 @@ Partial Public Class frmMain
                                 Case Else
                                     .SubItems.Add("-")
                             End Select
-                            If dr.GetValue(strModelCol) <> "CX-2" Then
+                            If dr.GetValue(nModelCol) <> "CX-2" Then
                                 .SubItems.Add(g_ClsStringHandler.Bool2OnOff(dr.GetValue(nAutoZeroCol)))
                             Else
                                 .SubItems.Add("---")
                             End If
-                            Select Case dr.GetValue(strModelCol)
+                            Select Case dr.GetValue(nModelCol)
                                 Case "EAGLE2"
                                     .SubItems.Add(g_ClsStringHandler.Bool2OnOff(dr.GetValue(nSpanFactorCol)))
                                 Case "GX-2012"
@@ -695,12 +693,12 @@ Partial Public Class frmMain
                             End Select
                             .SubItems.Add(g_ClsStringHandler.Bool2OnOff(dr.GetValue(nPasswordCol)))
                             strValue = ""
-                            If dr.GetValue(strModelCol) <> "GX-2009" And _
-                                    dr.GetValue(strModelCol) <> "CX-2" And _
-                                    dr.GetValue(strModelCol) <> "GP-03" And _
-                                    dr.GetValue(strModelCol) <> "HS-03" And _
-                                    dr.GetValue(strModelCol) <> "CO-03" And _
-                                    dr.GetValue(strModelCol) <> "OX-03" Then
+                            If dr.GetValue(nModelCol) <> "GX-2009" And _
+                                    dr.GetValue(nModelCol) <> "CX-2" And _
+                                    dr.GetValue(nModelCol) <> "GP-03" And _
+                                    dr.GetValue(nModelCol) <> "HS-03" And _
+                                    dr.GetValue(nModelCol) <> "CO-03" And _
+                                    dr.GetValue(nModelCol) <> "OX-03" Then
                                 ' LBMODE codes 0 to 3 map to fixed labels. The models excluded
                                 ' above do not have this setting.
                                 Select Case dr.GetValue(nLBMODE)
@@ -717,12 +715,12 @@ Partial Public Class frmMain
                                 strValue = "---"
                             End If
                             .SubItems.Add(strValue)
-                            If dr.GetValue(strModelCol) <> "GX-2009" And _
-                                    dr.GetValue(strModelCol) <> "CX-2" And _
-                                    dr.GetValue(strModelCol) <> "GP-03" And _
-                                    dr.GetValue(strModelCol) <> "HS-03" And _
-                                    dr.GetValue(strModelCol) <> "CO-03" And _
-                                    dr.GetValue(strModelCol) <> "OX-03" Then
+                            If dr.GetValue(nModelCol) <> "GX-2009" And _
+                                    dr.GetValue(nModelCol) <> "CX-2" And _
+                                    dr.GetValue(nModelCol) <> "GP-03" And _
+                                    dr.GetValue(nModelCol) <> "HS-03" And _
+                                    dr.GetValue(nModelCol) <> "CO-03" And _
+                                    dr.GetValue(nModelCol) <> "OX-03" Then
                                 ' Bar-hole time codes 0, 1 and 2 are shown as 30, 45 and 60.
                                 Select Case dr.GetValue(nBarHoleTime)
                                     Case 0
@@ -736,7 +734,7 @@ Partial Public Class frmMain
                                 strValue = "---"
                             End If
                             .SubItems.Add(strValue)
-                            Select Case dr.GetValue(strModelCol)
+                            Select Case dr.GetValue(nModelCol)
                                 Case "EAGLE2"
                                     .SubItems.Add(g_ClsStringHandler.Bool2OnOff(dr.GetValue(dr.GetOrdinal("CONVERSION"))))
                                 Case "GX-2012"
@@ -756,7 +754,7 @@ Partial Public Class frmMain
                                 Case Else
                                     .SubItems.Add("-")
                             End Select
-                            Select Case dr.GetValue(strModelCol)
+                            Select Case dr.GetValue(nModelCol)
                                 Case "EAGLE2"
                                     Select Case dr.GetValue(nBeepCol)
                                         Case 0
@@ -791,7 +789,7 @@ Partial Public Class frmMain
                             ' A battery code of 0 is shown as ALKALINE, and any other value as
                             ' Ni-MH.
                             .SubItems.Add(IIf(dr.GetValue(nBatteryCol) = 0, "ALKALINE", "Ni-MH"))
-                            Select Case dr.GetValue(strModelCol)
+                            Select Case dr.GetValue(nModelCol)
                                 Case "EAGLE2"
                                     ' A date-format code of 0 is shown as MM/DD/YYYY, and any
                                     ' other value as DD/MM/YYYY.
@@ -845,7 +843,6 @@ Partial Public Class frmMain
                             .SubItems.Add("-")
                             .SubItems.Add("-")
                         End If
-                        '2008/01/28 changes
                         If strLeastCalDate <> "" Then
                             ' The row turns orange once Now is within ReCalibrationNotice days of
                             ' the calibration due date, and red once the due date has passed. The
@@ -867,10 +864,10 @@ Partial Public Class frmMain
                 dr.Close()
 
                 For nIndex = 1 To g_Cradles.Count
-                    ' strCalStrVal lists the comm ports of cradles whose device produced a row.
+                    ' strPortList lists the comm ports of cradles whose device produced a row.
                     ' Any cradle whose port is not found in that list gets its own idle row, with
                     ' "-" in the device columns. g_Cradles is zero-based, hence nIndex - 1.
-                    If InStr("," & strCalStrVal, "," & g_Cradles(nIndex - 1).CommPort & ",") = 0 Then
+                    If InStr("," & strPortList, "," & g_Cradles(nIndex - 1).CommPort & ",") = 0 Then
                         ' The icon for an idle cradle depends on STS_ERROR versus any other status
                         ' and on the cradle model.
                         If g_Cradles(nIndex - 1).CradleStatus = BaseCradle.EnumStatus.STS_ERROR Then
@@ -952,7 +949,6 @@ Partial Public Class frmMain
             lvwDevice.AutoArrange = True
             lvwDevice.Sort()
 
-            'Task#12012
             bChildForm = False
             ' CommandEnable(-1) is called only when a frmConfig or frmStatus form owned by this
             ' form is open.
@@ -966,7 +962,6 @@ Partial Public Class frmMain
                 Call CommandEnable(-1)
             End If
 
-            'Task#12012
             For Each lvi As ListViewItem In lvwDevice.Items
                 ' The selection is restored by comparing the serial-number column text, not item
                 ' identity, because every item was recreated.

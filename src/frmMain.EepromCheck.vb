@@ -36,7 +36,7 @@ Partial Public Class frmMain
             ' Only unexpected exceptions get err -9 and a log entry. The time-out raise is
             ' recognised by its number, so its err of -7 is kept. Both paths return False.
             If Err.Number <> vbObjectError + 513 Then
-                dev.err = -9
+                dev.err = BaseDevice.EnumErr.CradleFault
                 dev.ErrDescription = "EEPROM_Check()" & ex.Message
                 g_AppLog.WriteLine(General.AppLog.EnumLogMode.RELEASE, ex.Message & ControlChars.NewLine & ex.StackTrace)
             End If
@@ -78,7 +78,7 @@ Partial Public Class frmMain
                 ElseIf (dev.Status = BaseDevice.EnumStatus.CalibrationError) And dev.err <> 0 Then
 
                     Select Case dev.err
-                        Case -4
+                        Case EnumError.AirFlow_Low
                             iRet = dev.Cradle.CradleLEDWrite(BaseCradle.EnumLED.BLINK_GREEN, BaseCradle.EnumLEDPosition.CAL)
                         Case Else
                             iRet = dev.Cradle.CradleLEDWrite(BaseCradle.EnumLED.BLINK_RED, BaseCradle.EnumLEDPosition.CAL)

@@ -22,10 +22,10 @@ Partial Public Class frmMain
         Dim runningLoopCount3 As Integer
         Dim resultBoolean As Boolean
         Dim msgStr As String
-        Dim ValveOpenTimeArray As Integer
+        Dim valveOpenSeconds As Integer
         executeImmediatelyWaitingSecond = g_Setting.ValveOpenTimeAirCalibration
         If g_Setting.ValveOpenTimeCalibration = "Auto" Then
-            ValveOpenTimeArray = 60
+            valveOpenSeconds = 60
             For Each cradle In g_Cradles
                 device = cradle.Device
                 If Not device Is Nothing Then
@@ -41,16 +41,16 @@ Partial Public Class frmMain
                                     ' seventh sensor flags. A flagged sensor of type 3 or 4
                                     ' doubles the open time to 120 s.
                                     If device(cylinderCnt - 1).Substring(runningLoopCount3, 1) = "1" AndAlso device.SensorType.Read.Type(runningLoopCount3) = 3 Then
-                                        ValveOpenTimeArray = 120
+                                        valveOpenSeconds = 120
                                         Exit Do
                                     ElseIf device(cylinderCnt - 1).Substring(runningLoopCount3, 1) = "1" AndAlso device.SensorType.Read.Type(runningLoopCount3) = 4 Then
-                                        ValveOpenTimeArray = 120
+                                        valveOpenSeconds = 120
                                     End If
                                     runningLoopCount3 += 1
                                 Loop
                             End If
                         Catch ex As Exception
-                            device.err = -9
+                            device.err = BaseDevice.EnumErr.CradleFault
                             msgStr = g_ClsAppMessage.GetMessage("Message000")
                             ' This raise is not inside any outer handler, so it leaves doCal
                             ' before any valve time is applied and before CommandEnable runs.
@@ -61,18 +61,18 @@ Partial Public Class frmMain
             Next
         Else
             ' A setting that is neither "Auto" nor numeric makes CInt throw here.
-            ValveOpenTimeArray = CInt(g_Setting.ValveOpenTimeCalibration)
+            valveOpenSeconds = CInt(g_Setting.ValveOpenTimeCalibration)
         End If
         ' Both times are shortened by BaseTime. With Auto at 120 and BaseTime 20, the valve closes
         ' 100 s after the next line runs.
-        ValveOpenTimeArray -= BaseTime
+        valveOpenSeconds -= BaseTime
         executeImmediatelyWaitingSecond -= BaseTime
         ' Both deadlines are fixed before stabirizeWait, so the stabilising wait counts against
         ' the valve and air windows rather than adding to them.
-        Dim dateValveCloseTime As Date = Now.AddSeconds(ValveOpenTimeArray)
+        Dim dateValveCloseTime As Date = Now.AddSeconds(valveOpenSeconds)
         Dim dateCalibrationEndTime2 As Date = Now.AddSeconds(executeImmediatelyWaitingSecond)
         Call stabirizeWait(g_Setting.FlowCheckStartTime)
-        Dim isAirCalibrationDone As Boolean = False
+        Dim airRefreshPending As Boolean = False
         While Now < dateValveCloseTime
             For Each cradle In g_Cradles
                 device = cradle.Device
@@ -87,7 +87,7 @@ Partial Public Class frmMain
                             If enumRtn <> 0 Then
                                 msgStr = g_ClsAppMessage.GetMessage("Message061")
                                 WriteLogList(1, msgStr)
-                                device.err = -5
+                                device.err = ERR_CONNECTION_OTHER
                                 Err.Raise(vbObjectError + 513, , msgStr)
                             End If
                             If Not FlowCheck(device) Then
@@ -106,10 +106,10 @@ Partial Public Class frmMain
                                 ' limit resets it. With TimeOutB = 3, the valve closes on the
                                 ' fourth low reading counted for that cradle.
                                 If device.Cradle.CradleErrorCount > g_Setting.TimeOutB Then
-                                    device.Cradle.ElectromagneticValveControlWrite(CStr(0))
+                                    device.Cradle.ElectromagneticValveControlWrite(BaseCradle.EnumValve.CLOSE)
                                     msgStr = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message050"), Trim(device.SerialNo), "", "")
                                     WriteLogList(1, msgStr)
-                                    device.err = -4
+                                    device.err = EnumError.AirFlow_Low
                                     device.Cradle.CradleErrorCount = 0
                                     Err.Raise(vbObjectError + 513, , msgStr)
                                 End If
@@ -118,7 +118,7 @@ Partial Public Class frmMain
                             If enumRtn <> 0 Then
                                 msgStr = g_ClsAppMessage.GetMessage("Message061")
                                 WriteLogList(1, msgStr)
-                                device.err = -5
+                                device.err = ERR_CONNECTION_OTHER
                                 Err.Raise(vbObjectError + 513, , msgStr)
                             Else
                                 msgStr = device.SerialNo & " = "
@@ -137,16 +137,16 @@ Partial Public Class frmMain
                                 ' owed, which keeps the loop after the result phase running. After
                                 ' the deadline the flag takes the RemainAirRefresh result instead.
                                 If Now.CompareTo(dateCalibrationEndTime2) >= 0 Then
-                                    enumRtn = device.BalvePompWrite(0)
+                                    enumRtn = device.BalvePompWrite(BaseCradle.EnumValve.CLOSE)
                                     If enumRtn <> 0 Then
                                         msgStr = g_ClsAppMessage.GetMessage("Message061")
                                         WriteLogList(1, msgStr)
-                                        device.err = -5
+                                        device.err = BaseDevice.EnumErr.SolenoidFault
                                         Err.Raise(vbObjectError + 513, , msgStr)
                                     End If
-                                    isAirCalibrationDone = RemainAirRefresh(cylinderCnt, frmMain.EnumStatus.CANCEL)
+                                    airRefreshPending = RemainAirRefresh(cylinderCnt, frmMain.EnumStatus.CANCEL)
                                 Else
-                                    isAirCalibrationDone = True
+                                    airRefreshPending = True
                                 End If
                             End If
                         Else
@@ -165,7 +165,7 @@ Partial Public Class frmMain
                         ' logged a message, so only other exceptions are marked -9 here. Any
                         ' nonzero err drops the device from every later step.
                         If Err.Number <> vbObjectError + 513 Then
-                            device.err = -9
+                            device.err = BaseDevice.EnumErr.CradleFault
                             device.ErrDescription = "6044:doCal() " & ex.Message
                             g_AppLog.WriteLine(General.AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
                         End If
@@ -212,7 +212,7 @@ Partial Public Class frmMain
                             If enumRtn <> 0 Then
                                 msgStr = g_ClsAppMessage.GetMessage("Message061")
                                 WriteLogList(1, msgStr)
-                                device.err = -5
+                                device.err = ERR_CONNECTION_OTHER
                                 Err.Raise(vbObjectError + 513, , msgStr)
                             End If
                         Else
@@ -220,7 +220,7 @@ Partial Public Class frmMain
                             If enumRtn <> 0 Then
                                 msgStr = g_ClsAppMessage.GetMessage("Message061")
                                 WriteLogList(1, msgStr)
-                                device.err = -5
+                                device.err = ERR_CONNECTION_OTHER
                                 Err.Raise(vbObjectError + 513, , msgStr)
                             End If
                         End If
@@ -231,7 +231,7 @@ Partial Public Class frmMain
                     End If
                 Catch procInst As Exception
                     If Err.Number <> vbObjectError + 513 Then
-                        device.err = -9
+                        device.err = BaseDevice.EnumErr.CradleFault
                         device.ErrDescription = "4755:ExecuteCalibration() " & procInst.Message
                         g_AppLog.WriteLine(General.AppLog.EnumLogMode.RELEASE, procInst.Message & vbCrLf & procInst.StackTrace)
                     End If
@@ -258,7 +258,7 @@ Partial Public Class frmMain
                                 If enumRtn <> 0 Then
                                     msgStr = g_ClsAppMessage.GetMessage("Message061")
                                     WriteLogList(1, msgStr)
-                                    device.err = -5
+                                    device.err = ERR_CONNECTION_OTHER
                                     Err.Raise(vbObjectError + 513, , msgStr)
                                 End If
                                 For SensorGroup = 1 To device.SensorCmdCount
@@ -282,7 +282,7 @@ Partial Public Class frmMain
                                 ' Only GX-2012 units with a passing sensor are queued for the
                                 ' EEPROM check.
                                 If device.Model = "GX-2012" Then
-                                    If Not device.err = -5 And device.booleanTmp2 Then
+                                    If Not device.err = ERR_CONNECTION_OTHER And device.booleanTmp2 Then
                                         runningLoopCount2 += 1
                                     End If
                                 End If
@@ -292,22 +292,22 @@ Partial Public Class frmMain
                         ElseIf (device.Status = BaseDevice.EnumStatus.Calibration Or device.Status = BaseDevice.EnumStatus.Bump) AndAlso InStr(device(cylinderCnt - 1), "1") = 0 AndAlso device.err = 0 Then
                             If device.BalvePomp.Read = 1 Then
                                 If Now.CompareTo(dateCalibrationEndTime2) >= 0 Then
-                                    enumRtn = device.BalvePompWrite(0)
+                                    enumRtn = device.BalvePompWrite(BaseCradle.EnumValve.CLOSE)
                                     If enumRtn <> 0 Then
                                         msgStr = g_ClsAppMessage.GetMessage("Message061")
                                         WriteLogList(1, msgStr)
-                                        device.err = -5
+                                        device.err = BaseDevice.EnumErr.SolenoidFault
                                         Err.Raise(vbObjectError + 513, , msgStr)
                                     End If
-                                    isAirCalibrationDone = RemainAirRefresh(cylinderCnt, frmMain.EnumStatus.CANCEL)
+                                    airRefreshPending = RemainAirRefresh(cylinderCnt, frmMain.EnumStatus.CANCEL)
                                 Else
-                                    isAirCalibrationDone = True
+                                    airRefreshPending = True
                                 End If
                             End If
                         End If
                     Catch procInst As Exception
                         If Err.Number <> vbObjectError + 513 Then
-                            device.err = -9
+                            device.err = BaseDevice.EnumErr.CradleFault
                             device.ErrDescription = "6181:doCal() " & procInst.Message
                             g_AppLog.WriteLine(General.AppLog.EnumLogMode.RELEASE, procInst.Message & vbCrLf & procInst.StackTrace)
                         End If
@@ -321,8 +321,8 @@ Partial Public Class frmMain
                 End If
             Next
         End While
-        While isAirCalibrationDone
-            isAirCalibrationDone = False
+        While airRefreshPending
+            airRefreshPending = False
             For Each cradle In g_Cradles
                 device = cradle.Device
                 If Not device Is Nothing Then
@@ -333,19 +333,19 @@ Partial Public Class frmMain
                         If (device.Status = BaseDevice.EnumStatus.Calibration Or device.Status = BaseDevice.EnumStatus.Bump) AndAlso InStr(device(cylinderCnt - 1), "1") = 0 AndAlso device.err = 0 Then
                             If device.BalvePomp.Read = 1 Then
                                 If Now.CompareTo(dateCalibrationEndTime2) >= 0 Then
-                                    enumRtn = device.BalvePompWrite(0)
+                                    enumRtn = device.BalvePompWrite(BaseCradle.EnumValve.CLOSE)
                                     If enumRtn <> 0 Then
                                         msgStr = g_ClsAppMessage.GetMessage("Message061")
                                         WriteLogList(1, msgStr)
-                                        device.err = -5
+                                        device.err = BaseDevice.EnumErr.SolenoidFault
                                         Err.Raise(vbObjectError + 513, , msgStr)
                                     End If
-                                    isAirCalibrationDone = RemainAirRefresh(cylinderCnt, frmMain.EnumStatus.CANCEL)
-                                    If Not isAirCalibrationDone Then
+                                    airRefreshPending = RemainAirRefresh(cylinderCnt, frmMain.EnumStatus.CANCEL)
+                                    If Not airRefreshPending Then
                                         Exit For
                                     End If
                                 Else
-                                    isAirCalibrationDone = True
+                                    airRefreshPending = True
                                 End If
                             End If
                         End If
@@ -353,7 +353,7 @@ Partial Public Class frmMain
                     End Try
                 End If
             Next
-            If isAirCalibrationDone AndAlso Now < dateCalibrationEndTime2 Then
+            If airRefreshPending AndAlso Now < dateCalibrationEndTime2 Then
                 System.Threading.Thread.Sleep(1000)
             End If
         End While
@@ -378,7 +378,7 @@ Partial Public Class frmMain
                         runningLoopCount2 -= 1
                     Catch procInst As Exception
                         If Err.Number <> vbObjectError + 513 Then
-                            device.err = -9
+                            device.err = BaseDevice.EnumErr.CradleFault
                             device.ErrDescription = "6224:doCal() " & procInst.Message
                             g_AppLog.WriteLine(General.AppLog.EnumLogMode.RELEASE, procInst.Message & vbCrLf & procInst.StackTrace)
                         End If

@@ -603,8 +603,7 @@ Partial Public Class frmMain
             ' Invoke runs the setter on the UI thread and waits for it, so callers may come from
             ' any thread.
             If Me.InvokeRequired Then
-                Dim d As New DelegateBoolean(AddressOf SetPortSignal_)
-                Me.Invoke(d, New Object() {value})
+                Me.Invoke(New DelegateBoolean(AddressOf SetPortSignal_), New Object() {value})
             Else
                 SetPortSignal_(value)
             End If
@@ -650,8 +649,7 @@ Partial Public Class frmMain
 
             'Invoke
             If Me.InvokeRequired Then
-                Dim d As New DelegateStr(AddressOf SetStatus_)
-                Me.Invoke(d, New Object() {msgstr})
+                Me.Invoke(New DelegateStr(AddressOf SetStatus_), New Object() {msgstr})
             Else
                 SetStatus_(msgstr)
             End If
@@ -666,8 +664,7 @@ Partial Public Class frmMain
 
         'Invoke
         If Me.InvokeRequired Then
-            Dim d As New DelegateBoolean(AddressOf EnableMenu_)
-            Me.Invoke(d, New Object() {isEnable})
+            Me.Invoke(New DelegateBoolean(AddressOf EnableMenu_), New Object() {isEnable})
         Else
             EnableMenu_(isEnable)
         End If

@@ -17,7 +17,7 @@ Partial Public Class frmMain
 
             Dim i As ListViewItem
 
-            Dim SerialNo As String
+            Dim strMessage As String
             Dim Cradle As BaseCradle
             Dim aDevice As BaseDevice
             Dim hasCheckedItem As Boolean
@@ -53,8 +53,8 @@ Partial Public Class frmMain
 
             If hasCheckedItem = False Then Exit Sub
 
-            SerialNo = g_ClsAppMessage.GetMessage("Message586")
-            If MessageBox.Show(SerialNo, Application.ProductName, MessageBoxButtons.OKCancel, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Cancel Then Exit Sub
+            strMessage = g_ClsAppMessage.GetMessage("Message586")
+            If MessageBox.Show(strMessage, Application.ProductName, MessageBoxButtons.OKCancel, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Cancel Then Exit Sub
 
             ' Only devices flagged above are changed. Polling on each cradle is switched off
             ' before the device status is set.
@@ -84,7 +84,7 @@ Partial Public Class frmMain
 
             Dim i As ListViewItem
 
-            Dim SerialNo As String
+            Dim strMessage As String
             Dim Cradle As BaseCradle
             Dim aDevice As BaseDevice
             Dim hasCheckedItem As Boolean
@@ -118,8 +118,8 @@ Partial Public Class frmMain
 
             If hasCheckedItem = False Then Exit Sub
 
-            SerialNo = g_ClsAppMessage.GetMessage("Message590")
-            If MessageBox.Show(SerialNo, Application.ProductName, MessageBoxButtons.OKCancel, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Cancel Then Exit Sub
+            strMessage = g_ClsAppMessage.GetMessage("Message590")
+            If MessageBox.Show(strMessage, Application.ProductName, MessageBoxButtons.OKCancel, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Cancel Then Exit Sub
 
             For Each Cradle In g_Cradles
                 If Not Cradle.Device Is Nothing Then
@@ -196,7 +196,7 @@ Partial Public Class frmMain
         Try
 
             Dim i As ListViewItem
-            Dim SerialNo As String
+            Dim strMessage As String
             Dim Cradle As BaseCradle
             Dim aDevice As BaseDevice
             Dim hasCheckedItem As Boolean
@@ -223,8 +223,8 @@ Partial Public Class frmMain
 
             If hasCheckedItem = False Then Exit Sub
 
-            SerialNo = g_ClsAppMessage.GetMessage("Message588")
-            If MessageBox.Show(SerialNo, Application.ProductName, MessageBoxButtons.OKCancel, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Cancel Then Exit Sub
+            strMessage = g_ClsAppMessage.GetMessage("Message588")
+            If MessageBox.Show(strMessage, Application.ProductName, MessageBoxButtons.OKCancel, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Cancel Then Exit Sub
 
             For Each Cradle In g_Cradles
                 If Not Cradle.Device Is Nothing Then
@@ -254,7 +254,7 @@ Partial Public Class frmMain
         Dim hasError As Boolean = False
         Dim hasDownloadOrBumpOrCal As Boolean = False
         Dim iIndex As Integer
-        Dim u2IsValidCradle As Boolean = False
+        Dim isDetectorRow As Boolean = False
 
         Try
 
@@ -281,12 +281,12 @@ Partial Public Class frmMain
                     lvwDevice.SelectedItems(iIndex).SubItems(chdModel.Index).Text = "SDM-CX2" OrElse _
                     lvwDevice.SelectedItems(iIndex).SubItems(chdModel.Index).Text = "SDM-03" Then
 
-                    u2IsValidCradle = False
+                    isDetectorRow = False
                 Else
-                    u2IsValidCradle = True
+                    isDetectorRow = True
                 End If
 
-                If u2IsValidCradle Then
+                If isDetectorRow Then
 
                     mniOpen.Enabled = True
                     If COMM <> "----" Then

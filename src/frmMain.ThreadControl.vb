@@ -178,12 +178,12 @@ Partial Public Class frmMain
     Private Sub StatusButtonText_(ByVal type As Short)
         ' The new form exists only to supply its type. It is disposed when an owned instance
         ' already exists.
-        Dim fsDevice As New frmStatus
-        Dim frmChild As frmStatus = g_ClsOther.GetOwnedFormByType(Me, fsDevice.GetType)
+        Dim fsStatus As New frmStatus
+        Dim frmChild As frmStatus = g_ClsOther.GetOwnedFormByType(Me, fsStatus.GetType)
 
         Dim strBtnText As String
         If Not frmChild Is Nothing Then
-            fsDevice.Dispose() : fsDevice = Nothing
+            fsStatus.Dispose() : fsStatus = Nothing
             If type = 1 Then
                 strBtnText = g_ClsAppMessage.GetMessage("String100")
             ElseIf type = 2 Then
@@ -205,10 +205,10 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub CloseResult_()
-        Dim fsDevice As New frmStatus
-        Dim frmChild As frmStatus = g_ClsOther.GetOwnedFormByType(Me, fsDevice.GetType)
+        Dim fsStatus As New frmStatus
+        Dim frmChild As frmStatus = g_ClsOther.GetOwnedFormByType(Me, fsStatus.GetType)
         If Not frmChild Is Nothing Then
-            fsDevice.Dispose() : fsDevice = Nothing
+            fsStatus.Dispose() : fsStatus = Nothing
             frmChild.btnOK_Click(Nothing, Nothing)
         End If
     End Sub
@@ -226,14 +226,14 @@ Partial Public Class frmMain
     ''' one.
     ''' </summary>
     Private Sub ShowResult_(ByVal Value As Short)
-        Dim fsDevice As New frmStatus
-        Dim fsChild As frmStatus = g_ClsOther.GetOwnedFormByType(Me, fsDevice.GetType)
+        Dim fsStatus As New frmStatus
+        Dim fsChild As frmStatus = g_ClsOther.GetOwnedFormByType(Me, fsStatus.GetType)
         If fsChild Is Nothing Then
-            Me.AddOwnedForm(fsDevice)
-            fsDevice.Show()
-            fsDevice.RefreshResult(Value)
+            Me.AddOwnedForm(fsStatus)
+            fsStatus.Show()
+            fsStatus.RefreshResult(Value)
         Else
-            fsDevice.Dispose() : fsDevice = Nothing
+            fsStatus.Dispose() : fsStatus = Nothing
             fsChild.Visible = True
             If fsChild.WindowState = FormWindowState.Minimized Then fsChild.WindowState = FormWindowState.Normal
             fsChild.Show()
@@ -349,19 +349,19 @@ Partial Public Class frmMain
                 WriteLogList(2, "Polling Disabled")
             End If
         ElseIf (e.Shift And e.Control) And e.KeyCode = Keys.C Then
-            ShowResult(1)
+            ShowResult(BaseDevice.EnumTimeZone.SingleCal)
         ElseIf (e.Shift And e.Control) And e.KeyCode = Keys.T Then
             ShowResult(0)
         ElseIf (e.Shift And e.Control) And e.KeyCode = Keys.L Then
             Try
                 Cursor.Current = Cursors.WaitCursor
-                Dim fsDevice As New frmWaiting
-                Dim frmChild As Form = g_ClsOther.GetOwnedFormByType(Me, fsDevice.GetType)
+                Dim fsWaiting As New frmWaiting
+                Dim frmChild As Form = g_ClsOther.GetOwnedFormByType(Me, fsWaiting.GetType)
                 If frmChild Is Nothing Then
-                    Me.AddOwnedForm(fsDevice)
-                    fsDevice.Show()
+                    Me.AddOwnedForm(fsWaiting)
+                    fsWaiting.Show()
                 Else
-                    fsDevice.Dispose() : fsDevice = Nothing
+                    fsWaiting.Dispose() : fsWaiting = Nothing
                     frmChild.Activate()
                     Exit Sub
                 End If
@@ -371,7 +371,7 @@ Partial Public Class frmMain
                     Thread.Sleep(10)
                     Application.DoEvents()
                 Loop
-                fsDevice.Dispose() : fsDevice = Nothing
+                fsWaiting.Dispose() : fsWaiting = Nothing
 
                 Dim fsDebug As New frmDebug
                 frmChild = g_ClsOther.GetOwnedFormByType(Me, fsDebug.GetType)

@@ -65,14 +65,12 @@ Public Module mdlCalibrationStation
     ''' </summary>
     Friend g_AppLog As General.AppLog
 
-    '-- 2011.07.06 Add Start --------------------------------------------------------
     '証明書一覧
     Friend g_CertificateGUID As String      '個体を区別するID
     ''' <summary>
     ''' Set to 0 whenever Main stores a new certificate GUID.
     ''' </summary>
     Friend g_CertificateCnt As Integer      '追加上限
-    '-- 2011.07.06 Add End ----------------------------------------------------------
 
     Friend g_MixCnt As Short
 
@@ -144,7 +142,6 @@ Public Module mdlCalibrationStation
     ''' not reuse a value already taken.
     ''' </summary>
     Friend Const enumGasEventNONE As Integer = -101
-    '+7.9.0.2
     Friend Const enumGasEventNORM As Integer = -102
     Friend Const enumGasEventWARN As Integer = -103
     Friend Const enumGasEventALRM As Integer = -104
@@ -169,11 +166,11 @@ Public Module mdlCalibrationStation
     Friend Const enumGasEventMIN As Integer = -116
     Friend Const enumGasEventSAMPLING As Integer = -117
     Friend Const enumGasEventIMPOSSIBLE As Integer = -118
-    Friend Const enumGasEventNODATA As Integer = -121      'added 06-09-2007 5.3
+    Friend Const enumGasEventNODATA As Integer = -121
     ''' <summary>
     ''' NODATA0000 lies far outside the other ranges, at -9999.
     ''' </summary>
-    Friend Const enumGasEventNODATA0000 As Integer = -9999        'added 06-09-2007 5.3
+    Friend Const enumGasEventNODATA0000 As Integer = -9999
     '-----------------------
     'addad。Replace ZERO with PASS. replace SPAN with PASS 
     Friend Const enumGasEventFailZERO As Integer = -130
@@ -467,7 +464,7 @@ Public Module mdlCalibrationStation
         Dim value As String = ""
 
         Dim num As Single
-        Dim gsnu As String = ""
+        Dim gasWithUnit As String = ""
 
         Try
             ' curCul is taken from CurrentCulture. Only CurrentUICulture is forced to en-US below,
@@ -606,12 +603,12 @@ Public Module mdlCalibrationStation
             ' literal.
             dr = oleDbConSys.SelectSql(sql)
 
-            gsnu = ""
+            gasWithUnit = ""
             While dr.Read
                 Dim GasNamed As String = dr.GetValue(0)
-                g_ClsOther.PickupNumeric(GasNamed, gsnu, num)
+                g_ClsOther.PickupNumeric(GasNamed, gasWithUnit, num)
 
-                If (gsnu = "CH4(vol%)" And num > 5) OrElse gsnu = "CH4(ppm)" OrElse gsnu = "i-C4H10(ppm)" Then
+                If (gasWithUnit = "CH4(vol%)" And num > 5) OrElse gasWithUnit = "CH4(ppm)" OrElse gasWithUnit = "i-C4H10(ppm)" Then
                     sql = "UPDATE M_STDGAS SET SOLENOID = 2 "
                     sql = sql & " WHERE GAS = '" & Replace(GasNamed, "'", "''") & "'"
                     Ret = oleDbConSys.ExecuteSql(sql)
@@ -620,7 +617,6 @@ Public Module mdlCalibrationStation
             dr.Close()
 
             '証明書一覧
-            '-- 2011.07.06 Add Start --------------------------------------------------------
             'Tableがかわった
             'SeqNoかわった
             Ret = oleDbConSys.chkTable("EXTENT", "T_CYLINDER")
@@ -640,7 +636,6 @@ Public Module mdlCalibrationStation
                 sql = sql & "EXTENT VARCHAR(128));"
                 oleDbConSys.DDL(sql)
             End If
-            '-- 2011.07.06 Add End ----------------------------------------------------------
 
             ' GUID生成
             ' ID取得
@@ -678,7 +673,6 @@ Public Module mdlCalibrationStation
                 dr.Read()
                 ' With several CERTIFICATE rows, the first one returned is used.
                 g_CertificateGUID = dr.GetValue(0)
-                '-- 2011.07.06 Add Start --------------------------------------------------------
                 'Tableとの適合がうまくいっていない
                 'きれいにやり直ししますか？
 
@@ -711,7 +705,6 @@ Public Module mdlCalibrationStation
                         g_CertificateCnt = 0
                     End If
                 End If
-                '-- 2011.07.06 Add End ----------------------------------------------------------
             End If
             dr.Close()
 
@@ -728,9 +721,7 @@ Public Module mdlCalibrationStation
             If Ret <> 0 Then
                 Select Case Ret
                     Case -2
-                        '-- 2010.03.18 Change Start -----------------------------------------------------
                         value = g_ClsAppMessage.GetMessage("Message002")
-                        '-- 2010.03.18 Change End -------------------------------------------------------
                 End Select
                 g_AppLog.WriteLine(General.AppLog.EnumLogMode.RELEASE, Application.StartupPath)
                 MessageBox.Show(value, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -809,15 +800,15 @@ Public Module mdlCalibrationStation
     ''' </summary>
     Private Sub updateMaster()
         Dim strLine As String
-        Dim loginLine As String = ""
+        Dim sqlStatement As String = ""
         Dim updateDate As Date
-        Dim u_iTable As General.OleDbCon = Nothing
-        Dim l_iTable As General.OleDbCon = Nothing
+        Dim oleDbConSys As General.OleDbCon = Nothing
+        Dim oleDbConLog As General.OleDbCon = Nothing
         Dim fio As IO.StreamReader
-        Dim blncream As Boolean = False
+        Dim blnSysSectionOpen As Boolean = False
         Dim lvl As General.AppLog.EnumLogMode
         Dim strTName As String
-        Dim blnOne As Boolean = False
+        Dim blnLogSectionOpen As Boolean = False
 
         ' One timestamp is written into every marker table of this run.
         updateDate = Now
@@ -832,8 +823,8 @@ Public Module mdlCalibrationStation
 
         ' Both databases are opened even when the script touches only one of them; Finally closes
         ' both.
-        u_iTable = New General.OleDbCon(g_SysDataLocation, MDB_PASSWORD, SQL_RETRY_INTERVAL, SQL_RETRY_TIMES)
-        l_iTable = New General.OleDbCon(g_Setting.DataLocation, MDB_PASSWORD, SQL_RETRY_INTERVAL, SQL_RETRY_TIMES)
+        oleDbConSys = New General.OleDbCon(g_SysDataLocation, MDB_PASSWORD, SQL_RETRY_INTERVAL, SQL_RETRY_TIMES)
+        oleDbConLog = New General.OleDbCon(g_Setting.DataLocation, MDB_PASSWORD, SQL_RETRY_INTERVAL, SQL_RETRY_TIMES)
 
         '-----------------------
         ' 更新ファイルのそれぞれの行を見る
@@ -882,28 +873,28 @@ Public Module mdlCalibrationStation
                     If strLine.Substring(0, 1) = "[" And strLine.Substring(strLine.Length - 1, 1) = "]" Then
 
                         'sysテーブル
-                        If blncream = True Then
-                            blncream = False
+                        If blnSysSectionOpen = True Then
+                            blnSysSectionOpen = False
                             ' strTName still holds the previous header with its brackets, which
                             ' Access reads as a quoted table name. So "[SYS1]" creates a table
                             ' named SYS1.
-                            u_iTable.CommitTrans()
+                            oleDbConSys.CommitTrans()
 
                             '更新テーブルなかったら作っておく
-                            u_iTable.DDL("CREATE TABLE " & strTName & "(UPDATE_DATE DATE)")
-                            u_iTable.BeginTrans()
-                            u_iTable.ExecuteSql("INSERT INTO " & strTName & " (UPDATE_DATE) VALUES (" & u_iTable.Val2SqlStr(updateDate) & ")")
-                            u_iTable.CommitTrans()
+                            oleDbConSys.DDL("CREATE TABLE " & strTName & "(UPDATE_DATE DATE)")
+                            oleDbConSys.BeginTrans()
+                            oleDbConSys.ExecuteSql("INSERT INTO " & strTName & " (UPDATE_DATE) VALUES (" & oleDbConSys.Val2SqlStr(updateDate) & ")")
+                            oleDbConSys.CommitTrans()
 
-                        ElseIf blnOne = True Then
-                            blnOne = False
-                            l_iTable.CommitTrans()
+                        ElseIf blnLogSectionOpen = True Then
+                            blnLogSectionOpen = False
+                            oleDbConLog.CommitTrans()
 
                             '更新テーブルなかったら作っておく
-                            l_iTable.DDL("CREATE TABLE " & strTName & "(UPDATE_DATE DATE)")
-                            l_iTable.BeginTrans()
-                            l_iTable.ExecuteSql("INSERT INTO " & strTName & " (UPDATE_DATE) VALUES (" & l_iTable.Val2SqlStr(updateDate) & ")")
-                            l_iTable.CommitTrans()
+                            oleDbConLog.DDL("CREATE TABLE " & strTName & "(UPDATE_DATE DATE)")
+                            oleDbConLog.BeginTrans()
+                            oleDbConLog.ExecuteSql("INSERT INTO " & strTName & " (UPDATE_DATE) VALUES (" & oleDbConLog.Val2SqlStr(updateDate) & ")")
+                            oleDbConLog.CommitTrans()
 
                         End If
 
@@ -911,38 +902,38 @@ Public Module mdlCalibrationStation
                             ' The name inside the brackets is looked up, and 0 means no such
                             ' table, so the section has not run yet. Any other result leaves the
                             ' section inactive: its statements are still read but never executed.
-                            Dim rt As Integer = u_iTable.chkTable("UPDATE_DATE", strLine.Substring(1, strLine.Length - 2))
+                            Dim rt As Integer = oleDbConSys.chkTable("UPDATE_DATE", strLine.Substring(1, strLine.Length - 2))
 
                             '更新を見る
                             If rt = 0 Then 'テーブルがなかったら
                                 strTName = strLine
-                                u_iTable.BeginTrans()
-                                blncream = True
+                                oleDbConSys.BeginTrans()
+                                blnSysSectionOpen = True
                             Else
-                                blncream = False
+                                blnSysSectionOpen = False
 
                             End If
                         ElseIf strLine.Substring(1, 3) = "LOG" Then
-                            Dim rt As Integer = l_iTable.chkTable("UPDATE_DATE", strLine.Substring(1, strLine.Length - 2))
+                            Dim rt As Integer = oleDbConLog.chkTable("UPDATE_DATE", strLine.Substring(1, strLine.Length - 2))
 
                             '更新を見る
                             If rt = 0 Then 'テーブルがなかったら
                                 strTName = strLine
-                                l_iTable.BeginTrans()
-                                blnOne = True
+                                oleDbConLog.BeginTrans()
+                                blnLogSectionOpen = True
                             Else
-                                blnOne = False
+                                blnLogSectionOpen = False
                             End If
                         ElseIf strLine.Substring(1, 4) = "CONF" Then
-                            Dim rt As Integer = l_iTable.chkTable("UPDATE_DATE", strLine.Substring(1, strLine.Length - 2))
+                            Dim rt As Integer = oleDbConLog.chkTable("UPDATE_DATE", strLine.Substring(1, strLine.Length - 2))
 
                             '更新を見る
                             If rt = 0 Then 'テーブルがなかったら
                                 strTName = strLine
-                                l_iTable.BeginTrans()
-                                blnOne = True
+                                oleDbConLog.BeginTrans()
+                                blnLogSectionOpen = True
                             Else
-                                blnOne = False
+                                blnLogSectionOpen = False
 
                             End If
                         End If
@@ -955,35 +946,35 @@ Public Module mdlCalibrationStation
                     ' several lines, and the pieces are joined with spaces.
                     If strLine.Length > 2 AndAlso strLine.Substring(0, 2) <> "--" Then
                         '------------------
-                        loginLine = loginLine & " " & strLine
+                        sqlStatement = sqlStatement & " " & strLine
 
                         Try
                             ' A statement runs once its text ends in ";", which is stripped first.
                             ' Statements outside an active section are collected and discarded the
                             ' same way.
-                            If loginLine.EndsWith(";") Then
+                            If sqlStatement.EndsWith(";") Then
 
                                 '------------------
-                                If blncream = True Then
-                                    u_iTable.ExecuteSql(loginLine.Substring(0, loginLine.Length - 1))
-                                ElseIf blnOne = True Then
-                                    l_iTable.ExecuteSql(loginLine.Substring(0, loginLine.Length - 1))
+                                If blnSysSectionOpen = True Then
+                                    oleDbConSys.ExecuteSql(sqlStatement.Substring(0, sqlStatement.Length - 1))
+                                ElseIf blnLogSectionOpen = True Then
+                                    oleDbConLog.ExecuteSql(sqlStatement.Substring(0, sqlStatement.Length - 1))
                                 End If
 
-                                loginLine = ""
+                                sqlStatement = ""
 
                             End If
                         Catch exSql As Exception
                             ' A failing statement rolls back the whole section and deactivates it,
                             ' and the rest of its statements are skipped. No marker is written, so
                             ' the section is tried again on the next start.
-                            loginLine = ""
-                            If blncream = True Then
-                                u_iTable.RollbackTrans()
-                                blncream = False
-                            ElseIf blnOne = True Then
-                                l_iTable.RollbackTrans()
-                                blnOne = False
+                            sqlStatement = ""
+                            If blnSysSectionOpen = True Then
+                                oleDbConSys.RollbackTrans()
+                                blnSysSectionOpen = False
+                            ElseIf blnLogSectionOpen = True Then
+                                oleDbConLog.RollbackTrans()
+                                blnLogSectionOpen = False
                             End If
                         End Try
 
@@ -992,40 +983,40 @@ Public Module mdlCalibrationStation
             End While
             ' At end of file the last active section is committed and marked the same way as at a
             ' header.
-            If blncream = True Then
-                u_iTable.CommitTrans()
+            If blnSysSectionOpen = True Then
+                oleDbConSys.CommitTrans()
 
                 '更新テーブルなかったら作っておく
-                u_iTable.DDL("CREATE TABLE " & strTName & "(UPDATE_DATE DATE)")
-                u_iTable.BeginTrans()
-                u_iTable.ExecuteSql("INSERT INTO " & strTName & " (UPDATE_DATE) VALUES (" & u_iTable.Val2SqlStr(updateDate) & ")")
-                u_iTable.CommitTrans()
+                oleDbConSys.DDL("CREATE TABLE " & strTName & "(UPDATE_DATE DATE)")
+                oleDbConSys.BeginTrans()
+                oleDbConSys.ExecuteSql("INSERT INTO " & strTName & " (UPDATE_DATE) VALUES (" & oleDbConSys.Val2SqlStr(updateDate) & ")")
+                oleDbConSys.CommitTrans()
 
-            ElseIf blnOne = True Then
-                l_iTable.CommitTrans()
+            ElseIf blnLogSectionOpen = True Then
+                oleDbConLog.CommitTrans()
 
                 '更新テーブルなかったら作っておく
-                l_iTable.DDL("CREATE TABLE " & strTName & "(UPDATE_DATE DATE)")
-                l_iTable.BeginTrans()
-                l_iTable.ExecuteSql("INSERT INTO " & strTName & " (UPDATE_DATE) VALUES (" & l_iTable.Val2SqlStr(updateDate) & ")")
-                l_iTable.CommitTrans()
+                oleDbConLog.DDL("CREATE TABLE " & strTName & "(UPDATE_DATE DATE)")
+                oleDbConLog.BeginTrans()
+                oleDbConLog.ExecuteSql("INSERT INTO " & strTName & " (UPDATE_DATE) VALUES (" & oleDbConLog.Val2SqlStr(updateDate) & ")")
+                oleDbConLog.CommitTrans()
 
             End If
 
         Catch ex As Exception
             ' Any other error rolls back the active section, and the exception is not rethrown.
-            If blncream = True Then
-                u_iTable.RollbackTrans()
-            ElseIf blnOne = True Then
-                l_iTable.RollbackTrans()
+            If blnSysSectionOpen = True Then
+                oleDbConSys.RollbackTrans()
+            ElseIf blnLogSectionOpen = True Then
+                oleDbConLog.RollbackTrans()
             End If
 
         Finally
             fio.Close()
 
-            u_iTable.Disconnect()
+            oleDbConSys.Disconnect()
 
-            l_iTable.Disconnect()
+            oleDbConLog.Disconnect()
 
             g_AppLog.Mode = lvl
         End Try
@@ -2455,7 +2446,6 @@ Public Module mdlCalibrationStation
             oleDbConLog.DDL(sql)
         End If
 
-        '-- 2011.07.06 Add Start --------------------------------------------------------
         'Tableがかわった
         'SeqNoかわった
         Ret = oleDbConLog.chkTable("C_NUMBER", "T_CERTIFICATE")
@@ -2476,7 +2466,6 @@ Public Module mdlCalibrationStation
             sql = sql & "EXECUTOR VARCHAR(40));"
             oleDbConLog.DDL(sql)
         End If
-        '-- 2011.07.06 Add End ----------------------------------------------------------
         oleDbConLog.Disconnect()
 
     End Sub
@@ -2510,7 +2499,7 @@ Public Module mdlCalibrationStation
         Dim gas(3) As String
 
         Dim itemAddOK As Short
-        Dim dev As BaseCradle
+        Dim cradle As BaseCradle
         Dim dev_device As DockingE2.BaseDevice
 
         Dim blnExist As Boolean
@@ -2539,7 +2528,6 @@ Public Module mdlCalibrationStation
 
             '   ヘッダ作成
             dtbGasGroup.Columns.Add("Unit SerialNo", System.Type.GetType("System.String"))
-            '2013.09.01 Added
             dtbGasGroup.Rows.Clear()
 
             ' The slot rows are added first so that device rows always start at index g_MixCnt;
@@ -2556,8 +2544,8 @@ Public Module mdlCalibrationStation
             itemAddOK = 0
 
 
-            For Each dev In g_Cradles
-                dev_device = dev.Device
+            For Each cradle In g_Cradles
+                dev_device = cradle.Device
                 If dev_device Is Nothing = False Then
                     'MIX will only for cal station
                     'Only for calstandby
@@ -2569,7 +2557,7 @@ Public Module mdlCalibrationStation
                         ipRow = dtbGasGroup.NewRow()
                         ipRow("Unit SerialNo") = dev_device.SerialNo
                         dtbGasGroup.Rows.Add(ipRow)
-                        For sensorType = 0 To dev.Device.SensorCmdCount - 1
+                        For sensorType = 0 To cradle.Device.SensorCmdCount - 1
                             ' A Sensor value of 0 leaves the port out of every group.
                             If dev_device.GasCombination.Read.Sensor(sensorType) > 0 Then
 
@@ -3299,7 +3287,6 @@ Public Module mdlCalibrationStation
         elem2 = False
         elemElse = False
 
-        '-- 2010.03.18 Add Start --------------------------------------------------------
         'SDM-CX2 単独は81
         For Each item In g_MainForm.lvwDevice.SelectedItems
             dev = g_Cradles.DeviceBySerialNo(item.SubItems(g_MainForm.chdSerialNo.Index).Text)
@@ -3340,7 +3327,6 @@ Public Module mdlCalibrationStation
     '-----------------------------------------------------------------------------------------------
     '   Get separator
     '   output String
-    '   2008.11.02
     '-----------------------------------------------------------------------------------------------
     Public Function separater() As String
         ' Returns the user's list separator, sList, from the registry key named in SDECIMAL.
@@ -3392,7 +3378,6 @@ Public Module mdlCalibrationStation
     '-----------------------------------------------------------------------------------------------
     '   Get Decimal Point
     '   output String
-    '   2008.11.02
     '-----------------------------------------------------------------------------------------------
     Public Function getDecimalPoint() As String
         ' Reads sDecimal from the user's regional settings in the registry on every call,
