@@ -1,12 +1,6 @@
 Partial Public Class CradleGX2009
 
     ''' <summary>
-    ''' Status character that ends a command at once, without retry (ERR_FATAL). The cradles
-    ''' answer SUB (&amp;H1A) there, as the other cradle classes test, so it is BaseCommunication's SUBS.
-    ''' </summary>
-    Private Const SUB_STATUS As Char = SUBS
-
-    ''' <summary>
     ''' Results of the cradle commands, the codes of the other cradle classes: 0 success, -1
     ''' timeout (SendCommand), -2 checksum, -3 NAK, -4 header, -5 SUB or a write whose echo
     ''' never matched, -9 an exception.

@@ -120,11 +120,11 @@ Public Class CradleGX2009
             End If
             If retErr = ERR_NONE Then
                 ' Position 10 holds the reply status character. NAK is retried as ERR_RESPONSE.
-                ' SUB_STATUS becomes ERR_FATAL and is returned without retry.
+                ' SUB (SUBS) becomes ERR_FATAL and is returned without retry.
                 If retStr.Substring(10, 1) = NAK Then
                     retErr = ERR_RESPONSE
                 End If
-                If retStr.Substring(10, 1) = SUB_STATUS Then
+                If retStr.Substring(10, 1) = SUBS Then
                     retErr = ERR_FATAL
                 End If
             End If
@@ -133,7 +133,7 @@ Public Class CradleGX2009
                 g_MainForm.WriteLogList(2, "#" & CommPort & " [ " & cmd & " " & subcmd & " (" & RetryCnt & ") -> " & retErr & " ]")
                 g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, "#" & CommPort & " [ " & cmd & " " & subcmd & " (" & RetryCnt & ") -> " & retErr & " ]")
             End If
-            ' Success and SUB_STATUS end the loop at once. Errors below ERR_NONE, other than timeout,
+            ' Success and SUB end the loop at once. Errors below ERR_NONE, other than timeout,
             ' response and header, switch the next attempt to the NAK frame built below. All other
             ' errors resend the original frame.
             If retErr = ERR_NONE Or retErr = ERR_FATAL Then
