@@ -380,6 +380,12 @@ Partial Public Class frmDevice
             ' The device is looked up again because it may have been removed between the click and
             ' the tick.
             objDev = g_Cradles.DeviceBySerialNo(txtHeaderSerialNo.Text)
+            If objDev Is Nothing Then
+                m_fmWaiting.Dispose()
+                m_SaveCradle.EnablePolling = True
+                CloseByDeviceEject()
+                Exit Sub
+            End If
             strMsg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message082"), Trim(txtHeaderSerialNo.Text), "", "")
             g_MainForm.WriteLogList((frmMain.enumLogList.Information), strMsg)
             ' 0 means success. The codes -1, -2 and -3 each map to their own error message below.
@@ -417,7 +423,7 @@ Partial Public Class frmDevice
             ' Both change flags are cleared once the save path finishes, before the form closes.
             m_IsModifyComment = False
 
-            objDev.Cradle.EnablePolling = True
+            m_SaveCradle.EnablePolling = True
 
             ' The form closes after the write whether it succeeded or failed. Any failure has
             ' already been reported above.

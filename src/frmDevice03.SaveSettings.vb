@@ -237,6 +237,12 @@ Partial Public Class frmDevice03
             ' The device is looked up again because it may have been removed while the wait dialog
             ' was up.
             oDevice = g_Cradles.DeviceBySerialNo(txtHeaderSerialNo.Text)
+            If oDevice Is Nothing Then
+                m_fmWaiting.Dispose()
+                m_PollingDevice.Cradle.EnablePolling = True
+                CloseByDeviceEject()
+                Exit Sub
+            End If
 
             strMessage = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message082"), Trim(txtHeaderSerialNo.Text), "", "")
             g_MainForm.WriteLogList(1, strMessage)

@@ -275,6 +275,12 @@ Partial Public Class frmDevice2009
 
             ' The device is looked up again because it may have been removed since OK was clicked.
             Dim myDevice As BaseDevice = g_Cradles.DeviceBySerialNo(txtHeaderSerialNo.Text)
+            If myDevice Is Nothing Then
+                m_fmWaiting.Dispose()
+                m_SaveCradle.EnablePolling = True
+                CloseByDeviceEject()
+                Exit Sub
+            End If
 
             '送信開始
             msg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message082") _
@@ -321,7 +327,7 @@ Partial Public Class frmDevice2009
             m_IsModify = False
             m_IsModifyComment = False
 
-            myDevice.Cradle.EnablePolling = True
+            m_SaveCradle.EnablePolling = True
 
             Me.Close()
 

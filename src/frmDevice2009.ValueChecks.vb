@@ -61,13 +61,13 @@ Partial Public Class frmDevice2009
     ''' </summary>
     Private Function CheckSetupValue(ByVal Row As Integer) As Integer
         ' Values not listed in an inner Select leave result at 0, the same code as the first
-        ' listed value. For example, a bump time of 90 returns 0.
+        ' listed value.
         Dim result As Integer
         Select Case Row
             Case SetupEnums.enumBumpTime
                 Dim bt As Integer
                 bt = nudBumpTime.Value
-                ' Bump time maps 30/45/60 seconds to codes 0/1/2.
+                ' Bump time maps 30/45/60/90 seconds to codes 0/1/2/3.
                 Select Case bt
                     Case 30
                         result = 0
@@ -75,6 +75,8 @@ Partial Public Class frmDevice2009
                         result = 1
                     Case 60
                         result = 2
+                    Case 90
+                        result = 3
                 End Select
             Case SetupEnums.enumBumpThreshold
                 Dim bt As Decimal

@@ -7,6 +7,9 @@ Partial Public Class frmDevice2012
 
 #End Region
 
+    ' Cradle whose polling was switched off in btnOK_Click for the pending save.
+    Private m_SaveCradle As BaseCradle
+
     ''' <summary>
     ''' Checks the edits, asks for confirmation, then hands the write to tmrSave so the waiting form
     ''' can appear first. A comment-only change is saved here at once, without the device.
@@ -261,14 +264,15 @@ Partial Public Class frmDevice2012
                 Exit Sub
             End If
 
-            ' Cradle polling is turned off for the write. tmrSave_Tick turns it back on only if
-            ' the device is still found.
+            ' Cradle polling is turned off for the write. tmrSave_Tick turns it back on, on the
+            ' cradle kept here when the device has gone.
             Cursor.Current = Cursors.WaitCursor
 
             '-------------------------------------
             'f[^MOLuÂ
             '-------------------------------------
             device.Cradle.EnablePolling = False
+            m_SaveCradle = device.Cradle
 
             'oR[g̏Ƀo쐬
             If Me.InsertCommentLog() <> 0 Then
@@ -311,6 +315,13 @@ Partial Public Class frmDevice2012
 
             ' Looked up again because the detector may have been removed since OK was pressed.
             device = g_Cradles.DeviceBySerialNo(txtHeaderSerialNo.Text)
+
+            If device Is Nothing Then
+                Me.m_fmWaiting.Dispose()
+                m_SaveCradle.EnablePolling = True
+                Me.CloseByDeviceEject()
+                Exit Sub
+            End If
 
             msg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message082"), Trim(txtHeaderSerialNo.Text), "", "")
             g_MainForm.WriteLogList(1, msg)

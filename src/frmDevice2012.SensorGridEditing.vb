@@ -344,13 +344,15 @@ Partial Public Class frmDevice2012
         Select Case Row
             Case SetupEnums.enumBumpTime
                 tmp = CInt(nudBumpTime.Value)
-                ' 30/45/60 map to 0/1/2.
+                ' 30/45/60/90 map to 0/1/2/3, as GX2012.BumpCondWrite sends them.
                 If tmp = 30 Then
                     ret = 0
                 ElseIf tmp = 45 Then
                     ret = 1
                 ElseIf tmp = 60 Then
                     ret = 2
+                ElseIf tmp = 90 Then
+                    ret = 3
                 End If
             Case SetupEnums.enumBumpThreshold
                 tmpD = nudBumpThreshold.Value

@@ -1081,6 +1081,80 @@ Public Class DeviceTests
 
 #End Region
 
+#Region " Device windows: save after the detector left "
+
+    ''' <summary>
+    ''' Each device window's OK turns its cradle's polling off and starts the timed save; when the
+    ''' detector has left the cradle by the timer tick, the tick turns that cradle's polling back
+    ''' on and closes the window after the eject notice, with no error box.
+    ''' </summary>
+    <Fact>
+    Public Sub Eagle2Window_SaveAfterTheDetectorLeftTurnsPollingBackOnAndCloses()
+        SaveAfterTheDetectorLeft(NewEagle2(), "E2SAVE00000000000001", "EAGLE2", Function(id) New frmDevice(id))
+    End Sub
+
+    <Fact>
+    Public Sub Gx2009Window_SaveAfterTheDetectorLeftTurnsPollingBackOnAndCloses()
+        Dim dev As New GX2009
+        dev.StationID.Read.List(0) = "STATION"
+        dev.UserID.Read.List(0) = "USER"
+        SetStructField(dev, "m_Password", "Read", "1234")
+        SaveAfterTheDetectorLeft(dev, "GX09SAVE0000000001", "GX-2009", Function(id) New frmDevice2009(id))
+    End Sub
+
+    <Fact>
+    Public Sub Gx2012Window_SaveAfterTheDetectorLeftTurnsPollingBackOnAndCloses()
+        Dim dev As New GX2012
+        ' The station and user in use are in the detector's lists, as after a download.
+        dev.StationID.Read.List(0) = "STATION"
+        dev.UserID.Read.List(0) = "USER"
+        ' A password of 4 digits, which the window's password box needs to let the window close.
+        SetStructField(dev, "m_Password", "Read", "1234")
+        SaveAfterTheDetectorLeft(dev, "GX12SAVE0000000001", "GX-2012", Function(id) New frmDevice2012(id))
+    End Sub
+
+    Private Sub SaveAfterTheDetectorLeft(ByVal dev As BaseDevice, ByVal serial As String, ByVal model As String, ByVal newWindow As Func(Of Integer, Form))
+        Dim id As Integer = InsertLogRow(dev, serial, model)
+        Dim cradle As New FakeCradle
+        Dim oldCradles As Cradles = g_Cradles
+        g_Cradles = New Cradles()
+        g_Cradles.Add(cradle)
+        cradle.EnablePolling = True
+        m_OnModal = Function(box As Form)
+                        Dim fi As FieldInfo = box.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)
+                        If fi Is Nothing OrElse CStr(fi.GetValue(box)) <> g_ClsAppMessage.GetMessage("Message005") Then Return False
+                        box.DialogResult = DialogResult.Yes
+                        Return True
+                    End Function
+        Dim shown As New Dictionary(Of String, Object)
+        Try
+            RunOnSta(Sub()
+                         Dim f As Form = newWindow(id)
+                         ShowWatched(f)
+                         dev.SerialNo = f.Controls.Find("txtHeaderSerialNo", True)(0).Text
+                         cradle.Device = dev
+                         dev.Cradle = cradle
+                         SetField(f, "m_IsModify", True)
+                         CallPrivate(Of Object)(f, "btnOK_Click", f.Controls.Find("btnOK", True)(0), EventArgs.Empty)
+                         shown("pollingInSave") = cradle.EnablePolling
+                         ' The detector is taken out before the tick.
+                         cradle.Device = Nothing
+                         CallPrivate(Of Object)(f, "tmrSave_Tick", Nothing, EventArgs.Empty)
+                         shown("closed") = f.IsDisposed
+                         If Not f.IsDisposed Then CloseUnsaved(f)
+                     End Sub)
+        Finally
+            m_OnModal = Nothing
+            g_Cradles = oldCradles
+        End Try
+
+        Assert.False(CBool(shown("pollingInSave")))
+        Assert.True(cradle.EnablePolling, "the cradle's polling stays off")
+        Assert.True(CBool(shown("closed")), "the window stays open")
+    End Sub
+
+#End Region
+
 End Class
 
 ''' <summary>
