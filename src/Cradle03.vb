@@ -607,9 +607,10 @@ Public Class Cradle03
                                     ' loop below exits on its first pass.
                                     Device.Status = BaseDevice.EnumStatus.Standby
                                 End If
-                                ' This loop has no time limit. It checks once a second and ends
-                                ' only when Device.Status is no longer ClearLogs. A detector taken
-                                ' out (RC reads NOTUSED) ends it as a failed clear.
+                                ' This loop checks once a second and ends only when Device.Status
+                                ' is no longer ClearLogs. A detector taken out (RC reads NOTUSED),
+                                ' or no completion within one minute, ends it as a failed clear.
+                                Dim clearWaitTo As Date = Now.AddMinutes(1)
                                 Do
                                     If Device.CheckComplete("XC") Then
                                         strTmp = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message096"), Trim(Device.SerialNo), "", "")
@@ -628,7 +629,7 @@ Public Class Cradle03
                                             g_MainForm.WriteLogList(1, strTmp)
                                         End If
                                     End If
-                                    If Device.Status = BaseDevice.EnumStatus.ClearLogs AndAlso DeviceConnectionConfirmRead() = 0 AndAlso DeviceConnectionConfirm.Read = "NOTUSED" Then
+                                    If Device.Status = BaseDevice.EnumStatus.ClearLogs AndAlso (Now > clearWaitTo OrElse (DeviceConnectionConfirmRead() = 0 AndAlso DeviceConnectionConfirm.Read = "NOTUSED")) Then
                                         strTmp = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message578"), Trim(Device.SerialNo), "", "")
                                         g_MainForm.WriteLogList(1, strTmp)
                                         Device.Status = BaseDevice.EnumStatus.Standby
@@ -799,16 +800,17 @@ Public Class Cradle03
                                         strTmp = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message578"), currentdev.SerialNo, "", "")
                                         g_MainForm.WriteLogList(1, strTmp)
                                     Else
-                                        ' This loop has no time limit. It waits, checking once a
-                                        ' second, until CheckComplete("XC") is true or RC reads
-                                        ' NOTUSED because the detector was taken out.
+                                        ' This loop waits, checking once a second, until
+                                        ' CheckComplete("XC") is true, or RC reads NOTUSED because
+                                        ' the detector was taken out, or one minute has passed.
+                                        Dim clearWaitTo As Date = Now.AddMinutes(1)
                                         Do
                                             If currentdev.CheckComplete("XC") Then
                                                 strTmp = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message096"), currentdev.SerialNo, "", "")
                                                 g_MainForm.WriteLogList(1, strTmp)
                                                 Exit Do
                                             End If
-                                            If DeviceConnectionConfirmRead() = 0 AndAlso DeviceConnectionConfirm.Read = "NOTUSED" Then
+                                            If Now > clearWaitTo OrElse (DeviceConnectionConfirmRead() = 0 AndAlso DeviceConnectionConfirm.Read = "NOTUSED") Then
                                                 strTmp = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message578"), currentdev.SerialNo, "", "")
                                                 g_MainForm.WriteLogList(1, strTmp)
                                                 Exit Do

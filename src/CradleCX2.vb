@@ -728,7 +728,9 @@ Public Class CradleCX2
                                 End If
                                 ' Checks once a second until CheckComplete("XC") is True or the
                                 ' status is no longer ClearLogs. A detector taken out (RC reads
-                                ' NOTUSED) ends it as a failed clear.
+                                ' NOTUSED), or no completion within one minute, ends it as a
+                                ' failed clear.
+                                Dim clearWaitTo As Date = Now.AddMinutes(1)
                                 Do
                                     If Device.CheckComplete("XC") Then
                                         msg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message096"), Trim(Device.SerialNo), "", "")
@@ -750,7 +752,7 @@ Public Class CradleCX2
                                             g_MainForm.WriteLogList(1, msg)
                                         End If
                                     End If
-                                    If Device.Status = BaseDevice.EnumStatus.ClearLogs AndAlso DeviceConnectionConfirmRead() = 0 AndAlso DeviceConnectionConfirm.Read = "NOTUSED" Then
+                                    If Device.Status = BaseDevice.EnumStatus.ClearLogs AndAlso (Now > clearWaitTo OrElse (DeviceConnectionConfirmRead() = 0 AndAlso DeviceConnectionConfirm.Read = "NOTUSED")) Then
                                         msg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message578"), Trim(Device.SerialNo), "", "")
                                         g_MainForm.WriteLogList(1, msg)
                                         Device.Status = BaseDevice.EnumStatus.Standby
@@ -953,16 +955,17 @@ Public Class CradleCX2
                                             msg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message578"), currentDevice.SerialNo, "", "")
                                             g_MainForm.WriteLogList(1, msg)
                                         Else
-                                            ' Checks once a second, with no time limit, until
+                                            ' Checks once a second, for at most one minute, until
                                             ' CheckComplete("XC") reports completion or RC reads
                                             ' NOTUSED because the detector was taken out.
+                                            Dim clearWaitTo As Date = Now.AddMinutes(1)
                                             Do
                                                 If currentDevice.CheckComplete("XC") Then
                                                     msg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message096"), currentDevice.SerialNo, "", "")
                                                     g_MainForm.WriteLogList(1, msg)
                                                     Exit Do
                                                 End If
-                                                If Me.DeviceConnectionConfirmRead() = 0 AndAlso Me.DeviceConnectionConfirm.Read = "NOTUSED" Then
+                                                If Now > clearWaitTo OrElse (Me.DeviceConnectionConfirmRead() = 0 AndAlso Me.DeviceConnectionConfirm.Read = "NOTUSED") Then
                                                     msg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message578"), currentDevice.SerialNo, "", "")
                                                     g_MainForm.WriteLogList(1, msg)
                                                     Exit Do

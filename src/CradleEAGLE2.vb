@@ -812,11 +812,12 @@ Public Class CradleEAGLE2
                                     Device.Status = BaseDevice.EnumStatus.Standby
                                 End If
                                 ' This polls once a second until Status leaves ClearLogs. That
-                                ' happens on a read error, on completion, or when other code
-                                ' changes the status.
+                                ' happens on a read error, on completion, after one minute
+                                ' without completion, or when other code changes the status.
+                                Dim clearWaitTo As Date = Now.AddMinutes(1)
                                 Do While True
                                     iResult = Device.BalvePompRead()
-                                    If iResult <> 0 Then
+                                    If iResult <> 0 OrElse (Not Device.DataLogClear.Complete AndAlso Now > clearWaitTo) Then
                                         strMsg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message578"), Trim(Device.SerialNo), "", "")
                                         g_MainForm.WriteLogList(1, strMsg)
                                         Device.Status = BaseDevice.EnumStatus.Standby
@@ -1020,8 +1021,8 @@ Public Class CradleEAGLE2
                                 Err.Raise(vbObjectError + 513, , msg)
                             Else
                                 ' Logs are cleared only when the instrument reports Downloaded and
-                                ' ClearLogAfterStored is set. The wait loop ends on a read error
-                                ' or on completion, and then sets Standby.
+                                ' ClearLogAfterStored is set. The wait loop ends on a read error,
+                                ' on completion or after one minute, and then sets Standby.
                                 If tmpDevice.Downloaded And g_Setting.ClearLogAfterStored Then
                                     'Clear log
                                     msg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message097"), newSerialNo, "", "")
@@ -1032,9 +1033,10 @@ Public Class CradleEAGLE2
                                         msg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message578"), tmpDevice.SerialNo, "", "")
                                         g_MainForm.WriteLogList(1, msg)
                                     Else
+                                        Dim clearWaitTo As Date = Now.AddMinutes(1)
                                         Do While True
                                             iResult = tmpDevice.BalvePompRead()
-                                            If iResult <> 0 Then
+                                            If iResult <> 0 OrElse (Not tmpDevice.DataLogClear.Complete AndAlso Now > clearWaitTo) Then
                                                 msg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message578"), tmpDevice.SerialNo, "", "")
                                                 g_MainForm.WriteLogList(1, msg)
                                                 Exit Do

@@ -821,9 +821,10 @@ Public Class CradleGX2009
                                 Device.Status = BaseDevice.EnumStatus.Standby
                             End If
 
-                            ' Checks once a second, with no time limit, while the status stays
-                            ' ClearLogs. A detector taken out (RC reads NOTUSED) ends it as a
-                            ' failed clear.
+                            ' Checks once a second while the status stays ClearLogs. A detector
+                            ' taken out (RC reads NOTUSED), or no completion within one minute,
+                            ' ends it as a failed clear.
+                            Dim clearWaitTo As Date = Now.AddMinutes(1)
                             Do
                                 If Device.CheckComplete("XC") Then
                                     msg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message096"), Trim(Device.SerialNo), "", "")
@@ -843,7 +844,7 @@ Public Class CradleGX2009
                                         g_MainForm.WriteLogList(1, msg)
                                     End If
                                 End If
-                                If Device.Status = BaseDevice.EnumStatus.ClearLogs AndAlso DeviceConnectionConfirmRead() = ERR_NONE AndAlso DeviceConnectionConfirm.Read = "NOTUSED" Then
+                                If Device.Status = BaseDevice.EnumStatus.ClearLogs AndAlso (Now > clearWaitTo OrElse (DeviceConnectionConfirmRead() = ERR_NONE AndAlso DeviceConnectionConfirm.Read = "NOTUSED")) Then
                                     msg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message578"), Trim(Device.SerialNo), "", "")
                                     g_MainForm.WriteLogList(1, msg)
                                     Device.Status = BaseDevice.EnumStatus.Standby
@@ -1046,7 +1047,8 @@ Public Class CradleGX2009
 
                                     DataDevice.Status = BaseDevice.EnumStatus.ClearLogs
                                     ' The status stays ClearLogs if the clear fails. It returns to
-                                    ' Standby after XC completes or the detector is taken out.
+                                    ' Standby after XC completes, the detector is taken out or one
+                                    ' minute has passed.
                                     errRet = DataDevice.DataLogClearExec()
                                     If errRet Then
                                         errMsg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message578"), DataDevice.SerialNo, "", "")
@@ -1054,15 +1056,16 @@ Public Class CradleGX2009
                                     Else
 
                                         'WAIT UNTIL XC COMPLETE
+                                        Dim clearWaitTo As Date = Now.AddMinutes(1)
                                         Do
-                                            ' No time limit: waits once a second until XC
-                                            ' completes or RC reads NOTUSED.
+                                            ' Waits once a second until XC completes, RC reads
+                                            ' NOTUSED or one minute has passed.
                                             If DataDevice.CheckComplete("XC") Then
                                                 errMsg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message096"), DataDevice.SerialNo, "", "")
                                                 g_MainForm.WriteLogList(1, errMsg)
                                                 Exit Do
                                             End If
-                                            If DeviceConnectionConfirmRead() = ERR_NONE AndAlso DeviceConnectionConfirm.Read = "NOTUSED" Then
+                                            If Now > clearWaitTo OrElse (DeviceConnectionConfirmRead() = ERR_NONE AndAlso DeviceConnectionConfirm.Read = "NOTUSED") Then
                                                 errMsg = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message578"), DataDevice.SerialNo, "", "")
                                                 g_MainForm.WriteLogList(1, errMsg)
                                                 Exit Do

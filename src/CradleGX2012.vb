@@ -802,7 +802,8 @@ Public Class CradleGX2012
 								' Checks once per second. It leaves only when the status is no
 								' longer ClearLogs: either after completion, or after a failed
 								' DataLogClearExec has set Standby, or when RC reads NOTUSED
-								' because the detector was taken out.
+								' because the detector was taken out, or after one minute.
+								Dim clearWaitTo As Date = Now.AddMinutes(1)
 								Do
 									If Device.CheckComplete("XC") Then
 										strTmp = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message096"), Trim(Device.SerialNo), "", "")
@@ -826,7 +827,7 @@ Public Class CradleGX2012
 											g_MainForm.WriteLogList(1, strTmp)
 										End If
 									End If
-									If Device.Status = BaseDevice.EnumStatus.ClearLogs AndAlso DeviceConnectionConfirmRead() = 0 AndAlso DeviceConnectionConfirm.Read = "NOTUSED" Then
+									If Device.Status = BaseDevice.EnumStatus.ClearLogs AndAlso (Now > clearWaitTo OrElse (DeviceConnectionConfirmRead() = 0 AndAlso DeviceConnectionConfirm.Read = "NOTUSED")) Then
 										strTmp = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message578"), Trim(Device.SerialNo), "", "")
 										g_MainForm.WriteLogList(1, strTmp)
 										Device.Status = BaseDevice.EnumStatus.Standby
@@ -1021,15 +1022,16 @@ Public Class CradleGX2012
 										g_MainForm.WriteLogList(1, strTmp)
 									Else
 										' Leaves when CheckComplete("XC") returns True, or when RC
-										' reads NOTUSED because the detector was taken out,
-										' checking once per second.
+										' reads NOTUSED because the detector was taken out, or
+										' after one minute, checking once per second.
+										Dim clearWaitTo As Date = Now.AddMinutes(1)
 										Do
 											If tmpDev.CheckComplete("XC") Then
 												strTmp = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message096"), tmpDev.SerialNo, "", "")
 												g_MainForm.WriteLogList(1, strTmp)
 												Exit Do
 											End If
-											If DeviceConnectionConfirmRead() = 0 AndAlso DeviceConnectionConfirm.Read = "NOTUSED" Then
+											If Now > clearWaitTo OrElse (DeviceConnectionConfirmRead() = 0 AndAlso DeviceConnectionConfirm.Read = "NOTUSED") Then
 												strTmp = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message578"), tmpDev.SerialNo, "", "")
 												g_MainForm.WriteLogList(1, strTmp)
 												Exit Do
