@@ -942,9 +942,9 @@ Public Module mdlCalibrationStation
                         strLine = ""
                     End If
 
-                    ' Only lines longer than two characters are appended. A statement may span
-                    ' several lines, and the pieces are joined with spaces.
-                    If strLine.Length > 2 AndAlso strLine.Substring(0, 2) <> "--" Then
+                    ' Every non-blank line is appended. A statement may span several lines, and
+                    ' the pieces are joined with spaces.
+                    If strLine.Length <> 0 AndAlso Not strLine.StartsWith("--") Then
                         '------------------
                         sqlStatement = sqlStatement & " " & strLine
 
@@ -978,7 +978,7 @@ Public Module mdlCalibrationStation
                             End If
                         End Try
 
-                    End If ' strLine.Length <> 0 AndAlso strLine.Substring(0, 2) <> "--" Then
+                    End If ' strLine.Length <> 0 AndAlso Not strLine.StartsWith("--") Then
                 End If 'strLine.Length <> 0 Then
             End While
             ' At end of file the last active section is committed and marked the same way as at a
@@ -2584,7 +2584,9 @@ Public Module mdlCalibrationStation
                                         End If
 
                                         ' gas() has four slots, which limits an STD mix to ports 0
-                                        ' to 3.
+                                        ' to 3. Slots past sensorCount stay empty rather than keep
+                                        ' the previous device's gases.
+                                        ReDim gas(3)
                                         For sensorType2 = 0 To CShort(sensorCount)
                                             If dev_device.Model = MODEL_GX2012 AndAlso isEnableHC(sensorType2, dev_device) = False Then
                                                 gasFlag = False
@@ -2633,7 +2635,7 @@ Public Module mdlCalibrationStation
 
                                             For delcnt = 0 To itemAddOK
                                                 ' 2013.09.01 Added.  related with cx2 , strange...: mix all slots: changed h2s part move to below
-                                                If ((Trim(dev_device.Name.Read.Data(delcnt)) <> "H2S") Or (g_Setting.MixGasType = 0)) And (gas(delcnt) <> "") Then
+                                                If gas(delcnt) <> "" AndAlso ((Trim(dev_device.Name.Read.Data(delcnt)) <> "H2S") Or (g_Setting.MixGasType = 0)) Then
                                                     ' Empty slots are not compared. When MixGasType is
                                                     ' not 0, a port named H2S is also skipped, so such a
                                                     ' device can still join a group that differs only
@@ -3155,8 +3157,11 @@ Public Module mdlCalibrationStation
                                     tmpStr = ipRow_0(sensorType)
                                     Debug.Print(tmpStr)
                                     'for solenoid equal to 1
-                                    addColumn = dtbSolenoidAndGas.Columns.Add(tmpStr, Type.GetType("System.Single"))
-                                    addColumn.DefaultValue = -1
+                                    ' A gas that an earlier group already holds shares its column.
+                                    If Not dtbSolenoidAndGas.Columns.Contains(tmpStr) Then
+                                        addColumn = dtbSolenoidAndGas.Columns.Add(tmpStr, Type.GetType("System.Single"))
+                                        addColumn.DefaultValue = -1
+                                    End If
                                     ipRow(tmpStr) = tmpFlo
                                 End If
                             End If

@@ -589,4 +589,66 @@ Public Class CalibrationTests
         Assert.False(CBool(canAction.Invoke(main, {dev})))
         main.Dispose()
     End Sub
+
+    <Fact>
+    Public Sub CylinderRows_OfTwoGroupsWithTheSameGas_BothHoldIt()
+        ' A single-gas group H2S and a mix holding the same H2S, then O2 (slot rows 0 to 3).
+        g_MixCnt = 4
+        dtbGasGroup.Rows.Clear()
+        dtbGasGroup.Columns.Clear()
+        dtbGasGroup.Columns.Add("Unit SerialNo", GetType(String))
+        dtbGasGroup.Columns.Add("H2S(25.0ppm)", GetType(String))
+        dtbGasGroup.Columns.Add(STDGAS & "H2S(25.0)+O2(12.0)", GetType(String))
+        For i As Integer = 0 To 3
+            dtbGasGroup.Rows.Add(" ")
+        Next
+        dtbGasGroup.Rows(0)(1) = "H2S(25.0ppm)"
+        dtbGasGroup.Rows(0)(2) = "H2S(25.0ppm)"
+        dtbGasGroup.Rows(1)(2) = "O2(12.0vol%)"
+
+        setSolenoidGas(-1, -1)
+
+        Assert.Equal(2, dtbSolenoidAndGas.Rows.Count)
+        Assert.Equal(25.0F, CSng(dtbSolenoidAndGas.Rows(0)("H2S(25.0ppm)")))
+        Assert.Equal(25.0F, CSng(dtbSolenoidAndGas.Rows(1)("H2S(25.0ppm)")))
+        Assert.Equal(12.0F, CSng(dtbSolenoidAndGas.Rows(1)("O2(12.0vol%)")))
+    End Sub
+
+    <Fact>
+    Public Sub GasGroups_OfAGX2009AndTwoCX2_CountEveryDetector()
+        ' Cradles that are not polled, all waiting for calibration: a GX-2009 with CH4, O2, H2S
+        ' and CO in its mix, then two CX-2 each with O2 (port 0, mixed) and CO (port 1, single).
+        Dim gx As New GX2009
+        Dim cx1 As New CX2
+        Dim cx2 As New CX2
+        Dim gases(,) As Object = {{"CH4", "1", 50.0F}, {"O2", "0", 12.0F}, {"H2S", "2", 25.0F}, {"CO", "2", 50.0F}}
+        For Each dev As BaseDevice In New BaseDevice() {gx, cx1, cx2}
+            Dim crd As BaseCradle = CType(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(CradleCX2)), BaseCradle)
+            dev.SerialNo = "SN" & g_Cradles.Count
+            dev.Cradle = crd
+            dev.Status = BaseDevice.EnumStatus.CalibrationStandby
+            For port As Integer = 0 To dev.SensorCmdCount - 1
+                Dim g As Integer = If(dev Is gx, port, 1 + port * 2)
+                dev.Name.Read.Data(port) = CStr(gases(g, 0))
+                dev.Unit.Read.Data(port) = CStr(gases(g, 1))
+                dev.AutoCALDensity.Read.SensorValue(port) = CSng(gases(g, 2))
+                dev.GasCombination.Read.Sensor(port) = 1 << port
+            Next
+            crd.Device = dev
+            g_Cradles.Add(crd)
+        Next
+        Dim gas1 As Short
+        Dim gas2 As Short
+        getGasGroup(0, gas1, gas2)
+
+        ' Each detector row counts in at least one group.
+        Assert.Equal(4 + 3, dtbGasGroup.Rows.Count)
+        For r As Integer = 4 To 6
+            Dim counted As Boolean = False
+            For c As Integer = 1 To dtbGasGroup.Columns.Count - 1
+                If Not dtbGasGroup.Rows(r).IsNull(c) AndAlso CInt(dtbGasGroup.Rows(r)(c)) > 0 Then counted = True
+            Next
+            Assert.True(counted, CStr(dtbGasGroup.Rows(r)(0)) & vbLf & LogTestEnv.AppLogText())
+        Next
+    End Sub
 End Class

@@ -72,4 +72,20 @@ Public Class StartTests
         Assert.Equal(8, LogTestEnv.Count("SELECT SUM(N) FROM UPD_TEST"))
     End Sub
 
+    <Fact>
+    Public Sub UpdateScript_StatementOverLines_EndingInAShortLine_Runs()
+        LogTestEnv.NewLogDb()
+        LogTestEnv.Exec("CREATE TABLE UPD_TEST (N INTEGER)")
+        Dim upd As String = IO.Path.Combine(Application.StartupPath, UPDATE_FILE_NAME)
+        IO.File.WriteAllLines(upd, {"[CONF2]", "INSERT INTO UPD_TEST (N)", "VALUES (1", ");",
+            "INSERT INTO UPD_TEST (N) VALUES (2);"})
+        Try
+            GetType(mdlCalibrationStation).GetMethod("updateMaster", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic).Invoke(Nothing, Nothing)
+        Finally
+            IO.File.Delete(upd)
+        End Try
+        Assert.Equal(2, LogTestEnv.Count("SELECT COUNT(*) FROM UPD_TEST"))
+        Assert.Equal(3, LogTestEnv.Count("SELECT SUM(N) FROM UPD_TEST"))
+    End Sub
+
 End Class
