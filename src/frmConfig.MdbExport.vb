@@ -14,8 +14,8 @@ Partial Public Class frmConfig
     ''' Copies every record of the given detectors from the station database into the file at
     ''' fileName, then copies their trend folders. serialNoStr is pasted inside IN ( ... ), so it
     ''' must already be a comma-separated list of SQL literals. An empty string produces "IN ()",
-    ''' which fails at the first query. Any exception is only logged here, so the caller is never
-    ''' told, and rows copied before the failure stay in the export file.
+    ''' which fails at the first query. Any exception is logged and rethrown, so the caller keeps
+    ''' the detectors; rows copied before the failure stay in the export file.
     ''' </summary>
     Private Sub ExportDataToMDB(ByVal serialNoStr As String, ByVal fileName As String)
         Dim ExportOleDB As OleDbCon = Nothing
@@ -243,6 +243,7 @@ Partial Public Class frmConfig
 
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message + vbCrLf + ex.StackTrace)
+            Throw ex
         Finally
             If ExportOleDB IsNot Nothing Then ExportOleDB.Disconnect()
             If StationOleDB IsNot Nothing Then StationOleDB.Disconnect()

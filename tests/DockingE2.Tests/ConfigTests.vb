@@ -306,7 +306,44 @@ Public Class ConfigTests
         Assert.Equal(New String() {Msg("Message055") & vbCrLf & Msg("Message008")}, m_Shown.ToArray())
         Assert.Equal(2, LogTestEnv.Count("SELECT COUNT(*) FROM IDS"))
         Assert.Equal(8, LogTestEnv.Count("SELECT COUNT(*) FROM LOG_HEAD"))
+
+        ' OK imports it again: the file's latest calibration row replaces the one here, and the
+        ' file keeps its own.
+        Assert.Equal(0, CInt(CallPrivate(frm, "ImportDataFromMDB", exported)))
+        Assert.Equal(1, LogTestEnv.Count("SELECT COUNT(*) FROM CLATESTHIST WHERE SERIALNO = ?", SERIAL))
+        Dim file As New OleDbCon(exported, "", 1000, 10)
+        Assert.Equal(1, CInt(file.SelectSqlScalar("SELECT COUNT(*) FROM CLATESTHIST WHERE SERIALNO = ?", SERIAL)))
+        file.Disconnect()
         m_Guard.AssertNone()
+    End Sub
+
+    <Fact>
+    Public Sub ExportWithRemove_WhenTheExportFails_KeepsTheDevice()
+        AddDevice(1, SERIAL, 1, 1)
+        Dim trend As String = FileOf(g_Setting.DataLocation, SERIAL, FOLDER, "IV0001")
+        IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(trend))
+        IO.File.WriteAllBytes(trend, New Byte() {1, 2, 3})
+        Dim exported As String = IO.Path.Combine(IO.Path.GetDirectoryName(g_Setting.DataLocation), "Export.mdb")
+
+        Dim frm As New frmConfig
+        m_Dialogs.Add(frm)
+        frm.Show()
+        Application.DoEvents()
+        frm.tabOption.SelectedTab = frm.tpgDatabase
+        Application.DoEvents()
+        frm.rboMDB.Checked = True
+        frm.chkRemove.Checked = True
+        frm.lvwDevice.Items(0).Selected = True
+        ' The trend file is in use, so the folder copy at the end of the export fails.
+        Using inUse As New IO.FileStream(trend, IO.FileMode.Open, IO.FileAccess.ReadWrite, IO.FileShare.None)
+            StartWork(frm, exported, False)
+        End Using
+        Assert.Equal(New String() {Msg("Message000")}, m_Shown.ToArray())
+        Assert.Equal(1, LogTestEnv.Count("SELECT COUNT(*) FROM IDS WHERE SERIALNO = ?", SERIAL))
+        Assert.Equal(4, LogTestEnv.Count("SELECT COUNT(*) FROM LOG_HEAD WHERE SERIALNO = ?", SERIAL))
+        Assert.True(IO.File.Exists(trend))
+        Assert.Equal(1, frm.lvwDevice.Items.Count)
+        frm.Close()
     End Sub
 
 #End Region
